@@ -1,0 +1,57 @@
+Partial Class MainWindow
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents totalFrzUpCountLabel As System.Windows.Forms.Label
+    Friend WithEvents totalFrzCountLabel As System.Windows.Forms.Label
+    Friend WithEvents totalFreezeUpperLabel As System.Windows.Forms.Label
+    Friend WithEvents popupAutoHRBoxTubingMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents toolSwichBranch As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents toolToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents resultC1TabPage2 As C1.Win.C1Command.C1DockingTabPage
+    Friend WithEvents DiamJudgePanel2 As System.Windows.Forms.Panel
+    Friend WithEvents totalFrzUpCountLabel2 As System.Windows.Forms.Label
+    Friend WithEvents totalFrzCountLabel2 As System.Windows.Forms.Label
+    Friend WithEvents totalFreezeUpperLabel2 As System.Windows.Forms.Label
+    Friend WithEvents totalFreezeLabel2 As System.Windows.Forms.Label
+    Friend WithEvents AddOilCountLabel2 As System.Windows.Forms.Label
+    Friend WithEvents AddOliLabel2 As System.Windows.Forms.Label
+    Friend WithEvents FreezeOliLabel2 As System.Windows.Forms.Label
+    Friend WithEvents DiamJudgeLabel2 As System.Windows.Forms.Label
+    Friend WithEvents OutJudgePictureBox2 As System.Windows.Forms.PictureBox
+    Friend WithEvents OutOfJudgePipeLabel2 As System.Windows.Forms.Label
+    Friend WithEvents JudgeOutPipeCountLabel2 As System.Windows.Forms.Label
+    Friend WithEvents RenewalListView2 As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader7 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader8 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader9 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader10 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader11 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents tubeListView2 As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader12 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader13 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader14 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader15 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader16 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents tubingLengthCheckPictureBox2 As System.Windows.Forms.PictureBox
+    Friend WithEvents branchC1TabPage2 As C1.Win.C1Command.C1DockingTabPage
+    Friend WithEvents jointListView2 As System.Windows.Forms.ListView
+    Friend WithEvents ColumnHeader17 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents ColumnHeader18 As System.Windows.Forms.ColumnHeader
+    Friend WithEvents toolPipingLengthCheckButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolPipingLengthCheckMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TempToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tempFloorManagerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents editSystemAddCaptureToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents helpCheckUpdateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents helpToolStripSeparator As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ShowTubingSystemInfoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents editInputFreeAngleLineMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Private WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents editFloorManagerMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents editRoomManagerMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents zoomAllToolStripButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents zoomInToolStripButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents zoomOutToolStripButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents zoomSystemToolStripButton As System.Windows.Forms.ToolStripButton
+End Class
