@@ -10,7 +10,7 @@ Imports Belnedex.DrawingObjects.Utilities
 ''' </summary>
 <Serializable()> _
 Public Class SdoLayer
-    Inherits Belnedex.DrawingObjects.BaseCollections.DataCountKeyObjectItemBase(Of Belnedex.DrawingObjects.SdoLayerCollection, Belnedex.DrawingObjects.SdoLayer)
+    Inherits Belnedex.BaseCollections.DataCountKeyObjectItemBase(Of Belnedex.DrawingObjects.SdoLayerCollection, Belnedex.DrawingObjects.SdoLayer)
 
     Public GroupName As String = "グループ1"
 
@@ -99,7 +99,7 @@ Public Class SdoLayer
         End Get
     End Property
 
-    Public Overrides Sub LoadXml(ByVal parent As System.Xml.XmlElement, ByVal args As SdoReadXmlIOArgs)
+    Public Overrides Sub LoadXml(ByVal parent As System.Xml.XmlElement, ByVal args As Belnedex.BaseCollections.XmlIOArgs)
         MyBase.LoadXml(parent, args)
         ' Tag is neither read here nor written by WriteXmlAttribute, so it does not survive a
         ' save and load.
@@ -114,7 +114,7 @@ Public Class SdoLayer
         Me.OwnerData = XmlTools.GetAttributeValueInteger(parent, "OwnerData")
     End Sub
 
-    Public Overrides Sub WriteXmlAttribute(ByVal writer As System.Xml.XmlWriter, ByVal args As SdoWriteXmlIOArgs)
+    Public Overrides Sub WriteXmlAttribute(ByVal writer As System.Xml.XmlWriter, ByVal args As Belnedex.BaseCollections.XmlIOArgs)
         MyBase.WriteXmlAttribute(writer, args)
         XmlTools.WriteAttribute(writer, "GroupName", Me.GroupName)
         XmlTools.WriteAttribute(writer, "Visible", Me.Visible, True)

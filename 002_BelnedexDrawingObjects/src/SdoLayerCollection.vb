@@ -2,7 +2,7 @@ Imports System.Drawing
 
 <Serializable()> _
 Public Class SdoLayerCollection
-    Inherits Belnedex.DrawingObjects.BaseCollections.DataCountKeyCollectionBase(Of SdoLayerCollection, SdoLayer)
+    Inherits Belnedex.BaseCollections.DataCountKeyCollectionBase(Of SdoLayerCollection, SdoLayer)
 
     Public Const NoneKey As Integer = -1
     Public Const GeneralKey As Integer = 0
@@ -91,12 +91,12 @@ Public Class SdoLayerCollection
     ''' <summary>
     ''' アイテムを削除します。
     ''' </summary>
-    Public Overrides Sub Remove(ByVal item As SdoLayer)
+    Public Overrides Function Remove(ByVal item As SdoLayer) As Boolean
         ' Same rule for a single layer. Removing a layer that is not selected leaves the
         ' selection unchanged.
         _selectedItems.Remove(item)
-        MyBase.Remove(item)
-    End Sub
+        Return MyBase.Remove(item)
+    End Function
 
 
 #End Region

@@ -1,7 +1,7 @@
 Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Xml
-Imports Belnedex.DrawingObjects.BaseCollections
+Imports Belnedex.BaseCollections
 <Serializable()> _
 Public Class SdoLineTipPointStyle
     Inherits DataCountKeyObjectItemBase(Of SdoLineTipPointStyleCollection, SdoLineTipPointStyle)

@@ -3,7 +3,6 @@ Imports System.Windows.Forms
 
 Partial Public NotInheritable Class SdoPage
     Implements System.IDisposable
-    Private Property _shapes() As SdoShapeCollection
 
     Public Delegate Sub ActionMouseSelectionDelegate(ByVal e As MouseEventArgs)
 

@@ -267,13 +267,6 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
     '''<summary>附加的BackgroundPage</summary>
     <NonSerialized> Private _backgroundPage As SdoPage
 
-    '设置或获取Active Layer,Active Layer可以通过mouse click选择.需要Active Layer时用LayerKey,不需要时用-1.
-    '当作为显示用时，不Active的值是-1 显示用时，可以用自己的Layer的text，当做active标记
-    <NonSerialized> Private _activeLayerKey As Integer
-
-    '''<summary>Region找Shape所在的FindLayerKeyString,"All"或"LayerKey,LayerKey,LayerKey..."</summary>
-    <NonSerialized> Private _activeRegionFindLayerKeys As List(Of Integer)
-
     '选择集
     <NonSerialized> Private _selection As SdoShapeSelection
 

@@ -1,5 +1,5 @@
 Imports System.Drawing
-Imports Belnedex.DrawingObjects.BaseCollections
+Imports Belnedex.BaseCollections
 
 ''' --------------------------------------------------
 ''' <summary>

@@ -935,7 +935,7 @@ End Class
 '----------------------------------------------------------------------------------------------------------------------
 '----------------------------------------------------------------------------------------------------------------------
 <Serializable()> Public Class SdoShapeTypeItem
-    Inherits Belnedex.DrawingObjects.BaseCollections.DataFixedKeyObjectItemBase(Of _
+    Inherits Belnedex.BaseCollections.DataFixedKeyObjectItemBase(Of _
         SdoShapeTypeItemCollection, _
         SdoShapeTypes, _
         SdoShapeTypeItem)
@@ -948,7 +948,7 @@ End Class
 End Class
 
 <Serializable()> Public Class SdoShapeTypeItemCollection
-    Inherits Belnedex.DrawingObjects.BaseCollections.DataFixedKeyCollectionBase(Of _
+    Inherits Belnedex.BaseCollections.DataFixedKeyCollectionBase(Of _
         SdoShapeTypeItemCollection, _
         SdoShapeTypes, _
         SdoShapeTypeItem)

@@ -45,7 +45,7 @@ Public Class SdoWriteXmlIOArgs
 End Class
 
 Public MustInherit Class SdoXmlIOArgs
-    Public ReadOnly FolderPath As String = Nothing
+    Inherits Belnedex.BaseCollections.XmlIOArgs
     Public ReadOnly DataSubFolderPath As String = Nothing '相対的なSub Objectの読み込みの基点となるFolder
     ''' <summary>
     ''' Writable so that readers and writers can flag a failure while the arguments are passed
@@ -53,7 +53,7 @@ Public MustInherit Class SdoXmlIOArgs
     ''' </summary>
     Public HasError As Boolean = False
     Public Sub New(ByVal baseFolderPath As String, ByVal dataSubFolderName As String)
-        FolderPath = baseFolderPath
+        MyBase.New(baseFolderPath)
         ' Only Nothing is replaced with the default. An empty string is passed on to
         ' Path.Combine unchanged.
         If dataSubFolderName Is Nothing Then
