@@ -33,7 +33,7 @@ Public Class ObjectCreator_JP
 
     Public Overrides Function CreateTextExportTotalTable(ByVal root As Root, ByVal filePath As String) As TextExportObjects.TextExportTotalTable
         ' Global makes the nested Lorvolin.Lorvolin path resolve from the root namespace.
-        Return New Global.Lorvolin.Lorvolin.TextExportObjects.TextExportTotalTable_JP(root, filePath)
+        Return New Global.Lorvolin.TextExportObjects.TextExportTotalTable_JP(root, filePath)
     End Function
 
     '管路材 集計表の出力

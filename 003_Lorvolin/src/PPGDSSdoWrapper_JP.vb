@@ -446,7 +446,7 @@ Public Class PPGDSSdoWrapper_JP
                                         If ou.Master IsNot Nothing Then
                                             ' In ESPP mode, a line with the system's set model
                                             ' number comes first.
-                                            If _root.ApplicationMode = Root.ApplicationModeKeys.ESPP Then
+                                            If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                                                 If _activeSystem.SetOutdoorUnit IsNot Nothing Then
                                                     Modelname = "セット品番 : " & _activeSystem.SetOutdoorUnit.ModelName & vbCrLf
                                                 Else

@@ -9,7 +9,7 @@ Public Class Root_JP
         ' The mode is always Heavy for this edition. The text export writes its per-system totals
         ' block above the tube list only in Heavy mode, so changing the mode here changes the
         ' exported table.
-        MyBase.New(args, Root.ApplicationModeKeys.Heavy)
+        MyBase.New(args, Root.ApplicationModeKeys.国内)
     End Sub
 
     ''' <summary>

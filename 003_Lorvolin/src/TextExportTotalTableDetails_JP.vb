@@ -36,7 +36,7 @@ Friend Class TextExportTotalTableDetails_JP
         _row = 3
         'TotalResult表示
         Dim totalResults As Dictionary(Of Integer, totalResultInfo) = New Dictionary(Of Integer, totalResultInfo)
-        If _root.ApplicationMode = Root.ApplicationModeKeys.Heavy Then
+        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
             For tsCnt As Integer = 0 To _ulm.TubingSystems.Count - 1
                 Dim ts As TubingSystem = _ulm.TubingSystems.Values(tsCnt)
 

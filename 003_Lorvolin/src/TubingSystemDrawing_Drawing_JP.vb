@@ -245,7 +245,7 @@ Public Class TubingSystemDrawing_Drawing_JP
         Dim bAsMainTube As Boolean = False
 
         Select Case Me._root.ApplicationMode
-          Case Root.ApplicationModeKeys.Renewal
+          Case Root.ApplicationModeKeys.国内
             ' In Renewal mode a branch is sized from outdoor capacity only when it has more than
             ' one OU and its inlet tube comes straight from an OU. It also qualifies when the
             ' inlet comes from another OU-connected branch, which covers branches chained in
@@ -264,7 +264,7 @@ Public Class TubingSystemDrawing_Drawing_JP
             End If
 
           ' In HeatPump mode any OU-connected branch counts, provided there is more than one OU.
-          Case Root.ApplicationModeKeys.HeatPump
+          Case Root.ApplicationModeKeys.海外版
             If Me._tubingSystem.OutdoorUnits.Count > 1 Then
               bAsMainTube = br.IsConnectOutdoorUnit
             End If

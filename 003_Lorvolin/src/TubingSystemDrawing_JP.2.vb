@@ -26,7 +26,7 @@ Partial Public Class TubingSystemDrawing_JP
         ' means no marking in either mode.
         Dim BPSShapeAdditional = False
         Select Case Me._root.ApplicationMode
-            Case Root.ApplicationModeKeys.LatestMode
+            Case Root.ApplicationModeKeys.国内
                 If Me._tubingSystem.OutdoorUnitDivision IsNot Nothing Then
                     If Me._tubingSystem.OutdoorUnitDivision.Type = EnergyTypes.HeatPump Then
                         If Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorGroupKeys.GroupKey500 OrElse Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorGroupKeys.GroupKey550 Then
@@ -36,7 +36,7 @@ Partial Public Class TubingSystemDrawing_JP
                         BPSShapeAdditional = Me._tubingSystem.OutdoorUnits.Count > 1
                     End If
                 End If
-            Case Root.ApplicationModeKeys.PluralOutdoorOneBpsMode
+            Case Root.ApplicationModeKeys.海外版
                 BPSShapeAdditional = (Me._tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso Me._tubingSystem.OutdoorUnitDivision.Type <> EnergyTypes.HeatPump) And Me._tubingSystem.OutdoorUnits.Count > 1
         End Select
         If BPSShapeAdditional Then
@@ -45,7 +45,7 @@ Partial Public Class TubingSystemDrawing_JP
             If Me._tubingSystem.OutdoorUnits.Typical.MasterDivision IsNot Nothing Then
                 If Me._tubingSystem.OutdoorUnits.Typical.MasterDivision.BalancePipeSize.Length > 0 Then
                     Dim normal As Boolean = False
-                    If Me._root.ApplicationMode = Root.ApplicationModeKeys.LatestMode Then
+                    If Me._root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                         ' In LatestMode BPSShapeAdditional can only be true when
                         ' OutdoorUnitDivision is not Nothing, so it is read here without a
                         ' check.

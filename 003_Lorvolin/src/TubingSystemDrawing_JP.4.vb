@@ -345,7 +345,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                 Else
                     Select Case Me._root.ApplicationMode
-                        Case Root.ApplicationModeKeys.Replacement
+                        Case Root.ApplicationModeKeys.国内
                             ' In replacement mode the model is split over two lines just
                             ' before its first hyphen or digit. Example: "AB-12" has index 2
                             ' and becomes "AB" / "-12". When the text starts with such a
@@ -359,7 +359,7 @@ Partial Public Class TubingSystemDrawing_JP
                                 ModelText = ModelText & vbCrLf
                                 ModelText = ModelText & IDU.Master.Text
                             End If
-                        Case Root.ApplicationModeKeys.Addition
+                        Case Root.ApplicationModeKeys.海外版
                             ModelText = ModelText & vbCrLf
                             ModelText = ModelText & IDU.Master.Text
 
@@ -827,7 +827,7 @@ Partial Public Class TubingSystemDrawing_JP
         Next
 
         'クリーンレス配管キットの追加
-        If Me._root.ApplicationMode = Root.ApplicationModeKeys.Replacement Then
+        If Me._root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
             ' Cleanless kits are labelled only in replacement mode. The text is created at the
             ' pin and then re-pinned 25 left and 20 lower in Y, anchored at its left bottom
             ' corner.
@@ -1258,7 +1258,7 @@ Partial Public Class TubingSystemDrawing_JP
                     ' that indoor unit, a set outdoor unit and one of the listed unit sizes.
                     ' pairCounterConection marks outdoor-side tubes of group 610 systems with
                     ' more than one outdoor unit.
-                    If Me._root.ApplicationMode = Root.ApplicationModeKeys.Replacement Then
+                    If Me._root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                         ' GroupNumber_600 = 室内機1台
                         If Me._tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso Me._tubingSystem.IndoorUnits.Count = 1 Then
                             If Me._tubingSystem.GroupKey = 600 OrElse Me._tubingSystem.GroupKey = 610 Then

@@ -260,7 +260,7 @@ Partial Public Class TubingSystemDrawing_JP
             Dim totalCapacity As Double = 0.0
             Dim flg As Boolean = False
             Select Case _root.ApplicationMode
-                Case Root.ApplicationModeKeys.SizeBuilder
+                Case Root.ApplicationModeKeys.国内
                     ' In SizeBuilder, flg needs more than one outdoor unit. The branch's inlet
                     ' tube must come straight from an outdoor unit or from another branch
                     ' connected to an outdoor unit.
@@ -281,7 +281,7 @@ Partial Public Class TubingSystemDrawing_JP
                     End If
                 ' In MultiOutdoor, any branch connected to an outdoor unit counts once there is
                 ' more than one outdoor unit. Other application modes always use indoor capacity.
-                Case Root.ApplicationModeKeys.MultiOutdoor
+                Case Root.ApplicationModeKeys.海外版
                     If _tubingSystem.OutdoorUnits.Count > 1 Then
                         flg = Branch1.IsConnectOutdoorUnit
                     End If

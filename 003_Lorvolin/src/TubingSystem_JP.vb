@@ -27,7 +27,7 @@ Public Class TubingSystem_JP
 
         _lengthCheckItems.Clear()
 
-        If _root.ApplicationMode = Root.ApplicationModeKeys.Equipment1600 Then
+        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso IsUXEquipment1600 Then
             _eqLengthCheckItems2.Clear()
         End If
 
@@ -702,7 +702,7 @@ Public Class TubingSystem_JP
                         End If
                     Case TubingLengthCheckItemKeys.Main_safetyshut17
                         '安全シャットオフ弁 から 室内機 までのチューブ長
-                        If _root.ApplicationMode = Root.ApplicationModeKeys.Equipment1600 Then
+                        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso IsUXEquipment1600 Then
                             Dim svLen As Decimal = 0D
                             For Each indoorUnit As IndoorUnit In Me.IndoorUnits
                                 Dim obj As Object = Nothing
@@ -1110,7 +1110,7 @@ Public Class TubingSystem_JP
 
         ' The per-unit additions come after the non-fill zeroing, so they still apply when the
         ' tubes are short.
-        If _root.ApplicationMode = Root.ApplicationModeKeys.Equipment Then
+        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
             For Each outdoorUnit As OutdoorUnit In _outdoorUnits
                 If Not outdoorUnit.Master Is Nothing AndAlso outdoorUnit.Master.AddChargePerUnit > 0 Then
                     addLen += outdoorUnit.Master.AddChargePerUnit
@@ -1124,13 +1124,13 @@ Public Class TubingSystem_JP
                     addLen += outdoorUnit.Master.AdditionalChargeEveryOutdoorUnit
                 End If
 
-                If _root.ApplicationMode = Root.ApplicationModeKeys.Equipment1600 AndAlso outdoorUnit.Master.AddRefrigerant > 0 Then
+                If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso IsUXEquipment1600 AndAlso outdoorUnit.Master.AddRefrigerant > 0 Then
                     addLen += outdoorUnit.Master.AddRefrigerant
                 End If
             End If
         Next
 
-        If _root.ApplicationMode = Root.ApplicationModeKeys.Equipment1600 Then
+        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso IsUXEquipment1600 Then
             Select Case OutdoorUnitDivision.GroupKey
                 Case OutdoorUnitGroupKeys.CS0B075, OutdoorUnitGroupKeys.Old76, OutdoorUnitGroupKeys.CS0B077 _
                 , OutdoorUnitGroupKeys.CD0B083, OutdoorUnitGroupKeys.CD0B084 _
@@ -1451,7 +1451,7 @@ Public Class TubingSystem_JP
         Else
             If OutdoorUnits.Typical.Master.IsValidChargelessRerigerant Then
 
-                If _root.ApplicationMode = Root.ApplicationModeKeys.Equipment1600 Then
+                If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso IsUXEquipment1600 Then
                     ' The chargeless amount depends on the indoor unit count: 1 uses the
                     ' single value, 2 the twin value, and 3 or more the over-triple value.
                     Select Case IndoorUnits.Count

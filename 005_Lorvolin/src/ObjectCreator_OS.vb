@@ -5,7 +5,7 @@ Imports Lorvolin.PrintObjects
 ''' OS用ObjectCreatorオブジェクトクラス
 ''' </summary>
 Public Class ObjectCreator_OS
-    Inherits Global.ObjectCreator
+    Inherits ObjectCreator
 
     ''' <summary>
     ''' Accepts only a Root_OS, so this creator is built for the OS product line's root alone.

@@ -277,7 +277,7 @@ Public Class TubingSystemDrawing_Drawing_OS
             Dim isTopConnection As Boolean = False
 
             Select Case _root.ApplicationMode
-                Case Root.ApplicationModeKeys.AirCon
+                Case Root.ApplicationModeKeys.国内
                     ' In AirCon mode, a branch counts as top-side only with several outdoor
                     ' units. Its input tube must also come from an outdoor unit or from a
                     ' branch connected to one.
@@ -295,7 +295,7 @@ Public Class TubingSystemDrawing_Drawing_OS
                         End If
                     End If
 
-                Case Root.ApplicationModeKeys.OutdoorSub
+                Case Root.ApplicationModeKeys.海外版
                     If _tubingSystem.OutdoorUnits.Count > 1 Then
                         isTopConnection = branchItem.IsConnectOutdoorUnit
                     End If

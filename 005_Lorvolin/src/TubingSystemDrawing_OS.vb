@@ -1873,7 +1873,7 @@ Public Class TubingSystemDrawing_OS
 
         ' These counters refresh only in VRF mode with the pipe diameter check group. They run
         ' after all size texts have been placed in this call.
-        If _root.ApplicationMode = Root.ApplicationModeKeys.VRF Then
+        If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
             If _tubingSystem.OutdoorUnitDivision IsNot Nothing Then
                 If _tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.VRF_PipeDiameterCheck Then
                     _root.MainWindow.PipseDiamJudgeCountRefresh(_tubingSystem.TubingSizeErrorCount)

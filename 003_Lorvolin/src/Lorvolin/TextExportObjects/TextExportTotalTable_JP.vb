@@ -1,4 +1,4 @@
-Namespace Lorvolin.TextExportObjects
+Namespace TextExportObjects
 Friend Class TextExportTotalTable_JP
     Inherits Global.Lorvolin.TextExportObjects.TextExportTotalTable
 
