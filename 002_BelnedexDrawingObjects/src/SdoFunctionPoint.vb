@@ -62,6 +62,9 @@ Partial Public Class SdoFunctionPoint
     Public Sub New(ByVal parent As XmlElement)
         Me.LoadXml(parent)
     End Sub
+    Public Sub New(ByVal source As SdoFunctionPoint)
+        Me.Import(source)
+    End Sub
     Public Sub New(ByVal bytes() As Byte, ByRef startIndex As Int32)
         Me.FromBytes(bytes, startIndex)
     End Sub

@@ -506,7 +506,7 @@ Public Class SdoLayerCollection
     ''' Both the text and the background flag must match, so the same text can name one
     ''' background layer and one ordinary layer. Returns the first match or Nothing.
     ''' </summary>
-    Public Function ItemOfText(ByVal text As String, ByVal background As Boolean) As SdoLayer
+    Public Overloads Function ItemOfText(ByVal text As String, ByVal background As Boolean) As SdoLayer
         Dim retLayer As SdoLayer = Nothing
 
         For Each l As SdoLayer In Me

@@ -118,7 +118,7 @@ Public Class SdoLineShape
     ''' <param name="vertexes">頂点コレクション</param>
     ''' <param name="vertexeIndex">頂点インデックス</param>
     ''' <param name="newPoint">新しい座標</param>
-    Public Shared Sub MoveVertexePoint(ByVal vertexes As SdoPointCollection, ByVal vertexeIndex As Integer, ByVal newPoint As SdoPoint)
+    Public Overloads Shared Sub MoveVertexePoint(ByVal vertexes As SdoPointCollection, ByVal vertexeIndex As Integer, ByVal newPoint As SdoPoint)
         ' An out-of-range index is ignored without raising an error.
         If vertexeIndex >= 0 AndAlso vertexeIndex < vertexes.Count Then
             ' If the target equals the current point, the collection is left alone; otherwise a
@@ -149,7 +149,7 @@ Public Class SdoLineShape
         Dim region As SdoRectRegion = GetRectRegion(True)
         Dim points As SdoPointCollection
 
-        If LineDraw() Then
+        If LineDraw Then
             points = WorkDatas
 
             '  始点側

@@ -186,12 +186,12 @@ Partial Public NotInheritable Class SdoPage
                                     Case SdoShapeEditHandleTypes.始点
                                         Select Case _mouseDownShape.ShapeType
                                             Case SdoShapeTypes.線分, SdoShapeTypes.ポリライン
-                                                .SearchPrevPoint = _mouseDownShape.WorkDatas(1)
+                                                .SearchPrevPoint = _mouseDownShape.WorkDatas.Item(1)
                                         End Select
                                     Case SdoShapeEditHandleTypes.終点
                                         Select Case _mouseDownShape.ShapeType
                                             Case SdoShapeTypes.線分, SdoShapeTypes.ポリライン
-                                                .SearchPrevPoint = _mouseDownShape.WorkDatas(_mouseDownShape.WorkDatas.Count - 2)
+                                                .SearchPrevPoint = _mouseDownShape.WorkDatas.Item(_mouseDownShape.WorkDatas.Count - 2)
                                         End Select
                                 End Select
 

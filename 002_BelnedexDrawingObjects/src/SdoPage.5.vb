@@ -185,6 +185,7 @@ Partial Public NotInheritable Class SdoPage
             End If
         End Set
     End Property
+    Private _IsHandScrollEnabled As Boolean = True
     Public Property IsHandScrollEnabled As Boolean
         Get
             Return _IsHandScrollEnabled

@@ -86,7 +86,7 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
 
 #Region "@Paper Vars"
 
-    <NonSerialized> Private _paper As SdoPaper
+    <NonSerialized> Private _paper As SdoPaper = SdoConstants.Papers(SdoPaperKeys.Unknown)
 
     ''' <summary>
     ''' This is the only paper setting that is serialized. The other paper fields below are not

@@ -8,7 +8,7 @@ Public Class SdoRegionDivideLine
     Private _point1 As SdoPoint
     Private _invalid1 As Boolean
 
-    Default Public Property Point(ByVal index As Integer) As SdoPoint
+    Default Public Property Item(ByVal index As Integer) As SdoPoint
         Get
             ' Index 0 selects the first point. Any other index, including negative values,
             ' selects the second.
@@ -89,7 +89,7 @@ Public Class SdoRegionDivideLinePosition
         Get
             ' Reads through to the shared divide line, so a later change to that line's point
             ' shows here.
-            Return Me.DivideLine.Point(Me.PointIndex)
+            Return Me.DivideLine(Me.PointIndex)
         End Get
     End Property
 

@@ -126,7 +126,7 @@ Public Class SdoRightAnglePolylineShape
     ''' <param name="vertexeIndex">頂点インデックス</param>
     ''' <param name="newPoint">新しい座標</param>
     ''' <remarks>直角ポリラインは終点指定後、頂点が３点以上になると編集地点から２点が直交していなければならない。</remarks>
-    Public Shared Sub MoveVertexePoint(ByVal vertexes As SdoPointCollection, ByVal vertexeIndex As Integer, ByVal newPoint As SdoPoint)
+    Public Overloads Shared Sub MoveVertexePoint(ByVal vertexes As SdoPointCollection, ByVal vertexeIndex As Integer, ByVal newPoint As SdoPoint)
         ' The orientation of the first and last segment is taken before any change (True means
         ' same X, a vertical segment) so repairs at the ends keep it.
         Dim sideStartX As Boolean = vertexes.Item(0).IdenticalX(vertexes.Item(1).X)

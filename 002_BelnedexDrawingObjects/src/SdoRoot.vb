@@ -11,6 +11,8 @@ Public Class SdoRoot
     ''' </summary>
     Public Shared IsImageDraggingFullView As Boolean = True
 
+    Public OperationMode As SdoOperationModes = SdoOperationModes.Draw
+
     ''' <summary>
     ''' 線分先端点スタイルのコレクション データ用変数
     ''' </summary>

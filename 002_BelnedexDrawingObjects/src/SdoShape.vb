@@ -595,11 +595,11 @@ Public MustInherit Class SdoShape
                         ' two, so each decoration follows the direction of its end segment.
                         If .LineStartTipPointStyleInfo.LineTipPointStyle IsNot Nothing Then
                             '始点の装飾の描く
-                            .LineStartTipPointStyleInfo.Draw(d, penInfo.Pen, .LineWidth, .WorkDatas(0), .WorkDatas(1))
+                            .LineStartTipPointStyleInfo.Draw(d, penInfo.Pen, .LineWidth, .WorkDatas.Item(0), .WorkDatas.Item(1))
                         End If
                         If .LineEndTipPointStyleInfo.LineTipPointStyle IsNot Nothing Then
                             '終点の装飾の描く
-                            .LineEndTipPointStyleInfo.Draw(d, penInfo.Pen, .LineWidth, .WorkDatas(.WorkDatas.Count - 1), .WorkDatas(.WorkDatas.Count - 2))
+                            .LineEndTipPointStyleInfo.Draw(d, penInfo.Pen, .LineWidth, .WorkDatas.Item(.WorkDatas.Count - 1), .WorkDatas.Item(.WorkDatas.Count - 2))
                         End If
                     Else
                         If lineWidthEdgeDraw = True Then
@@ -608,7 +608,7 @@ Public MustInherit Class SdoShape
                             device.DrawPolygon(penInfo.Pen, polygonRgn)
                         Else
                             '閉じていてグラフィックス実装の関数の属性:True
-                            If .WorkDatas(0).Identical(.WorkDatas(.WorkDatas.Count - 1)) = True Then
+                            If .WorkDatas.Item(0).Identical(.WorkDatas.Item(.WorkDatas.Count - 1)) = True Then
                                 '最初と最後が同一の場合は、そのまま線を描く
                                 device.DrawLines(penInfo.Pen, .WorkDatas)
                             Else

@@ -1138,7 +1138,7 @@ Public Class SdoShapeCollection
             ' Caches GetZOrderPosition, which scans the whole list on every call.
             Dim shapeIndexes As New Dictionary(Of Integer, Integer)
             Dim isFind As Boolean = True
-            Dim vertexesLines As List(Of SdoLine) = vertexes.ToLineList
+            Dim vertexesLines As List(Of SdoLine) = vertexes.ToPolygonLineList
             For Each shp As SdoShape In lst
                 '外枠領域
                 For Each skl As SdoLine In shp.WorkDatas.ToLineList(shp.Closed)
@@ -1164,7 +1164,7 @@ Public Class SdoShapeCollection
                 For Each shp As SdoShape In lst
                     For Each skl As SdoLine In shp.WorkDatas.ToLineList(shp.Closed)
                         For ci As Integer = 0 To vertexesChildCount - 1
-                            For Each ckl As SdoLine In vertexesChilds(ci).ToLineList
+                            For Each ckl As SdoLine In vertexesChilds(ci).ToPolygonLineList
                                 If SdoTools.LineOverlap(ckl.P1, ckl.P2, skl.P1, skl.P2) Then
                                     If Not shapeIndexes.ContainsKey(shp.Key) Then
                                         shapeIndexes.Add(shp.Key, Me.GetZOrderPosition(shp))

@@ -129,6 +129,12 @@ Imports System.Drawing
         End Get
     End Property
 
+    Public ReadOnly Property Item(ByVal index As Integer) As SdoShape
+        Get
+            Return _items(index)
+        End Get
+    End Property
+
     Public ReadOnly Property ItemOfShape(ByVal shape As SdoShape) As SdoShape
         Get
             ' Throws KeyNotFoundException when the shape is not selected. Check Contains
@@ -909,7 +915,7 @@ Rtn:
                 For Each childShape As SdoShape In childShapes
                     ' A child whose ParentAsync is True but that is not yet selected is
                     ' collected. It is added after the loop, so _items does not grow mid-scan.
-                    If childShape.ParentAsync() AndAlso Not _items.Contains(childShape) Then
+                    If childShape.ParentAsync AndAlso Not _items.Contains(childShape) Then
                         addSelectionShape.Add(childShape)
                     End If
                 Next

@@ -45,7 +45,7 @@ Public Class SdoSplineShape
             Dim ps(Me.Vertexes.Count + 1) As SdoPoint
             'コント0 + 頂点 + コント1
             For n As Integer = 0 To Me.Vertexes.Count - 1
-                ps(n + 1) = Me.Vertexes.Item.Item(n)
+                ps(n + 1) = Me.Vertexes.Item(n)
             Next
             '移動対象のインデックス
             Dim psIndex As Integer = 0
@@ -106,7 +106,7 @@ Public Class SdoSplineShape
                 '曲線描画パラメータの作成
                 Dim ps(Me.Vertexes.Count + 1) As SdoPoint
                 For i As Integer = 1 To Me.Vertexes.Count
-                    ps(i) = New SdoPoint(Me.Vertexes.Item.Item(i - 1).X, Me.Vertexes.Item.Item(i - 1).Y)
+                    ps(i) = New SdoPoint(Me.Vertexes.Item(i - 1).X, Me.Vertexes.Item(i - 1).Y)
                 Next
                 ps(0) = ps(1)
                 ' ps(Count) is the last vertex, the same slot as ps(Length - 2).
@@ -126,7 +126,7 @@ Public Class SdoSplineShape
             Case Else
                 '直線表示
                 For i As Integer = 0 To Me.Vertexes.Count - 1
-                    Me.WorkDatas.Add(Me.Vertexes.Item.Item(i).X, Me.Vertexes.Item.Item(i).Y)
+                    Me.WorkDatas.Add(Me.Vertexes.Item(i).X, Me.Vertexes.Item(i).Y)
                 Next
         End Select
         '複数点(ポリライン)の連続する同一点を削除するなど最適化する

@@ -285,7 +285,7 @@ Public Class AppConfig
             '-----------------------------------------------------------
             _flags = New SortedList(Of SystemDiagramSectionKeys, Boolean)
 
-            For key As SystemDiagramSectionKeys = SystemDiagramSectionKeys.min To SystemDiagramSectionKeys.max
+            For key As SystemDiagramSectionKeys = SystemDiagramSectionKeys.First To SystemDiagramSectionKeys.Last
                 ' All keys from min to max are added as True. This lets the getters use Item
                 ' without a missing-key error, and it supplies the default that
                 ' GetSystemDiagramSectionSettings falls back to.

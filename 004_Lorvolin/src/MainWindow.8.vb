@@ -551,7 +551,7 @@ Partial Public Class MainWindow
     Private Sub selectDefaultRegionForNewProjects()
         If (Me._root.ApplicationMode = Root.ApplicationModeKeys.海外版) Then
             '設定時に必ず一度選ばすために、起動時毎回下で照会をかける
-            If (CInt(Me._root.AppConfig.DefaultRegionForNewProjects) = CInt(RegionKeys.規定なし)) Then
+            If (CInt(Me._root.AppConfig.DefaultRegionForNewProjects) = CInt(RegionKeys.None)) Then
                 Dim setting As RegionSetting = New RegionSetting(Me._root)
                 setting.ShowDialog(Me)
             End If

@@ -29,6 +29,9 @@ Public Class ObjectCreator
     Public Overridable Function CreateTube(ByVal ownerCollection As DocumentObjects.Tubes, ByVal key As Integer) As DocumentObjects.Tube
         Return New DocumentObjects.Tube(ownerCollection, key)
     End Function
+    Public Function CreateTube(ByVal ownerCollection As DocumentObjects.Tubes) As DocumentObjects.Tube
+        Return CreateTube(ownerCollection, 0)
+    End Function
 
     Public Overridable Function CreateTubingSystem(ByVal ownerCollection As DocumentObjects.TubingSystems, ByVal key As Integer, ByVal drawingMode As DocumentObjects.DrawingModeKeys) As DocumentObjects.TubingSystem
         Return New DocumentObjects.TubingSystem(ownerCollection, key, drawingMode, "")

@@ -21,56 +21,6 @@ Partial Public Class PPGDSSdoWrapper
     Inherits SdoWrapperBase
 
 
-#Region " フィールド"
-
-    Protected _gpLabel As Label       ' ガス
-
-    Protected _lpLabel As Label       ' 液
-
-    Protected _xLabel As Label        ' [x]
-
-    Protected _machLabel As Label        ' [正規]
-
-    Protected _preSizeLabel As Label        ' [正規]
-
-    Protected _comboChg As Boolean
-
-    Protected _normalLineColor As Color
-
-    Protected _selectLineColor As Color
-    Protected _afterScroll As Boolean
-
-
-    Protected _dsLabel As Label
-
-    '配管径入力のFloatingWindowに使う画像の準備
-    Protected _pipeEditWidth2Way As Integer
-    Protected _pipeEditWidth3Way As Integer
-    Protected _pipeEditHeight As Integer
-
-    Protected _3wayInput As Boolean
-
-#End Region
-
-#Region " コンポーネントのプロジェクトへのFloatingWindowの設定"
-
-#Region " プロパティ"
-
-    Protected WithEvents _toolTip As ToolTip                     'ツールチップ
-
-    Protected WithEvents _pictBox As PictureBox     ' 配管径編集用（ピクチャ）
-
-    Protected WithEvents _gazCombo As ComboBox      '' ガス用配管径コンボボックス
-
-    Protected WithEvents _liqCombo As ComboBox      '' 液管用配管径コンボボックス
-
-    Protected WithEvents _disCombo As ComboBox      '' 吐出管用配管径コンボボックス
-
-
-#End Region
-
-#End Region
-
 #Region " Publicメソッド"
 
 

@@ -193,7 +193,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         ' When AngleVarious is set, each shape keeps its own angle. Otherwise the
                         ' spinner value is applied.
                         If Not dlg.AngleVarious Then
-                            shp.Angle = CDouble(dlg.angleUpDown.Value)
+                            shp.Angle = CDbl(dlg.angleUpDown.Value)
                             shp.Refresh()
                         End If
 
@@ -229,7 +229,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             End If
 
                             If Not dlg.AngleVarious Then
-                                shp.Angle = CDouble(dlg.angleUpDown.Value)
+                                shp.Angle = CDbl(dlg.angleUpDown.Value)
                                 shp.Refresh()
                             End If
                         Next
@@ -290,7 +290,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         End If
 
                         If Not dlg.AngleVarious Then
-                            shp.Angle = CDouble(dlg.angleUpDown.Value)
+                            shp.Angle = CDbl(dlg.angleUpDown.Value)
                             shp.Refresh()
                         End If
 
@@ -320,7 +320,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 End If
 
                                 If Not dlg.AngleVarious Then
-                                    shp.Angle = CDouble(dlg.angleUpDown.Value)
+                                    shp.Angle = CDbl(dlg.angleUpDown.Value)
                                     shp.Refresh()
                                 End If
 

@@ -3,6 +3,26 @@ namespace Belnedex.Utilities
 	/// <summary>テキストに関する汎用処理</summary>
 	public static class TextTools
 	{
+		/// <summary>通番の種類</summary>
+		public enum IndexLabelTypes
+		{
+			/// <summary>半角数字（1, 2, 3 ...）</summary>
+			HalfAlphanumeric = 0,
+			/// <summary>全角数字（１, ２, ３ ...）</summary>
+			FullAlphanumeric = 1,
+		}
+
+		/// <summary>通し値 index を指定の種類の通番テキストにします。</summary>
+		public static string GetIndexLabel(int index, IndexLabelTypes type)
+		{
+			string label = index.ToString();
+			if (type != IndexLabelTypes.FullAlphanumeric) return label;
+			char[] chars = label.ToCharArray();
+			for (int i = 0; i < chars.Length; i++)
+				chars[i] = chars[i] == '-' ? '－' : (char)(chars[i] - '0' + '０');
+			return new string(chars);
+		}
+
 		static bool IsDigit(char c) { return (c >= '0' && c <= '9') || (c >= '０' && c <= '９'); }
 
 		/// <summary>テキストの最後の数字（半角・全角）を1つ進めます。数字がなければ"2"を付けます。</summary>

@@ -21,7 +21,7 @@ Namespace DialogObjects
 		''' <summary>
 		''' 引数有りコンストラクタ
 		''' </summary>
-		Public Sub New(ByVal root As Lorvolin.Rootsystem.Root)
+		Public Sub New(ByVal root As Lorvolin.Root)
 			InitializeComponent()
 
 			' ルートを設定

@@ -250,7 +250,7 @@ Partial Friend Class actualCapacity_Dialog
 
                 Else
                     '実能力算定不可に設定された型番ではない場合
-                    If selectedSystem.OutdoorUnitDivision.ActualCapacityCancel() = False Then
+                    If selectedSystem.OutdoorUnitDivision.ActualCapacityCancel = False Then
 
                         If selectedSystem.IsActualCapacityNewLayout Then
                             Dim cc = selectedSystem.Calculation(PpgGlobal.CalculatingExceptionMode.None, PpgGlobal.EnergyTypes.All, Nothing)

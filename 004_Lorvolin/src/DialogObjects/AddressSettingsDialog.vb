@@ -497,7 +497,7 @@ Friend Class AddressSettingsDialog
                 .SetData(r, ColumnKeys.グループ, groupNumber.ToString)
                 Me.RefreshAddress(r)
 
-                If Me._root.ApplicationMode = DialogObjects.Root.ApplicationModeKeys.国内 AndAlso _
+                If Me._root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso _
                             Me._controllerType = ObjectTypeKeys.インテリジェントコントローラ AndAlso _
                             .GetData(r, ColumnKeys.集中制御アドレス) IsNot Nothing Then
                     unitNumber = ConvertValue.ToInt(.GetData(r, ColumnKeys.集中制御アドレス).ToString)

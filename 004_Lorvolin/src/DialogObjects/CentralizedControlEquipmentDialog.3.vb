@@ -10,11 +10,6 @@ Partial Public Class CentralizedControlEquipmentDialog
 #End Region
 
 #Region "Constants"
-    ''' <summary>
-    ''' A private message number in the WM_USER range (&amp;H400 + 1). It must not clash with any
-    ''' other custom message this form handles in WndProc.
-    ''' </summary>
-    Private Const WM_REFRESH_RESULT As Integer = &H401
 #End Region
 
 #Region "Variables"
@@ -23,7 +18,6 @@ Partial Public Class CentralizedControlEquipmentDialog
 
 #Region "方法"
 
-    Private Declare Auto Function PostMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal Msg As UInt32, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
 
 
 #Region "編成ツリーの初期化"

@@ -33,7 +33,7 @@ Namespace DialogObjects
 
             iu.DrawingNumber = drawingNumberTextBox.Text
 
-            iu.Temperature = New DocumentObjects.Temperature( _
+            iu.Temperature = New Lorvolin.Temperature( _
                 CDbl(dbSummerTextBox.Text), CDbl(dbWinterTextBox.Text), _
                 CDbl(wbSummerTextBox.Text), CDbl(wbWinterTextBox.Text), _
                 CDbl(rhSummerTextBox.Text), CDbl(rhWinterTextBox.Text))

@@ -603,7 +603,7 @@ Partial Class tableEditDialog
                     Me.systemC1FlexGrid.Item(_systemWR, index) = ts.Text
                 Case SystemCols.室内外機容量比
                     ' The capacity ratio shown is the cooling value.
-                    Me.systemC1FlexGrid.Item(_systemWR, index) = ts.VolumeRatio(PpgGlobalModule.CoolHeatKeys.冷房)
+                    Me.systemC1FlexGrid.Item(_systemWR, index) = ts.CapacityRatio(PpgGlobalModule.CoolHeatKeys.冷房)
                 Case SystemCols.夏季DB
                     Me.systemC1FlexGrid.Item(_systemWR, index) = ts.Temperature.DB.Summer
                     ' Each & in the mask admits one character, so the mask caps how many

@@ -269,7 +269,7 @@ Public Class WizardIndoorUnitsPage
                         .Cols(colIndex).AllowEditing = True
                     Case ColumnName.Floor
                         _bottomItem.Data = _parentForm.Root.TextManager.GetText(TextResourceKeys.画面_系統図作成ウィザード, 20)
-                        If _parentForm.FloorMode = FloorModeType.Single Then
+                        If _parentForm.FloorMode = FloorModeType.Simple Then
                             ' In Single floor mode the Floor column is read-only, and
                             ' SetIndoorUnitData sets no floor value.
                             .Cols(ColumnName.Floor).AllowEditing = False

@@ -161,7 +161,7 @@ Namespace DialogObjects
                     Me.SetOutdoorUnits(s)
 
                     Dim Requestdiversity As Double
-                    Requestdiversity = _parentForm.TubingSystem.Diversity(CoolHeatKeys.冷房)
+                    Requestdiversity = _parentForm.TubingSystem.CapacityRatio(CoolHeatKeys.冷房)
                     '需要率が対象機種の下限値より小さい、又需要率が上限値より大きい（未設定の場合は上限チェックなし）場合は何もしない
                     If s.MinCapacityRatio > Requestdiversity OrElse _
                             ((s.MaxCapacityRatio <> 0) AndAlso _
@@ -263,7 +263,7 @@ Namespace DialogObjects
 
             ' In Single mode every indoor unit goes on one row, and BasyoNum stays -100 so the
             ' outdoor units share that row.
-            If _parentForm.FloorMode = FloorModeKeys.Single Then
+            If _parentForm.FloorMode = FloorModeType.Simple Then
                 '
                 ' 【Single】
                 '

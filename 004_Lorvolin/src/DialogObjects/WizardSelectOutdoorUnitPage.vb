@@ -195,7 +195,7 @@ Public Class WizardSelectOutdoorUnitPage
     ''' Floor選択
     ''' </summary>
     Private Sub SetFloorList()
-        If Me._parentForm.FloorMode = FloorModeType.Single Then
+        If Me._parentForm.FloorMode = FloorModeType.Simple Then
             Me.OutdoorUnitListComboBox.Enabled = False
             Exit Sub
         End If

@@ -118,9 +118,9 @@ Partial Friend Class actualCapacity_Dialog
                 Select Case column
 
                     Case BSystemInformationHeaderColumns.冷暖房
-                        _item.Data = _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, TestResourceOffsetKeys.Spread, TextResourceOffsetKeys.Spread_冷暖房)
+                        _item.Data = _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, TestResourceOffsetKeys.Spread, 11)
                         ' Row 3 takes the 冷暖房 heading text and row 4 the 冷房 text.
-                        _item2.Data = _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, TestResourceOffsetKeys.Spread, TextResourceOffsetKeys.Spread_冷房)
+                        _item2.Data = _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, TestResourceOffsetKeys.Spread, 12)
 
                     Case BSystemInformationHeaderColumns.室外機
 

@@ -19,18 +19,18 @@ Partial Public Class AutoTubing_Drawing
 		Dim tube As Tube = Nothing
 		Dim line As SdoPolylineShape = Nothing
 		' Keyed by pin X, so units are taken left to right, and unit i is wired to port i + fp.
-		Dim iuList As New SortedList(Of Double, Detail.IndoorUnit)
-		Dim beList As New SortedList(Of Double, Detail.IndoorUnit)
+		Dim iuList As New SortedList(Of Double, IndoorUnit)
+		Dim beList As New SortedList(Of Double, IndoorUnit)
 		Dim xRightCount As Integer = 0
 		Dim existError As Boolean
-		Dim iu As Detail.IndoorUnit, be As Detail.IndoorUnit
+		Dim iu As IndoorUnit, be As IndoorUnit
 		Dim rect As SdoRectangle, pin As SdoPoint
 		Dim boundaryY As Double
 
 
 		'室内機の収集
 		For Each shape As SdoShape In _currentPage.Selection
-			If TypeOf shape.Tag Is Detail.IndoorUnit = True Then
+			If TypeOf shape.Tag Is IndoorUnit = True Then
 				xRightCount += 1
 				pin = shape.Pin
 				If hrbPoint.Y < pin.Y Then
@@ -38,11 +38,11 @@ Partial Public Class AutoTubing_Drawing
 					' stacked at the same X. A unit level with the box is counted but lands in
 					' neither list, and is rejected the same way.
 					If (iuList.ContainsKey(pin.X) = False) Then
-						iuList.Add(pin.X, CType(shape.Tag, Detail.IndoorUnit))
+						iuList.Add(pin.X, CType(shape.Tag, IndoorUnit))
 					End If
 				ElseIf pin.Y < hrbPoint.Y Then
 					If (beList.ContainsKey(pin.X) = False) Then
-						beList.Add(pin.X, CType(shape.Tag, Detail.IndoorUnit))
+						beList.Add(pin.X, CType(shape.Tag, IndoorUnit))
 					End If
 				End If
 			End If
@@ -116,7 +116,7 @@ Partial Public Class AutoTubing_Drawing
 
 		' Each unit's existing first tube and its size text are removed before new tubes are
 		' drawn, so a repeated run replaces the connection instead of doubling it.
-		For Each item As Detail.IndoorUnit In iuList.Values
+		For Each item As IndoorUnit In iuList.Values
 			If item.InItems.Count > 0 AndAlso TypeOf item.InItems(0) Is Tube Then
 				tube = CType(item.InItems(0), Tube)
 				If tube.Shape IsNot Nothing Then
@@ -136,7 +136,7 @@ Partial Public Class AutoTubing_Drawing
 			End If
 		Next
 
-		For Each item As Detail.IndoorUnit In beList.Values
+		For Each item As IndoorUnit In beList.Values
 			If item.InItems.Count > 0 AndAlso TypeOf item.InItems(0) Is Tube Then
 				tube = CType(item.InItems(0), Tube)
 				If tube.Shape IsNot Nothing Then

@@ -2,10 +2,8 @@ Imports System.Windows.Forms
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Xml
-Imports Belnedex.BaseCollections
 Imports Belnedex.DrawingObjects
 Imports Belnedex.CadDrawing.Printing
-Imports Belnedex.Utilities
 Imports Lorvolin.BaseCollections
 Imports Belnedex.CadDrawing
 Imports System.IO.Compression

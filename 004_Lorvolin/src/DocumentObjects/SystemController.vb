@@ -2,7 +2,6 @@ Imports System.Xml
 Imports Belnedex.DrawingObjects
 Imports Belnedex.DrawingObjects.SdoTools
 Imports Belnedex.DrawingObjects.BaseCollections
-Imports Belnedex.Utilities
 Imports Belnedex.CadBase.Utilities
 Imports Lorvolin.PpgGlobalModule
 Imports Lorvolin.FixedDataObjects

@@ -12,14 +12,6 @@ Namespace DocumentObjects
 Partial Public Class [TubingSystem]
     Inherits DocumentDataCountKeyObjectItemBase(Of TubingSystems, TubingSystem)
 
-#Region "フィールド"
-
-    Protected _root As [Root]
-    Protected _sdoPage As SdoPage
-    Protected _controlWires As [ControlWires]
-
-#End Region
-
 #Region "建屋自動操作配線"
 
     Private Sub AutoControlWiringCreateIu(iuRectList As List(Of SdoShape), _iuRangeRect As SdoRectangle, leftTopIuShape As SdoShape, rightBottomIuShape As SdoShape, _ouRangeRect As SdoRectangle, endOuShape As SdoShape, ouLocation As UnitLocation)

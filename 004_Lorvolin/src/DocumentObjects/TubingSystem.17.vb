@@ -316,7 +316,7 @@ Namespace DocumentObjects
                     If rec("UnitSize") = CDec(hp) Then
                         valueSet = True
                         maxValue = rec("Value")
-                        If GetIndoorUnitCapacityRatio(CoolHeatKeys.冷房) <= rec("CapacityRatio") Then
+                        If CapacityRatio(CoolHeatKeys.冷房) <= rec("CapacityRatio") Then
                             ret = rec("Value")
                             Exit For
                         End If

@@ -537,7 +537,7 @@ Partial Public Class TubingSystem
                     ' When renewal is supported and this system is in renewal mode, gas, discharge
                     ' and liquid size comments are not created at all. Their keys are absent from
                     ' _comments afterwards.
-                    If _root.RenewalSupported AndAlso Me.OperationMode = OperationModeKeys.リニューアル AndAlso (c.Status = CommentStatusKeys.GasPipeSize OrElse c.Status = CommentStatusKeys.DischargePipeSize OrElse c.Status = CommentStatusKeys.LiquidPipeSize) Then
+                    If _root.RenewalSupported AndAlso Me.OperationMode = OperationModeKeys.リニューアル AndAlso (c.Status = CommentStatusKeys.Tube_RenewalGaz OrElse c.Status = CommentStatusKeys.Tube_RenewalDischarge OrElse c.Status = CommentStatusKeys.Tube_RenewalLiquid) Then
                         ''リニューアル時ガス管と液管は除外する
                         Continue For
                     End If

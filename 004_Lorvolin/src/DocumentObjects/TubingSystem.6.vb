@@ -42,7 +42,6 @@ Namespace DocumentObjects
 
 #Region "プロパティ"
 
-        Public Property ActiveFloor As Floor
 
 #Region "page関連"
         Public Function GetActivePage() As SdoPage
@@ -687,7 +686,7 @@ Namespace DocumentObjects
         ''' This is indoor capacity as a percentage of outdoor capacity, for cooling by default or
         ''' for heating. The outdoor side prefers the selected set unit over the placed units.
         ''' </summary>
-        Public ReadOnly Property CapacityRatio(Optional ByVal reiDan As PpgGlobalModule.CoolHeatKeys = PpgGlobalModule.CoolHeatKeys.冷房) As Double
+        Default Public ReadOnly Property CapacityRatio(ByVal reiDan As PpgGlobalModule.CoolHeatKeys) As Double
             Get
                 Dim 分母 As Double = 0
                 Dim 分子 As Double = 0

@@ -60,13 +60,15 @@ Namespace FixedDataObjects
             ''' <summary>
             ''' Returns Nothing for a field name the table does not define.
             ''' </summary>
-            Public Function Item(fieldName As String) As Object
+            Default Public ReadOnly Property Item(fieldName As String) As Object
+                Get
                 Dim value As Object = Nothing
                 If Fields.ContainsKey(fieldName) = True Then
                     value = Fields(fieldName)
                 End If
                 Return value
-            End Function
+                End Get
+            End Property
             ''' <summary>
             ''' Returns False for an unknown field name, so False does not prove the field exists.
             ''' </summary>

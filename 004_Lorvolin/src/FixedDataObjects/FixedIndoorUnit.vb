@@ -160,7 +160,7 @@ Namespace FixedDataObjects
             ' A zero size is derived from capacity times ten, rounded down, preferring 50 Hz. For
             ' example, Cool50Hz 5.6 gives 56, and Cool50Hz 0 with Cool60Hz 7.1 gives 71.
             If UnitSize = 0 Then
-                UnitSize = If(Cool50Hz > 0, Floor(Cool50Hz * 10), Floor(Cool60Hz * 10))
+                UnitSize = If(Cool50Hz > 0, Math.Floor(Cool50Hz * 10), Math.Floor(Cool60Hz * 10))
             End If
 
             AddBranchKey11 = dr("AddBranchKey11")

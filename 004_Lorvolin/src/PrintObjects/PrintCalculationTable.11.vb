@@ -62,7 +62,7 @@ Partial Friend Class PrintCalculationTable
             g.DrawString(str, Me._normalFont, Brushes.Black, Me._colsD(DColKeys.系統名).Left + Me._normalFontWidth, yReal)
             yReal += Me._normalFontHeight
             'プランニングでは表示のみ
-            If _root.ApplicationMode = Lorvolin.DocumentObjects.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
+            If _root.ApplicationMode = Lorvolin.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
                 ' In overseas cool-only mode the heating label prints without its value because
                 ' the "$$1 %" placeholder is removed.
                 str = _root.TextManager.GetFormattedText(51354).Replace("$$1 %", "")
@@ -86,7 +86,7 @@ Partial Friend Class PrintCalculationTable
             g.DrawString(str, Me._normalFont, Brushes.Black, Me._colsD(DColKeys.系統名).Left + Me._normalFontWidth, yReal)
             yReal += Me._normalFontHeight
             '定格歴能力合計暖房
-            If _root.ApplicationMode = Lorvolin.DocumentObjects.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
+            If _root.ApplicationMode = Lorvolin.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
                 ' The "$$1kW" placeholder is removed, so the label prints without a value.
                 str = _root.TextManager.GetFormattedText(51340).Replace("$$1kW", "")
             Else
@@ -140,7 +140,7 @@ Partial Friend Class PrintCalculationTable
             g.DrawString(str, Me._normalFont, Brushes.Black, Me._colsD(DColKeys.系統名).Left + Me._normalFontWidth, yReal)
             yReal += Me._normalFontHeight
             '定格歴能力合計暖房
-            If _root.ApplicationMode = Lorvolin.DocumentObjects.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
+            If _root.ApplicationMode = Lorvolin.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
                 str = _root.TextManager.GetFormattedText(51340).Replace("$$1kW", "")
             Else
                 Dim outdoorTotal2 As Decimal = 0
@@ -184,7 +184,7 @@ Partial Friend Class PrintCalculationTable
             g.DrawString(str, Me._normalFont, Brushes.Black, Me._colsD(DColKeys.系統名).Left + Me._normalFontWidth, yReal)
             yReal += Me._normalFontHeight
             'システム能力(kW)-暖房
-            If _root.ApplicationMode = Lorvolin.DocumentObjects.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
+            If _root.ApplicationMode = Lorvolin.Root.ApplicationModeKeys.海外版 AndAlso ts.OutdoorUnitDivision.CoolOnly Then
                 str = _root.TextManager.GetFormattedText(51340).Replace("$$1kW", "")
             Else
                 Dim totalActualcapa2 As Decimal = 0
@@ -284,7 +284,7 @@ Partial Friend Class PrintCalculationTable
                         For ch As CoolHeatKeys = CoolHeatKeys.冷房 To CoolHeatKeys.暖房
 
                             'ﾌﾟﾗﾝﾆﾝｸﾞでは暖房を出力しない
-                            If _root.ApplicationMode = Lorvolin.DocumentObjects.Root.ApplicationModeKeys.海外版 AndAlso (ctg < DColKeys.番号_図番 OrElse ctg > DColKeys.冷暖房) AndAlso ts.OutdoorUnitDivision.CoolOnly AndAlso ch = CoolHeatKeys.暖房 Then
+                            If _root.ApplicationMode = Lorvolin.Root.ApplicationModeKeys.海外版 AndAlso (ctg < DColKeys.番号_図番 OrElse ctg > DColKeys.冷暖房) AndAlso ts.OutdoorUnitDivision.CoolOnly AndAlso ch = CoolHeatKeys.暖房 Then
                                 Continue For
                             End If
 

@@ -37,22 +37,6 @@ Namespace PrintObjects
 
 #Region "内部構造体"
 
-    Private Structure _RenTube
-      Public LiquidSize As Double
-      Public AddGaz As Double
-      Public Length As Double
-      Public TotalAddGaz As Double
-
-      ''' <summary>
-      ''' Only the liquid size and added amount are set here; Length and TotalAddGaz stay 0 until
-      ''' assigned.
-      ''' </summary>
-      Public Sub New(ByVal liquidVal As Double, ByVal addGazVal As Double)
-        LiquidSize = liquidVal
-        AddGaz = addGazVal
-      End Sub
-    End Structure
-
     ''' <summary>
     ''' No member has the value 0, so an unassigned variable of this type holds a value that matches
     ''' none of these settings.
@@ -111,16 +95,6 @@ Namespace PrintObjects
       記号
       冷媒量_室容量
       max = 1
-    End Enum
-
-    Private Enum RenewalTubeColumnsHeader
-      液管サイズ
-      追加冷媒量
-      _1
-      _2
-      _3
-      _4
-      max = 5
     End Enum
 
     Public Enum TubingLengthColumns

@@ -159,10 +159,10 @@ Namespace PrintObjects
                                 ' others show the cooling rate only, with a "%" suffix.
                                 If tubSystem.OutdoorUnitDivision.CalcPatternKey = CalcPatternKeys.能力計算DLL Then
                                     text = _root.TextManager.GetFormattedText(TextResourceKeys.印刷_能力計算DLL負荷率表示, New String() _
-                                                           {tubSystem.LoadingRate(CoolHeatKeys.冷房).ToString("0.00"), _
-                                                            tubSystem.LoadingRate(CoolHeatKeys.暖房).ToString("0.00")})
+                                                           {tubSystem.CapacityRatio(CoolHeatKeys.冷房).ToString("0.00"), _
+                                                            tubSystem.CapacityRatio(CoolHeatKeys.暖房).ToString("0.00")})
                                 Else
-                                    loadingRate = tubSystem.LoadingRate(CoolHeatKeys.冷房)
+                                    loadingRate = tubSystem.CapacityRatio(CoolHeatKeys.冷房)
                                     text = loadingRate.ToString("0.00") & "%"
                                 End If
                             End If

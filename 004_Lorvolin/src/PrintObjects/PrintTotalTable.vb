@@ -407,7 +407,7 @@ Public Class PrintTotalTable
 						Case SystemNameColumns.室内外容量比
 							' The cooling ratio is rounded to a whole number; for example, 98.6
 							' gives "99 %".
-							_text = ts.Item(PpgGlobalModule.CoolHeatKeys.冷房).ToString("0") & " %"
+							_text = ts.CapacityRatio(PpgGlobalModule.CoolHeatKeys.冷房).ToString("0") & " %"
 					End Select
 					Me._textSize = g.MeasureString(_text, Me._normalFont)
 					If systemName = SystemNameColumns.系統名称 Then

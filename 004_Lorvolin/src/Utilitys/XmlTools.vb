@@ -166,7 +166,7 @@ Namespace Utilitys
         ''' <param name="name">キー属性名</param>
         ''' <param name="value">値</param>
         ''' <returns>追加した子要素</returns>
-        Public Function AppendValue(parent As XmlElement, name As String, value As String) As XmlAttribute
+        <System.Runtime.CompilerServices.Extension()> Public Function AppendValue(parent As XmlElement, name As String, value As String) As XmlAttribute
             ' An empty or Nothing value adds nothing and returns Nothing.
             Return AppendAttribute(parent, name, value)
         End Function
@@ -300,7 +300,7 @@ Namespace Utilitys
         ''' <param name="parent">親要素</param>
         ''' <param name="name">子要素名</param>
         ''' <returns>追加した子要素</returns>
-        Public Function AppendElement(parent As XmlElement, name As String) As XmlElement
+        <System.Runtime.CompilerServices.Extension()> Public Function AppendElement(parent As XmlElement, name As String) As XmlElement
             ' The element must come from parent's own document to be appendable. It is created
             ' with no namespace and goes after any existing children.
             Dim subElement As XmlElement = parent.OwnerDocument.CreateElement(name)
@@ -315,7 +315,7 @@ Namespace Utilitys
         ''' <param name="name">子要素名</param>
         ''' <param name="innerText">値</param>
         ''' <returns>追加した子要素</returns>
-        Public Function AppendElement(parent As XmlElement, name As String, innerText As String) As XmlElement
+        <System.Runtime.CompilerServices.Extension()> Public Function AppendElement(parent As XmlElement, name As String, innerText As String) As XmlElement
             Dim subElement As XmlElement = Nothing
 
             ' An empty or Nothing text adds no element and returns Nothing. Reading it back later

@@ -1,0 +1,22 @@
+Imports Belnedex.DrawingObjects
+
+''' <summary>
+''' Owns the SdoRoot on which a system diagram print item is laid out. The paper is the print
+''' item's square of BlockCount blocks of 200 units.
+''' </summary>
+Public Class PrintingSdoWrapper
+    Inherits SdoWrapperBase
+
+    Private _printItem As DocumentObjects.SystemDiaglamPrintItem = Nothing
+
+    Public Sub New(ByVal root As Root, ByVal printItem As DocumentObjects.SystemDiaglamPrintItem)
+        MyBase.New(root)
+        _printItem = printItem
+    End Sub
+
+    Public Overrides Sub InitializeSdoPage(ByVal sdoPage As SdoPage)
+        MyBase.InitializeSdoPage(sdoPage)
+        sdoPage.PaperOriginalSize = New System.Drawing.Size(200 * _printItem.BlockCount, 200 * _printItem.BlockCount)
+    End Sub
+
+End Class
