@@ -148,7 +148,7 @@ Public Enum SdoPaperOrientations
     Landscape = 2
 End Enum
 
-''' <summary>操作モード</summary>
+''' <summary>操作モード。Disable と ReadOnly は利用側が自分で扱うモードで、ページは何もしない。</summary>
 Public Enum SdoOperationModes
     None = 0
     Shape = 1
@@ -156,6 +156,8 @@ Public Enum SdoOperationModes
     Draw = 3
     HandScroll = 4
     AreaZoom = 5
+    Disable = 6
+    [ReadOnly] = 7
 End Enum
 
 ''' <summary>

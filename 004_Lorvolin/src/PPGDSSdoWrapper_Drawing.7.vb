@@ -339,7 +339,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 ' The left button maps to System and the right to Unit, so a
                                 ' second link must take the opposite direction.
                                 If Me._activeSystem.LinkSystems.Count > 0 Then
-                                    If Me._activeSystem.LinkSystems.ItemAt(0).Direction = LinkSystem.LinkSystemDirectionKeys.System Then
+                                    If Me._activeSystem.LinkSystems.ItemAt(0).Direction = LinkSystem.DirectionKeys.Left Then
                                         linkDialog.dirLeftRadioButton.Enabled = False
                                     Else
                                         linkDialog.dirRightRadioButton.Enabled = False
@@ -352,7 +352,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     If linkDialog.systemComboBox.SelectedItem Is Nothing Then Exit Sub
 
                                     Dim newLinkSystem As LinkSystem = Me._activeSystem.LinkSystems.Add
-                                    newLinkSystem.Direction = If(linkDialog.dirLeftRadioButton.Checked = True, LinkSystem.LinkSystemDirectionKeys.System, LinkSystem.LinkSystemDirectionKeys.Unit)
+                                    newLinkSystem.Direction = If(linkDialog.dirLeftRadioButton.Checked = True, LinkSystem.DirectionKeys.Left, LinkSystem.DirectionKeys.Right)
                                     newLinkSystem.TubingSystem = CType(linkDialog.systemComboBox.SelectedItem, TubingSystem)
 
                                     Dim polyline As SdoPolylineShape = Me._sdoActivePage.Shapes.AddRightAnglePolylineShape(SdoPolylineTypes.dsSdoPolylineTypeRectilinear)

@@ -73,7 +73,7 @@ Public Class SdoWrapperBase
                     .Layers(ReservedLayerKeys.TubeAccessories).Visible = (inputM = InputModeTypes.冷媒配管)
                     ' Branch information is shown only in refrigerant mode and only when the
                     ' document's balance pipe display mode is not None.
-                    .Layers(ReservedLayerKeys.BranchInfomation).Visible = (inputM = InputModeTypes.冷媒配管) AndAlso _root.ActiveDocument.Properties.BalancePipeDisplayMode <> BalancedPipeDisplayModeTypes.None
+                    .Layers(ReservedLayerKeys.BranchInfomation).Visible = (inputM = InputModeTypes.冷媒配管) AndAlso _root.ActiveDocument.Properties.BalancePipeDisplayMode <> TextDisplayModes.Hide
                     .Layers(ReservedLayerKeys.UnitComment).Visible = (inputM = InputModeTypes.冷媒配管)
 
                     .Layers(ReservedLayerKeys.ControlWiring).Visible = (inputM = InputModeTypes.操作配線)
@@ -85,11 +85,11 @@ Public Class SdoWrapperBase
                     .Layers(ReservedLayerKeys.PowerSupplyWiringDecoration).Visible = (inputM = InputModeTypes.電源配線)
                     .Layers(ReservedLayerKeys.FreeText_PowerSupplyWiring).Visible = (inputM = InputModeTypes.電源配線)
 
-                    .Layers(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = (inputM = InputModeTypes.冷媒配管) AndAlso _root.ActiveDocument.Properties.BalancePipeDisplayMode <> BalancedPipeDisplayModeTypes.None
+                    .Layers(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = (inputM = InputModeTypes.冷媒配管) AndAlso _root.ActiveDocument.Properties.BalancePipeDisplayMode <> TextDisplayModes.Hide
                     ' Terminal connection and power information appear in control wiring mode,
                     ' each only when its document setting is not None.
-                    .Layers(ReservedLayerKeys.TerminalConnection).Visible = (inputM = InputModeTypes.操作配線) AndAlso _root.ActiveDocument.Properties.TerminalConnection <> TerminalConnectionTypes.None
-                    .Layers(ReservedLayerKeys.PowerInformation).Visible = (inputM = InputModeTypes.操作配線) AndAlso _root.ActiveDocument.Properties.PowerInformation <> PowerInformationTypes.None
+                    .Layers(ReservedLayerKeys.TerminalConnection).Visible = (inputM = InputModeTypes.操作配線) AndAlso _root.ActiveDocument.Properties.TerminalConnection <> TextDisplayModes.Hide
+                    .Layers(ReservedLayerKeys.PowerInformation).Visible = (inputM = InputModeTypes.操作配線) AndAlso _root.ActiveDocument.Properties.PowerInformation <> TextDisplayModes.Hide
 
                     .Draw()
                     RaiseEvent InputModeChanged(_inputMode)

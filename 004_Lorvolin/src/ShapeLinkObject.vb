@@ -499,7 +499,7 @@ Public MustInherit Class ShapeLinkObject
         ''' <returns>持っているならtrue、持っていないならfalse</returns>
         Public Function ContainsItem(Of TItem As ShapeLinkObject)() As Boolean
             Dim contains As Boolean = False
-            For Each item In Me
+            For Each item As ShapeLinkObject In Me
                 ' Stops at the first item of the type, so GetItem returns the earliest one in list
                 ' order.
                 If TypeOf item Is TItem Then

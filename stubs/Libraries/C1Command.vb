@@ -69,9 +69,23 @@ Namespace C1.Win.C1Command
         End Property
     End Class
 
+    ''' <summary>The pages of a C1DockingTab, typed as its pages.</summary>
+    Public Class C1DockingTabPageCollection
+        Inherits TabControl.TabPageCollection
+        Public Sub New(ByVal owner As TabControl)
+            MyBase.New(owner)
+        End Sub
+        Default Public Shadows ReadOnly Property Item(ByVal index As Integer) As C1DockingTabPage
+            Get
+                Return CType(MyBase.Item(index), C1DockingTabPage)
+            End Get
+        End Property
+    End Class
+
     Public Class C1DockingTab
         Inherits TabControl
         Private _dragPage As TabPage
+        Public Shadows ReadOnly Property TabPages As New C1DockingTabPageCollection(Me)
         Private _moving As Boolean
         Public Property Animate As Boolean
         Public Property AutoHiding As Boolean

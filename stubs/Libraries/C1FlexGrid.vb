@@ -174,6 +174,7 @@ Namespace C1.Win.C1FlexGrid
         Private _font As Font
         Private _textAlign As TextAlignEnum?
         Private _trimming As StringTrimming?
+        Private _wordWrap As Boolean?
         Private _dataType As Type
         Private _dataMap As IDictionary
         Private ReadOnly _border As New CellBorder
@@ -237,6 +238,14 @@ Namespace C1.Win.C1FlexGrid
                 _trimming = value
             End Set
         End Property
+        Public Property WordWrap As Boolean
+            Get
+                Return If(_wordWrap, _parent IsNot Nothing AndAlso _parent.WordWrap)
+            End Get
+            Set(value As Boolean)
+                _wordWrap = value
+            End Set
+        End Property
         Public Property DataType As Type
             Get
                 Return If(_dataType, If(_parent Is Nothing, Nothing, _parent.DataType))
@@ -262,7 +271,7 @@ Namespace C1.Win.C1FlexGrid
         Friend Function CloneUnnamed() As CellStyle
             Dim s As New CellStyle("", _parent)
             s._backColor = _backColor : s._foreColor = _foreColor : s._font = _font : s._textAlign = _textAlign
-            s._trimming = _trimming : s._dataType = _dataType : s._dataMap = _dataMap
+            s._trimming = _trimming : s._wordWrap = _wordWrap : s._dataType = _dataType : s._dataMap = _dataMap
             s._border.CopyFrom(_border)
             Return s
         End Function
@@ -332,7 +341,7 @@ Namespace C1.Win.C1FlexGrid
     End Class
 
     ''' <summary>A block of cells from (r1, c1) to (r2, c2) of one grid.</summary>
-    Public Structure CellRange
+    Public Class CellRange
         Friend Grid As C1FlexGrid
         Public r1 As Integer
         Public c1 As Integer
@@ -410,7 +419,7 @@ Namespace C1.Win.C1FlexGrid
             Next
             Grid.Invalidate()
         End Sub
-    End Structure
+    End Class
 
     Public Class CellRangeCollection
         Inherits System.Collections.ObjectModel.Collection(Of CellRange)
@@ -783,9 +792,9 @@ Namespace C1.Win.C1FlexGrid
         End Function
 
         ''' <summary>Stores the value, converted to the cell's data type where it converts; a change raises CellChanged.</summary>
-        Public Function SetData(ByVal row As Integer, ByVal col As Integer, ByVal value As Object) As Boolean
+        Public Function SetData(ByVal row As Integer, ByVal col As Integer, ByVal value As Object, Optional ByVal coerce As Boolean = True) As Boolean
             Dim t As Type = DataTypeOf(row, col)
-            If value IsNot Nothing AndAlso t IsNot Nothing AndAlso Not t.IsInstanceOfType(value) Then
+            If coerce AndAlso value IsNot Nothing AndAlso t IsNot Nothing AndAlso Not t.IsInstanceOfType(value) Then
                 Try
                     value = Convert.ChangeType(value, t)
                 Catch ex As Exception
@@ -827,6 +836,18 @@ Namespace C1.Win.C1FlexGrid
         Public Sub SetCellImage(ByVal row As Integer, ByVal col As Integer, ByVal image As Image)
             CellAt(row, col).Image = image
             Invalidate()
+        End Sub
+
+        ''' <summary>Clears what the flags name from every cell; Everything also drops the merged ranges.</summary>
+        Public Sub Clear(Optional ByVal flags As ClearFlags = ClearFlags.All)
+            FinishEditing(False)
+            If _rows.Count > 0 AndAlso _cols.Count > 0 Then GetCellRange(0, 0, _rows.Count - 1, _cols.Count - 1).Clear(flags)
+            If (flags And ClearFlags.UserData) <> 0 Then
+                For Each rc As RowCol In _rows.Cast(Of RowCol).Concat(_cols)
+                    rc.UserData = Nothing
+                Next
+            End If
+            If flags = ClearFlags.Everything Then _mergedRanges.Clear()
         End Sub
 
         Public Function GetCellRange(ByVal row As Integer, ByVal col As Integer) As CellRange
@@ -996,9 +1017,9 @@ Namespace C1.Win.C1FlexGrid
             Return own
         End Function
 
-        Private Shared Function ToFormat(ByVal align As TextAlignEnum, ByVal trimming As StringTrimming) As StringFormat
-            Dim f As New StringFormat With {.Trimming = trimming}
-            Dim name As String = align.ToString()
+        Private Shared Function ToFormat(ByVal s As CellStyle) As StringFormat
+            Dim f As New StringFormat With {.Trimming = s.Trimming, .FormatFlags = If(s.WordWrap, 0, StringFormatFlags.NoWrap)}
+            Dim name As String = s.TextAlign.ToString()
             f.Alignment = If(name.StartsWith("Left"), StringAlignment.Near, If(name.StartsWith("Right"), StringAlignment.Far, StringAlignment.Center))
             f.LineAlignment = If(name.EndsWith("Top"), StringAlignment.Near, If(name.EndsWith("Bottom"), StringAlignment.Far, StringAlignment.Center))
             Return f
@@ -1045,7 +1066,7 @@ Namespace C1.Win.C1FlexGrid
                 g.DrawImage(cl.Image, textRect.X, rect.Y + (rect.Height - cl.Image.Height) \ 2)
                 textRect.X += cl.Image.Width + 2 : textRect.Width -= cl.Image.Width + 2
             End If
-            Using fore As New SolidBrush(If(selected, _styles.Highlight.ForeColor, s.ForeColor)), f As StringFormat = ToFormat(s.TextAlign, s.Trimming)
+            Using fore As New SolidBrush(If(selected, _styles.Highlight.ForeColor, s.ForeColor)), f As StringFormat = ToFormat(s)
                 g.DrawString(DisplayText(r, c), s.Font, fore, textRect, f)
             End Using
             If s.Border.Style <> BorderStyleEnum.None Then

@@ -24,11 +24,25 @@ Namespace C1.C1Pdf
             NewPage()
         End Sub
 
-        Public ReadOnly Property Pages As PdfPages
-            Get
-                Return _document.Pages
-            End Get
-        End Property
+        Public ReadOnly Property Pages As New PageCollection(Me)
+
+        ''' <summary>The document's pages.</summary>
+        Public Class PageCollection
+            Private ReadOnly _owner As C1PdfDocument
+            Friend Sub New(ByVal owner As C1PdfDocument)
+                _owner = owner
+            End Sub
+            Public ReadOnly Property Count As Integer
+                Get
+                    Return _owner._document.PageCount
+                End Get
+            End Property
+            Public Sub Clear()
+                While Count > 0
+                    _owner._document.Pages.RemoveAt(0)
+                End While
+            End Sub
+        End Class
 
         ''' <summary>The current (last) page's area in points.</summary>
         Public ReadOnly Property PageRectangle As RectangleF

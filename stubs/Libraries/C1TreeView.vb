@@ -185,8 +185,8 @@ Namespace C1.Win.TreeView
                 If TreeNode.TreeView IsNot Nothing Then TreeNode.TreeView.SelectedNode = If(value, TreeNode, Nothing)
             End Set
         End Property
-        Public Sub Expand()
-            TreeNode.Expand()
+        Public Sub Expand(Optional ByVal expandChildren As Boolean = False)
+            If expandChildren Then TreeNode.ExpandAll() Else TreeNode.Expand()
         End Sub
         Public Sub Collapse()
             TreeNode.Collapse()
@@ -197,7 +197,7 @@ Namespace C1.Win.TreeView
             Return v
         End Function
         ''' <summary>Column 0's value is also the node's text.</summary>
-        Public Sub SetValue(ByVal value As Object, ByVal column As Integer)
+        Public Sub SetValue(ByVal value As Object, Optional ByVal column As Integer = 0)
             _values(column) = value
             If column = 0 Then TreeNode.Text = If(value Is Nothing, "", value.ToString())
         End Sub

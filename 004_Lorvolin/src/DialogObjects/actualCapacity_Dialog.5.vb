@@ -133,7 +133,7 @@ Partial Friend Class actualCapacity_Dialog
                                 ' The model factor is shown only when results are output and the
                                 ' calculation pattern is not 能力計算DLL.
                                 If CBool(outputResult And ts.OutdoorUnitDivision.CalcPatternKey <> PpgGlobalModule.CalcPatternKeys.能力計算DLL) = True Then
-                                    .Item(row + CInt(coolHeat), headerColumn) = calc.TotalOutdoorUnitResult.Item(coolHeat).ToString(PpgGlobalModule.ConvertFormat("0.00"))
+                                    .Item(row + CInt(coolHeat), headerColumn) = calc.TotalOutdoorUnitResult(coolHeat).ToString(PpgGlobalModule.ConvertFormat("0.00"))
                                 End If
                             Case AActualCapacityHeaderColumns.空気条件による能力補正_空気条件
                                 If outputResult = True Then

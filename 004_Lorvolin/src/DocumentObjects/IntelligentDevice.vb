@@ -399,6 +399,10 @@ Namespace DocumentObjects
     Public Class LinkSystem
         Inherits SpgDocumentCountKeyObjectItemBase(Of LinkSystems, LinkSystem)
 
+        Public Enum DirectionKeys
+            Left
+            Right
+        End Enum
 
         '----------------
         '固有のメンバー

@@ -1211,7 +1211,7 @@ SKIP_SSVK_:
                         LengthString = ""
                         ' The length is shown unless the mode is 非表示, and only when it is
                         ' positive, with two decimals: 12.5 gives "[12.50]".
-                        If _tubingSystem.OwnerCollection.Document.Properties.PipeLengthDisplayMode <> LengthDisplayMode.非表示 AndAlso tb.Length > 0 Then
+                        If _tubingSystem.OwnerCollection.Document.Properties.PipeLengthDisplayMode <> TextDisplayModes.Hide AndAlso tb.Length > 0 Then
                             LengthString = "[" & tb.Length.ToString("0.00") & "]"
                         End If
 

@@ -474,8 +474,8 @@ Partial Public Class TubingSystemErrorCheck_Drawing
                     '③	AP約74_電磁弁（圧力）逆止機能付き
                     If tube1.InItems(0).Equals(tube2.InItems(0)) Then
                         If DirectCast(tube1.InItems(0), HRBox).Master.SetFlag = True Then
-                            Dim funcLoc1 As PpgGlobalModule.HRBoxFunctionPointKeys = DirectCast(tube1.InItems(0), HRBox).Item(tube1)
-                            Dim funcLoc2 As PpgGlobalModule.HRBoxFunctionPointKeys = DirectCast(tube2.InItems(0), HRBox).Item(tube2)
+                            Dim funcLoc1 As PpgGlobalModule.HRBoxFunctionPointKeys = DirectCast(tube1.InItems(0), HRBox).GetConnectPointKey(tube1)
+                            Dim funcLoc2 As PpgGlobalModule.HRBoxFunctionPointKeys = DirectCast(tube2.InItems(0), HRBox).GetConnectPointKey(tube2)
                             ' An HR-BOX port pair passes only when both function points fall in
                             ' 2–5 or both fall in 6–9. For example, 3 and 7 sets bXHR, while 6 and
                             ' 9 passes. A point below 2 always fails. When funcLoc1 is above 9,

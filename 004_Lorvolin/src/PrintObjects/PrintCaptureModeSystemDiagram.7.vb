@@ -573,12 +573,12 @@ Namespace PrintObjects
                                                 If ts.IsUXEquipment1600 = True Then
                                                     If lastCleanlessPipingKit1600 = False Then
                                                         If unitListManager.Eq1600JointList1.ContainsKey(item.Key) Then
-                                                            setCount = unitListManager.Eq1600JointList1.Item(item.Key).Item(ts.Key)
+                                                            setCount = unitListManager.Eq1600JointList1.Item(item.Key).Count(ts.Key)
                                                         End If
                                                         lastCleanlessPipingKit1600 = True
                                                     Else
                                                         If unitListManager.Eq1600JointList2.ContainsKey(item.Key) Then
-                                                            setCount = unitListManager.Eq1600JointList2.Item(item.Key).Item(ts.Key)
+                                                            setCount = unitListManager.Eq1600JointList2.Item(item.Key).Count(ts.Key)
                                                         End If
                                                         lastCleanlessPipingKit1600 = False
                                                     End If

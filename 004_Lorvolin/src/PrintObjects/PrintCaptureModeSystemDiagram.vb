@@ -297,14 +297,14 @@ Namespace PrintObjects
             ' before each floor is drawn.
             _sdoPage.Layers(PpgSdoLayerKeys.冷媒管レイアウトレイヤ).Visible = False
 
-            If _root.ActiveDocument.Properties.BalancePipeDisplayMode = UserProperty.BalancePipeDisplayStyles.非表示 Then
+            If _root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
               _sdoPage.Layers(PpgSdoLayerKeys.ブランチ配管レイヤ).Visible = False
               _sdoPage.Layers(PpgSdoLayerKeys.ブランチ配管追加レイヤ).Visible = False
             End If
-            If _root.ActiveDocument.Properties.TerminalConnection = UserProperty.TerminalConnectionStyles.非表示 Then
+            If _root.ActiveDocument.Properties.TerminalConnection = TextDisplayModes.Hide Then
               _sdoPage.Layers(PpgSdoLayerKeys.端子接続配管追加レイヤ).Visible = False
             End If
-            If _root.ActiveDocument.Properties.PowerInformation = UserProperty.PowerInformationStyles.非表示 Then
+            If _root.ActiveDocument.Properties.PowerInformation = TextDisplayModes.Hide Then
               _sdoPage.Layers(PpgSdoLayerKeys.電源入力レイヤ).Visible = False
             End If
 

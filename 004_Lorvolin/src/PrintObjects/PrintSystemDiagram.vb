@@ -323,17 +323,17 @@ Namespace PrintObjects
                 page.Layers(SpgLayerKeys.ReferenceLayer).Visible = False
 
                 '電通管・バランス管
-                If _root.ActiveDocument.Properties.BalancePipeDisplayMode = OnOffKeys.Off Then
+                If _root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
                     page.Layers(SpgLayerKeys.BalancePipeLayer).Visible = False
                 End If
 
                 '端子台
-                If _root.ActiveDocument.Properties.TerminalConnection = OnOffKeys.Off Then
+                If _root.ActiveDocument.Properties.TerminalConnection = TextDisplayModes.Hide Then
                     page.Layers(SpgLayerKeys.TerminalLayer).Visible = False
                 End If
 
                 '電源情報
-                If _root.ActiveDocument.Properties.PowerInformation = OnOffKeys.Off Then
+                If _root.ActiveDocument.Properties.PowerInformation = TextDisplayModes.Hide Then
                     page.Layers(SpgLayerKeys.PowerInfoLayer).Visible = False
                 End If
 
