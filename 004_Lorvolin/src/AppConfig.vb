@@ -395,7 +395,7 @@ Public Class AppConfig
     '------------------------------------------------------------------------------
     ' メンバー変数
     '------------------------------------------------------------------------------
-    Private _appMode As AppModeKeys = PpgGlobalModule.AppModeKeys.PAC_GHP  'PPG
+    Private _appMode As AppModeKeys = AppModeKeys.PAC_GHP  'PPG
     ''' <summary>
     ''' This is the mode passed to the constructor. It is not read from the file and not written
     ''' back.
@@ -406,7 +406,7 @@ Public Class AppConfig
     Protected _textOffsets As TextOffsets = Nothing
     Protected _systemDiagramSections As SystemDiagramSections = Nothing
 
-    Protected _systemDiagramPrintMode As PpgGlobalModule.SystemDiagramPrintModeKeys = PpgGlobalModule.SystemDiagramPrintModeKeys.系統図 'PPG Add 2014/10/01 系統図印刷設定
+    Protected _systemDiagramPrintMode As SystemDiagramPrintModeKeys = SystemDiagramPrintModeKeys.系統図 'PPG Add 2014/10/01 系統図印刷設定
 
     Protected _defaultRegionForNewProjects As DefaultRegionForNewProjectsKeys = DefaultRegionForNewProjectsKeys.None  'PPG Add 2016/01/01
 

@@ -63,7 +63,7 @@ Public Class ExcelOutput
 
     Private Sub GetSchematicSystem()
         For Each ts As Lorvolin.DocumentObjects.TubingSystem In _root.ActiveDocument.TubingSystems
-            If ts.DrawingMode = Lorvolin.PpgGlobalModule.RefrigerantSystemDrawingModes.Schematic Then
+            If ts.DrawingMode = Lorvolin.DocumentObjects.DrawingModeKeys.系統図 Then
                 _schematicTubingSystems.Add(ts)
             End If
         Next

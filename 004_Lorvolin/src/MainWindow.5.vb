@@ -135,7 +135,7 @@ Partial Public Class MainWindow
                 End If
 
                 'PAC or GHPの種別でフィルタ
-                If fixedOUD.Type <> If(usageIndex = 1, ourUnitTypes.Pac, ourUnitTypes.Ghp) Then
+                If fixedOUD.Type <> If(usageIndex = 1, EnergyTypes.PAC, EnergyTypes.GHP) Then
                     Continue For
                 End If
 
@@ -382,7 +382,7 @@ Partial Public Class MainWindow
             '----------------------------------------------------
             For Each indoorDivision As FixedIndoorUnitDivision In Lorvolin.FixedDataObjects.FixedDatas.IndoorUnitDivisons
 
-                If indoorDivision.Type = If(usageIndex = 1, ourUnitTypes.Pac, ourUnitTypes.Ghp) AndAlso indoorDivision.Usable(_activeSystem) Then
+                If indoorDivision.Type = If(usageIndex = 1, EnergyTypes.PAC, EnergyTypes.GHP) AndAlso indoorDivision.Usable(_activeSystem) Then
 
                     ' modelItemNode doubles as the marker for "no division node yet". It is
                     ' cleared for each indoor division, so the first matching unit creates

@@ -208,7 +208,7 @@ Partial Public Class MainWindow
         If Not _root.ActiveDocument Is Nothing Then
 
             ' 管線長表示ON/OFF
-            If _root.ActiveDocument.Properties.PipeLengthDisplayMode = PpgGlobalModule.PipeLengthDisplayModeKeys.OFF Then
+            If _root.ActiveDocument.Properties.PipeLengthDisplayMode = TextDisplayModes.Hide Then
                 ' These two menu items are kept mutually exclusive; the same holds for each group
                 ' below.
                 viewHideLengthMenuItem.Checked = True
@@ -236,7 +236,7 @@ Partial Public Class MainWindow
             End Select
 
             '均圧管表示
-            If _root.ActiveDocument.Properties.BalancePipeDisplayMode = PpgGlobalModule.BalancePipeDisplayModeKeys.OFF Then
+            If _root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
                 viewShowBalancePipeMenuItem.Checked = False
                 viewHideBalancePipeMenuItem.Checked = True
 
@@ -328,7 +328,7 @@ Partial Public Class MainWindow
             End Select
 
             '室内機-分配器接続枝管長表示
-            If _root.ActiveDocument.Properties.TerminalConnection = PpgGlobalModule.TerminalConnectionModeKeys.OFF Then
+            If _root.ActiveDocument.Properties.TerminalConnection = TextDisplayModes.Hide Then
                 viewHideTerminalConnectionMenuItem.Checked = True
                 viewShowTerminalConnectionMenuItem.Checked = False
 
@@ -380,7 +380,7 @@ Partial Public Class MainWindow
 
             '空調機動力表示
             If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
-                If _root.ActiveDocument.Properties.PowerInformation = PpgGlobalModule.PowerInformationModeKeys.OFF Then
+                If _root.ActiveDocument.Properties.PowerInformation = TextDisplayModes.Hide Then
                     viewHidepowerInformationMenuItem.Checked = True
                     viewShowpowerInformationMenuItem.Checked = False
 

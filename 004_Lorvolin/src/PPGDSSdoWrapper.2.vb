@@ -5,7 +5,6 @@ Imports Talvato.CalculationObjects
 Imports Lorvolin.DocumentObjects
 Imports ppg = Lorvolin.PpgGlobalModule
 Imports sdo = Belnedex.DrawingObjects
-Imports Aspose = Aspose.Pdf.Drawing
 Imports System.Drawing
 
 Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase

@@ -14,10 +14,13 @@ Partial Public Class PPGDSSdoWrapper
     Public Delegate Sub RefreshStatusMessageEventHandler(ByVal message As String)
 #End Region
 
-    ''' <summary>入力中の操作</summary>
+    ''' <summary>
+    ''' 入力中の操作. Normal is 1 and System names the same value: the overrides of
+    ''' RefreshInformationLayer default to Normal, System and 1, which must all be one value.
+    ''' </summary>
     Public Enum SdoWrapperActionModeKeys
-        Normal
-        System
+        Normal = 1
+        System = Normal
         配管長入力
         配管径入力
         分岐管選択

@@ -243,17 +243,17 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     ' model object carried by a copied or edited shape; the Else branch rebinds
                     ' its master data and imports it.
                     If TypeOf shape.Tag Is ShapeTagItem Then
-                        Dim tag As ShapeTagItem = DirectCast(img_shape.Tag, Global.PpgGlobalModule.ShapeTagItem)
+                        Dim tag As ShapeTagItem = DirectCast(img_shape.Tag, PpgGlobalModule.ShapeTagItem)
 
                         Select Case tag.ItemType
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.室内機,
-                                Global.PpgGlobalModule.ObjectTypeKeys.室外機,
-                                Global.PpgGlobalModule.ObjectTypeKeys.氷蓄熱ユニット '室内機
+                            Case PpgGlobalModule.ObjectTypeKeys.室内機,
+                                PpgGlobalModule.ObjectTypeKeys.室外機,
+                                PpgGlobalModule.ObjectTypeKeys.氷蓄熱ユニット '室内機
                                 ' 氷蓄熱ユニット matches the outer case but falls to the inner Case Else,
                                 ' so no model object is created for it on this path.
                                 Select Case tag.ItemType
-                                    Case Global.PpgGlobalModule.ObjectTypeKeys.室外機
+                                    Case PpgGlobalModule.ObjectTypeKeys.室外機
                                         Dim ou As OutdoorUnit = _activeSystem.OutdoorUnits.Add
                                         ou.Floor = _activeSystem.ActiveFloor
                                         ' Overseas mode numbers units by count after adding, so
@@ -300,7 +300,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                             ' the count 2 and ends placement.
                                             _shapeAddChainStopFlg = True
                                         End If
-                                    Case Global.PpgGlobalModule.ObjectTypeKeys.室内機
+                                    Case PpgGlobalModule.ObjectTypeKeys.室内機
                                         Dim iu As IndoorUnit = _activeSystem.IndoorUnits.Add
                                         iu.Floor = _activeSystem.ActiveFloor
                                         If TypeOf tag.Item Is FixedIndoorUnitDivision Then
@@ -476,13 +476,13 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     Case Else
                                 End Select
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.ヘッダー
+                            Case PpgGlobalModule.ObjectTypeKeys.ヘッダー
                                 Dim hj As HeaderJoint = _activeSystem.HeaderJoints.Add
                                 hj.Floor = _activeSystem.ActiveFloor
                                 ' For headers, tag.Item is itself a ShapeTagItem wrapping the
                                 ' fixed header joint. Master is set only when that inner item is a
                                 ' FixedHeaderJoint.
-                                Dim sub_tag As ShapeTagItem = DirectCast(tag.Item, Global.PpgGlobalModule.ShapeTagItem)
+                                Dim sub_tag As ShapeTagItem = DirectCast(tag.Item, PpgGlobalModule.ShapeTagItem)
                                 If TypeOf sub_tag.Item Is FixedHeaderJoint Then
                                     hj.Master = DirectCast(sub_tag.Item, Global.Lorvolin.FixedDataObjects.FixedHeaderJoint)
                                 End If
@@ -495,12 +495,12 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 ' end placement after one symbol.
                                 _shapeAddChainStopFlg = True
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.電磁弁
+                            Case PpgGlobalModule.ObjectTypeKeys.電磁弁
                                 Dim pnt As New Belnedex.DrawingObjects.SdoPoint(shape.Pin.X, shape.Pin.Y)
                                 ' The valve must sit on a refrigerant tubing polyline found at its
                                 ' pin. Without one, only this valve is refused; the chain-stop
                                 ' flag is not set.
-                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, Global.PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
                                 If Not conect_siran_line Is Nothing Then
                                     If conect_siran_line.Tag IsNot Nothing AndAlso TypeOf conect_siran_line.Tag Is Tube Then
                                         Dim tube As Tube = DirectCast(conect_siran_line.Tag, Tube)
@@ -564,10 +564,10 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     e.Cancel = True
                                 End If
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.安全しゃ断弁キット
+                            Case PpgGlobalModule.ObjectTypeKeys.安全しゃ断弁キット
 
                                 Dim pnt As New Belnedex.DrawingObjects.SdoPoint(shape.Pin.X, shape.Pin.Y)
-                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, Global.PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
 
                                 If Not conect_siran_line Is Nothing Then
                                     If conect_siran_line.Tag IsNot Nothing AndAlso TypeOf conect_siran_line.Tag Is Tube Then
@@ -625,7 +625,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     e.Cancel = True
                                 End If
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.集合電磁弁
+                            Case PpgGlobalModule.ObjectTypeKeys.集合電磁弁
                                 ' Compound valves get no master on this path.
                                 Dim csv As CompoundSolenoidValve = _activeSystem.CompoundSolenoidValves.Add
                                 csv.Floor = _activeSystem.ActiveFloor
@@ -635,7 +635,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 shape.Refresh()
                                 _shapeAddChainStopFlg = True
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.HRBox
+                            Case PpgGlobalModule.ObjectTypeKeys.HRBox
                                 ' When HR boxes are not supported, no model object is created, and
                                 ' the shape is neither cancelled nor ends placement.
                                 If _root.HRBoxSupported Then
@@ -660,10 +660,10 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     _shapeAddChainStopFlg = True
                                 End If
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.トリプル
+                            Case PpgGlobalModule.ObjectTypeKeys.トリプル
                                 Dim brunch As TripleBranch = _activeSystem.TripleBranches.Add
                                 brunch.Floor = _activeSystem.ActiveFloor
-                                Dim t_tag As ShapeTagItem = DirectCast(tag.Item, Global.PpgGlobalModule.ShapeTagItem)
+                                Dim t_tag As ShapeTagItem = DirectCast(tag.Item, PpgGlobalModule.ShapeTagItem)
 
                                 If TypeOf t_tag.Item Is FixedBranch Then
                                     brunch.Master = DirectCast(t_tag.Item, Global.Lorvolin.FixedDataObjects.FixedBranch)
@@ -687,11 +687,11 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 shape.Refresh()
                                 _shapeAddChainStopFlg = True
 
-                            Case Global.PpgGlobalModule.ObjectTypeKeys.レデューサー
+                            Case PpgGlobalModule.ObjectTypeKeys.レデューサー
                                 ' Reducers need a refrigerant tubing polyline at the pin but,
                                 ' unlike valves, keep the pin unchanged.
                                 Dim pnt As SdoPoint = shape.Pin
-                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, Global.PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
                                 If Not conect_siran_line Is Nothing Then
                                     Dim br As Reducer = _activeSystem.Reducers.Add
                                     br.Floor = _activeSystem.ActiveFloor
@@ -1275,7 +1275,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 Case ObjectTypeKeys.立上り立下がり
                                     '冷媒配管くくりの場合、shape はユーザシェイプの左上Pin点であることに注意
                                     '既に立上り立下がりが配置されていないか検索する
-                                    Dim shp_org As SdoShape = SearchSdoShapeEx(_sdoActivePage, mpnt, Global.PpgGlobalModule.ReservedLayerKeys.Accessories, CType(12, SdoShapeTypes), shape)
+                                    Dim shp_org As SdoShape = SearchSdoShapeEx(_sdoActivePage, mpnt, PpgGlobalModule.ReservedLayerKeys.Accessories, CType(12, SdoShapeTypes), shape)
                                     If Not shp_org Is Nothing Then
                                         If TypeOf shp_org.TopMost.Tag Is UpDown Then
                                             Dim msg As String = _root.TextManager.GetText(TextResourceKeys.全般, 24)
@@ -1294,7 +1294,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     cc.Refresh()
                                     _sdoActivePage.Draw()
 
-                                    shp_org = SearchSdoShapeEx(_sdoActivePage, mpnt, Global.PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Polyline, Nothing)
+                                    shp_org = SearchSdoShapeEx(_sdoActivePage, mpnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Polyline, Nothing)
                                     If Not shp_org Is Nothing Then
                                         Dim org_org As SdoPolylineShape = DirectCast(shp_org, SdoPolylineShape)
                                         ' The up/down must lie on the tube but not on its first or
@@ -1355,7 +1355,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         If TypeOf shp.Tag Is UpDown Then
                             ' A copied or edited up/down must sit on a refrigerant tube; otherwise
                             ' message 27 is shown and the shape cancelled.
-                            Dim shp2 As SdoShape = SearchSdoShapeEx(_sdoActivePage, shp.Pin, Global.PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                            Dim shp2 As SdoShape = SearchSdoShapeEx(_sdoActivePage, shp.Pin, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
                             If shp2 Is Nothing Then
                                 Dim msg As String = _root.TextManager.GetText(TextResourceKeys.全般, 27)
                                 MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

@@ -559,7 +559,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             ' Stops before forming a segment beyond the last vertex.
             If i > polyline.Vertexes.Count - 2 Then Exit For
 
-            If PointOnLine(p, polyline.Vertexes.Item(i), polyline.Vertexes.Item(i + 1)) = True Then
+            If SdoTools.PointOnLine(p, polyline.Vertexes.Item(i), polyline.Vertexes.Item(i + 1)) = True Then
                 j = i
                 Exit For
             End If

@@ -1265,13 +1265,13 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                     If CType(child_shape, SdoTextShape).Text.Length = 0 Then
                                         e.Cancel = True
                                     Else
-                                        child_shape.ZOrder(ZOrderKeys.Top) 'zオーダーの設定
+                                        child_shape.ZOrder(1) 'zオーダーの設定
                                     End If
                                 Else
                                     e.Cancel = True
                                 End If
                             Else
-                                child_shape.ZOrder(ZOrderKeys.Top)
+                                child_shape.ZOrder(1)
                             End If
                         End If
 
@@ -1301,7 +1301,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                 End If
                         End Select
 
-                        child_shape.ZOrder(ZOrderKeys.Top)
+                        child_shape.ZOrder(1)
 
                     Case SdoShapeTypes.ElectricBranch
                         ' Electric branches become wires only in control or power wiring mode;

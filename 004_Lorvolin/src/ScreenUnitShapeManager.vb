@@ -138,11 +138,11 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 		Dim mainLayer As SdoLayer = page.Layers.Add(mainLayerName)
 		Dim auxLayer As SdoLayer = page.Layers.Add(auxLayerName)
 		mainLayer.GroupName = mainLayer.Text
-		mainLayer.OwnerData = Lorvolin.PpgGlobalModule.LayerOwnerData.System
+		mainLayer.OwnerData = LayerOwnerDatas.System
 		' The aux layer takes the main layer's name as its group, so both layers belong to one
 		' group.
 		auxLayer.GroupName = mainLayer.Text
-		auxLayer.OwnerData = Lorvolin.PpgGlobalModule.LayerOwnerData.System
+		auxLayer.OwnerData = LayerOwnerDatas.System
 
 		Dim offsetX As Double = 0
 		Dim cnt = 0

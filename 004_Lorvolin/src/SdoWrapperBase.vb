@@ -717,7 +717,7 @@ Public Class SdoWrapperBase
                 End If
 
                 ' 次改良配管対応
-                If Not targetDivision Is Nothing AndAlso Not targetDivision.IceThemalStorageUnitModeKey = IceThemalUnitModeTypes.None Then
+                If Not targetDivision Is Nothing AndAlso Not targetDivision.IceThemalStorageUnitModeKey = 0 Then
                     If shape.Vertexes.Item(0).Identical(iceThermalUnit.Shape.FunctionPoints(0).Location) Then
                         frontPoint = shape.Vertexes.Item(0)
                         backPoint = shape.Vertexes.Item(1)

@@ -68,10 +68,7 @@ Namespace C1.C1Excel
             _setup = setup
         End Sub
         ''' <summary>False prints at 100 %.</summary>
-        Public Property AutoScale As Boolean
-            Get
-                Return _setup.PagesWide > 0 OrElse _setup.PagesTall > 0
-            End Get
+        Public WriteOnly Property AutoScale As Boolean
             Set(value As Boolean)
                 If Not value Then _setup.Scale = 100
             End Set
@@ -126,18 +123,12 @@ Namespace C1.C1Excel
             _source = source
         End Sub
 
-        Public Property BorderBottom As XLLineStyleEnum
-            Get
-                Return _borderBottom.GetValueOrDefault()
-            End Get
+        Public WriteOnly Property BorderBottom As XLLineStyleEnum
             Set(value As XLLineStyleEnum)
                 _borderBottom = value
             End Set
         End Property
-        Public Property BorderColorBottom As Color
-            Get
-                Return _borderColorBottom.GetValueOrDefault()
-            End Get
+        Public WriteOnly Property BorderColorBottom As Color
             Set(value As Color)
                 _borderColorBottom = value
             End Set

@@ -100,10 +100,8 @@ Namespace C1.Win.C1FlexGrid
 
     Public Class RangeEventArgs
         Inherits EventArgs
-        Public ReadOnly OldRange As CellRange
         Public ReadOnly NewRange As CellRange
-        Public Sub New(ByVal oldRange As CellRange, ByVal newRange As CellRange)
-            Me.OldRange = oldRange
+        Public Sub New(ByVal newRange As CellRange)
             Me.NewRange = newRange
         End Sub
     End Class
@@ -322,12 +320,12 @@ Namespace C1.Win.C1FlexGrid
                 Return Item("Fixed")
             End Get
         End Property
-        Public ReadOnly Property Highlight As CellStyle
+        Friend ReadOnly Property Highlight As CellStyle
             Get
                 Return Item("Highlight")
             End Get
         End Property
-        Public ReadOnly Property EmptyArea As CellStyle
+        Friend ReadOnly Property EmptyArea As CellStyle
             Get
                 Return Item("EmptyArea")
             End Get
@@ -353,17 +351,17 @@ Namespace C1.Win.C1FlexGrid
                 Return Math.Min(r1, r2)
             End Get
         End Property
-        Public ReadOnly Property BottomRow As Integer
+        Friend ReadOnly Property BottomRow As Integer
             Get
                 Return Math.Max(r1, r2)
             End Get
         End Property
-        Public ReadOnly Property LeftCol As Integer
+        Friend ReadOnly Property LeftCol As Integer
             Get
                 Return Math.Min(c1, c2)
             End Get
         End Property
-        Public ReadOnly Property RightCol As Integer
+        Friend ReadOnly Property RightCol As Integer
             Get
                 Return Math.Max(c1, c2)
             End Get
@@ -407,7 +405,7 @@ Namespace C1.Win.C1FlexGrid
         Public ReadOnly Property StyleNew As CellStyle
             Get
                 Dim old As CellStyle = Grid.CellAt(TopRow, LeftCol).Style
-                Dim s As CellStyle = If(old Is Nothing, New CellStyle("", Grid.Styles.Normal), If(old.Name = "", old.CloneUnnamed(), New CellStyle("", old)))
+                Dim s As CellStyle = If(old Is Nothing, New CellStyle("", Grid.BaseStyleOf(TopRow, LeftCol)), If(old.Name = "", old.CloneUnnamed(), New CellStyle("", old)))
                 Style = s
                 Return s
             End Get
@@ -436,7 +434,7 @@ Namespace C1.Win.C1FlexGrid
     Public MustInherit Class RowCol
         Friend Grid As C1FlexGrid
         Private _style As CellStyle
-        Public Property Visible As Boolean = True
+        Private _visible As Boolean = True
         Public Property AllowEditing As Boolean = True
         Public Property AllowMerging As Boolean
         Public Property UserData As Object
@@ -446,6 +444,15 @@ Namespace C1.Win.C1FlexGrid
         Public Property DataType As Type
         Public Property DataMap As IDictionary
         Public MustOverride ReadOnly Property Index As Integer
+        Public Property Visible As Boolean
+            Get
+                Return _visible
+            End Get
+            Set(value As Boolean)
+                _visible = value
+                If Grid IsNot Nothing Then Grid.LayoutChanged()
+            End Set
+        End Property
 
         ''' <summary>The row's or column's own style, made on first use.</summary>
         Public ReadOnly Property Style As CellStyle
@@ -486,14 +493,6 @@ Namespace C1.Win.C1FlexGrid
             Set(value As Integer)
                 Height = value
                 Grid.LayoutChanged()
-            End Set
-        End Property
-        Default Public Property Item(ByVal col As Integer) As Object
-            Get
-                Return Grid.GetData(Index, col)
-            End Get
-            Set(value As Object)
-                Grid.SetData(Index, col, value)
             End Set
         End Property
     End Class
@@ -921,7 +920,7 @@ Namespace C1.Win.C1FlexGrid
             _row = row : _col = col : _rowSel = row : _colSel = col
             ScrollIntoView(row, col)
             Invalidate()
-            If old.r1 <> row OrElse old.c1 <> col Then RaiseEvent AfterRowColChange(Me, New RangeEventArgs(old, CursorCell))
+            If old.r1 <> row OrElse old.c1 <> col Then RaiseEvent AfterRowColChange(Me, New RangeEventArgs(CursorCell))
             RaiseEvent SelChange(Me, EventArgs.Empty)
         End Sub
 
@@ -933,7 +932,10 @@ Namespace C1.Win.C1FlexGrid
 #End Region
 
 #Region "layout and painting"
+        ''' <summary>Keeps the cursor inside the grid and fits the scroll area to the rows and columns.</summary>
         Friend Sub LayoutChanged()
+            _row = Math.Min(_row, _rows.Count - 1) : _rowSel = Math.Min(_rowSel, _rows.Count - 1)
+            _col = Math.Min(_col, _cols.Count - 1) : _colSel = Math.Min(_colSel, _cols.Count - 1)
             If Not _redraw Then Return
             Dim w As Integer = 0, h As Integer = 0
             For Each c As Column In _cols
@@ -1007,11 +1009,16 @@ Namespace C1.Win.C1FlexGrid
             Return result
         End Function
 
+        Friend Function BaseStyleOf(ByVal row As Integer, ByVal col As Integer) As CellStyle
+            Return If(row < _rows.Fixed OrElse col < _cols.Fixed, _styles.Fixed, _styles.Normal)
+        End Function
+
+        ''' <summary>The cell's own style, else its row's, else (below the fixed rows) its column's, else Fixed or Normal.</summary>
         Private Function StyleOf(ByVal row As Integer, ByVal col As Integer) As CellStyle
             Dim cl As Cell = Nothing
             If _rows(row).Cells.TryGetValue(_cols(col), cl) AndAlso cl.Style IsNot Nothing Then Return cl.Style
-            Dim baseStyle As CellStyle = If(row < _rows.Fixed OrElse col < _cols.Fixed, _styles.Fixed, _styles.Normal)
-            Dim own As CellStyle = If(_rows(row).StyleIfAny, _cols(col).StyleIfAny)
+            Dim baseStyle As CellStyle = BaseStyleOf(row, col)
+            Dim own As CellStyle = If(_rows(row).StyleIfAny, If(row < _rows.Fixed, Nothing, _cols(col).StyleIfAny))
             If own Is Nothing Then Return baseStyle
             own.Parent = baseStyle
             Return own
@@ -1076,6 +1083,11 @@ Namespace C1.Win.C1FlexGrid
                 End Using
             End If
             If r = _row AndAlso c = _col AndAlso Focused AndAlso _editor Is Nothing Then ControlPaint.DrawFocusRectangle(g, rect)
+        End Sub
+
+        Protected Overrides Sub OnFontChanged(ByVal e As EventArgs)
+            MyBase.OnFontChanged(e)
+            _styles.Normal.Font = Font
         End Sub
 
         Protected Overrides Sub OnScroll(ByVal se As ScrollEventArgs)

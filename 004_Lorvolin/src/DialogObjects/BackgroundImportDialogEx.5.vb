@@ -253,7 +253,7 @@ Namespace DialogObjects
                         dlgLeft = _sdoActivePage.WindowClient.PointToScreen(dlgLeft)
                         dlgLeft.Y += 8
 
-                        Dim diarogResult As DialogResult = Lorvolin.Dialogs.ShowEditTextShapeDialog(textShape, dlgLeft, True, False)
+                        Dim diarogResult As DialogResult = Lorvolin.DialogObjects.Dialogs.ShowEditTextShapeDialog(textShape, dlgLeft, True, False)
                         If diarogResult = System.Windows.Forms.DialogResult.OK Then
                             Exit Sub
                         Else

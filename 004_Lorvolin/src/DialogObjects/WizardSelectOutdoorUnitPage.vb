@@ -146,7 +146,7 @@ Public Class WizardSelectOutdoorUnitPage
                 If Not unitDivision.IsMulti Then
                     Continue For
                 End If
-                If (CInt(unitDivision.Type) <> If(i = 1, ElectricEquipmentType.PAC, ElectricEquipmentType.GHP)) Then
+                If (CInt(unitDivision.Type) <> If(i = 1, EnergyTypes.PAC, EnergyTypes.GHP)) Then
                     Continue For
                 End If
                 ' A division in one of these four regional folders is listed only when the
@@ -243,7 +243,7 @@ Public Class WizardSelectOutdoorUnitPage
         Dim i As Integer = 0
         For unitType As Integer = 1 To 2
             For Each iud As Lorvolin.FixedDataObjects.FixedIndoorUnitDivision In Lorvolin.FixedDataObjects.FixedDatas.IndoorUnitDivisons
-                If CInt(iud.Type) = If(unitType = 1, ElectricEquipmentType.PAC, ElectricEquipmentType.GHP) Then
+                If CInt(iud.Type) = If(unitType = 1, EnergyTypes.PAC, EnergyTypes.GHP) Then
                     ' Needs a selected outdoor division. Callers rely on CanLeave having ensured
                     ' that.
                     If (iud.OutdoorUnitDivisions.ContainsKey(Me._parentForm.OutdoorUnitDivision.Key)) Then

@@ -41,7 +41,7 @@ Partial Friend Class actualCapacity_Dialog
             If ts Is Nothing Then
                 ' The loop runs over every enum value from the first member to the last, so adding
                 ' or reordering members changes which columns are touched.
-                For j As ASystemInformationHeaderColumns = ASystemInformationHeaderColumns.冷暖房 To ASystemInformationHeaderColumns.地域寒冷地対応
+                For j As ASystemInformationHeaderColumns = ASystemInformationHeaderColumns.冷暖房 To ASystemInformationHeaderColumns.max
 
                     If j = ASystemInformationHeaderColumns.室内外能力比 OrElse j = ASystemInformationHeaderColumns.相当長 Then
                         Me._item = .GetCellRange(3, CInt(j), 4, CInt(j))
@@ -68,7 +68,7 @@ Partial Friend Class actualCapacity_Dialog
                 ' drawn with placeholders only: the outdoor condition cells show unit labels with
                 ' no numbers.
                 If ts.OutdoorUnitDivision.ActualCapacityCancel AndAlso ts.IsActualAHUKitCapacity = False Then
-                    For j As ASystemInformationHeaderColumns = ASystemInformationHeaderColumns.冷暖房 To ASystemInformationHeaderColumns.地域寒冷地対応
+                    For j As ASystemInformationHeaderColumns = ASystemInformationHeaderColumns.冷暖房 To ASystemInformationHeaderColumns.max
 
                         If j = ASystemInformationHeaderColumns.室内外能力比 OrElse j = ASystemInformationHeaderColumns.相当長 Then
                             Me._item = .GetCellRange(3, CInt(j), 4, CInt(j))
@@ -118,7 +118,7 @@ Partial Friend Class actualCapacity_Dialog
                         End If
                     Next
                 Else
-                    For j As ASystemInformationHeaderColumns = ASystemInformationHeaderColumns.冷暖房 To ASystemInformationHeaderColumns.地域寒冷地対応
+                    For j As ASystemInformationHeaderColumns = ASystemInformationHeaderColumns.冷暖房 To ASystemInformationHeaderColumns.max
                         Select Case j
                             Case ASystemInformationHeaderColumns.冷暖房, ASystemInformationHeaderColumns.室外温湿度条件, _
                                 ASystemInformationHeaderColumns.室内機補正能力合計, ASystemInformationHeaderColumns.室外機補正能力合計, ASystemInformationHeaderColumns.室内外機補正能力比

@@ -1295,7 +1295,7 @@ Namespace DocumentObjects
                             newRdShape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(newRd.Floor.Page.Shapes, New SdoPoint(0, 0), "reducer_top", ObjectTypeKeys.レデューサー, ReservedLayerKeys.Unit)
                     End Select
 
-                    newRdShape.LayerKey = LayerTypeKeys.Reducer
+                    newRdShape.LayerKey = ReservedLayerKeys.Accessories
 
                     ' The reducer sits at the first vertex of the downstream piece, which is also
                     ' where tb1 now ends.

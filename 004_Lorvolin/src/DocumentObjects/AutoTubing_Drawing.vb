@@ -6,7 +6,7 @@ Partial Public Class AutoTubing_Drawing
     Private _currentPage As Belnedex.DrawingObjects.SdoPage = Nothing
     Private _IsOutdoorUnitOnCurrentFloor As Boolean = False ''現在フロアに室外機あり
     Private _needRiserFloors As New List(Of Floor) ''ライザー必要フロアリスト
-    Protected _riserRangeRect As New PPGDS.Kernel.SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue) ''ライザーの領域
+    Protected _riserRangeRect As New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue) ''ライザーの領域
     Private _putTogetherIndoorUnit As Double = 0.0 ''分岐までの最大距離
 
     Public Sub New(ByVal root As Root, ByVal ts As TubingSystem)
@@ -68,7 +68,7 @@ Partial Public Class AutoTubing_Drawing
                 Me._IsOutdoorUnitOnCurrentFloor = False
 
                 ''現在フロア上に存在する左上の室外機を探し出す
-                Me._ouRangeRect = New PPGDS.Kernel.SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+                Me._ouRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
                 ' Each range starts as an empty box (Left at MaxValue, Bottom at MaxValue, Top and
                 ' Right at 0) and grows to cover every unit on this floor. Y grows upward here, so
                 ' Top keeps the largest value and Bottom the smallest.
@@ -78,7 +78,7 @@ Partial Public Class AutoTubing_Drawing
 
 
                         ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
-                        Dim ouItemRect As PPGDS.Kernel.SdoRectangle = GetBlokRect_Capture(Me._currentPage.Shapes.Item(ou.Shape.Key).Pin)
+                        Dim ouItemRect As SdoRectangle = GetBlokRect_Capture(Me._currentPage.Shapes.Item(ou.Shape.Key).Pin)
 
                         If Me._ouRangeRect.Left > ouItemRect.Left Then Me._ouRangeRect.Left = ouItemRect.Left
                         If Me._ouRangeRect.Top < ouItemRect.Top Then Me._ouRangeRect.Top = ouItemRect.Top
@@ -89,14 +89,14 @@ Partial Public Class AutoTubing_Drawing
                 Next
 
                 ''ライザーの領域を決める
-                Me._riserRangeRect = New PPGDS.Kernel.SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+                Me._riserRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
                 ' A riser counts as a 600 by 600 square centred on its pin. For example, pin
                 ' (1000, 2000) gives Left 700, Top 2300, Right 1300 and Bottom 1700.
                 For Each r As Riser In Me._ts.Risers
                     If r.Floor Is Me._currentFloor Then
                         ''ライザーの領域を決める
 
-                        Dim riserItemRect As New PPGDS.Kernel.SdoRectangle(r.Shape.Pin.X - 300.0#, r.Shape.Pin.Y + 300.0#, r.Shape.Pin.X + 300.0#, r.Shape.Pin.Y - 300.0#)
+                        Dim riserItemRect As New SdoRectangle(r.Shape.Pin.X - 300.0#, r.Shape.Pin.Y + 300.0#, r.Shape.Pin.X + 300.0#, r.Shape.Pin.Y - 300.0#)
                         If (riserItemRect.Left - 500) < Me._riserRangeRect.Left Then Me._riserRangeRect.Left = riserItemRect.Left
                         If riserItemRect.Top > Me._riserRangeRect.Top Then Me._riserRangeRect.Top = riserItemRect.Top
                         If riserItemRect.Right > Me._riserRangeRect.Right Then Me._riserRangeRect.Right = riserItemRect.Right
@@ -106,12 +106,12 @@ Partial Public Class AutoTubing_Drawing
                 Next
 
                 ''現在フロア上に存在する左上の室内機を探し出す
-                Me._iuRangeRect = New PPGDS.Kernel.SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+                Me._iuRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
                 For Each iu As IndoorUnit In Me._ts.IndoorUnits
                     If iu.Floor Is Me._currentFloor Then
 
                         ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
-                        Dim iuItemRect As PPGDS.Kernel.SdoRectangle = GetBlokRect_Capture(iu.Shape.Pin)
+                        Dim iuItemRect As SdoRectangle = GetBlokRect_Capture(iu.Shape.Pin)
 
                         If Me._iuRangeRect.Left > iuItemRect.Left Then Me._iuRangeRect.Left = iuItemRect.Left
                         If Me._iuRangeRect.Top < iuItemRect.Top Then Me._iuRangeRect.Top = iuItemRect.Top
@@ -122,12 +122,12 @@ Partial Public Class AutoTubing_Drawing
                 Next
 
                 ''現在フロア上に存在する左上の氷蓄熱を探し出す
-                Me._itsuRangeRect = New PPGDS.Kernel.SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+                Me._itsuRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
                 For Each itsu As IceThermalStorageUnit In Me._ts.IceThermalStorageUnits
                     If itsu.Floor Is Me._currentFloor Then
 
                         ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
-                        Dim itsuItemRect As PPGDS.Kernel.SdoRectangle = GetBlokRect_Capture(itsu.Shape.Pin)
+                        Dim itsuItemRect As SdoRectangle = GetBlokRect_Capture(itsu.Shape.Pin)
 
                         If Me._itsuRangeRect.Left > itsuItemRect.Left Then Me._itsuRangeRect.Left = itsuItemRect.Left
                         If Me._itsuRangeRect.Top < itsuItemRect.Top Then Me._itsuRangeRect.Top = itsuItemRect.Top
@@ -154,7 +154,7 @@ Partial Public Class AutoTubing_Drawing
                 Call BasicAutoTubing()
 
                 ''グルーピング
-                Me._root.MainWindow.SdoWrapper.CollectPolygonShapes(Me._currentPage.Shapes, PPGDS.Kernel.ReservedLayerKeys.RefrigerantTubing, Nothing, Me._currentFloor)
+                Me._root.MainWindow.SdoWrapper.CollectPolygonShapes(Me._currentPage.Shapes, ReservedLayerKeys.RefrigerantTubing, Nothing, Me._currentFloor)
             Next item
 
         End If
@@ -180,12 +180,12 @@ Partial Public Class AutoTubing_Drawing
         Dim rs2 As Riser = Me._ts.Risers.Add()
         rs2.RiserName = Me._ts.RiserBaseName
         rs2.Floor = pairRsFloor
-        rs2.Shape = Me._root.MainWindow.SdoWrapper.CreateSimbolShapes(rs2.Floor.Page, PPGDS.Kernel.ObjectTypeKeys.ライザー, rsPoint, 0, PPGDS.Kernel.ReservedLayerKeys.Accessories)
+        rs2.Shape = Me._root.MainWindow.SdoWrapper.CreateSimbolShapes(rs2.Floor.Page, ObjectTypeKeys.ライザー, rsPoint, 0, ReservedLayerKeys.Accessories)
         ' The shape's Tag points back to its riser.
         rs2.Shape.Tag = rs2
         rs2.ConnectedRiser = rs1
 
-        rs1.Shape = Me._root.MainWindow.SdoWrapper.CreateSimbolShapes(rsFloor.Page, PPGDS.Kernel.ObjectTypeKeys.ライザー, rsPoint, 0, PPGDS.Kernel.ReservedLayerKeys.Accessories)
+        rs1.Shape = Me._root.MainWindow.SdoWrapper.CreateSimbolShapes(rsFloor.Page, ObjectTypeKeys.ライザー, rsPoint, 0, ReservedLayerKeys.Accessories)
         rs1.Shape.Tag = rs1
         rs1.ConnectedRiser = rs2
 
@@ -203,7 +203,7 @@ Partial Public Class AutoTubing_Drawing
                     Dim rs3 As Riser = Me._ts.Risers.Add()
                     rs3.RiserName = Me._ts.RiserBaseName
                     rs3.Floor = floor
-                    rs3.Shape = Me._root.MainWindow.SdoWrapper.CreateSimbolShapes(rs3.Floor.Page, PPGDS.Kernel.ObjectTypeKeys.ライザー, rsPoint, 2, PPGDS.Kernel.ReservedLayerKeys.Accessories)
+                    rs3.Shape = Me._root.MainWindow.SdoWrapper.CreateSimbolShapes(rs3.Floor.Page, ObjectTypeKeys.ライザー, rsPoint, 2, ReservedLayerKeys.Accessories)
                     rs3.Shape.Tag = rs3
                     ' Intermediate risers link only to the start riser, while rs1 and rs2 link to
                     ' each other.

@@ -170,7 +170,7 @@ Namespace DocumentObjects
             End If
 
             '均油管の表示を設定する
-            If _root.ActiveDocument.Properties.BalancePipeDisplayMode = BalancePipeDisplayModeKeys.非表示 Then
+            If _root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
                 _ts_Schematic.SdoPage.Layers(ReservedLayerKeys.ReverseOilPipe).Visible = False
             Else
                 _ts_Schematic.SdoPage.Layers(ReservedLayerKeys.ReverseOilPipe).Visible = True
@@ -291,7 +291,7 @@ Namespace DocumentObjects
 
 
             'タブページを追加し、新しい配管系統を追加する
-            Dim workMode As PpgGlobalModule.DrawingModeKeys = PpgGlobalModule.DrawingModeKeys.系統図
+            Dim workMode As DrawingModeKeys = DrawingModeKeys.系統図
             '系統作成
             _ts_Schematic = _root.ActiveDocument.TubingSystems.Add(_ts_Drawing.Text, workMode)
             '図面オブジェクトを使用 単線にする

@@ -133,16 +133,6 @@ Namespace DocumentObjects
     End Structure
 
 
-    ''' <summary>
-    ''' None is -1, so a zero-initialized field reads as Normal, not None.
-    ''' </summary>
-    Public Enum HeightStateKeys
-        None = -1
-        Normal = 0  '通常
-        Setting = 1 '空間高さ設定済み
-        HeightNoMatch = 2 '高さが合わない
-    End Enum
-
     Public Enum InOutKeys
         上流 = 1
         下流 = 2
@@ -170,10 +160,6 @@ Namespace DocumentObjects
         None = -1
         MultiController = 1
         ONOFFController = 2
-    End Enum
-    Public Enum StartUnitKeys
-        室外機 = 1
-        室内機 = 2
     End Enum
     ''' <summary>
     ''' None is 1 here, not 0, so a default-initialized field (0) is neither None nor any location.

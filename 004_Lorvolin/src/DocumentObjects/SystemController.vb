@@ -161,7 +161,7 @@ Namespace DocumentObjects
     ''' </summary>
     Public Sub ResetImageShapeSize(ByVal shape As SdoImageShape)
       With shape
-        If _ownerCollection.TubingSystem.DrawingMode = TubingSystemDrawingModeKeys.Schematic Then
+        If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
           If .Image.Width > .Image.Height Then
             .Width = 80
             .Height = 80 * (.Image.Height / .Image.Width)
@@ -741,7 +741,7 @@ Namespace DocumentObjects
       If parent("Shape") IsNot Nothing Then
         ' Schematic systems keep the shape on the system page. Other modes put it on the active
         ' floor's page.
-        If _ownerCollection.TubingSystem.DrawingMode = TubingSystemDrawingModeKeys.Schematic Then
+        If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
           _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing)
         Else
           _shape = _ownerCollection.TubingSystem.ActiveFloor.Page.Shapes.Add(parent("Shape"), Nothing)

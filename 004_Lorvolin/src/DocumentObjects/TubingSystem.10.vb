@@ -42,7 +42,7 @@ Namespace DocumentObjects
                             PpgGlobalModule.OutdoorUnitGroupKeys.PAC_VK90_2WAY_寒冷地用_リニューアル, PpgGlobalModule.OutdoorUnitGroupKeys.PAC_VK105_2WAY_寒冷地用_リニューアル, PpgGlobalModule.OutdoorUnitGroupKeys.PAC_VK135_2WAY_寒冷地用_リニューアル
                             Dim MaintubeFirstShortestLimit As Double = OutdoorUnitDivision.AlertFirstBranchLongestShortest 'm
                             MaintubeFirstShortestLimit = 40
-                            If Me.LengthCheckItems.ContainsKey(Lorvolin.FixedDataObjects.TubingLengthCheckItemKeys.第一分岐から最長最短) AndAlso Me.LengthCheckItems(Lorvolin.FixedDataObjects.TubingLengthCheckItemKeys.第一分岐から最長最短).Value > MaintubeFirstShortestLimit Then
+                            If Me.LengthCheckItems.ContainsKey(Lorvolin.DocumentObjects.TubingLengthCheckItemKeys.第一分岐から最長最短) AndAlso Me.LengthCheckItems(Lorvolin.DocumentObjects.TubingLengthCheckItemKeys.第一分岐から最長最短).Value > MaintubeFirstShortestLimit Then
                             End If
                     End Select
                 End If

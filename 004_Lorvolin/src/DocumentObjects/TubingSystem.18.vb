@@ -77,7 +77,7 @@ Namespace DocumentObjects
 
                 Dim ouDifMode As Boolean = False
                 For Each ou As OutdoorUnit In _outdoorUnits
-                    If ou.Master.SpecialActionKey <> GhpWmultiSpecialActionKeys.None Then
+                    If ou.Master.SpecialActionKey <> OutdoorUnitSpecialActionKeys.None Then
                         '台数制御時特別機能設定有
                         ouDifMode = True : Exit For
                     End If

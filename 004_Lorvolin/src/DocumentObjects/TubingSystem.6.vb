@@ -832,7 +832,7 @@ Namespace DocumentObjects
             Get
                 ' With no division the property returns the default, False.
                 If OutdoorUnitDivision IsNot Nothing Then
-                    Return OutdoorUnitDivision.ActualCapacityLayoutKey = PpgGlobalModule.ActualCapacityLayoutKeys.新レイアウト
+                    Return OutdoorUnitDivision.ActualCapacityLayoutKey = PpgGlobalModule.LayoutKeys.新レイアウト
                 End If
             End Get
         End Property

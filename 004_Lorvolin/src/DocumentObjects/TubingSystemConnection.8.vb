@@ -25,7 +25,7 @@ Namespace DocumentObjects
 
             ' Results go into list and the return value is always Nothing. Only a branch fans out
             ' to all its outputs; every other piece follows its first outgoing link only.
-            Select Case DocumentObjects.GetObjectType(startObj)
+            Select Case PpgGlobalModule.GetObjectType(startObj)
                 Case PpgGlobalModule.ObjectTypeKeys.室内機
                     Dim im As IndoorUnit = CType(startObj, IndoorUnit)
                     list.Add(im)
@@ -103,7 +103,7 @@ Namespace DocumentObjects
             If tb.InItems.Count = 0 Then
                 b = False
             Else
-                Select Case DocumentObjects.GetObjectType(tb.InItems(0))
+                Select Case PpgGlobalModule.GetObjectType(tb.InItems(0))
                     Case PpgGlobalModule.ObjectTypeKeys.立上り立下がり
                         Dim u As UpDown = tb.InItems(0)
                         If u.InItems.Count > 0 AndAlso TypeOf u.InItems(0) Is Tube Then
@@ -136,7 +136,7 @@ Namespace DocumentObjects
             If tb.OutItems.Count = 0 Then
                 GetSSVTubes = False
             Else
-                Select Case DocumentObjects.GetObjectType(tb.OutItems(0))
+                Select Case PpgGlobalModule.GetObjectType(tb.OutItems(0))
                     Case PpgGlobalModule.ObjectTypeKeys.立上り立下がり
                         Dim u As UpDown = tb.OutItems(0)
                         If u.OutItems.Count > 0 AndAlso TypeOf u.OutItems(0) Is Tube Then
@@ -182,7 +182,7 @@ Namespace DocumentObjects
             ' Follows outgoing power links through wires and switches and stops at outdoor units.
             ' Indoor units and other objects end the walk. Each outdoor unit is listed once. The
             ' walk depends on the links built by RefreshPowerSupplyWiringConnection.
-            Select Case DocumentObjects.GetObjectType(item)
+            Select Case PpgGlobalModule.GetObjectType(item)
                 Case PpgGlobalModule.ObjectTypeKeys.電源配線
                     Dim pw As PowerWire = CType(item, PowerWire)
                     For Each obj As Object In pw.PWOutItems
@@ -244,7 +244,7 @@ Namespace DocumentObjects
         Public Sub SetPowerSupplyWiringConnection(ByVal inObj As Object, ByVal pt As SdoPoint, ByVal searchedObjectList As List(Of Integer))
 
             Dim connectedFlag As Boolean = False
-            Select Case DocumentObjects.GetObjectType(inObj)
+            Select Case PpgGlobalModule.GetObjectType(inObj)
                 Case PpgGlobalModule.ObjectTypeKeys.電源開閉器
                     Dim sn As PowerSwitch = CType(inObj, PowerSwitch)   '接続元
 
@@ -507,7 +507,7 @@ Namespace DocumentObjects
             ' Indoor and outdoor units pass on only their first outgoing link; wires and switches
             ' pass on all of theirs. An ice storage unit ends the walk. Results go into list and
             ' the return value is always Nothing.
-            Select Case DocumentObjects.GetObjectType(startObj)
+            Select Case PpgGlobalModule.GetObjectType(startObj)
                 Case PpgGlobalModule.ObjectTypeKeys.室外機
                     Dim ou As OutdoorUnit = CType(startObj, OutdoorUnit)
                     If ou.PWOutItems.Count > 0 Then
@@ -542,7 +542,7 @@ Namespace DocumentObjects
             ' Sums current over everything below startObj, following the same links as
             ' EnumSwitchConnectedIndoorUnits. Ice storage units and unknown types add 0.
             Dim ele As Double = 0
-            Select Case DocumentObjects.GetObjectType(startObj)
+            Select Case PpgGlobalModule.GetObjectType(startObj)
                 Case PpgGlobalModule.ObjectTypeKeys.室外機
                     Dim ou As OutdoorUnit = CType(startObj, OutdoorUnit)
                     ' Outdoor units add MaxElectricCurrent whatever the document's cycle.

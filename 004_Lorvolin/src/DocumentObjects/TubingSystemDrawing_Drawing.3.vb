@@ -2074,7 +2074,7 @@ SKIP_SSVK_:
                             Dim updownText As String
                             Dim oduText As String
                             Dim iduText As String
-                            updownText = If(udItem.UpDownType = UpDownKeys.UpPlace, "↑", "↓")
+                            updownText = If(udItem.UpDownType = UpDownTypeKeys.立上り, "↑", "↓")
                             oduText = "?"
                             iduText = "?"
                             If udItem.InItems.Count > 0 AndAlso TypeOf udItem.InItems(0) Is Tube Then
@@ -2147,7 +2147,7 @@ SKIP_SSVK_:
 
                         Else
                             Dim updownText As String
-                            updownText = If(udItem.UpDownType = UpDownKeys.UpPlace, "↑", "↓")
+                            updownText = If(udItem.UpDownType = UpDownTypeKeys.立上り, "↑", "↓")
                             ' Without a reducer: arrow plus absolute height, so -1.25 on a
                             ' non-UpPlace item gives "↓1.25m".
                             updownText += Math.Abs(udItem.UpDownHeight).ToString("0.00") + "m"

@@ -60,18 +60,26 @@ Namespace DocumentObjects
                 ElseIf ratio < master.MinCapacityRatio Then
                     errors.Add(ErrorListTypeKeys.室内外容量比, _root.TextManager.GetFormattedText(7237, ratio.ToString(), master.MinCapacityRatio.ToString("#.##")), ErrorLevelKeys.Exclamation, Nothing)
                 End If
-                If ts.IsHighFreshSelected Then Me.Check_HighFresh(True)
-                Me.Check_GHP_FloorMultiMix(True)
-                Me.Check_GHP_DirectExpansionCoil(True)
+                Me.Check_HighFresh(True)
+                If ts.OutdoorUnitDivision.Type = EnergyTypes.GHP Then
+                    Me.Check_GHP_FloorMultiMix(True)
+                    Me.Check_GHP_DirectExpansionCoil(True)
+                End If
             End If
 
             If (range = ErrorCheckRangeKeys.All OrElse range = ErrorCheckRangeKeys.冷媒配管) AndAlso ts.Tubes.Count > 0 Then
                 Me.CheckConnections()
                 Me.CheckLengths()
                 If Not errors.Cast(Of ErrorListItem)().Any(Function(item) item.ErrorTypeKey = ErrorListTypeKeys.冷媒配管接続) Then
-                    Select Case ts.GetTseriesMultitType()
-                        Case TseriesGHPType.System2, TseriesGHPType.System3
+                    Select Case ts.OutdoorUnitDivisionID
+                        Case OutdoorUnitDivisionKeys.GHP_System2, OutdoorUnitDivisionKeys.GHP_System3,
+                             OutdoorUnitDivisionKeys.GHP_System2_リニューアル, OutdoorUnitDivisionKeys.GHP_System3_リニューアル
                             Me.Check_GHP_SYSTEM2_SYSTEM3_RAPValveKit(True)
+                        Case Else
+                            Select Case ts.GetTseriesMultitType()
+                                Case TseriesGHPType.System2, TseriesGHPType.System3
+                                    Me.Check_GHP_SYSTEM2_SYSTEM3_RAPValveKit(True)
+                            End Select
                     End Select
                     Me.Check_GHP_SYSTEM3_IndoorUnitCapacityTotal(True)
                 End If
@@ -146,24 +154,63 @@ Namespace DocumentObjects
 
 #Region "配管長"
         ''' <summary>
-        ''' True when the main tube, with the tube after a reducer fitted right behind it, is
-        ''' longer than 50 m.
+        ''' 主管50m超: for the listed PAC groups, the main tube (with the tube after a reducer fitted
+        ''' right behind it) plus, towards any indoor unit, the further tubes of the main tube's
+        ''' size may not pass 50 m.
         ''' </summary>
         Public Overridable Function CheckLength_Main50mOver() As Boolean
-            Dim tb As Tube = _tubingSystem.MainTube
-            If tb Is Nothing Then Return False
+            Dim ts As TubingSystem = _tubingSystem
+            If ts.OutdoorUnitDivision Is Nothing OrElse ts.MainTube Is Nothing Then Return False
+            Select Case ts.OutdoorUnitDivision.GroupKey
+                Case OutdoorUnitGroupKeys.PAC_5N_EcoMulti_2way, OutdoorUnitGroupKeys.PAC_5N_EcoMulti_3way,
+                     OutdoorUnitGroupKeys.PAC_6Series_EcoMulti_2way, OutdoorUnitGroupKeys.PAC_6Series_EcoMulti_3way,
+                     OutdoorUnitGroupKeys.PAC_7Series_EcoMulti_2Way, OutdoorUnitGroupKeys.PAC_mini_8_10HP,
+                     OutdoorUnitGroupKeys.PAC_3WAY_MF3, OutdoorUnitGroupKeys.PAC_2WAY_MS3
+                Case Else
+                    Return False
+            End Select
+            Dim tb As Tube = ts.MainTube
             Dim length As Double = CDbl(tb.Length)
             If tb.OutItems.Count > 0 AndAlso TypeOf tb.OutItems(0) Is Reducer Then
                 Dim rd As Reducer = CType(tb.OutItems(0), Reducer)
-                If rd.OutItems.Count > 0 AndAlso TypeOf rd.OutItems(0) Is Tube Then length += CDbl(CType(rd.OutItems(0), Tube).Length)
+                If rd.OutItems.Count > 0 AndAlso TypeOf rd.OutItems(0) Is Tube Then
+                    tb = CType(rd.OutItems(0), Tube)
+                    length += CDbl(tb.Length)
+                End If
             End If
-            Return length > 50
+            If length > 50 Then Return True
+            Dim br As Branch = ts.Connection.GetFirstBranch()
+            If br Is Nothing Then Return False
+            For Each iu As IndoorUnit In ts.IndoorUnits
+                Dim sum As Double = 0
+                For Each t As Tube In ts.Connection.GetTopConnectedTubes(iu, br)
+                    If t Is ts.MainTube OrElse t Is tb OrElse t.BaseMaster Is Nothing OrElse t.BaseMaster IsNot ts.MainTube.BaseMaster Then Continue For
+                    If t.OutItems.Count > 0 AndAlso Not TypeOf t.OutItems(0) Is IndoorUnit AndAlso Not TypeOf t.OutItems(0) Is SolenoidValve Then sum += CDbl(t.Length)
+                Next
+                If length + sum > 50 Then Return True
+            Next
+            Return False
         End Function
 
-        ''' <summary>True when the longest piping to an indoor unit, as measured, is over 90 m.</summary>
+        ''' <summary>
+        ''' 相当長90m超: for the listed groups the longest piping to an indoor unit, as measured, may
+        ''' not pass 90 m.
+        ''' </summary>
         Public Overridable Function CheckLength_Equiv90mOver() As Boolean
-            For Each iu As IndoorUnit In _tubingSystem.IndoorUnits
-                If Me.GetPipingLength(iu) * _tubingSystem.MeasureCoefficient > 90 Then Return True
+            Dim ts As TubingSystem = _tubingSystem
+            If ts.OutdoorUnitDivision Is Nothing Then Return False
+            Select Case ts.OutdoorUnitDivision.GroupKey
+                Case OutdoorUnitGroupKeys.GHP_M1, OutdoorUnitGroupKeys.GHP_M1_Wマルチ,
+                     OutdoorUnitGroupKeys.PAC_5N_EcoMulti_2way, OutdoorUnitGroupKeys.PAC_5N_EcoMulti_3way,
+                     OutdoorUnitGroupKeys.PAC_6Series_EcoMulti_2way, OutdoorUnitGroupKeys.PAC_6Series_EcoMulti_3way,
+                     OutdoorUnitGroupKeys.PAC_Split_8HP, OutdoorUnitGroupKeys.PAC_7Series_EcoMulti_2Way, OutdoorUnitGroupKeys.PAC_mini_8_10HP,
+                     OutdoorUnitGroupKeys.GHP_M1_GE, OutdoorUnitGroupKeys.GHP_M1_Wマルチ_GE, OutdoorUnitGroupKeys.GHP_M1_3WAYマルチ_GF,
+                     OutdoorUnitGroupKeys.PAC_3WAY_MF3, OutdoorUnitGroupKeys.GHP_ハイブリッド, OutdoorUnitGroupKeys.PAC_2WAY_MS3
+                Case Else
+                    Return False
+            End Select
+            For Each iu As IndoorUnit In ts.IndoorUnits
+                If Me.GetPipingLength(iu) * ts.MeasureCoefficient > 90 Then Return True
             Next
             Return False
         End Function
@@ -225,7 +272,7 @@ Namespace DocumentObjects
             Dim outdoorExtra As Double = 0
             For Each iu As IndoorUnit In _tubingSystem.IndoorUnits
                 If iu.Master Is Nothing OrElse (e IsNot Nothing AndAlso e.Contains(iu.Shape)) Then Continue For
-                If iu.Master.HighFreshFlg OrElse iu.MasterDivision.HighFreshFlg Then
+                If iu.Master.HighFreshFlg OrElse (iu.MasterDivision IsNot Nothing AndAlso iu.MasterDivision.HighFreshFlg) Then
                     highFresh += CDbl(iu.GetCapacity(CoolHeatKeys.冷房))
                 Else
                     normal += CDbl(iu.GetCapacity(CoolHeatKeys.冷房))
@@ -260,13 +307,33 @@ Namespace DocumentObjects
         End Function
 
         ''' <summary>
-        ''' GHP multi: large indoor units (224/280, or 140 wall built-in) mixed with other units
-        ''' allow up to 100 % capacity ratio, large units alone up to 120 %. Systems with
-        ''' high-fresh or direct-expansion-coil units are not checked.
+        ''' マルチ・フロア混在設置 (listed GHP groups): large indoor units (224/280, or 140 wall
+        ''' built-in) mixed with other units allow up to 100 % capacity ratio, large units alone up
+        ''' to 120 %. Systems with high-fresh or direct-expansion-coil units are not checked.
         ''' </summary>
         Public Overridable Function Check_GHP_FloorMultiMix(Optional ByVal addErrorList As Boolean = False, Optional ByVal e As SdoShapeList = Nothing) As Boolean
             Dim division As FixedOutdoorUnitDivision = _tubingSystem.OutdoorUnitDivision
-            If division Is Nothing OrElse division.Type <> EnergyTypes.GHP OrElse Not division.IsMulti Then Return True
+            If division Is Nothing Then Return True
+            Dim isCheck As Boolean = False
+            Select Case _root.ApplicationMode
+                Case Root.ApplicationModeKeys.国内
+                    Select Case division.GroupKey
+                        Case OutdoorUnitGroupKeys.GHP_M1マルチフロア混合, OutdoorUnitGroupKeys.GHP_T1マルチ, OutdoorUnitGroupKeys.GHP_T1_3Wayマルチ,
+                             OutdoorUnitGroupKeys.GHP_S3_エクセルプラス, OutdoorUnitGroupKeys.GHP_S3_HiPowerエクセル, OutdoorUnitGroupKeys.GHP_T2マルチ,
+                             OutdoorUnitGroupKeys.GHP_T1_3Wayマルチ_リニューアル, OutdoorUnitGroupKeys.GHP_EP_ハイブリッドシステム, OutdoorUnitGroupKeys.GHP_U1マルチ,
+                             OutdoorUnitGroupKeys.GHP_U1ハイパワープラスマルチ, OutdoorUnitGroupKeys.GHP_U1ハイブリッドシステム, OutdoorUnitGroupKeys.GHP_A1マルチ,
+                             OutdoorUnitGroupKeys.GHP_EP_ハイブリッド_リニューアル, OutdoorUnitGroupKeys.GHP_U1マルチ_リニューアル, OutdoorUnitGroupKeys.GHP_U1ハイパワープラスマルチ_リニューアル,
+                             OutdoorUnitGroupKeys.GHP_U1ハイブリッドシステム_リニューアル, OutdoorUnitGroupKeys.GHP_A1マルチ_リニューアル, OutdoorUnitGroupKeys.GHP_A2マルチ_リニューアル
+                            isCheck = True
+                    End Select
+                Case Root.ApplicationModeKeys.海外版
+                    Select Case division.GroupKey
+                        Case OutdoorUnitGroupKeys.GHP_スーパースポットエアコン_アウトドアAC_4章436PDF, OutdoorUnitGroupKeys.GHP_スーパースポットエアコン_アウトドアAC_EC_4章436PDF,
+                             OutdoorUnitGroupKeys.GHP_スーパースポットエアコン_コンテナAC_4章436PDF, OutdoorUnitGroupKeys.GHP_ハイブリッド
+                            isCheck = True
+                    End Select
+            End Select
+            If Not isCheck Then Return True
             Dim masters As New List(Of FixedIndoorUnit)
             For Each iu As IndoorUnit In _tubingSystem.IndoorUnits
                 If iu.Master IsNot Nothing Then masters.Add(iu.Master)
@@ -280,7 +347,10 @@ Namespace DocumentObjects
             Dim indoor As Double = 0
             For Each m As FixedIndoorUnit In masters
                 If m.HighFreshFlg OrElse m.Division.HighFreshFlg OrElse m.Division.CategoryKey = IndoorUnitCategoryKeys.直膨コイル付外気処理ユニット Then Return True
-                If m.UnitSize = 224 OrElse m.UnitSize = 280 OrElse (m.UnitSize = 140 AndAlso m.Division.CategoryKey = IndoorUnitCategoryKeys.壁ビルトイン形) Then large += 1
+                Select Case m.Division.CategoryKey
+                    Case IndoorUnitCategoryKeys.天井埋込形, IndoorUnitCategoryKeys.壁ビルトイン形, IndoorUnitCategoryKeys.クリーンＰＡＣ_吸込一体形, IndoorUnitCategoryKeys.クリーンＰＡＣ_壁下吸込形
+                        If m.UnitSize = 224 OrElse m.UnitSize = 280 OrElse (m.UnitSize = 140 AndAlso m.Division.CategoryKey = IndoorUnitCategoryKeys.壁ビルトイン形) Then large += 1
+                End Select
                 indoor += Me.GetCoolCapacity(m)
             Next
             If large = 0 Then Return True
@@ -349,25 +419,52 @@ Namespace DocumentObjects
         End Function
 
         ''' <summary>
-        ''' SYSTEM3: the indoor units without a gas tube valve kit need at least half the outdoor
-        ''' capacity (the largest outdoor unit when there are two).
+        ''' SYSTEM3 (and SYSTEM1 with clean PAC units): the indoor units without a gas tube valve
+        ''' kit need at least half the capacity of a single 22.4-35.5 kW outdoor unit, 16 kW beside a
+        ''' 45-85 kW one, or half the largest of two outdoor units.
         ''' </summary>
         Public Overridable Function Check_GHP_SYSTEM3_IndoorUnitCapacityTotal(Optional ByVal addErrorList As Boolean = False, Optional ByVal e As SdoShapeCollection = Nothing) As Boolean
-            If _tubingSystem.OutdoorUnitDivision Is Nothing OrElse _tubingSystem.OutdoorUnitDivision.Is3way Then Return True
-            If _tubingSystem.GetTseriesMultitType <> TseriesGHPType.System3 Then Return True
+            Dim ts As TubingSystem = _tubingSystem
+            If ts.OutdoorUnitDivision Is Nothing OrElse ts.OutdoorUnitDivision.Is3way Then Return True
+            Dim hasCleanPac As Boolean = ts.IndoorUnits.Cast(Of IndoorUnit)().Any(Function(iu) iu.MasterDivision IsNot Nothing AndAlso
+                (iu.MasterDivision.CategoryKey = IndoorUnitCategoryKeys.クリーンＰＡＣ_吸込一体形 OrElse iu.MasterDivision.CategoryKey = IndoorUnitCategoryKeys.クリーンＰＡＣ_壁下吸込形))
+            Dim limited As Boolean = False
+            Select Case ts.OutdoorUnitDivisionID
+                Case 10003, 10012
+                    limited = True
+                Case 10001, 10010
+                    limited = hasCleanPac
+                Case Else
+                    Select Case ts.GetTseriesMultitType
+                        Case TseriesGHPType.System3
+                            limited = True
+                        Case TseriesGHPType.System1
+                            limited = hasCleanPac
+                    End Select
+            End Select
+            If Not limited Then Return True
+
             Dim withoutKit As Double = 0
-            For Each iu As IndoorUnit In _tubingSystem.IndoorUnits
+            For Each iu As IndoorUnit In ts.IndoorUnits
                 If iu.InItems.Count <> 1 OrElse Not TypeOf iu.InItems(0) Is Tube Then Return True
                 If Not CType(iu.InItems(0), Tube).RAPValveConnected Then withoutKit += CDbl(iu.GetCapacity(CoolHeatKeys.冷房))
             Next
+            If withoutKit <= 0 OrElse ts.OutdoorUnits.Count = 0 OrElse ts.OutdoorUnits.Count > ts.MaxOutdoorUnits Then Return True
+
             Dim largest As Double = 0
-            For Each ou As OutdoorUnit In _tubingSystem.OutdoorUnits
+            For Each ou As OutdoorUnit In ts.OutdoorUnits
                 largest = Math.Max(largest, CDbl(ou.GetCapacity(CoolHeatKeys.冷房)))
             Next
-            If withoutKit > 0 AndAlso withoutKit < largest * 0.5 Then
-                Return Me.Report(addErrorList, ErrorListTypeKeys.GHP_SYSTEM3_接続制限, _root.TextManager.GetText(TextResourceKeys.MSG_エラーチェック関連, If(_tubingSystem.OutdoorUnits.Count > 1, 57, 55)), False)
-            End If
-            Return True
+            Dim messageIndex As Integer = 0
+            Select Case ts.MaxOutdoorUnits
+                Case 1
+                    If largest >= 22.4 AndAlso largest <= 35.5 AndAlso withoutKit < largest * 0.5 Then messageIndex = 55
+                    If largest >= 45 AndAlso largest <= 85 AndAlso withoutKit < 16 Then messageIndex = 56
+                Case 2
+                    If withoutKit < largest * 0.5 Then messageIndex = 57
+            End Select
+            If messageIndex = 0 Then Return True
+            Return Me.Report(addErrorList, ErrorListTypeKeys.GHP_SYSTEM3_接続制限, _root.TextManager.GetText(TextResourceKeys.MSG_エラーチェック関連, messageIndex), False)
         End Function
 #End Region
 

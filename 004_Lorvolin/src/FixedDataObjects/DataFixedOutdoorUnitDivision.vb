@@ -30,7 +30,7 @@ Public Class FixedOutdoorUnitDivision
     Public BallValveGroupKey As Integer 'C4-984
     Public AllowTriple As Boolean = False
     Public GroupKey As OutdoorUnitGroupKeys
-    Public ActualCapacityLayoutKey As ActualCapacityLayoutKeys = ActualCapacityLayoutKeys.旧レイアウト 'R2V-253 ADD
+    Public ActualCapacityLayoutKey As LayoutKeys = LayoutKeys.旧レイアウト 'R2V-253 ADD
     Public ActualCapacityCancel As Boolean = False 'R2V-253 ADD
     Public FrostHeatRevisionCategoryKey As Integer = 0 'R2V-266 ADD
     Public CalcPatternKey As CalcPatternKeys = CalcPatternKeys.一般
@@ -186,7 +186,7 @@ Public Class FixedOutdoorUnitDivision
         ' An empty cell selects the new layout, even though the field's own default is the old
         ' layout.
         If TypeOf dr("ActualCapacityLayout") Is System.DBNull Then
-            Me.ActualCapacityLayoutKey = ActualCapacityLayoutKeys.新レイアウト
+            Me.ActualCapacityLayoutKey = LayoutKeys.新レイアウト
         Else
             Me.ActualCapacityLayoutKey = dr("ActualCapacityLayout")
         End If

@@ -331,13 +331,13 @@ Namespace FixedDataObjects
         ''' </summary>
         Public Function GetCapacity(ByVal reidan As CoolHeatKeys, ByVal ou As OutdoorUnit) As Decimal
             If ou Is Nothing Then
-                If reidan = CoolHeatKeys.Cool Then
+                If reidan = CoolHeatKeys.冷房 Then
                     Return Cool50Hz
                 Else
                     Return Hot50Hz
                 End If
             Else
-                If reidan = CoolHeatKeys.Cool Then
+                If reidan = CoolHeatKeys.冷房 Then
                     Dim flag As Boolean = False
                     Select Case FixedDatas.Root.ApplicationMode
                         Case Root.ApplicationModeKeys.国内
@@ -390,13 +390,13 @@ Namespace FixedDataObjects
         ''' </summary>
         Public Function GetCapacity_SH(ByVal reidan As CoolHeatKeys, ByVal ou As OutdoorUnit) As Decimal
             If ou Is Nothing Then
-                If reidan = CoolHeatKeys.Cool Then
+                If reidan = CoolHeatKeys.冷房 Then
                     Return Cool50Hz_SH
                 Else
                     Return Hot50Hz_SH
                 End If
             Else
-                If reidan = CoolHeatKeys.Cool Then
+                If reidan = CoolHeatKeys.冷房 Then
                     Dim flag As Boolean = False
                     Select Case FixedDatas.Root.ApplicationMode
                         Case Root.ApplicationModeKeys.国内

@@ -34,7 +34,7 @@ Namespace FixedDataObjects
         ''' isCompulsionSizeUp is set, else _sizeUpCoef2. The setter ignores both arguments and only
         ''' writes _sizeUpCoef.
         ''' </summary>
-        Public Property SizeUpCoef(Optional ByVal specialCoefType As Boolean = False, Optional ByVal isCompulsionSizeUp As Boolean = False) As Decimal
+        Default Public Property SizeUpCoef(ByVal specialCoefType As Boolean, ByVal isCompulsionSizeUp As Boolean) As Decimal
             Get
                 Dim result As Decimal = 0
                 If specialCoefType Then

@@ -5,15 +5,6 @@ Partial Friend Class PrintCalculationTable
     Inherits PrintDocumentBase
 
 #Region "列の宣言"
-    Private Enum LayoutKeys
-        None
-        旧レイアウト
-        新レイアウト
-        GHPレイアウト
-        能力計算DLL
-        GHPレイアウト_ハイブリッド
-    End Enum
-
     '新レイアウト(Bタイプ)
     Private Enum BColKeys
         系統名

@@ -79,7 +79,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
 
         ' The project, frequency and per-system rows are drawn only while _lastPrintedBlockKey is
         ' still before TitleBlock. Otherwise only the title line and the outer box are drawn.
-        If _lastPrintedBlockKey < PrintBlockKeys.TitleBlock Then
+        If _lastPrintedBlockKey < PrintBlockKeys.タイトル Then
             '2020/06/23 レイアウト変更 表題行追加
             Dim ci As New SortedList(Of NameColumns, ColumnInfo)
             ' The widths are 0.15, 0.4, 0.15 and 0.3 of the area, summing to 1. On a 1000-wide

@@ -104,15 +104,15 @@ Namespace PrintObjects
 
                 If getBlockSize = False Then
                     '系統列ヘッダ
-                    Dim str As String = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.印刷_冷媒配管系統図, Belnedex.Controls.TestResourceOffsetKeys.Base, 30) '"タイプ／番号"
+                    Dim str As String = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 30) '"タイプ／番号"
                     Me._textSize = g.MeasureString(str, Me._normalFont)
                     ' This header is offset by half a line so it sits centred across both header
                     ' rows.
                     g.DrawString(str, Me._normalFont, Brushes.Black, columnInfoList(UnitListColumns.タイプ).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
-                    str = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.印刷_冷媒配管系統図, Belnedex.Controls.TestResourceOffsetKeys.Base, 31) '"品番"
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 31) '"品番"
                     Me._textSize = g.MeasureString(str, Me._normalFont)
                     g.DrawString(str, Me._normalFont, Brushes.Black, columnInfoList(UnitListColumns.品番).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
-                    str = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.印刷_冷媒配管系統図, Belnedex.Controls.TestResourceOffsetKeys.Base, 32) '"系統"
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 32) '"系統"
                     Me._textSize = g.MeasureString(str, Me._normalFont)
                     ' The "系統" caption spans all four system columns (Width * 4) and is centred
                     ' over them in the first header row.
@@ -261,7 +261,7 @@ Namespace PrintObjects
                         '品名と品番と系統を印字
                         If TypeOf (usedUnit) Is FixedOutdoorUnit Then
                             Dim unitDrawLeft As Single = columnInfoList(UnitListColumns.タイプ).Left + Me._normalFontWidth / 2
-                            Dim str As String = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.オブジェクト_室外機) '"室外機"
+                            Dim str As String = Me._root.TextManager.GetText(TextResourceKeys.オブジェクト_室外機) '"室外機"
                             ' When a row has the same category as the row above, domestic mode
                             ' prints the ditto mark. It is centred under where the category name
                             ' would sit: shift right by half the name width, then left by half the
@@ -273,7 +273,7 @@ Namespace PrintObjects
                                     Case Root.ApplicationModeKeys.国内
                                         Me._textSize = g.MeasureString(categoryName, Me._normalFont)
                                         unitDrawLeft += Me._textSize.Width / 2
-                                        str = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.Ditto) '"〃"
+                                        str = Me._root.TextManager.GetText(TextResourceKeys.Ditto) '"〃"
                                         Me._textSize = g.MeasureString(str, Me._normalFont)
                                         unitDrawLeft -= Me._textSize.Width / 2
                                     Case Root.ApplicationModeKeys.海外版
@@ -368,7 +368,7 @@ Namespace PrintObjects
                                     Case Root.ApplicationModeKeys.国内
                                         Me._textSize = g.MeasureString(categoryName, Me._normalFont)
                                         drawX_Unit += Me._textSize.Width / 2
-                                        str = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.Ditto) '"〃"
+                                        str = Me._root.TextManager.GetText(TextResourceKeys.Ditto) '"〃"
                                         Me._textSize = g.MeasureString(str, Me._normalFont)
                                         drawX_Unit -= Me._textSize.Width / 2
                                     Case Root.ApplicationModeKeys.海外版
@@ -430,7 +430,7 @@ Namespace PrintObjects
                         ElseIf TypeOf (usedUnit) Is FixedIceThermalStorageUnit Then
                             Dim drawX_Unit As Single = columnInfoList(UnitListColumns.タイプ).Left + Me._normalFontWidth / 2
 
-                            Dim str As String = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.オブジェクト_蓄熱槽) '"蓄熱槽"
+                            Dim str As String = Me._root.TextManager.GetText(TextResourceKeys.オブジェクト_蓄熱槽) '"蓄熱槽"
 
                             If str <> categoryName Then
                                 categoryName = str
@@ -439,7 +439,7 @@ Namespace PrintObjects
                                     Case Root.ApplicationModeKeys.国内
                                         Me._textSize = g.MeasureString(categoryName, Me._normalFont)
                                         drawX_Unit += Me._textSize.Width / 2
-                                        str = Me._root.TextManager.GetText(Belnedex.Controls.TextResourceKeys.Ditto) '"〃"
+                                        str = Me._root.TextManager.GetText(TextResourceKeys.Ditto) '"〃"
                                         Me._textSize = g.MeasureString(str, Me._normalFont)
                                         drawX_Unit -= Me._textSize.Width / 2
                                     Case Root.ApplicationModeKeys.海外版
@@ -653,7 +653,7 @@ Namespace PrintObjects
                 If Me._pageMode = CaptureModeDiagramPageSettings.AllFloors AndAlso keyValue.LayerKey = ReservedLayerKeys.Information Then
                     'フロアを表す情報shapeは作り変える
                     Dim sdo As SdoTextShape = shapes.AddText(keyValue.RectRegion.X1, keyValue.RectRegion.Y2, _
-                                                     floor.FloorName, DrawingLayerKeys.None)
+                                                     floor.FloorName, ReservedLayerKeys.None)
                     sdo.Pin = New SdoPoint(sdo.Pin.X, sdo.Pin.Y)
                     sdo.PinType = SdoShapePinTypes.BottomLeft '左下基準
                     sdo.TextFontName = Me._root.RootRunArgs.InformationFontName
@@ -697,7 +697,7 @@ Namespace PrintObjects
             For Each sdo As SdoShape In metrix
                 ' This runs after every shape has been added, so back-most is relative to the full
                 ' copied set.
-                sdo.ZOrder(ZOrderTypes.ShapeBackMost)
+                sdo.ZOrder(SdoShapeZOrderConstants.sdoSendToBack)
             Next
 
 
