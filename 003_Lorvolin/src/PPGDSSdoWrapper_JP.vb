@@ -235,7 +235,7 @@ Public Class PPGDSSdoWrapper_JP
                 Dim cmt As Comment
                 ' The text is anchored by its bottom-left corner at the world point under the
                 ' text box's location.
-                st = _sdoActivePage.Shapes.AddText(tp.X, tp.Y, _textBox.Text, SdoTextMatrixKeys.Left_Bottom)
+                st = _sdoActivePage.Shapes.AddText(tp.X, tp.Y, _textBox.Text)
                 cmt = _activeSystem.Comments.Add
                 ' The shape and the Comment refer to each other, so either can be reached from
                 ' the other.
@@ -243,7 +243,7 @@ Public Class PPGDSSdoWrapper_JP
                 cmt.Shape = st
                 st.TextFontHeight = _root.RootRunArgs.NormalTextBaseHeight
                 st.Pin = tp
-                st.PinType = SdoShapePinTypes.Dynamic
+                st.PinType = SdoShapePinTypes.LeftBottom
                 st.Refresh()
 
             End If

@@ -521,7 +521,7 @@ Public Class TubingSystemDrawing_Drawing_JP
         For Each ou As OutdoorUnit In Me._tubingSystem.OutdoorUnits
           Dim shape As SdoImageShape = ou.Shape
           shape.FunctionPoints.Clear()
-          shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
+          shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
           shape.Refresh()
           shape = Nothing
         Next
@@ -537,8 +537,8 @@ Public Class TubingSystemDrawing_Drawing_JP
               offset = 300
             End If
 
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X - offset, shape.Pin.Y, 0, False, False, "")
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X + offset, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X - offset, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X + offset, shape.Pin.Y, 0, False, False, "")
           ElseIf (Me._tubingSystem.GroupKey = TubingSystemGroupKeys.PHEA OrElse Me._tubingSystem.GroupKey = TubingSystemGroupKeys.PHEA_P) AndAlso Not (Me._tubingSystem.SetOutdoorUnit Is Nothing) Then
             Select Case Me._tubingSystem.SetOutdoorUnit.UnitSize
               ' A PHEA indoor unit with nothing feeding it gets two points: ±20 for sizes 850,
@@ -548,18 +548,18 @@ Public Class TubingSystemDrawing_Drawing_JP
                 '100系850タイプには 例外 Ver2でIndoor1台の場合点追加
                 If iu.InItems.Count = 0 Then
                   '入力機器(Indoor)一台の時(アウトプットのみ)
-                  shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X - 20, shape.Pin.Y, 0, False, False, "")
-                  shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X + 20, shape.Pin.Y, 0, False, False, "")
+                  shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X - 20, shape.Pin.Y, 0, False, False, "")
+                  shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X + 20, shape.Pin.Y, 0, False, False, "")
                 End If
               Case 1600
                 If iu.InItems.Count = 0 Then
                   '入力機器(Indoor)一台の時(アウトプットのみ)
-                  shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X - 10, shape.Pin.Y, 0, False, False, "")
-                  shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X + 10, shape.Pin.Y, 0, False, False, "")
+                  shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X - 10, shape.Pin.Y, 0, False, False, "")
+                  shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X + 10, shape.Pin.Y, 0, False, False, "")
                 End If
             End Select
           Else
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
           End If
           shape.Refresh()
           shape = Nothing
@@ -568,11 +568,11 @@ Public Class TubingSystemDrawing_Drawing_JP
         For Each ou As OutdoorUnit In Me._tubingSystem.OutdoorUnits
           Dim shape As SdoImageShape = ou.Shape
           shape.FunctionPoints.Clear()
-          shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
+          shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
           '2015/09/11 段にした場合 対応
           If Not Me._tubingSystem.OutdoorUnitDivision Is Nothing AndAlso Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PACSTP1_P336x2 Then
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X - 10, shape.Pin.Y, 0, False, False, "")
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X + 10, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X - 10, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X + 10, shape.Pin.Y, 0, False, False, "")
           End If
 
           shape.Refresh()
@@ -585,10 +585,10 @@ Public Class TubingSystemDrawing_Drawing_JP
 
           'Ver.2.2リリース指摘事項 2014/9/22
           If iu.Master.PowerSupplyKey = PowerWireTypeKeys.Single Then
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X - 10, shape.Pin.Y, 0, False, False, "")
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X + 10, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X - 10, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X + 10, shape.Pin.Y, 0, False, False, "")
           Else
-            shape.FunctionPoints.Add(SdoFunctionPointTypes.Normal, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X, shape.Pin.Y, 0, False, False, "")
           End If
 
           shape.Refresh()
@@ -654,7 +654,7 @@ Public Class TubingSystemDrawing_Drawing_JP
 
           'Elbow.
           si = Me._tubingSystem.SdoPage.Shapes.AddImage(sp, imageSize, Me._root.ImageManager.GetImage("elb"), ReservedLayerKeys.Dimension)
-          si.PinType = SdoShapePinTypes.MiddleCenter
+          si.PinType = SdoShapePinTypes.CenterMiddle
 
           If lt Then
             ' The elbow centre sits 30 from the switch pin (10 plus 20), on the side away from the
@@ -674,7 +674,7 @@ Public Class TubingSystemDrawing_Drawing_JP
           sText = c.ToString
           sp = New SdoPoint(si.Pin.X + If(lt, -25, 25), si.Pin.Y)
           Dim ti As SdoTextShape = Me._tubingSystem.SdoPage.Shapes.AddText(sp.X, sp.Y, sText, ReservedLayerKeys.Dimension)
-          ti.PinType = SdoShapePinTypes.MiddleCenter
+          ti.PinType = SdoShapePinTypes.CenterMiddle
           ti.TextFontName = Me._root.RootRunArgs.InformationFontName
           ti.TextFontHeight = CShort(Me._root.RootRunArgs.InfomationTextBaseHeight)
           ti.Refresh()
@@ -686,7 +686,7 @@ Public Class TubingSystemDrawing_Drawing_JP
             Dim si2 As SdoImageShape = psw.Shape
             sp = New SdoPoint(si2.Pin.X + If(lt, -si2.Width / 2, si2.Width / 2), si2.Pin.Y - si2.Height / 2)
             Dim ti2 As SdoTextShape = Me._tubingSystem.SdoPage.Shapes.AddText(sp.X, sp.Y, sText, ReservedLayerKeys.Dimension)
-            ti2.PinType = If(lt, SdoShapePinTypes.BottomRight, SdoShapePinTypes.BottomLeft)
+            ti2.PinType = If(lt, SdoShapePinTypes.RightBottom, SdoShapePinTypes.LeftBottom)
             ti2.TextFontName = Me._root.RootRunArgs.InformationFontName
             ti2.TextFontHeight = 11
             ti2.Refresh()
@@ -697,7 +697,7 @@ Public Class TubingSystemDrawing_Drawing_JP
           If sText.Length > 0 Then
             sp = New SdoPoint(si.Pin.X + If(lt, si.Width / 2 - 5, -si.Width / 2 + 5), si.Pin.Y - si.Height / 2)
             Dim ti2 As SdoTextShape = Me._tubingSystem.SdoPage.Shapes.AddText(sp.X, sp.Y, sText, ReservedLayerKeys.Dimension)
-            ti2.PinType = If(lt, SdoShapePinTypes.BottomLeft, SdoShapePinTypes.BottomRight)
+            ti2.PinType = If(lt, SdoShapePinTypes.LeftBottom, SdoShapePinTypes.RightBottom)
             ti2.TextFontName = Me._root.RootRunArgs.InformationFontName
             ti2.TextFontHeight = 11
             ti2.Refresh()
@@ -727,7 +727,7 @@ Public Class TubingSystemDrawing_Drawing_JP
             End If
 
             Dim ti As SdoTextShape = Me._tubingSystem.SdoPage.Shapes.AddText(sp.X, sp.Y, sText, ReservedLayerKeys.Dimension)
-            ti.PinType = If(lineDirection = LineDirectionKeys.Vertical, SdoShapePinTypes.MiddleLeft, SdoShapePinTypes.TopCenter)
+            ti.PinType = If(lineDirection = LineDirectionKeys.Vertical, SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.CenterTop)
             ti.TextFontName = Me._root.RootRunArgs.InformationFontName
             ti.TextFontHeight = CShort(Me._root.RootRunArgs.InfomationTextBaseHeight)
 
@@ -770,7 +770,7 @@ Public Class TubingSystemDrawing_Drawing_JP
          , ReservedLayerKeys.Dimension)
         si.Height = 10
         si.Width = 10
-        si.PinType = SdoShapePinTypes.MiddleCenter
+        si.PinType = SdoShapePinTypes.CenterMiddle
         si.Pin = New SdoPoint(spac.Point.X, spac.Point.Y)
         si.Refresh()
       End If

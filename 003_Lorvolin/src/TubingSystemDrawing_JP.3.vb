@@ -33,7 +33,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' Clear first so each refresh replaces the points rather than stacking
                         ' them on the old ones.
                         .FunctionPoints.Clear()
-                        .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X, .Pin.Y)
+                        .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X, .Pin.Y)
                         '描画
                         .Refresh()
                     End With
@@ -52,8 +52,8 @@ Partial Public Class TubingSystemDrawing_JP
                                 ' so Pin.X 1000 gives 700 and 1300 instead of 990 and 1010.
                                 xPos = 300
                             End If
-                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X - xPos, .Pin.Y)
-                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X + xPos, .Pin.Y)
+                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X - xPos, .Pin.Y)
+                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X + xPos, .Pin.Y)
                         Else
                             '室内機が下に出た場合の派生機種で機種によりサイズが異なる場合
                             If (Me._tubingSystem.GroupKey = 600 OrElse Me._tubingSystem.GroupKey = 610) _
@@ -67,17 +67,17 @@ Partial Public Class TubingSystemDrawing_JP
                                         ' unit sizes outside these cases get none either, so after
                                         ' Clear the symbol keeps no connection points.
                                         If indoorUnit.InItems.Count = 0 Then
-                                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X - 20, .Pin.Y)
-                                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X + 20, .Pin.Y)
+                                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X - 20, .Pin.Y)
+                                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X + 20, .Pin.Y)
                                         End If
                                     Case 1600
                                         If indoorUnit.InItems.Count = 0 Then
-                                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X - 10, .Pin.Y)
-                                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X + 10, .Pin.Y)
+                                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X - 10, .Pin.Y)
+                                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X + 10, .Pin.Y)
                                         End If
                                 End Select
                             Else
-                                .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X, .Pin.Y)
+                                .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X, .Pin.Y)
                             End If
                         End If
                         '描画
@@ -89,14 +89,14 @@ Partial Public Class TubingSystemDrawing_JP
                 For Each outdoorUnit As OutdoorUnit In Me._tubingSystem.OutdoorUnits
                     With outdoorUnit.Shape
                         .FunctionPoints.Clear()
-                        .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X, .Pin.Y)
+                        .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X, .Pin.Y)
                         'ツインの場合
                         If Me._tubingSystem.OutdoorUnitDivision IsNot Nothing _
                            AndAlso Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.X48 Then
                             ' These are added beside the centre point, so an X48 outdoor unit ends
                             ' up with three points.
-                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X - 10, .Pin.Y)
-                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X + 10, .Pin.Y)
+                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X - 10, .Pin.Y)
+                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X + 10, .Pin.Y)
                         End If
                         '描画
                         .Refresh()
@@ -110,10 +110,10 @@ Partial Public Class TubingSystemDrawing_JP
                         .FunctionPoints.Clear()
                         If indoorUnit.Master.PowerSupplyKey = PowerWireTypeKeys.SingleDouble Then
                             '単複の場合
-                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X - 10, .Pin.Y)
-                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X + 10, .Pin.Y)
+                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X - 10, .Pin.Y)
+                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X + 10, .Pin.Y)
                         Else
-                            .FunctionPoints.Add(SdoFunctionPointTypes.Invariable, .Pin.X, .Pin.Y)
+                            .FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, .Pin.X, .Pin.Y)
                         End If
 
                         '描画

@@ -180,7 +180,7 @@ Partial Public Class TubingSystemDrawing_JP
                         UnitPoint.X += (ModelText_AddMode.Width - 200) / 2
                         ModelText_AddMode.Pin = UnitPoint
                     End If
-                    ModelText_AddMode.PinType = SdoShapePinTypes.Bottom
+                    ModelText_AddMode.PinType = SdoShapePinTypes.CenterBottom
                     ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
                     ModelComment = Me._tubingSystem.Comments.Add()
@@ -568,7 +568,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                 Dim ModelText = "[" & (i.Master.IndexOf + 1).ToString & "]"
                 Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
-                newText.PinType = SdoShapePinTypes.Left
+                newText.PinType = SdoShapePinTypes.LeftMiddle
                 newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                 newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
                 newText.TextColor = Color.DarkGreen
@@ -598,7 +598,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                     Dim ModelText = "<" & (i.Master.IndexOf + 1).ToString & ">"
                     Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
-                    newText.PinType = SdoShapePinTypes.Left
+                    newText.PinType = SdoShapePinTypes.LeftMiddle
                     newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                     newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
                     newText.TextColor = Color.DarkGreen
@@ -701,7 +701,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                         Dim coord = New SdoPoint(i.Shape.Pin.X, i.Shape.Pin.Y)
                         Dim newMlutyTubeNameText = Me._tubingSystem.SdoPage.Shapes.AddText(i.Shape.Pin.X, i.Shape.Pin.Y + 5, newMlutyTubeText, DefineLayerNos.DiameterJudgeErrorLayer)
-                        newMlutyTubeNameText.PinType = SdoShapePinTypes.Bottom
+                        newMlutyTubeNameText.PinType = SdoShapePinTypes.CenterBottom
                         newMlutyTubeNameText.TextFontName = Me._root.RootRunArgs.InformationFontName
                         newMlutyTubeNameText.TextFontHeight = CSng(Me._root.RootRunArgs.DebugTextBaseHeight)
                         newMlutyTubeNameText.TextColor = SpgDrawingConfig.RenewalText_Blue
@@ -764,7 +764,7 @@ Partial Public Class TubingSystemDrawing_JP
                 End If
 
                 Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
-                newText.PinType = SdoShapePinTypes.Right
+                newText.PinType = SdoShapePinTypes.RightMiddle
                 newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                 newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
                 newText.TextColor = Color.DarkGreen
@@ -818,7 +818,7 @@ Partial Public Class TubingSystemDrawing_JP
                 End If
 
                 Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
-                newText.PinType = SdoShapePinTypes.Right
+                newText.PinType = SdoShapePinTypes.RightMiddle
                 newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                 newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
                 newText.TextColor = Color.DarkGreen
@@ -1332,25 +1332,25 @@ Partial Public Class TubingSystemDrawing_JP
                                     CenterPS.X -= 5
                                     newSizeText.Pin = CenterPS
                                     newSizeText.PinType = SdoShapePinTypes.RightTop
-                                    newSizeText.TextHAligin = SdoTextHAlignTypes.Right
+                                    newSizeText.TextHAligin = SdoTextHAlignTypes.右揃え
                                 Else
                                     CenterPS.X += 5
                                     newSizeText.Pin = CenterPS
                                     newSizeText.PinType = SdoShapePinTypes.LeftTop
-                                    newSizeText.TextHAligin = SdoTextHAlignTypes.Left
+                                    newSizeText.TextHAligin = SdoTextHAlignTypes.左揃え
                                 End If
                             End If
                         Else
                             If aDirection = LineDirectionKeys.Vertical Then
                                 If Tube.IsMainTube Then
                                     newSizeText.Pin = New SdoPoint(aMidPoint.X, aMidPoint.Y - 3)
-                                    newSizeText.PinType = SdoShapePinTypes.Top
+                                    newSizeText.PinType = SdoShapePinTypes.CenterTop
                                 Else
                                     ' In renewal mode a vertical branch label moves 14 further
                                     ' left of the tube.
                                     If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then aMidPoint.X -= 14
                                     newSizeText.Pin = New SdoPoint(aMidPoint.X, aMidPoint.Y + 3)
-                                    newSizeText.PinType = SdoShapePinTypes.Bottom
+                                    newSizeText.PinType = SdoShapePinTypes.CenterBottom
                                 End If
                             Else
                                 '水平に配置して紙からはみ出る場合
@@ -1369,7 +1369,7 @@ Partial Public Class TubingSystemDrawing_JP
                                     End If
                                     newSizeText.Pin = New SdoPoint(aMidPoint.X + 5, aMidPoint.Y)
                                 End If
-                                newSizeText.PinType = SdoShapePinTypes.Left
+                                newSizeText.PinType = SdoShapePinTypes.LeftMiddle
                             End If
                         End If
 
@@ -1392,12 +1392,12 @@ Partial Public Class TubingSystemDrawing_JP
                         ' operation mode changes. Labels beside an indoor unit keep the anchor
                         ' chosen above.
                         If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
-                            If newSizeText.PinType = SdoShapePinTypes.Top Then newSizeText.PinType = SdoShapePinTypes.LeftTop
-                            If newSizeText.PinType = SdoShapePinTypes.Bottom Then newSizeText.PinType = SdoShapePinTypes.LeftBottom
+                            If newSizeText.PinType = SdoShapePinTypes.CenterTop Then newSizeText.PinType = SdoShapePinTypes.LeftTop
+                            If newSizeText.PinType = SdoShapePinTypes.CenterBottom Then newSizeText.PinType = SdoShapePinTypes.LeftBottom
                         Else
                             If OutDoorUnitConection = False Then
-                                If newSizeText.PinType = SdoShapePinTypes.LeftTop Then newSizeText.PinType = SdoShapePinTypes.Top
-                                If newSizeText.PinType = SdoShapePinTypes.LeftBottom Then newSizeText.PinType = SdoShapePinTypes.Bottom
+                                If newSizeText.PinType = SdoShapePinTypes.LeftTop Then newSizeText.PinType = SdoShapePinTypes.CenterTop
+                                If newSizeText.PinType = SdoShapePinTypes.LeftBottom Then newSizeText.PinType = SdoShapePinTypes.CenterBottom
                             End If
                         End If
 
@@ -1408,9 +1408,9 @@ Partial Public Class TubingSystemDrawing_JP
                             ' right-top label also makes them right-aligned.
                             Select Case newSizeText.PinType
                                 Case SdoShapePinTypes.LeftTop : newGaZSizeText.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.Left, SdoShapePinTypes.LeftBottom : newGaZSizeText.PinType = SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom : newGaZSizeText.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop : newGaZSizeText.PinType = SdoShapePinTypes.RightTop
-                                    newGaZSizeText.TextHAligin = SdoTextHAlignTypes.Right
+                                    newGaZSizeText.TextHAligin = SdoTextHAlignTypes.右揃え
                             End Select
                             newGaZSizeText.Width = newSizeText.Width
                             newGaZSizeText.TextFontName = CommentGLFontName
@@ -1429,9 +1429,9 @@ Partial Public Class TubingSystemDrawing_JP
                             newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, DefineLayerNos.PipeSizeText)
                             Select Case newSizeText.PinType
                                 Case SdoShapePinTypes.LeftTop : newLiquidSizeText.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.Left, SdoShapePinTypes.LeftBottom : newLiquidSizeText.PinType = SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom : newLiquidSizeText.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop : newLiquidSizeText.PinType = SdoShapePinTypes.RightTop
-                                    newLiquidSizeText.TextHAligin = SdoTextHAlignTypes.Right
+                                    newLiquidSizeText.TextHAligin = SdoTextHAlignTypes.右揃え
                             End Select
                             newLiquidSizeText.Width = newSizeText.Width
                             newLiquidSizeText.TextFontName = CommentGLFontName
@@ -1460,13 +1460,13 @@ Partial Public Class TubingSystemDrawing_JP
                         ' Same anchor switching as for new labels, so an existing label
                         ' follows a change of operation mode.
                         If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
-                            If newSizeText.PinType = SdoShapePinTypes.Top Then newSizeText.PinType = SdoShapePinTypes.LeftTop
-                            If newSizeText.PinType = SdoShapePinTypes.Bottom Then newSizeText.PinType = SdoShapePinTypes.LeftBottom
+                            If newSizeText.PinType = SdoShapePinTypes.CenterTop Then newSizeText.PinType = SdoShapePinTypes.LeftTop
+                            If newSizeText.PinType = SdoShapePinTypes.CenterBottom Then newSizeText.PinType = SdoShapePinTypes.LeftBottom
                         Else
                             ' 配管が室内機に直接接続している場合ウェイに対応した上に
                             If OutDoorUnitConection = False Then
-                                If newSizeText.PinType = SdoShapePinTypes.LeftTop Then newSizeText.PinType = SdoShapePinTypes.Top
-                                If newSizeText.PinType = SdoShapePinTypes.LeftBottom Then newSizeText.PinType = SdoShapePinTypes.Bottom
+                                If newSizeText.PinType = SdoShapePinTypes.LeftTop Then newSizeText.PinType = SdoShapePinTypes.CenterTop
+                                If newSizeText.PinType = SdoShapePinTypes.LeftBottom Then newSizeText.PinType = SdoShapePinTypes.CenterBottom
 
                                 '非表示にしたら品番表示を消す処理対応
                                 ClearPipeSizeTexts(Tube, True)
@@ -1497,7 +1497,7 @@ Partial Public Class TubingSystemDrawing_JP
                                     Select Case newSizeText.PinType
                                         Case SdoShapePinTypes.LeftTop, SdoShapePinTypes.RightTop
                                             GaZY = newSizeText.Pin.Y - CommentGLFontHeight
-                                        Case SdoShapePinTypes.Left
+                                        Case SdoShapePinTypes.LeftMiddle
                                             GaZY = newSizeText.Pin.Y - CommentGLFontHeight / 2
                                         Case SdoShapePinTypes.LeftBottom
                                             GaZY = newSizeText.Pin.Y + CommentGLFontHeight
@@ -1529,7 +1529,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                             Select Case newSizeText.PinType
                                 Case SdoShapePinTypes.LeftTop : newGaZSizeText.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.Left, SdoShapePinTypes.LeftBottom : newGaZSizeText.PinType = SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom : newGaZSizeText.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop : newGaZSizeText.PinType = SdoShapePinTypes.RightTop
                             End Select
 
@@ -1576,7 +1576,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                             Select Case newSizeText.PinType
                                 Case SdoShapePinTypes.LeftTop : newLiquidSizeText.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.Left, SdoShapePinTypes.LeftBottom : newLiquidSizeText.PinType = SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom : newLiquidSizeText.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop : newLiquidSizeText.PinType = SdoShapePinTypes.RightTop
                             End Select
 
@@ -1634,7 +1634,7 @@ Partial Public Class TubingSystemDrawing_JP
                     End If
                     Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(newpoint.X, newpoint.Y, rm, DefineLayerNos.DiameterJudgeErrorLayer)
 
-                    newText.PinType = SdoShapePinTypes.Right
+                    newText.PinType = SdoShapePinTypes.RightMiddle
                     newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                     newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
                     newText.TextColor = Color.DarkGreen

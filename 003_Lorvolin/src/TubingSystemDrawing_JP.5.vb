@@ -298,7 +298,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' hokanPoint still holds the last wire's midpoint and is only the start
                         ' position. The Pin set below places the symbol.
                         powerShape = _tubingSystem.SdoPage.Shapes.AddImage(hokanPoint, scale, _root.ImageManager.GetImage("elb"), ReservedLayerKeys.FixingValves)
-                        powerShape.PinType = SdoShapePinTypes.Center
+                        powerShape.PinType = SdoShapePinTypes.CenterMiddle
                         If isLeft Then
                             ' The symbol centre sits 30 from the switch pin: 10 of gap plus half
                             ' of the 40 width set below. Example: pin X 500 with isLeft gives
@@ -319,7 +319,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' its edge. Centre 470 puts it at 445.
                         hokanPoint = New SdoPoint(powerShape.Pin.X + If(isLeft, -25, 25), powerShape.Pin.Y)
                         Dim r As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(hokanPoint.X, hokanPoint.Y, psStr, ReservedLayerKeys.FixingValves)
-                        r.PinType = SdoShapePinTypes.Center
+                        r.PinType = SdoShapePinTypes.CenterMiddle
                         r.TextFontName = _root.RootRunArgs.InformationFontName
                         r.TextFontHeight = CShort(_root.RootRunArgs.InfomationTextBaseHeight)
                         r.Refresh()
@@ -331,7 +331,7 @@ Partial Public Class TubingSystemDrawing_JP
                             ' is anchored so it runs away from the switch.
                             hokanPoint = New SdoPoint(gShape.Pin.X + If(isLeft, -gShape.Width / 2, gShape.Width / 2), gShape.Pin.Y - gShape.Height / 2)
                             Dim rr As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(hokanPoint.X, hokanPoint.Y, psStr, ReservedLayerKeys.FixingValves)
-                            rr.PinType = If(isLeft, SdoShapePinTypes.Right, SdoShapePinTypes.Left)
+                            rr.PinType = If(isLeft, SdoShapePinTypes.RightMiddle, SdoShapePinTypes.LeftMiddle)
                             rr.TextFontName = _root.RootRunArgs.InformationFontName
                             rr.TextFontHeight = 11
                             rr.Refresh()
@@ -343,7 +343,7 @@ Partial Public Class TubingSystemDrawing_JP
                             ' nearer the switch. Centre 470 with width 40 gives X 485.
                             hokanPoint = New SdoPoint(powerShape.Pin.X + If(isLeft, CType(powerShape.Width / 2 - 5, Double), CType(-powerShape.Width / 2 + 5, Double)), powerShape.Pin.Y - powerShape.Height / 2)
                             Dim rr As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(hokanPoint.X, hokanPoint.Y, psStr, ReservedLayerKeys.FixingValves)
-                            rr.PinType = If(isLeft, SdoShapePinTypes.Left, SdoShapePinTypes.Right)
+                            rr.PinType = If(isLeft, SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.RightMiddle)
                             rr.TextFontName = _root.RootRunArgs.InformationFontName
                             rr.TextFontHeight = 11
                             rr.Refresh()
@@ -372,7 +372,7 @@ Partial Public Class TubingSystemDrawing_JP
                         Dim r As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(hokanPoint.X, hokanPoint.Y, psStr, ReservedLayerKeys.FixingValves)
                         ' The letter sits 10 along the wire from its midpoint. It is anchored by
                         ' its bottom on a horizontal wire and by its top otherwise.
-                        r.PinType = If(direct = LineDirectionKeys.Horizontal, SdoShapePinTypes.Bottom, SdoShapePinTypes.Top)
+                        r.PinType = If(direct = LineDirectionKeys.Horizontal, SdoShapePinTypes.CenterBottom, SdoShapePinTypes.CenterTop)
                         r.TextFontName = _root.RootRunArgs.InformationFontName
                         r.TextFontHeight = CShort(_root.RootRunArgs.InfomationTextBaseHeight)
                         r.Refresh()
@@ -411,7 +411,7 @@ Partial Public Class TubingSystemDrawing_JP
                 powerShape = _tubingSystem.SdoPage.Shapes.AddImage(hokanPoint, scale, _root.ImageManager.GetImage("pullbox"), ReservedLayerKeys.FixingValves)
                 powerShape.Height = 10
                 powerShape.Width = 10
-                powerShape.PinType = SdoShapePinTypes.Center
+                powerShape.PinType = SdoShapePinTypes.CenterMiddle
                 powerShape.Pin = New SdoPoint(tmp.Point.X, tmp.Point.Y)
                 powerShape.Refresh()
             End If

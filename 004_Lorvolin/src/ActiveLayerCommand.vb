@@ -62,7 +62,7 @@ Public Class ActiveLayerCommand : Inherits CommandBase
 			Dim page As SdoPage = _root.ActiveSdoPage
 			' Enabled only in Process mode. A layer whose OwnerData is -1 disables the picker.
 			' With no layer to show, it stays enabled.
-			If Not page Is Nothing AndAlso page.OperationMode = SdoOperationModes.Process Then
+			If Not page Is Nothing AndAlso page.OperationMode = SdoOperationModes.None Then
 				Dim uiLayer As SdoLayer = GetUILayer(page)
 				If Not uiLayer Is Nothing Then
 					ret = (uiLayer.OwnerData <> -1)
@@ -231,7 +231,7 @@ Public Class ActiveLayerCommand : Inherits CommandBase
 						If shape.LayerKey <> layer.Key AndAlso shape.Layer.OwnerData <> -1 Then
 
 							'shapeはundoBufferで管理されています。削除しないで下さい。
-							undoBuffer.AddShape(SdoUndoActionTypes.Modified, shape.Key, False, False)
+							undoBuffer.AddShape(SdoUndoActionTypes.Edit, shape.Key, False, False)
 
 							shape.LayerKey = layer.Key
 						End If

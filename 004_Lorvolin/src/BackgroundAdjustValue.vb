@@ -185,7 +185,7 @@ Public Class BackgroundAdjustValue
     ''' </summary>
     Public Class MeasureShapeInfo
         Public Sub New()
-            PinType = Belnedex.DrawingObjects.SdoShapePinTypes.TopLeft
+            PinType = Belnedex.DrawingObjects.SdoShapePinTypes.LeftTop
             Pin = Nothing
             Width = 0
             Height = 0

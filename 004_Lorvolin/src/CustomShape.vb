@@ -22,7 +22,7 @@ Public Class CustomShape
 		MyBase.New(ownerCollection, key)
 
 		Me.Text = ownerCollection.GetUniqueText("図形(1)")
-		Me.ActionMode = Belnedex.DrawingObjects.SdoActionModes.Line
+		Me.ActionMode = Belnedex.DrawingObjects.SdoActionModes.単線
 	End Sub
 
 	Public ReadOnly Property Folder() As CustomShapeFolder
@@ -59,42 +59,42 @@ Public Class CustomShape
 	Public Shared Function GetActionMode(shape As Belnedex.DrawingObjects.SdoShape) As Belnedex.DrawingObjects.SdoActionModes
 		' 現在操作モードを返す
 
-		Dim resultMode As Belnedex.DrawingObjects.SdoActionModes = Belnedex.DrawingObjects.SdoActionModes.Line
+		Dim resultMode As Belnedex.DrawingObjects.SdoActionModes = Belnedex.DrawingObjects.SdoActionModes.単線
 
 		If shape Is Nothing = False Then
 			Select Case shape.ShapeType
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Line
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Line
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.単線
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Arc
 
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Arc
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.円弧
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Spline
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Spline
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.スプライン
 				Case Belnedex.DrawingObjects.SdoShapeTypes.RightAnglePolyline
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.RightAnglePolyline
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.直角ポリライン
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Polyline
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Polyline
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.ポリライン
 
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Rectangle
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Rectangle
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.長方形
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Circle
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Circle
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.円
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Ellipse
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Ellipse
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.楕円
 
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Point
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Point
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.点
 				Case Belnedex.DrawingObjects.SdoShapeTypes.StartingPoint
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.StartingPoint
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.図面間表示位置同期点
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Breakerline
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Breakerline
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.領域
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Text
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Text
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.テキスト
 
 				Case Belnedex.DrawingObjects.SdoShapeTypes.RightAngleRectangle
 					' A RightAngleRectangle counts as Rectangle, so it is kept when the mode is
 					' Rectangle.
-					resultMode = Belnedex.DrawingObjects.SdoActionModes.Rectangle
+					resultMode = Belnedex.DrawingObjects.SdoActionModes.長方形
 
 				Case Belnedex.DrawingObjects.SdoShapeTypes.Group
 					' Any type not listed, and a Nothing shape, gives Line.
@@ -148,11 +148,11 @@ Public Class CustomShape
 		' A Line shape maps back to Line, so without this step switching to LineRightAngle or
 		' LineRectangle would always clear and rebuild. This keeps one line shared by all three
 		' line modes.
-		If shapeActionMode = Belnedex.DrawingObjects.SdoActionModes.Line Then
-			If newActionMode = Belnedex.DrawingObjects.SdoActionModes.LineRightAngle Then
-				shapeActionMode = Belnedex.DrawingObjects.SdoActionModes.LineRightAngle
-			ElseIf newActionMode = Belnedex.DrawingObjects.SdoActionModes.LineRectangle Then
-				shapeActionMode = Belnedex.DrawingObjects.SdoActionModes.LineRectangle
+		If shapeActionMode = Belnedex.DrawingObjects.SdoActionModes.単線 Then
+			If newActionMode = Belnedex.DrawingObjects.SdoActionModes.折線 Then
+				shapeActionMode = Belnedex.DrawingObjects.SdoActionModes.折線
+			ElseIf newActionMode = Belnedex.DrawingObjects.SdoActionModes.長方形の線分 Then
+				shapeActionMode = Belnedex.DrawingObjects.SdoActionModes.長方形の線分
 			End If
 		End If
 
@@ -172,55 +172,55 @@ Public Class CustomShape
 			' 初期図形の作成
 
 			Select Case newActionMode
-				Case Belnedex.DrawingObjects.SdoActionModes.Line
+				Case Belnedex.DrawingObjects.SdoActionModes.単線
 					Me.Shapes.AddLine(0, 1000, 1000, 0)
-				Case Belnedex.DrawingObjects.SdoActionModes.LineRightAngle
+				Case Belnedex.DrawingObjects.SdoActionModes.折線
 					Me.Shapes.AddLine(0, 1000, 1000, 0)
-				Case Belnedex.DrawingObjects.SdoActionModes.LineRectangle
+				Case Belnedex.DrawingObjects.SdoActionModes.長方形の線分
 					Me.Shapes.AddLine(0, 1000, 1000, 0)
 
-				Case Belnedex.DrawingObjects.SdoActionModes.Arc
+				Case Belnedex.DrawingObjects.SdoActionModes.円弧
 					Me.Shapes.AddArc(New Belnedex.DrawingObjects.SdoPoint(0, 0), 1000, 0, Belnedex.DrawingObjects.SdoMath.Radians(90))
 
-				Case Belnedex.DrawingObjects.SdoActionModes.Rectangle
+				Case Belnedex.DrawingObjects.SdoActionModes.長方形
 					Me.Shapes.AddRectangle(0, 0, 1000, 1000)
-				Case Belnedex.DrawingObjects.SdoActionModes.Circle
+				Case Belnedex.DrawingObjects.SdoActionModes.円
 					Me.Shapes.AddCircle(0, 0, 1000)
-				Case Belnedex.DrawingObjects.SdoActionModes.Ellipse
+				Case Belnedex.DrawingObjects.SdoActionModes.楕円
 					Me.Shapes.AddEllipse(0, 0, 1000, 1000)
 
-				Case Belnedex.DrawingObjects.SdoActionModes.Polyline
+				Case Belnedex.DrawingObjects.SdoActionModes.ポリライン
 					Me.Shapes.AddPolyline()
-				Case Belnedex.DrawingObjects.SdoActionModes.Spline
+				Case Belnedex.DrawingObjects.SdoActionModes.スプライン
 					Me.Shapes.AddSpline()
-				Case Belnedex.DrawingObjects.SdoActionModes.RightAnglePolyline
+				Case Belnedex.DrawingObjects.SdoActionModes.直角ポリライン
 					Me.Shapes.AddRightAnglePolylineShape()
 
-				Case Belnedex.DrawingObjects.SdoActionModes.StartingPoint
+				Case Belnedex.DrawingObjects.SdoActionModes.図面間表示位置同期点
 					Me.Shapes.AddStartingPoint(0, 0)
-				Case Belnedex.DrawingObjects.SdoActionModes.Breakerline
+				Case Belnedex.DrawingObjects.SdoActionModes.領域
 					Me.Shapes.Add(Belnedex.DrawingObjects.SdoShapeTypes.Breakerline)
 
-				Case Belnedex.DrawingObjects.SdoActionModes.Text
+				Case Belnedex.DrawingObjects.SdoActionModes.テキスト
 					Me.Shapes.AddText(0, 0, "")
 			End Select
 		End If
 		' This runs even when the shape was kept, so RefreshShape and every mode change put the
 		' first shape back to the default geometry.
 		Select Case newActionMode
-			Case Belnedex.DrawingObjects.SdoActionModes.Line, Belnedex.DrawingObjects.SdoActionModes.LineRightAngle
+			Case Belnedex.DrawingObjects.SdoActionModes.単線, Belnedex.DrawingObjects.SdoActionModes.折線
 				Dim line As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				line.Vertexes.Clear()
 				line.Vertexes.Add(0, 1000)
 				line.Vertexes.Add(1000, 0)
 				line.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.LineRectangle
+			Case Belnedex.DrawingObjects.SdoActionModes.長方形の線分
 				Dim rectLine As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				rectLine.Vertexes.Clear()
 				rectLine.Vertexes.Add(0, 1000)
 				rectLine.Vertexes.Add(1000, 0)
 				rectLine.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.Arc
+			Case Belnedex.DrawingObjects.SdoActionModes.円弧
 				Dim arc As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				arc.Center = New Belnedex.DrawingObjects.SdoPoint(0, 0)
 				arc.Radius = 1000.0
@@ -231,18 +231,18 @@ Public Class CustomShape
 				arc.Vertexes.Add(1000, 0)
 				arc.Vertexes.Add(0, 1000)
 				arc.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.Rectangle
+			Case Belnedex.DrawingObjects.SdoActionModes.長方形
 				Dim rect As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				rect.Pin = New Belnedex.DrawingObjects.SdoPoint(0, 0)
 				rect.Width = 1000
 				rect.Height = 1000
 				rect.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.Circle
+			Case Belnedex.DrawingObjects.SdoActionModes.円
 				Dim circle As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				circle.Center = New Belnedex.DrawingObjects.SdoPoint(0, 0)
 				circle.Radius = 1000
 				circle.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.Ellipse
+			Case Belnedex.DrawingObjects.SdoActionModes.楕円
 				Dim ellipse As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				ellipse.Pin = New Belnedex.DrawingObjects.SdoPoint(0, 0)
 				ellipse.Width = 1000
@@ -251,7 +251,7 @@ Public Class CustomShape
 				ellipse.Height = 2000
 				ellipse.Refresh()
 
-			Case Belnedex.DrawingObjects.SdoActionModes.Polyline, Belnedex.DrawingObjects.SdoActionModes.Spline
+			Case Belnedex.DrawingObjects.SdoActionModes.ポリライン, Belnedex.DrawingObjects.SdoActionModes.スプライン
 				Dim polyline As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				polyline.Vertexes.Clear()
 
@@ -262,7 +262,7 @@ Public Class CustomShape
 				polyline.Vertexes.Add(0, 2000 * 2 / 3)
 				polyline.Vertexes.Add(2000, 2000)
 				polyline.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.RightAnglePolyline
+			Case Belnedex.DrawingObjects.SdoActionModes.直角ポリライン
 				Dim polyline As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				polyline.Vertexes.Clear()
 
@@ -271,11 +271,11 @@ Public Class CustomShape
 				polyline.Vertexes.Add(2000, 1000)
 				polyline.Vertexes.Add(2000, 2000)
 				polyline.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.StartingPoint
+			Case Belnedex.DrawingObjects.SdoActionModes.図面間表示位置同期点
 				Dim startingPoint As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				startingPoint.Center = New Belnedex.DrawingObjects.SdoPoint(0, 0)
 				startingPoint.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.Breakerline
+			Case Belnedex.DrawingObjects.SdoActionModes.領域
 				Dim breakerline As Belnedex.DrawingObjects.SdoShape = Me.Shapes.First
 				breakerline.Vertexes.Clear()
 				breakerline.Vertexes.Add(0, 0)
@@ -286,7 +286,7 @@ Public Class CustomShape
 				breakerline.Closed = True
 				breakerline.VertexesChildsClear()
 				breakerline.Refresh()
-			Case Belnedex.DrawingObjects.SdoActionModes.Text
+			Case Belnedex.DrawingObjects.SdoActionModes.テキスト
 				' The first shape must be an SdoTextShape; the assignment casts it and fails for
 				' any other shape type.
 				Dim textShape As Belnedex.DrawingObjects.SdoTextShape = Me.Shapes.First
@@ -316,7 +316,7 @@ Public Class CustomShape
 		Else
 			page.PaperMarginPixel = New Point(5, 5)
 		End If
-		page.PaperKey = Belnedex.DrawingObjects.SdoPaperKeys.Custom
+		page.PaperKey = Belnedex.DrawingObjects.SdoPaperKeys.Original
 		page.PaperOriginalSize = New Size(32, 32)
 		' The icon scale is two thirds of the paper scale; the default 50 gives about 33.3.
 		page.PaperScale = Me._paperScale * 2 / 3
@@ -332,7 +332,7 @@ Public Class CustomShape
 		page.Shapes.Import(Me.Shapes)
 		page.Shapes.RefreshAll()
 		Select Case actionMode
-			Case Belnedex.DrawingObjects.SdoActionModes.LineRectangle
+			Case Belnedex.DrawingObjects.SdoActionModes.長方形の線分
 				' Redraws the line as a rectangle over its bounding region so the corners join.
 				' The default line (0,1000)-(1000,0) gives 0..1000 on both axes.
 				If page.Shapes.First.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Line Then
@@ -347,7 +347,7 @@ Public Class CustomShape
 					newShape.Refresh()
 					page.Shapes.Remove(shape, True)
 				End If
-			Case Belnedex.DrawingObjects.SdoActionModes.Breakerline
+			Case Belnedex.DrawingObjects.SdoActionModes.領域
 				If page.Shapes.First.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Breakerline Then
 					' 外形線のグレー化
 					Dim shape As Belnedex.DrawingObjects.SdoShape = page.Shapes.First

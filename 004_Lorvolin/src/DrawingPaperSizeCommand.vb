@@ -78,7 +78,7 @@ Public Class DrawingPaperSizeCommand
                 result = result & _papers(drawingPaperSizeDatas.PaperKey).Text
 
                 ' When no paper is chosen, no orientation text is added. The scale is still added.
-                If drawingPaperSizeDatas.PaperKey = Belnedex.DrawingObjects.SdoPaperKeys.None Then
+                If drawingPaperSizeDatas.PaperKey = Belnedex.DrawingObjects.SdoPaperKeys.Original Then
                 Else
                     If drawingPaperSizeDatas.PaperOrientation = Belnedex.DrawingObjects.SdoPaperOrientations.Landscape Then
                         '横
@@ -96,7 +96,7 @@ Public Class DrawingPaperSizeCommand
             Else
                 result = result & page.Paper.Text
 
-                If page.Paper.Key = Belnedex.DrawingObjects.SdoPaperKeys.None Then
+                If page.Paper.Key = Belnedex.DrawingObjects.SdoPaperKeys.Original Then
                 Else
                     If page.PaperOrientation = Belnedex.DrawingObjects.SdoPaperOrientations.Landscape Then
                         '横
@@ -125,7 +125,7 @@ Public Class DrawingPaperSizeCommand
             Select Case True
                 'アクティブなページがない
                 Case _page Is Nothing
-                Case _page.OperationMode <> Belnedex.DrawingObjects.SdoOperationModes.Pointer_Select
+                Case _page.OperationMode <> Belnedex.DrawingObjects.SdoOperationModes.None
 
                 Case _page.ActionMode <> Belnedex.DrawingObjects.SdoActionModes.None
 

@@ -49,7 +49,7 @@ Public Class GripScrollCommand
             ' Starting from Enabled means ActiveSdoPage is never read when no page is active.
             Dim result As Boolean = Enabled
 
-            If result = True AndAlso Root.ActiveSdoPage.OperationMode <> SdoOperationModes.Hand_Grip Then
+            If result = True AndAlso Root.ActiveSdoPage.OperationMode <> SdoOperationModes.HandScroll Then
                 result = False
             End If
 
@@ -60,8 +60,8 @@ Public Class GripScrollCommand
 
 #Region "Click"
     Public Overrides Sub Click()
-        If Root.ActiveSdoPage.OperationMode <> SdoOperationModes.Hand_Grip Then
-            _root.ActiveSdoPage.OperationMode = SdoOperationModes.Hand_Grip
+        If Root.ActiveSdoPage.OperationMode <> SdoOperationModes.HandScroll Then
+            _root.ActiveSdoPage.OperationMode = SdoOperationModes.HandScroll
         Else
             ' Restores PreOperationMode instead of a fixed mode, so turning grip scroll off
             ' returns to the mode the page had before.

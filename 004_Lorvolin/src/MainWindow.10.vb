@@ -65,7 +65,7 @@ Partial Public Class MainWindow
 
                     ' The vertex list is recorded for undo before the insert, so undo restores the
                     ' line without the new bend point.
-                    Call undoBuffer.AddShape(SdoUndoActionTypes.EditVertex, tubingShape.Key, True, False)
+                    Call undoBuffer.AddShape(SdoUndoActionTypes.Edit, tubingShape.Key, True, False)
 
                     ' Inserting at i + 1 puts the point between vertices i and i + 1. For example,
                     ' a hit on segment 0-1 of a three-vertex line makes the new point index 1, and
@@ -122,7 +122,7 @@ Partial Public Class MainWindow
                 undoBuffer = _sdoActivePage.UndoBuffers.Add
             End If
             ' As with adding, the vertex list goes into the undo buffer before it changes.
-            Call undoBuffer.AddShape(SdoUndoActionTypes.EditVertex, tubingShape.Key, True, False)
+            Call undoBuffer.AddShape(SdoUndoActionTypes.Edit, tubingShape.Key, True, False)
 
             tubingShape.Vertexes.Remove(nearPointIndex)
 
@@ -316,7 +316,7 @@ Partial Public Class MainWindow
                 undoBuffer = _sdoActivePage.UndoBuffers.Add
                 ' The removal is recorded before the shape leaves the page, and the add at 329
                 ' after the new shape exists. Undo needs both entries in this order.
-                undoBuffer.AddShape(SdoUndoActionTypes.Remove, shape.Key, False, False)
+                undoBuffer.AddShape(SdoUndoActionTypes.Delete, shape.Key, False, False)
                 _sdoActivePage.Shapes.Remove(shape, True)
 
                 ' The TripleBranch object is kept and only its shape is replaced. GetImageKey runs
@@ -404,18 +404,18 @@ Partial Public Class MainWindow
                         _sdoWrapper.InputMode = InputModeTypes.冷媒配管
 
                         If _sdoWrapper.ActivePage IsNot Nothing AndAlso _
-                           _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPointFree Then
+                           _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ポリライン Then
 
-                            _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPoint
+                            _sdoWrapper.ActivePage.ActionMode = SdoActionModes.直角ポリライン
                         End If
                     Case Else
                         ' 入力モードの変更
                         _sdoWrapper.InputMode = InputModeTypes.冷媒配管_フリー
 
                         If _sdoWrapper.ActivePage IsNot Nothing AndAlso _
-                           _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPoint Then
+                           _sdoWrapper.ActivePage.ActionMode = SdoActionModes.直角ポリライン Then
 
-                            _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPointFree
+                            _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ポリライン
                         End If
                 End Select
             Else
@@ -423,9 +423,9 @@ Partial Public Class MainWindow
                 _sdoWrapper.InputMode = InputModeTypes.冷媒配管
 
                 If _sdoWrapper.ActivePage IsNot Nothing AndAlso _
-                   _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPointFree Then
+                   _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ポリライン Then
 
-                    _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPoint
+                    _sdoWrapper.ActivePage.ActionMode = SdoActionModes.直角ポリライン
                 End If
             End If
 
@@ -441,9 +441,9 @@ Partial Public Class MainWindow
             ' Wiring modes always draw free-angle lines, so a point-to-point action mode is
             ' switched over.
             If _sdoWrapper.ActivePage IsNot Nothing AndAlso _
-               _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPoint Then
+               _sdoWrapper.ActivePage.ActionMode = SdoActionModes.直角ポリライン Then
 
-                _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPointFree
+                _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ポリライン
             End If
 
             'コア表示
@@ -461,9 +461,9 @@ Partial Public Class MainWindow
             _sdoWrapper.InputMode = InputModeTypes.電源配線
 
             If _sdoWrapper.ActivePage IsNot Nothing AndAlso _
-               _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPoint Then
+               _sdoWrapper.ActivePage.ActionMode = SdoActionModes.直角ポリライン Then
 
-                _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ls_LineExtendFromPointToPointFree
+                _sdoWrapper.ActivePage.ActionMode = SdoActionModes.ポリライン
             End If
         End If
 
@@ -505,7 +505,7 @@ Partial Public Class MainWindow
 
     Private Sub viewScrollMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles viewScrollMenuItem.Click, _handScrollToolStripButton.Click
         If _sdoActivePage IsNot Nothing Then
-            _sdoActivePage.OperationMode = SdoOperationModes.Scroll
+            _sdoActivePage.OperationMode = SdoOperationModes.HandScroll
         End If
     End Sub
 

@@ -211,11 +211,11 @@ Partial Public Class MainWindow
             If Not _sdoWrapper.ActivePage Is Nothing Then
                 ' Refrigerant tubing input moves the page from 配管描画 to 配管選択. Wiring input moves it
                 ' from 配管選択 back to 配管描画.
-                If _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.冷媒配管_配管描画 AndAlso _sdoWrapper.InputMode = PpgGlobalModule.InputModeTypes.冷媒配管 Then
-                    _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.冷媒配管_配管選択
-                ElseIf _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.冷媒配管_配管選択 AndAlso _
+                If _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.ポリライン AndAlso _sdoWrapper.InputMode = PpgGlobalModule.InputModeTypes.冷媒配管 Then
+                    _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.直角ポリライン
+                ElseIf _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.直角ポリライン AndAlso _
                         (_sdoWrapper.InputMode = PpgGlobalModule.InputModeTypes.操作配線 OrElse _sdoWrapper.InputMode = PpgGlobalModule.InputModeTypes.電源配線) Then
-                    _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.冷媒配管_配管描画
+                    _sdoWrapper.ActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.ポリライン
                 End If
             End If
 

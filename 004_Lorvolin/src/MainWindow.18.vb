@@ -559,7 +559,7 @@ Partial Public Class MainWindow
         If Me._sdoWrapper.ActivePage IsNot Nothing Then
             ' Switching floors cancels any action in progress and clears undo, so undo history
             ' from the previous floor's page is not replayed on the new one.
-            Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.[Nothing]
+            Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.None
             Me._sdoWrapper.ActivePage.UndoBuffers.Clear()
             RefreshEditMenuEnabled()
             ' Layer status is reapplied to every layer of the active page. Each layer key is cast

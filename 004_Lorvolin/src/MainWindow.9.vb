@@ -452,16 +452,16 @@ Partial Public Class MainWindow
             Case PpgGlobalModule.InputModeTypes.冷媒配管, InputModeTypes.冷媒配管_フリー
                 _sdoActivePage.ActiveLayerKey = ReservedLayerKeys.RefrigerantTubing
                 If sender Is editInputLineMenuItem Then
-                    _sdoActivePage.ActionMode = SdoActionModes.InputLineConnect
+                    _sdoActivePage.ActionMode = SdoActionModes.直角ポリライン
                 Else
-                    _sdoActivePage.ActionMode = SdoActionModes.InputLine
+                    _sdoActivePage.ActionMode = SdoActionModes.ポリライン
                 End If
             Case PpgGlobalModule.InputModeTypes.操作配線
                 _sdoActivePage.ActiveLayerKey = ReservedLayerKeys.ControlWiring
-                _sdoActivePage.ActionMode = SdoActionModes.InputLine
+                _sdoActivePage.ActionMode = SdoActionModes.ポリライン
             Case PpgGlobalModule.InputModeTypes.電源配線
                 _sdoActivePage.ActiveLayerKey = ReservedLayerKeys.PowerWiring
-                _sdoActivePage.ActionMode = SdoActionModes.InputLine
+                _sdoActivePage.ActionMode = SdoActionModes.ポリライン
         End Select
     End Sub
 

@@ -415,7 +415,7 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
         End If
 
         ' Undo entries are recorded before each change to the shape; keep that order.
-        If Not undoCancel Then undo.AddShape(SdoUndoActionTypes.Change, shape1.Key)
+        If Not undoCancel Then undo.AddShape(SdoUndoActionTypes.Edit, shape1.Key)
         shape1.Vertexes.Clear()
         For i As Integer = i0 To i1 Step dt
             shape1.Vertexes.Add(vertexes.Item(i))
@@ -524,7 +524,7 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
                 Next
                 polyline2.Refresh()
 
-                If Not undoCancel Then undo.AddShape(SdoUndoActionTypes.Change, polyline.Key)
+                If Not undoCancel Then undo.AddShape(SdoUndoActionTypes.Edit, polyline.Key)
 
                 polyline.Vertexes.Clear()
                 For i As Integer = 0 To index

@@ -99,7 +99,7 @@ Partial Public Class PPGDSSdoWrapper
                     If (i <= shape.Vertexes.Count - 1) AndAlso (shape.Vertexes.Item(i).Equals(shape.Vertexes.Item(i - 1))) Then
                         ' Each removal records the whole shape in the undo buffer before the
                         ' vertex is taken out. A tube is also flagged for a size text reset.
-                        undo.AddShape(SdoUndoActionTypes.Remove, shape.Key, False, False)
+                        undo.AddShape(SdoUndoActionTypes.Edit, shape.Key, False, False)
                         shape.Vertexes.Remove(i)
                         shape.Refresh()
                         If TypeOf (shape.Tag) Is Tube Then CType(shape.Tag, Tube).SizeTextResetFlg = True
@@ -113,7 +113,7 @@ Partial Public Class PPGDSSdoWrapper
                         Exit Do
                     ElseIf shape.Vertexes.Item(i - 1).X = shape.Vertexes.Item(i).X And shape.Vertexes.Item(i).X = shape.Vertexes.Item(i + 1).X Or _
                         shape.Vertexes.Item(i - 1).Y = shape.Vertexes.Item(i).Y And shape.Vertexes.Item(i).Y = shape.Vertexes.Item(i + 1).Y Then
-                        undo.AddShape(SdoUndoActionTypes.Remove, shape.Key, False, False)
+                        undo.AddShape(SdoUndoActionTypes.Edit, shape.Key, False, False)
                         shape.Vertexes.Remove(i)
                         shape.Refresh()
                         If TypeOf (shape.Tag) Is Tube Then CType(shape.Tag, Tube).SizeTextResetFlg = True

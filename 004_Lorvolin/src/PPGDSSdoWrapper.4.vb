@@ -89,7 +89,7 @@ Partial Public Class PPGDSSdoWrapper
                                                             ' The added wire is recorded in the page's active
                                                             ' undo item together with the rest of the current
                                                             ' edit.
-                                                            _sdoActivePage.UndoBuffers.ActiveItem.AddShape(SdoUndoActionTypes.sdoUndoActionAdd, addPolyLineShape.Key, False, False)
+                                                            _sdoActivePage.UndoBuffers.ActiveItem.AddShape(SdoUndoActionTypes.Add, addPolyLineShape.Key, False, False)
                                                             'ループ方式に変更(SPG対応)
                                                             blnPlusLoopFlag = True
                                                             Exit For

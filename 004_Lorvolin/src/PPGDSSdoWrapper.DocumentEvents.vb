@@ -22,7 +22,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
     ''' </summary>
     Protected Overrides Sub _sdoActivePage_ShapeRestoring(ByVal sender As Object, ByVal e As SdoShapesEventArgs) Handles _sdoActivePage.ShapeRestoring
         Select Case e.ActionType
-            Case ShapeEventActionTypes.Deleted
+            Case ShapeEventActionTypes.Delete
                 For Each shape In e.ShapeList
                     Select Case shape.ShapeType
                         Case SdoShapeTypes.SdoPolylineShape, SdoShapeTypes.SdoSectionShape
@@ -89,7 +89,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                     End Select
                 Next
-            Case ShapeEventActionTypes.Added
+            Case ShapeEventActionTypes.Input
                 For Each shape In e.ShapeList
                     Select Case shape.ShapeType
                         Case SdoShapeTypes.SdoImageShape
@@ -150,7 +150,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             End If
                     End Select
                 Next
-            Case ShapeEventActionTypes.Updated
+            Case ShapeEventActionTypes.Change
                 For Each shape In e.ShapeList
                     Select Case shape.ShapeType
                         Case SdoShapeTypes.SdoPolylineShape, SdoShapeTypes.SdoSectionShape
@@ -199,7 +199,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
     End Sub
 
     Protected Overrides Sub _sdoActivePage_ShapeQueryContinueInput(ByVal sender As Object, ByVal e As SdoShapeQueryContinueInputEventArgs) Handles _sdoActivePage.ShapeQueryContinueInput
-        If _sdoActivePage.ActionMode = SdoActionModes.UserDefine Then
+        If _sdoActivePage.ActionMode = SdoActionModes.ポリライン Then
             ' While a polyline is being drawn, input stops once the last point lands on an
             ' existing polyline, so the pipe ends at that connection.
             Dim connectShape As SdoShape = SearchSdoShapeEx(_sdoActivePage, e.LastLocation, ReservedLayerKeys.None, SdoShapeTypes.SdoPolylineShape, Nothing)
@@ -259,7 +259,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     ' Enter finishes every polyline still being drawn that has at least two work
                     ' points. A copy goes onto the active layer and runs through the normal
                     ' ShapeAdding and ShapeAdded handlers, so it is treated like a drawn shape.
-                    If _sdoActivePage.ActionMode = SdoActionModes.UserDefine Then
+                    If _sdoActivePage.ActionMode = SdoActionModes.ポリライン Then
                         For Each shape As SdoShape In _sdoActivePage.ActiveActionShapes
                             If shape IsNot Nothing Then
                                 If shape.WorkDatas.Count >= 2 Then
@@ -269,19 +269,19 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     shape.Refresh()
                                     Dim ubuffer As SdoUndoBuffer = _sdoActivePage.UndoBuffers.Create()
                                     Dim lastShape As SdoShape = _sdoActivePage.Shapes.AddShapesCopy(New SdoShapeList(shape), _sdoActivePage.ActiveLayer, Nothing).Item(0)
-                                    Dim ssceoa As New SdoCancelShapesEventArgs(ShapeEventActionTypes.Added, ubuffer, lastShape, _sdoActivePage.ActiveActionArgument)
+                                    Dim ssceoa As New SdoCancelShapesEventArgs(ShapeEventActionTypes.Input, ubuffer, lastShape, _sdoActivePage.ActiveActionArgument)
                                     _sdoActivePage_ShapeAdding(_sdoActivePage, ssceoa)
                                     ' A cancelled add removes the copy again, and its undo buffer
                                     ' is never added, so the cancelled add leaves no undo step.
                                     If Not ssceoa.Cancel = True Then
                                         For Each layer As SdoLayer In ssceoa.LayerList
-                                            ubuffer.AddLayer(SdoUndoActionTypes.Addition, layer)
+                                            ubuffer.AddLayer(SdoUndoActionTypes.Add, layer)
                                         Next
                                         For Each shapeitem As SdoShape In ssceoa.ShapeList
-                                            ubuffer.AddShape(SdoUndoActionTypes.Addition, shapeitem.Key, False, False)
+                                            ubuffer.AddShape(SdoUndoActionTypes.Add, shapeitem.Key, False, False)
                                         Next
                                         _sdoActivePage.UndoBuffers.Add(ubuffer)
-                                        _sdoActivePage_ShapeAdded(_sdoActivePage, New SdoShapesEventArgs(ShapeEventActionTypes.Added, ubuffer, lastShape, _sdoActivePage.ActiveActionArgument))
+                                        _sdoActivePage_ShapeAdded(_sdoActivePage, New SdoShapesEventArgs(ShapeEventActionTypes.Input, ubuffer, lastShape, _sdoActivePage.ActiveActionArgument))
                                     Else
                                         _sdoActivePage.Shapes.Remove(lastShape.Key, True)
                                     End If
@@ -292,7 +292,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         ' Setting None before UserDefine makes the mode really change, so whatever
                         ' runs on entering UserDefine runs again after the shapes are committed.
                         _sdoActivePage.ActionMode = SdoActionModes.None
-                        _sdoActivePage.ActionMode = SdoActionModes.UserDefine
+                        _sdoActivePage.ActionMode = SdoActionModes.ポリライン
 
                     End If
                 End If

@@ -58,7 +58,7 @@ Partial Public Class PPGDSSdoWrapper
         If dot Then
             Dim c As SdoCircleShape = page.Shapes.AddCircle(pt, r / 4.0R, layerKey)
             c.FillDraw = True
-            c.FillColor = c.LineColor
+            c.FillColor = If(c.LineColor.IsEmpty, Color.Black, c.LineColor)
             c.Refresh()
             children.Add(c)
         End If

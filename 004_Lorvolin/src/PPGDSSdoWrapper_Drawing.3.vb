@@ -40,7 +40,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
         ' Returns early whenever anything ends up selected, so the refresh flags and notices
         ' further down are then not raised by this call.
-        If e.ActionType = Belnedex.DrawingObjects.ShapeEventActionTypes.Select Then
+        If e.ActionType = Belnedex.DrawingObjects.ShapeEventActionTypes.Paste Then
             _sdoActivePage.Selection.Clear()
             For Each shape As Belnedex.DrawingObjects.SdoShape In e.ShapeList
                 If (shape.LayerKey = 10 Or shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.IndoorUnit) AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Text Then
@@ -93,7 +93,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     _sdoActivePage.UndoBuffers.Enabled = True
                     _sdoActivePage.UndoBuffers.RemoveLast()
                 End If
-                _sdoActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.Standby
+                _sdoActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.None
                 If accessoryAdded Then
                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso objectType = PpgGlobalModule.ObjectTypeKeys.室内機 AndAlso Not _activeSystem.OutdoorUnitDivision Is Nothing Then
                         Dim divid As PpgGlobalModule.OutdoorUnitGroupKeys = _activeSystem.OutdoorUnitDivision.GroupKey
@@ -134,7 +134,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         ' A pending chain stop ends continuous placement by returning the page to Standby once.
         If _shapeAddChainStopFlg Then
             _shapeAddChainStopFlg = False
-            _sdoActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.Standby
+            _sdoActivePage.ActionMode = Belnedex.DrawingObjects.SdoActionModes.None
         End If
         ' The branch flag is raised only when a pipe-line polyline or polygon was added; the rest
         ' are raised on every add that reaches this point.

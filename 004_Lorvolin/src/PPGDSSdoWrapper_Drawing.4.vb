@@ -755,7 +755,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             ' system carries the result. The scan restarts after each increment,
                             ' so the loop ends on the first pass with no match. The number is also
                             ' written back to tmp_ou.
-                            If CBool(e.ActionType = ShapeEventActionTypes.CopiedByUser) AndAlso CStr(ou.DrawingNumber) <> "" Then
+                            If CBool(e.ActionType = ShapeEventActionTypes.Paste) AndAlso CStr(ou.DrawingNumber) <> "" Then
                                 Dim new_num As String = Lorvolin.Utilitys.TextTools.NumberIncrement(ou.DrawingNumber)
                                 Dim duplicate As Boolean = False
                                 Do
@@ -813,7 +813,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             iu.Shape = DirectCast(shape, SdoImageShape)
                             iu.Import(tmp_iu, False)
-                            If CBool(e.ActionType = ShapeEventActionTypes.CopiedByUser) AndAlso CStr(iu.DrawingNumber) <> "" Then
+                            If CBool(e.ActionType = ShapeEventActionTypes.Paste) AndAlso CStr(iu.DrawingNumber) <> "" Then
                                 Dim new_num As String = Lorvolin.Utilitys.TextTools.NumberIncrement(iu.DrawingNumber)
                                 Dim duplicate As Boolean = False
                                 Do
@@ -858,7 +858,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             ' Only copies are renumbered to the end; other actions keep the
                             ' imported Order.
-                            If CBool(e.ActionType = ShapeEventActionTypes.CopiedByUser) Then
+                            If CBool(e.ActionType = ShapeEventActionTypes.Paste) Then
                                 iu.Order = _activeSystem.IndoorUnits.Count
                             End If
                             shape.Tag = iu
@@ -1067,7 +1067,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     '--------------------------------------------------
                     'アクションタイプがUserが修正した場合
                     '--------------------------------------------------
-                    If e.ActionType = ShapeEventActionTypes.EditedByUser _
+                    If e.ActionType = ShapeEventActionTypes.Change _
                     AndAlso TypeOf shape.Tag Is Comment Then
                         Dim tanka_comment As Comment = DirectCast(shape.Tag, Global.Lorvolin.DocumentObjects.Comment)
                         ' An edited comment with status 0 owned by a Tube is removed from the page
@@ -1117,7 +1117,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                         ' A freshly pushed text opens the editor. A cancelled dialog or an empty
                         ' text cancels the shape; otherwise the text is brought to the front.
-                        If e.ActionType = ShapeEventActionTypes.Push Then
+                        If e.ActionType = ShapeEventActionTypes.Input Then
                             If EditFreeText(shape.Pin, DirectCast(shape, SdoTextShape)) = True Then
                                 If DirectCast(shape, SdoTextShape).Text.Length = 0 Then
                                     e.Cancel = True
@@ -1158,7 +1158,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                         ' On copy or edit, the stored size texts are dropped and SizeTextResetFlg
                         ' is set, so no size text is carried over from the source.
-                        If e.ActionType = ShapeEventActionTypes.CopiedByUser OrElse CBool(e.ActionType = ShapeEventActionTypes.EditedByUser) Then
+                        If e.ActionType = ShapeEventActionTypes.Paste OrElse CBool(e.ActionType = ShapeEventActionTypes.Change) Then
                             Dim tube As Tube = DirectCast(shape.Tag, Global.Lorvolin.DocumentObjects.Tube)
 
                             tube.SizeText = Nothing
@@ -1319,7 +1319,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                                     tmp_ud.Shape = CreateSimbolShapes(_sdoActivePage, ObjectTypeKeys.立上り立下がり, tmp_pnt, If(tmp_ud.UpDownType <> 0, 1, 0), PpgGlobalModule.ReservedLayerKeys.Accessories)
                                                     tmp_ud.Shape.Tag = tmp_ud
 
-                                                    _sdoActivePage.UndoBuffers.Add.AddShape(SdoUndoActionTypes.AddByUser, tmp_ud.Shape.Key, True, False)
+                                                    _sdoActivePage.UndoBuffers.Add.AddShape(SdoUndoActionTypes.Add, tmp_ud.Shape.Key, True, False)
 
                                                     RefreshTubeConnectedUpDown(CType(org_org.Tag, Tube))
                                                     tmp_ud.Shape.ZOrder(0)
@@ -1351,7 +1351,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     e.Cancel = True '一時的に貼りたかったシンボルは消しとく
                             End Select
                         End If
-                    ElseIf e.ActionType = ShapeEventActionTypes.CopiedByUser OrElse CBool(e.ActionType = ShapeEventActionTypes.EditedByUser) Then
+                    ElseIf e.ActionType = ShapeEventActionTypes.Paste OrElse CBool(e.ActionType = ShapeEventActionTypes.Change) Then
                         If TypeOf shp.Tag Is UpDown Then
                             ' A copied or edited up/down must sit on a refrigerant tube; otherwise
                             ' message 27 is shown and the shape cancelled.
@@ -1378,7 +1378,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 tmp_ud.Import(ud, True)
                                 If RefreshUpDown(DirectCast(man_pol.Tag, Tube), pnt) Then
                                     tmp_ud.Shape.Tag = tmp_ud
-                                    _sdoActivePage.UndoBuffers.Add.AddShape(SdoUndoActionTypes.AddByUser, tmp_ud.Shape.Key, True, False)
+                                    _sdoActivePage.UndoBuffers.Add.AddShape(SdoUndoActionTypes.Add, tmp_ud.Shape.Key, True, False)
                                     RefreshTubeConnectedUpDown(DirectCast(man_pol.Tag, Tube))
                                     tmp_ud.Shape.ZOrder(0)
                                 Else

@@ -67,8 +67,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 Select Case e.Button
                     Case System.Windows.Forms.MouseButtons.Left
                         Select Case Me._sdoActivePage.ActionMode
-                            Case SdoActionModes.dsSdoRubberBandAction
-                            Case SdoActionModes.dsSdoSelectUnderCursorAction
+                            Case SdoActionModes.選択
+                            Case SdoActionModes.選択
                         End Select
 
                     Case System.Windows.Forms.MouseButtons.Right
@@ -113,8 +113,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                         ' The context menu opens only in normal operation mode with no page action
                         ' in progress.
-                        If Me._sdoActivePage.OperationMode = SdoOperationModes.dsSdoOperationModeNormal And
-                           Me._sdoActivePage.ActionMode = SdoActionModes.dsSdoNoAction Then
+                        If Me._sdoActivePage.OperationMode = SdoOperationModes.None And
+                           Me._sdoActivePage.ActionMode = SdoActionModes.None Then
                             '左クリックしながら他の入力オブジェクトを選択すると、右クリックが発生し
                             '制御配線を引き込み中に右クリックを行うとエラーが発生する為、それを未然に防ぐ
                             If (System.Windows.Forms.Control.MouseButtons And System.Windows.Forms.MouseButtons.Left) <> 0 Then Exit Sub
@@ -355,7 +355,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     newLinkSystem.Direction = If(linkDialog.dirLeftRadioButton.Checked = True, LinkSystem.DirectionKeys.Left, LinkSystem.DirectionKeys.Right)
                                     newLinkSystem.TubingSystem = CType(linkDialog.systemComboBox.SelectedItem, TubingSystem)
 
-                                    Dim polyline As SdoPolylineShape = Me._sdoActivePage.Shapes.AddRightAnglePolylineShape(SdoPolylineTypes.dsSdoPolylineTypeRectilinear)
+                                    Dim polyline As SdoPolylineShape = Me._sdoActivePage.Shapes.AddRightAnglePolylineShape()
                                     ' The new link line is anchored at the outdoor unit shape's
                                     ' pin.
                                     Me.RefreshLinkSystemShape(newLinkSystem, polyline, resultControlWiring.Pin)

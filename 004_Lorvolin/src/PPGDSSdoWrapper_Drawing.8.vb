@@ -352,8 +352,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 length = 300.0
                             End If
                             groupShape.FunctionPoints.Clear()
-                            groupShape.FunctionPoints.Add(SdoFunctionPointTypes.None, groupShape.Pin.X - length, groupShape.Pin.Y)
-                            groupShape.FunctionPoints.Add(SdoFunctionPointTypes.None, groupShape.Pin.X + length, groupShape.Pin.Y)
+                            groupShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, groupShape.Pin.X - length, groupShape.Pin.Y)
+                            groupShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, groupShape.Pin.X + length, groupShape.Pin.Y)
                         End If
                     End If
                 End If
@@ -515,8 +515,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     End If
                 Case SdoShapeTypes.Polyline
                     For Each rpt As SdoFunctionPoint In sdoc.FunctionPoints
-                        If rpt.Type = SdoFunctionPointTypes.None Then
-                            If rpt.Type = SdoFunctionPointTypes.None Then
+                        If rpt.Type = SdoFunctionPointTypes.ConnectPoint Then
+                            If rpt.Type = SdoFunctionPointTypes.ConnectPoint Then
                                 If pt.Identical(rpt.Location) Then
                                     ret = True
                                     ' This leaves only the function-point loop. ret stays True

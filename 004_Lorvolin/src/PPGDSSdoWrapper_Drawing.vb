@@ -26,7 +26,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
     ''' </summary>
     Public Overrides Sub InitializeSdoPage(ByVal sdoPage As Belnedex.DrawingObjects.SdoPage)
         sdoPage.PaperOrientation = Belnedex.DrawingObjects.SdoPaperOrientations.Landscape
-        sdoPage.PaperKey = Belnedex.DrawingObjects.SdoPaperKeys.A4_Horz
+        sdoPage.PaperKey = Belnedex.DrawingObjects.SdoPaperKeys.A4
         sdoPage.PaperScale = 100.0
         sdoPage.PaperVisible = False
         sdoPage.OriginVisible = True
@@ -90,7 +90,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                 Else
                     shape.LineColor = PpgGlobalModule.SpgDrawingConfig.RefrigerantTube_3way
                 End If
-                shape.VertexCornerType = Belnedex.DrawingObjects.SdoVertexCornerTypes.Standard
+                shape.VertexCornerType = Belnedex.DrawingObjects.SdoVertexCornerTypes.なし
         End Select
         shape.Refresh()
     End Sub
@@ -119,7 +119,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                 ' Line shapes get circular corners of radius 100, while polylines keep standard
                 ' corners.
                 shape.VertexCornerRadius = 100.0
-                shape.VertexCornerType = Belnedex.DrawingObjects.SdoVertexCornerTypes.Circular
+                shape.VertexCornerType = Belnedex.DrawingObjects.SdoVertexCornerTypes.角
         End Select
 
     End Sub
@@ -164,8 +164,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                     End If
                 Case Belnedex.DrawingObjects.SdoShapeTypes.LinkShape
                     For Each subShape As Belnedex.DrawingObjects.SdoFunctionPoint In sdoShape.FunctionPoints
-                        If subShape.Type = Belnedex.DrawingObjects.SdoFunctionPointTypes.Cornerstone AndAlso _
-                            subShape.Type = Belnedex.DrawingObjects.SdoFunctionPointTypes.Cornerstone AndAlso _
+                        If subShape.Type = Belnedex.DrawingObjects.SdoFunctionPointTypes.LocationPoint AndAlso _
+                            subShape.Type = Belnedex.DrawingObjects.SdoFunctionPointTypes.LocationPoint AndAlso _
                             Not list.Contains(subShape.Location) Then
                             list.Add(subShape.Location)
                         End If
@@ -417,7 +417,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                             If i <= (sdoShape.Vertexes.Count - 1) AndAlso
                                 sdoShape.Vertexes.Item(i).Equals(sdoShape.Vertexes.Item(i - 1)) Then
                                 ' The undo entry is recorded before the vertex is removed.
-                                If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.DeleteVertex, sdoShape.Key)
+                                If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.Edit, sdoShape.Key)
                                 sdoShape.Vertexes.Remove(i)
                                 sdoShape.Refresh()
                                 If TypeOf sdoShape.Tag Is Tube Then
@@ -428,7 +428,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                             ElseIf i + 1 <= (sdoShape.Vertexes.Count - 1) AndAlso
                                 ((sdoShape.Vertexes.Item(i - 1).X = sdoShape.Vertexes.Item(i).X) And (sdoShape.Vertexes.Item(i).X = sdoShape.Vertexes.Item(i + 1).X) _
                                     Or (sdoShape.Vertexes.Item(i - 1).Y = sdoShape.Vertexes.Item(i).Y) And (sdoShape.Vertexes.Item(i).Y = sdoShape.Vertexes.Item(i + 1).Y)) Then
-                                If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.DeleteVertex, sdoShape.Key)
+                                If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.Edit, sdoShape.Key)
                                 sdoShape.Vertexes.Remove(i)
                                 sdoShape.Refresh()
                                 If TypeOf sdoShape.Tag Is Tube Then
@@ -469,7 +469,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
         Else
             Return False
         End If
-        If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.DeleteVertex, shape1.Key)
+        If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.Edit, shape1.Key)
         shape1.Vertexes.Clear()
         For i As Integer = begin1 To end1 Step step1
             shape1.Vertexes.Add(aftList.Item(i))
@@ -528,7 +528,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
 
         ' The undo entry is recorded first. The model objects are then removed while shape2.Tag is
         ' still reachable, and the shape is removed from the page last.
-        If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.DeleteShape, shape2.Key)
+        If Not undoCancel Then undo.AddShape(Belnedex.DrawingObjects.SdoUndoActionTypes.Delete, shape2.Key)
         RemoveLineWithConnectedObjects(shape2)
         shapes.Remove(shape2, True)
         Return True

@@ -111,7 +111,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                                                     ' The stub is recorded as a Create in the active
                                                                     ' undo item, so undoing the user's drawing also
                                                                     ' removes the auto-created stubs.
-                                                                    _sdoActivePage.UndoBuffers.ActiveItem.AddShape(SdoUndoActionTypes.Create, tpl.Key, False, False)
+                                                                    _sdoActivePage.UndoBuffers.ActiveItem.AddShape(SdoUndoActionTypes.Add, tpl.Key, False, False)
 
                                                                     flag = True
                                                                     GoTo SkipCreateTube
@@ -196,7 +196,7 @@ SkipCreateTube:
                                                             tpl.Vertexes.Add(pt1)
                                                             tpl.Vertexes.Add(sh.Pin)
                                                             tpl.Refresh()
-                                                            _sdoActivePage.UndoBuffers.ActiveItem.AddShape(SdoUndoActionTypes.Create, tpl.Key, False, False)
+                                                            _sdoActivePage.UndoBuffers.ActiveItem.AddShape(SdoUndoActionTypes.Add, tpl.Key, False, False)
 
                                                             flag = True
                                                             GoTo SkipCreateTube
@@ -263,7 +263,7 @@ SkipCreateTube:
             End If
         Next
 
-        If e.ActionType = ShapeEventActionTypes.PasteShapes Then
+        If e.ActionType = ShapeEventActionTypes.Paste Then
             'コピーの場合は必要な要素を選択状態にする
             _sdoActivePage.Selection.Clear()
             For Each sh As SdoShape In e.ShapeList
@@ -364,7 +364,7 @@ SkipCreateTube:
             End If
         End If
         ' Moving shapes never triggers automatic tube or wire creation.
-        If Not e.ActionType = ShapeEventActionTypes.ShapeMove Then
+        If Not e.ActionType = ShapeEventActionTypes.Move Then
             Select Case Me._inputMode
                 Case InputModeTypes.冷媒配管
                     '室外機を新規に描画した場合のチューブ自動生成

@@ -847,7 +847,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             ' compared with every outdoor unit in the system and incremented
                             ' again until no unit uses it. Other action types keep the copied
                             ' number.
-                            If e.ActionType = ShapeEventActionTypes.ShapeAdded AndAlso outdoor_unit.DrawingNumber <> "" Then
+                            If e.ActionType = ShapeEventActionTypes.Paste AndAlso outdoor_unit.DrawingNumber <> "" Then
                                 Dim dn As String = TextTools.NumberIncrement(outdoor_unit.DrawingNumber)
                                 Dim f As Boolean = False
                                 Do
@@ -919,7 +919,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             indoor_unit.Import(tag, False)
                             ' Same renumbering rule as for outdoor units, checked against
                             ' indoor units.
-                            If e.ActionType = ShapeEventActionTypes.ShapeAdded AndAlso indoor_unit.DrawingNumber <> "" Then
+                            If e.ActionType = ShapeEventActionTypes.Paste AndAlso indoor_unit.DrawingNumber <> "" Then
                                 Dim dn As String = TextTools.NumberIncrement(indoor_unit.DrawingNumber)
                                 Dim f As Boolean = False
                                 Do
@@ -962,7 +962,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             End If
                             ' Only a plain ShapeAdded moves the unit to the end of the order;
                             ' other actions keep the imported Order.
-                            If e.ActionType = ShapeEventActionTypes.ShapeAdded Then
+                            If e.ActionType = ShapeEventActionTypes.Paste Then
                                 indoor_unit.Order = _activeSystem.IndoorUnits.Count
                             End If
 
@@ -1212,7 +1212,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
                         ' On ShapeChildAdded, a connection indication owned by a Tube is
                         ' removed from the page, not registered as a comment.
-                        If (e.ActionType = ShapeEventActionTypes.ShapeChildAdded AndAlso TypeOf child_shape.Tag Is Comment) Then
+                        If (e.ActionType = ShapeEventActionTypes.Group AndAlso TypeOf child_shape.Tag Is Comment) Then
                             Dim tempComment As Comment = CType(child_shape.Tag, Comment)
 
                             If tempComment.Status = CommentStatusKeys.IndicateConnection Then
@@ -1260,7 +1260,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             ' Newly drawn text opens the editor. Closing it without
                             ' confirming, or leaving the text empty, cancels the add; the loop
                             ' continues either way.
-                            If e.ActionType = ShapeEventActionTypes.ShapeCreated Then
+                            If e.ActionType = ShapeEventActionTypes.Input Then
                                 If Me.EditFreeText(child_shape.Pin, CType(child_shape, SdoTextShape)) = True Then
                                     If CType(child_shape, SdoTextShape).Text.Length = 0 Then
                                         e.Cancel = True

@@ -74,7 +74,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         Next
         ' Connections are collected again only for a user deletion, not when the deletion
         ' comes from undo.
-        If e.ActionType <> ShapeEventActionTypes.sdoUndo Then
+        If e.ActionType <> ShapeEventActionTypes.UndoRedo Then
             Select Case _inputMode
                 Case InputModeTypes.冷媒配管
                     CollectPolygonShapes(_sdoActivePage.Shapes, ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing, False)

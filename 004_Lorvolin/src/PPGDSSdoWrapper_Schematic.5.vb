@@ -253,7 +253,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                 ' Only shapes on enabled layers that are not already in the drag follow it.
                 ' Each one is added to the drag's undo buffer before it is moved.
                 If _sdoActivePage.Layers(shape.LayerKey).Enabled AndAlso e.ShapeList.Contains(shape) = False Then
-                    e.UndoBuffer.AddShape(SdoUndoActionTypes.Modify, shape.Key, False, False)
+                    e.UndoBuffer.AddShape(SdoUndoActionTypes.Edit, shape.Key, False, False)
                     shape.MoveOffset(_dropDelta.X, _dropDelta.Y)
                     shape.Refresh()
                 End If
@@ -275,7 +275,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     End Sub
 
     Protected Overrides Sub _sdoActivePage_MouseMove(sender As Object, e As SdoMouseEventArgs)
-        If _sdoActivePage.OperationMode = SdoOperationModes.Design Then
+        If _sdoActivePage.OperationMode = SdoOperationModes.None Then
             ' With renewal support, tooltips are suppressed while editing diameters or
             ' choosing a branch. The capacity error check runs in every design-mode move.
             If _root.RenewalSupported Then
@@ -344,7 +344,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         End If
 
                         If only_HRBox = False Then
-                            If _sdoActivePage.OperationMode = SdoOperationModes.Design And _
+                            If _sdoActivePage.OperationMode = SdoOperationModes.None And _
                                 _sdoActivePage.ActionMode = SdoActionModes.None Then
 
                                 If (Control.MouseButtons And MouseButtons.Left) = 0 Then ' データセット入力中のマウスイベントとの干渉を防ぐ

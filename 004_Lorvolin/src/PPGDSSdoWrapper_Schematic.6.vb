@@ -305,7 +305,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' re-created from their polylines and units are added anew to the active system.
     ''' </summary>
     Protected Overrides Sub _sdoActivePage_ShapeRestoring(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapesEventArgs)
-        If e.ActionType = ShapeEventActionTypes.Removing Then
+        If e.ActionType = ShapeEventActionTypes.Delete Then
             For Each sh As SdoShape In e.ShapeList
                 Select Case sh.ShapeType
                     Case SdoShapeTypes.Polyline
@@ -359,7 +359,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         End If
                 End Select
             Next
-        ElseIf e.ActionType = ShapeEventActionTypes.Adding Then
+        ElseIf e.ActionType = ShapeEventActionTypes.Input Then
             For Each sh As SdoShape In e.ShapeList
                 Select Case sh.ShapeType
                     Case SdoShapeTypes.Image
@@ -410,7 +410,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         End If
                 End Select
             Next
-        ElseIf e.ActionType = ShapeEventActionTypes.Editing Then
+        ElseIf e.ActionType = ShapeEventActionTypes.Change Then
             For Each sh As SdoShape In e.ShapeList
                 Select Case sh.ShapeType
                     Case SdoShapeTypes.Polyline
@@ -452,7 +452,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' </summary>
     Protected Overrides Sub _sdoActivePage_ShapeQueryContinueInput(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapeQueryContinueInputEventArgs)
 
-        If _sdoActivePage.ActionMode = SdoActionModes.PointInput Then
+        If _sdoActivePage.ActionMode = SdoActionModes.直角ポリライン Then
             Dim sh As SdoShape = SearchSdoShapeEx(_sdoActivePage, e.LastLocation, ReservedLayerKeys.None, SdoShapeTypes.Polyline, Nothing)
             If sh IsNot Nothing Then
                 e.Continue = False
@@ -466,7 +466,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' </summary>
     Protected Overrides Sub _sdoActivePage_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs)
         If e.KeyCode = System.Windows.Forms.Keys.Enter Then
-            If _sdoActivePage.ActionMode = SdoActionModes.PointInput OrElse _sdoActivePage.ActionMode = SdoActionModes.FreeInput Then
+            If _sdoActivePage.ActionMode = SdoActionModes.直角ポリライン OrElse _sdoActivePage.ActionMode = SdoActionModes.ポリライン Then
                 Dim at As SdoActionModes = _sdoActivePage.ActionMode
                 For Each sh As SdoShape In _sdoActivePage.ActiveActionShapes
                     ' Shapes with fewer than two work points are skipped and nothing is committed
@@ -483,7 +483,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         ' the same ShapeAdding handler as a mouse-drawn shape. If the handler
                         ' cancels, the copy is removed and no undo buffer is stored.
                         Dim newSh As SdoShape = _sdoActivePage.Shapes.AddShapesCopy(New SdoShapeList(sh), _sdoActivePage.ActiveLayer, Nothing)(0)
-                        Dim tempArgs As New Belnedex.DrawingObjects.SdoCancelShapesEventArgs(ShapeEventActionTypes.Adding, ub, newSh, _sdoActivePage.ActiveActionArgument)
+                        Dim tempArgs As New Belnedex.DrawingObjects.SdoCancelShapesEventArgs(ShapeEventActionTypes.Input, ub, newSh, _sdoActivePage.ActiveActionArgument)
                         _sdoActivePage_ShapeAdding(_sdoActivePage, tempArgs)
                         If Not tempArgs.Cancel Then
                             ' The undo buffer records every layer and shape the handler put in the
@@ -496,7 +496,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             Next
                             _sdoActivePage.UndoBuffers.Add(ub)
                             ' ShapeAdded is raised only after the undo buffer is registered.
-                            _sdoActivePage_ShapeAdded(_sdoActivePage, New SdoShapesEventArgs(ShapeEventActionTypes.Adding, ub, newSh, _sdoActivePage.ActiveActionArgument))
+                            _sdoActivePage_ShapeAdded(_sdoActivePage, New SdoShapesEventArgs(ShapeEventActionTypes.Input, ub, newSh, _sdoActivePage.ActiveActionArgument))
                         Else
                             _sdoActivePage.Shapes.Remove(newSh.Key, True)
                         End If

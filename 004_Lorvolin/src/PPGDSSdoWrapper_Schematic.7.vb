@@ -542,8 +542,8 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             Dim yohaku As Double = 10
                             If Me._activeSystem.DrawingMode = DrawingModeKeys.平面図 Then yohaku = 300
                             sdoShape.FunctionPoints.Clear()
-                            sdoShape.FunctionPoints.Add(SdoFunctionPointTypes.Move, sdoShape.Pin.X - yohaku, sdoShape.Pin.Y, 0, False, False, "")
-                            sdoShape.FunctionPoints.Add(SdoFunctionPointTypes.Move, sdoShape.Pin.X + yohaku, sdoShape.Pin.Y, 0, False, False, "")
+                            sdoShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, sdoShape.Pin.X - yohaku, sdoShape.Pin.Y, 0, False, False, "")
+                            sdoShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, sdoShape.Pin.X + yohaku, sdoShape.Pin.Y, 0, False, False, "")
                         End If
                     End If
 

@@ -42,7 +42,7 @@ Public Class RedoCommand
             ' mode or action is active it stays disabled, even if the page could redo.
             Select Case True
                 Case plan Is Nothing
-                Case plan.OperationMode <> SdoOperationModes.Pointer_Select
+                Case plan.OperationMode <> SdoOperationModes.None
 
                 Case plan.ActionMode <> SdoActionModes.None
 

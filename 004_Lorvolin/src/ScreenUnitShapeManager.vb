@@ -191,7 +191,7 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 		Dim detailRectRegion As SdoRectRegion = unitDxfData.DetailRectRegion
 
 		Dim imgShape As SdoImageShape = page.Shapes.AddImage(detailRectRegion.Center, detailRectRegion.ToSize, unitDxfData.Bmp, layerMain.Key)
-		imgShape.PinType = SdoShapePinTypes.BottomLeft
+		imgShape.PinType = SdoShapePinTypes.LeftBottom
 
 		' A count of zero adds no connection points; any other value, negative included, adds at
 		' least one because AddConnectPoint raises it to 1.
@@ -245,7 +245,7 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 		End If
 
 		' Not sets every non-snap flag except Right.
-		imgShape.NonSnapFlags = Not SdoShapeNonSnapFlags.Right
+		imgShape.NonSnapFlags = Not SdoShapeNonSnapFlags.接続点
 		imgShape.LinePrintWidth.Items.Clear()
 		imgShape.Refresh()
 
@@ -325,7 +325,7 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 		End If
 
 		imgShape = page.Shapes.AddImage(detailRectRegion.Center, detailRectRegion.ToSize, unitDxfData.Bmp, layerMain.Key)
-		imgShape.PinType = SdoShapePinTypes.BottomLeft
+		imgShape.PinType = SdoShapePinTypes.LeftBottom
 
 		imgShape.Refresh()
 
@@ -333,14 +333,14 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 		shapes.Add(imgShape)
 		shapes.Add(rectShape)
 		For Each shape In shapes
-			shape.NonSnapFlags = Not SdoShapeNonSnapFlags.Right
+			shape.NonSnapFlags = Not SdoShapeNonSnapFlags.接続点
 			shape.LinePrintWidth.Items.Clear()
 			shape.Refresh()
 		Next
 
 		unitShapeGrp = page.Shapes.AddGroup(shapes, layerMain.Key)
 		unitShapeGrp.GroupLocked = True
-		unitShapeGrp.NonSnapFlags = Not SdoShapeNonSnapFlags.Right
+		unitShapeGrp.NonSnapFlags = Not SdoShapeNonSnapFlags.接続点
 		unitShapeGrp.Refresh()
 
 		Return unitShapeGrp
@@ -370,7 +370,7 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 		For idx = 0 To connectPointCount - 1
 			Dim connectPoint = connectPointBuf
 			connectPoint.Offset(interval.Width * idx, interval.Height * idx)
-			shape.FunctionPoints.Add(SdoFunctionPointTypes.InOut, connectPoint.X, connectPoint.Y, 0, False, False, "")
+			shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, connectPoint.X, connectPoint.Y, 0, False, False, "")
 		Next
 
 	End Sub

@@ -147,7 +147,7 @@ Public Class SdoWrapperBase
     End Function
 
     Public Overridable Sub InitializeSdoPage(ByVal sdoPage As SdoPage)
-        sdoPage.PaperKey = SdoPaperKeys.None
+        sdoPage.PaperKey = SdoPaperKeys.Original
         sdoPage.PaperScale = 1.0        'ページスケール
         sdoPage.PaperAnchor = AnchorStyles.Top Or AnchorStyles.Bottom Or _
             AnchorStyles.Left Or AnchorStyles.Right

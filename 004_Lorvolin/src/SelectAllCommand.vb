@@ -29,7 +29,7 @@ Public Class SelectAllCommand
             If result = False Then
                 Dim page As Belnedex.DrawingObjects.SdoPage = _root.ActiveSdoPage
                 'ドキュメントがある
-                If page Is Nothing = False AndAlso page.WindowPictureBoxFocus = True AndAlso page.Shapes.Count > 0 AndAlso page.OperationMode = SdoOperationModes.Pointer_Select AndAlso page.ActionMode = SdoActionModes.None Then
+                If page Is Nothing = False AndAlso page.WindowPictureBoxFocus = True AndAlso page.Shapes.Count > 0 AndAlso page.OperationMode = SdoOperationModes.None AndAlso page.ActionMode = SdoActionModes.None Then
                     result = True
                 End If
             End If

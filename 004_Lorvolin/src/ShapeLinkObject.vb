@@ -109,7 +109,7 @@ Public MustInherit Class ShapeLinkObject
                 If modifyUndo = True Then
                     Dim buff As SdoUndoBuffer = ownerPage.UndoBuffers.Create
 
-                    buff.AddShape(SdoUndoActionTypes.ModifyShape, _
+                    buff.AddShape(SdoUndoActionTypes.Edit, _
                                     topMostShape.Key, True, False)
 
                     ownerPage.UndoBuffers.Add(buff)
@@ -431,9 +431,9 @@ Public MustInherit Class ShapeLinkObject
                         '図面縁端点の入力を行うため両端点のみ処理を行う。v3.0.0.2
                         For Each item As SdoShape In shapeList
                             If SdoLineTipConnectionInfo.IsLineTypeShape(item) Then
-                                Dim point1 As SdoFunctionPoint = New SdoFunctionPoint(SdoFunctionPointTypes.CROSSPOS, _
+                                Dim point1 As SdoFunctionPoint = New SdoFunctionPoint(SdoFunctionPointTypes.ConnectPoint, _
                                                                        item.Vertexes.Item(0))
-                                Dim point2 As SdoFunctionPoint = New SdoFunctionPoint(SdoFunctionPointTypes.CROSSPOS, _
+                                Dim point2 As SdoFunctionPoint = New SdoFunctionPoint(SdoFunctionPointTypes.ConnectPoint, _
                                                                        item.Vertexes.Item(item.Vertexes.Count - 1))
 
                                 _functionPointList.Add(point1)
@@ -450,7 +450,7 @@ Public MustInherit Class ShapeLinkObject
                     For Each childShape As SdoShape In shapeList
                         For i As Integer = 0 To childShape.FunctionPoints.Count - 1
                             Dim sdoFunctionPoint As SdoFunctionPoint = childShape.FunctionPoints(i)
-                            If sdoFunctionPoint.Type = SdoFunctionPointTypes.Invisible Then
+                            If sdoFunctionPoint.Type = SdoFunctionPointTypes.ConnectPoint Then
                                 _functionPointList.Add(sdoFunctionPoint)
                             End If
                         Next

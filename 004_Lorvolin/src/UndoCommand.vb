@@ -43,7 +43,7 @@ Public Class UndoCommand
             ' mode or action is active it stays disabled, even if CanUndo would be true.
             Select Case True
                 Case page Is Nothing
-                Case page.OperationMode <> SdoOperationModes.Pointer_Select
+                Case page.OperationMode <> SdoOperationModes.None
 
                 Case page.ActionMode <> SdoActionModes.None
 

@@ -30,7 +30,7 @@ Public Class UnitDxfConverter
         Dim page = New SdoPage(root, pageSize)
         page.PaperVisible = False
         page.PaperMarginPixel = New Point(0, 0)
-        page.PaperKey = SdoPaperKeys.FreeSize
+        page.PaperKey = SdoPaperKeys.Original
         page.PaperOriginalSize = pageSize
         page.PaperScale = 1
         page.GridVisible = False

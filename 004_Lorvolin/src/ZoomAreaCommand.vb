@@ -46,7 +46,7 @@ Public Class ZoomAreaCommand
             ' Starting from Enabled means ActiveSdoPage is never read when no page is active.
             Dim result As Boolean = Enabled
 
-            If result = True AndAlso Root.ActiveSdoPage.OperationMode <> SdoOperationModes.Zoom_Area Then
+            If result = True AndAlso Root.ActiveSdoPage.OperationMode <> SdoOperationModes.AreaZoom Then
                 result = False
             End If
 
@@ -61,7 +61,7 @@ Public Class ZoomAreaCommand
     ''' back to the previous mode.
     ''' </summary>
     Public Overrides Sub Click()
-        Root.ActiveSdoPage.OperationMode = SdoOperationModes.Zoom_Area
+        Root.ActiveSdoPage.OperationMode = SdoOperationModes.AreaZoom
     End Sub
 #End Region
 

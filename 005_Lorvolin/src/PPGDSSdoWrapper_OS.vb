@@ -58,7 +58,7 @@ Public Class PPGDSSdoWrapper_OS
 
                 '基準点
                 sdotext.Pin = pt
-                sdotext.PinType = SDO.SdoShapePinTypes.NormalPin
+                sdotext.PinType = SDO.SdoShapePinTypes.LeftBottom
                 sdotext.Refresh()
             End If
 

@@ -568,7 +568,7 @@ Public Class TubingSystemDrawing_Drawing_OS
                 For Each outdoor As OutdoorUnit In _tubingSystem.OutdoorUnits
                     Dim unitShape As SdoImageShape = outdoor.Shape
                     unitShape.FunctionPoints.Clear()
-                    unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
+                    unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
                     unitShape.Refresh()
                     unitShape = Nothing
                 Next
@@ -580,8 +580,8 @@ Public Class TubingSystemDrawing_Drawing_OS
                      indoor.MasterDivision.TwinOutdoorUnit = True Then
                         ' Twin-outdoor indoor units get two points, 10 to each side of the
                         ' pin, and none at the pin itself.
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
 
                     Else
                         If (_tubingSystem.GroupKey = DraviriaConst.GroupKey.High_Temp_Water OrElse
@@ -595,19 +595,19 @@ Public Class TubingSystemDrawing_Drawing_OS
                                 ' no in-items. Other sizes get no points.
                                 Case 850, 1120, 1400
                                     If indoor.InItems.Count = 0 Then
-                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X - 20, unitShape.Pin.Y, 0, False, False, "")
-                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X + 20, unitShape.Pin.Y, 0, False, False, "")
+                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X - 20, unitShape.Pin.Y, 0, False, False, "")
+                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X + 20, unitShape.Pin.Y, 0, False, False, "")
                                     End If
                                 Case 1600
                                     If indoor.InItems.Count = 0 Then
-                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
-                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
+                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
+                                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
                                     End If
                                 Case Else
                                     '20180305追加
                             End Select
                         Else
-                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
+                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
                         End If
                     End If
                     unitShape.Refresh()
@@ -618,14 +618,14 @@ Public Class TubingSystemDrawing_Drawing_OS
                 For Each outdoor As OutdoorUnit In _tubingSystem.OutdoorUnits
                     Dim unitShape As SdoImageShape = outdoor.Shape
                     unitShape.FunctionPoints.Clear()
-                    unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
+                    unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
                     ' Draviria_multi_small outdoor units end up with three points: the pin and
                     ' 10 to either side.
                     If _tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso _
                      _tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.Draviria_multi_small Then
 
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
 
                     End If
                     unitShape.Refresh()
@@ -638,11 +638,11 @@ Public Class TubingSystemDrawing_Drawing_OS
                     ' Indoor units with Wire_2 power supply get two points. All others get one
                     ' at the pin.
                     If indoor.Master.PowerSupplyKey = PowerWireTypeKeys.Wire_2 Then
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
 
                     Else
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Standard, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
 
                     End If
                     unitShape.Refresh()

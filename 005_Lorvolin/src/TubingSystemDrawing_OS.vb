@@ -548,7 +548,7 @@ Public Class TubingSystemDrawing_OS
                 For Each outdoorunit As OutdoorUnit In _tubingSystem.OutdoorUnits
                     Dim unitShape As SdoImageShape = outdoorunit.Shape
                     unitShape.FunctionPoints.Clear()
-                    unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Anchor, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
+                    unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
                     unitShape.Refresh()
                     unitShape = Nothing
                 Next
@@ -557,13 +557,13 @@ Public Class TubingSystemDrawing_OS
                     unitShape.FunctionPoints.Clear()
                     If indoorUnit.MasterDivision IsNot Nothing Then
                         If indoorUnit.MasterDivision.TwinOutdoorUnit Then
-                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Anchor, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
-                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Anchor, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
+                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X - 10, unitShape.Pin.Y, 0, False, False, "")
+                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
                         Else
-                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Anchor, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
+                            unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
                         End If
                     Else
-                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.Anchor, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
+                        unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X, unitShape.Pin.Y, 0, False, False, "")
                     End If
                     unitShape.Refresh()
                     unitShape = Nothing
@@ -1062,7 +1062,7 @@ Public Class TubingSystemDrawing_OS
 
                 Dim text As String = "[" & (headerJoint.Master.IndexOf + 1).ToString & "]"
                 Dim addShape As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pinPoint.X, pinPoint.Y, text, ReservedLayerKeys.TubingAccessoriesFreeLift)
-                addShape.PinType = SdoShapePinTypes.LeftCenter
+                addShape.PinType = SdoShapePinTypes.LeftMiddle
                 addShape.TextFontName = _root.RootRunArgs.InformationFontName
                 addShape.TextFontHeight = CShort(_root.RootRunArgs.DebugTextBaseHeight)
                 addShape.TextColor = Color.DarkGreen
@@ -1086,7 +1086,7 @@ Public Class TubingSystemDrawing_OS
                     End If
                     Dim text As String = "<" & (b.Master.IndexOf + 1).ToString & ">"
                     Dim add As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(centerPoint.X, centerPoint.Y, text, ReservedLayerKeys.TubingAccessoriesFreeLift)
-                    add.PinType = SdoShapePinTypes.LeftCenter
+                    add.PinType = SdoShapePinTypes.LeftMiddle
                     add.TextFontName = _root.RootRunArgs.InformationFontName
                     add.TextFontHeight = CShort(_root.RootRunArgs.DebugTextBaseHeight)
                     add.TextColor = Color.DarkGreen
@@ -1164,7 +1164,7 @@ Public Class TubingSystemDrawing_OS
                 End If
 
                 Dim addShape As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pinPoint.X, pinPoint.Y, text, ReservedLayerKeys.TubingAccessoriesFreeLift)
-                addShape.PinType = SdoShapePinTypes.RightCenter
+                addShape.PinType = SdoShapePinTypes.RightMiddle
                 addShape.TextFontName = _root.RootRunArgs.InformationFontName
                 addShape.TextFontHeight = CShort(_root.RootRunArgs.DebugTextBaseHeight)
                 addShape.TextColor = Color.DarkGreen
@@ -1562,14 +1562,14 @@ Public Class TubingSystemDrawing_OS
                                     tubePinPoint.X -= 5
                                     commentShape.Pin = tubePinPoint
                                     commentShape.PinType = SdoShapePinTypes.RightTop
-                                    commentShape.TextHAligin = SdoTextHAlignTypes.Rightside
+                                    commentShape.TextHAligin = SdoTextHAlignTypes.右揃え
 
                                 Else
                                     'unitpoint2
                                     tubePinPoint.X += 5
                                     commentShape.Pin = tubePinPoint
                                     commentShape.PinType = SdoShapePinTypes.LeftTop
-                                    commentShape.TextHAligin = SdoTextHAlignTypes.Leftside
+                                    commentShape.TextHAligin = SdoTextHAlignTypes.左揃え
                                 End If
                             End If
                         ElseIf direction = LineDirectionKeys.Horizontal Then
@@ -1600,7 +1600,7 @@ Public Class TubingSystemDrawing_OS
                                 End If
                                 commentShape.Pin = New SdoPoint(textPoint.X + 5, textPoint.Y)
                             End If
-                            commentShape.PinType = SdoShapePinTypes.LeftCenter
+                            commentShape.PinType = SdoShapePinTypes.LeftMiddle
 
                         End If
 
@@ -1640,11 +1640,11 @@ Public Class TubingSystemDrawing_OS
                             Select Case commentShape.PinType
                                 Case SdoShapePinTypes.LeftTop
                                     gasCommentShape.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.LeftCenter, SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom
                                     gasCommentShape.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop
                                     gasCommentShape.PinType = SdoShapePinTypes.RightTop
-                                    gasCommentShape.TextHAligin = SdoTextHAlignTypes.Rightside
+                                    gasCommentShape.TextHAligin = SdoTextHAlignTypes.右揃え
                             End Select
                             gasCommentShape.Width = commentShape.Width
                             gasCommentShape.TextFontName = renewalFontName
@@ -1670,11 +1670,11 @@ Public Class TubingSystemDrawing_OS
                             Select Case commentShape.PinType
                                 Case SdoShapePinTypes.LeftTop
                                     liquidCommentShape.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.LeftCenter, SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom
                                     liquidCommentShape.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop
                                     liquidCommentShape.PinType = SdoShapePinTypes.RightTop
-                                    liquidCommentShape.TextHAligin = SdoTextHAlignTypes.Rightside
+                                    liquidCommentShape.TextHAligin = SdoTextHAlignTypes.右揃え
                             End Select
                             liquidCommentShape.Width = commentShape.Width
                             liquidCommentShape.TextFontName = renewalFontName
@@ -1735,7 +1735,7 @@ Public Class TubingSystemDrawing_OS
                                 Select Case commentShape.PinType
                                     Case SdoShapePinTypes.LeftTop, SdoShapePinTypes.RightTop
                                         gasPinY = commentShape.Pin.Y - renewalFontHeight
-                                    Case SdoShapePinTypes.LeftCenter
+                                    Case SdoShapePinTypes.LeftMiddle
                                         gasPinY = commentShape.Pin.Y - renewalFontHeight / 2
                                     Case SdoShapePinTypes.LeftBottom
                                         gasPinY = commentShape.Pin.Y + renewalFontHeight
@@ -1767,7 +1767,7 @@ Public Class TubingSystemDrawing_OS
                             Select Case commentShape.PinType
                                 Case SdoShapePinTypes.LeftTop
                                     gasCommentShape.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.LeftCenter, SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom
                                     gasCommentShape.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop
                                     gasCommentShape.PinType = SdoShapePinTypes.RightTop
@@ -1806,7 +1806,7 @@ Public Class TubingSystemDrawing_OS
                             Select Case commentShape.PinType
                                 Case SdoShapePinTypes.LeftTop
                                     liquidCommentShape.PinType = SdoShapePinTypes.LeftTop
-                                Case SdoShapePinTypes.LeftCenter, SdoShapePinTypes.LeftBottom
+                                Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom
                                     liquidCommentShape.PinType = SdoShapePinTypes.LeftBottom
                                 Case SdoShapePinTypes.RightTop
                                     liquidCommentShape.PinType = SdoShapePinTypes.RightTop
@@ -1860,7 +1860,7 @@ Public Class TubingSystemDrawing_OS
                     End If
 
                     commentShape = _tubingSystem.SdoPage.Shapes.AddText(textPoint.X, textPoint.Y, sizeText, ReservedLayerKeys.TubingAccessoriesFreeLift)
-                    commentShape.PinType = SdoShapePinTypes.RightCenter
+                    commentShape.PinType = SdoShapePinTypes.RightMiddle
                     commentShape.TextFontName = _root.RootRunArgs.InformationFontName
                     commentShape.TextFontHeight = CShort(_root.RootRunArgs.DebugTextBaseHeight)
                     commentShape.TextColor = Color.DarkGreen

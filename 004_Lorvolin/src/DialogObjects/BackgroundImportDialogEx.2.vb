@@ -379,7 +379,7 @@ Partial Public Class BackgroundImportDialogEx
 
                 ' The original paper size only matters for custom paper, so it is copied only in
                 ' that case.
-                If page.PaperKey = SdoPaperKeys.Custom AndAlso page.PaperOriginalSize <> _sdoActivePage.PaperOriginalSize Then
+                If page.PaperKey = SdoPaperKeys.Original AndAlso page.PaperOriginalSize <> _sdoActivePage.PaperOriginalSize Then
                     page.PaperOriginalSize = _sdoActivePage.PaperOriginalSize
                     canZoomAll = True
                 End If
@@ -405,9 +405,9 @@ Partial Public Class BackgroundImportDialogEx
                 If sourceShape.Layer.Background Then
 
                     If Not _sdoActivePage.Shapes.Contains(sourceShape.Key) Then
-                        undoBuffer.AddShape(SdoUndoActionTypes.UndoRemove, sourceShape.Key, False, False)
+                        undoBuffer.AddShape(SdoUndoActionTypes.Delete, sourceShape.Key, False, False)
                     Else
-                        undoBuffer.AddShape(SdoUndoActionTypes.UndoUpdateProperty, sourceShape.Key, False, False)
+                        undoBuffer.AddShape(SdoUndoActionTypes.Edit, sourceShape.Key, False, False)
                         updatedShapeKeys.Add(sourceShape.Key)
                     End If
 
@@ -435,9 +435,9 @@ Partial Public Class BackgroundImportDialogEx
 
                 If layer.Background Then
                     If Not _sdoActivePage.Layers.Contains(layer.Key) Then
-                        undoBuffer.AddLayer(SdoUndoActionTypes.UndoRemove, layer)
+                        undoBuffer.AddLayer(SdoUndoActionTypes.Delete, layer)
                     Else
-                        undoBuffer.AddLayer(SdoUndoActionTypes.UndoUpdateProperty, layer)
+                        undoBuffer.AddLayer(SdoUndoActionTypes.Edit, layer)
                         updatedLayerKeys.Add(layer.Key)
                     End If
 
@@ -471,7 +471,7 @@ Partial Public Class BackgroundImportDialogEx
 
                         ' アンドゥバッファに追加
                         If Not updatedLayerKeys.Contains(layer.Key) Then
-                            undoBuffer.AddLayer(SdoUndoActionTypes.UndoAdd, newLayer)
+                            undoBuffer.AddLayer(SdoUndoActionTypes.Add, newLayer)
                         End If
 
                     End If
@@ -546,7 +546,7 @@ Partial Public Class BackgroundImportDialogEx
                     shape.Refresh(True)
 
                     If Not updatedShapeKeys.Contains(shape.Key) Then
-                        undoBuffer.AddShape(SdoUndoActionTypes.UndoAdd, shape.Key, True, False)
+                        undoBuffer.AddShape(SdoUndoActionTypes.Add, shape.Key, True, False)
                     End If
                 End If
 
@@ -630,7 +630,7 @@ Partial Public Class BackgroundImportDialogEx
     Private Sub RefreshUI()
         ' Opening files is allowed only in Normal operation mode, and Save & Close follows the
         ' same state.
-        _openBackgroundFileButton.Enabled = _sdoActivePage IsNot Nothing AndAlso _sdoActivePage.OperationMode = Belnedex.DrawingObjects.SdoOperationModes.Normal
+        _openBackgroundFileButton.Enabled = _sdoActivePage IsNot Nothing AndAlso _sdoActivePage.OperationMode = Belnedex.DrawingObjects.SdoOperationModes.None
         _openCadFileButton.Enabled = _openBackgroundFileButton.Enabled
 
         _saveCloseButton.Enabled = _openCadFileButton.Enabled

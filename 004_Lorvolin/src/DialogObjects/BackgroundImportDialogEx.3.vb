@@ -369,7 +369,7 @@ Partial Public Class BackgroundImportDialogEx
                         Dim topMostShape As SdoShape = shape.TopMost()
                         If Not deleteShapeKeys.Contains(topMostShape.Key) Then
                             '-- 元のシェイプをUndoBufferへ保存
-                            undoBuffer.AddShape(SdoUndoActionTypes.DeleteShape, topMostShape.Key, True, False)
+                            undoBuffer.AddShape(SdoUndoActionTypes.Delete, topMostShape.Key, True, False)
                             deleteShapeKeys.Add(topMostShape.Key)
                         End If
                     End If
@@ -386,7 +386,7 @@ Partial Public Class BackgroundImportDialogEx
                 Next
 
                 '-- レイヤをUndoBufferへ保存
-                undoBuffer.AddLayer(SdoUndoActionTypes.DeleteLayer, layer)
+                undoBuffer.AddLayer(SdoUndoActionTypes.Delete, layer)
                 ' The layer goes after its shapes and is recorded in the buffer after them.
                 page.Layers.Remove(layer)
             End If
@@ -447,7 +447,7 @@ Partial Public Class BackgroundImportDialogEx
                 layer.Visible = True
                 layer.Enabled = True
                 layer.OwnerData = 0
-                undoBuffer.AddLayer(SdoUndoActionTypes.AddLayer, layer)
+                undoBuffer.AddLayer(SdoUndoActionTypes.Add, layer)
             End If
 
             '-- シェイプの追加 
@@ -463,7 +463,7 @@ Partial Public Class BackgroundImportDialogEx
             createImageShape.Refresh()
             ' The shape is recorded in the undo buffer after Refresh, so the recorded state is the
             ' final one.
-            undoBuffer.AddShape(SdoUndoActionTypes.AddShape, createImageShape.Key, True, False)
+            undoBuffer.AddShape(SdoUndoActionTypes.Add, createImageShape.Key, True, False)
             createImageShape.Select()
 
         Else
@@ -559,7 +559,7 @@ Partial Public Class BackgroundImportDialogEx
                 layer.Visible = True
                 layer.Enabled = True
                 layer.OwnerData = 1
-                undoBuffer.AddLayer(SdoUndoActionTypes.AddLayer, layer)
+                undoBuffer.AddLayer(SdoUndoActionTypes.Add, layer)
             End If
 
 
@@ -734,7 +734,7 @@ Partial Public Class BackgroundImportDialogEx
         ' The layer's visible state is recorded in undo before hiding, and only when it is
         ' actually visible, so no empty update is recorded.
         If measureLayer IsNot Nothing AndAlso measureLayer.Visible <> False Then
-            undoBuffer.AddLayer(SdoUndoActionTypes.UpdateLayer, measureLayer)
+            undoBuffer.AddLayer(SdoUndoActionTypes.Edit, measureLayer)
 
             measureLayer.Visible = False
         End If

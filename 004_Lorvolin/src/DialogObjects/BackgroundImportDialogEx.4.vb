@@ -209,7 +209,7 @@ Namespace DialogObjects
             Next
             For Each key In remove
                 '元に戻る仕組みの中から削除
-                undoBuffer.AddShape(SdoUndoActionTypes.Remove, key, True, False)
+                undoBuffer.AddShape(SdoUndoActionTypes.Delete, key, True, False)
                 _sdoActivePage.Shapes.Remove(key, True)
             Next
 
@@ -223,7 +223,7 @@ Namespace DialogObjects
                     countOfLayerKeys.Item(sdoLayer.Key) = 0 Then
 
                     '元に戻る仕組みの中から削除
-                    undoBuffer.AddLayer(SdoUndoActionTypes.Remove, sdoLayer)
+                    undoBuffer.AddLayer(SdoUndoActionTypes.Delete, sdoLayer)
                     _sdoActivePage.Layers.Remove(sdoLayer)
                 End If
             End If
@@ -265,7 +265,7 @@ Namespace DialogObjects
             ' A hidden existing layer is shown again. The Change entry is recorded before Visible
             ' is switched, so undo hides it again.
             If sdoLayer.Visible = False Then
-                undoBuffer.AddLayer(SdoUndoActionTypes.Change, sdoLayer)
+                undoBuffer.AddLayer(SdoUndoActionTypes.Edit, sdoLayer)
                 sdoLayer.Visible = True
             End If
             Return sdoLayer.Key
@@ -287,7 +287,7 @@ Namespace DialogObjects
 
             Dim paperSize As New SdoSize(_sdoActivePage.PaperWorldSize.Width, _sdoActivePage.PaperWorldSize.Height)
             '計測ラインを追加
-            Dim ratio = If(_sdoActivePage.PaperOrientation = SdoPaperOrientations.EnlargeLongitudinal,
+            Dim ratio = If(_sdoActivePage.PaperOrientation = SdoPaperOrientations.Landscape,
                             _sdoActivePage.PaperWorldSize.Width / (SdoConstants.Papers(SdoPaperKeys.A1).Height * 200),
                             _sdoActivePage.PaperWorldSize.Height / (SdoConstants.Papers(SdoPaperKeys.A1).Height * 200))
             Dim sdoShape = Me.GetMeasureShape(measureShapeKey)
@@ -348,7 +348,7 @@ Namespace DialogObjects
             Dim sdoShape = TryCast(_sdoActivePage.Shapes.Item(measureShapeKey), SdoGroupShape)
             ' The Change entry is taken before any property is set. PinType goes before Pin,
             ' resizing is about the new pin, and the angle is applied last.
-            undoBuffer.AddShape(SdoUndoActionTypes.Change, measureShapeKey, True, False)
+            undoBuffer.AddShape(SdoUndoActionTypes.Edit, measureShapeKey, True, False)
 
             sdoShape.PinType = measureShapeInfo.PinType
             sdoShape.Pin = measureShapeInfo.Pin
@@ -400,7 +400,7 @@ Namespace DialogObjects
                     Dim backgroundParentShape = Me._sdoActivePage.Shapes.Item(backgroundParentShapeKey)
                     ' The undo entry is taken before ChangeScale so that it holds the shape's
                     ' pre-scale state.
-                    undoBuffer.AddShape(SdoUndoActionTypes.Change, backgroundParentShapeKey, True)
+                    undoBuffer.AddShape(SdoUndoActionTypes.Edit, backgroundParentShapeKey, True)
                     ' Scaling is about the page origin, so positions scale too. A shape at x=100
                     ' with WidthScale 2 ends up at x=200, not just wider in place.
                     backgroundParentShape.ChangeScale(New SdoPoint(0, 0), adjustValue.WidthScale, adjustValue.HeightScale)

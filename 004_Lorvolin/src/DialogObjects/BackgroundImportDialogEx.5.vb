@@ -238,7 +238,7 @@ Namespace DialogObjects
 
         Private Sub _sdoActivePage_ShapeAdding(ByVal sender As Object, ByVal e As SdoCancelShapesEventArgs)
             Select Case e.ActionType
-                Case ShapeEventActionTypes.Add
+                Case ShapeEventActionTypes.Input
                     ' Only the first shape of the list is checked. Cancelling the text edit dialog
                     ' cancels the add, so no empty text shape stays on the page.
                     If e.ShapeList(0).ShapeType = SdoShapeTypes.Text Then
@@ -262,7 +262,7 @@ Namespace DialogObjects
                         End If
                     End If
 
-                Case ShapeEventActionTypes.Copy
+                Case ShapeEventActionTypes.Paste
 
                     Dim bCancel As Boolean = False
 

@@ -91,7 +91,7 @@ Partial Public Class CentralControlDiagramPreviewDiagram
 
         _sdoActivePage.WindowScrollbarVisible = True
         _sdoActivePage.AutoScroll = False
-        _sdoActivePage.OperationMode = SdoOperationModes.Zoom
+        _sdoActivePage.OperationMode = SdoOperationModes.AreaZoom
     End Sub
 
     Private Sub zoomAllToolStripButton_Click(sender As Object, e As EventArgs) Handles zoomAllToolStripButton.Click

@@ -206,7 +206,7 @@ Namespace DialogObjects
         ''' Tag. Callers that cast Tag to SdoRectangleShape must pass rectRegion True; with False,
         ''' Tag is not set here.
         ''' </summary>
-        Private Function AddTextShape(pin As SdoPoint, textHeight As Integer, text As String, Optional ByVal hAlign As SdoTextHAlignTypes = SdoTextHAlignTypes.Center, Optional ByVal vAlign As SdoTextVAlignTypes = SdoTextVAlignTypes.Center, Optional ByVal pinType As SdoShapePinTypes = SdoShapePinTypes.Center, Optional ByVal margin As Integer = 0, Optional ByVal rectRegion As Boolean = True) As SdoTextShape
+        Private Function AddTextShape(pin As SdoPoint, textHeight As Integer, text As String, Optional ByVal hAlign As SdoTextHAlignTypes = SdoTextHAlignTypes.中央揃え, Optional ByVal vAlign As SdoTextVAlignTypes = SdoTextVAlignTypes.中央揃え, Optional ByVal pinType As SdoShapePinTypes = SdoShapePinTypes.CenterMiddle, Optional ByVal margin As Integer = 0, Optional ByVal rectRegion As Boolean = True) As SdoTextShape
             Dim textShape As SdoTextShape = Nothing
             textShape = _page.Shapes.AddText(pin, text, 100)
             textShape.TextHAligin = hAlign
@@ -261,7 +261,7 @@ Namespace DialogObjects
                 pinTop.Offset(0, unitShape.Height / 2)
 
                 ' 端子RS485 の作成
-                textShape = AddTextShape(pinTop, textHeight, "RS485", SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2, rectRegion:=True)
+                textShape = AddTextShape(pinTop, textHeight, "RS485", SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
                 textShape.Refresh()
 
                 ' The RS485 point is the unit's centre X at the label frame's Y2 edge; RS485 lines
@@ -276,8 +276,8 @@ Namespace DialogObjects
                 pinRight.Offset(unitShape.Width / 2, 0)
 
                 ' 端子USB の作成
-                textShape = AddTextShape(pinRight, textHeight, "USB", SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.RightCenter, margin:=2, rectRegion:=True)
-                textShape.PinType = SdoShapePinTypes.Center
+                textShape = AddTextShape(pinRight, textHeight, "USB", SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.RightMiddle, margin:=2, rectRegion:=True)
+                textShape.PinType = SdoShapePinTypes.CenterMiddle
                 textShape.Pin = New SdoPoint(textShape.Pin.X - textShape.Width / 2, textShape.Pin.Y)
                 textShape.Refresh()
 
@@ -303,7 +303,7 @@ Namespace DialogObjects
 
                     For num As Integer = 1 To 2
                         pinLeft = New SdoPoint(termX, termY)
-                        textShape = AddTextShape(pinLeft, textHeight, "U" + num.ToString, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2, rectRegion:=True)
+                        textShape = AddTextShape(pinLeft, textHeight, "U" + num.ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
                         textShape.Refresh()
                         Dim tmpRect As SdoRectangleShape = CType(textShape.Tag, SdoRectangleShape)
 
@@ -327,7 +327,7 @@ Namespace DialogObjects
                     'linkDeviceの追加（旧処理を使用）
                     For listCount As Integer = 0 To LinkList.Count - 1
                         pinLeft = New SdoPoint(termX, termY)
-                        Dim linkShape As SdoTextShape = AddTextShape(pinLeft, textHeight, "Link" & LinkList(listCount).ToString, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2, rectRegion:=True)
+                        Dim linkShape As SdoTextShape = AddTextShape(pinLeft, textHeight, "Link" & LinkList(listCount).ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
                         linkShape.Pin = New SdoPoint(linkShape.Pin.X + linkShape.Width / 2, linkShape.Pin.Y)
                         Dim tmpRect As SdoRectangleShape = CType(linkShape.Tag, SdoRectangleShape)
                         tmpRect.Pin = New SdoPoint(linkShape.Pin.X, tmpRect.Pin.Y)
@@ -343,9 +343,9 @@ Namespace DialogObjects
                         For num As Integer = 1 To 2
                             pinLeft = New SdoPoint(termX, termY)
                             If terminalChar Is Nothing Then
-                                textShape = AddTextShape(pinLeft, textHeight, "U" + num.ToString, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2, rectRegion:=True)
+                                textShape = AddTextShape(pinLeft, textHeight, "U" + num.ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
                             Else
-                                textShape = AddTextShape(pinLeft, textHeight, terminalChar(listCount) + num.ToString, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2, rectRegion:=True)
+                                textShape = AddTextShape(pinLeft, textHeight, terminalChar(listCount) + num.ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
                             End If
 
                             Dim tmpRect1 As SdoRectangleShape = CType(textShape.Tag, SdoRectangleShape)
@@ -402,7 +402,7 @@ Namespace DialogObjects
                     pinTop = unitShape.Pin
                     pinTop.Offset(0, unitShape.Height / 2 - 10)
 
-                    textShape = AddTextShape(pinTop, textHeight, (num + 1).ToString, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2, rectRegion:=True)
+                    textShape = AddTextShape(pinTop, textHeight, (num + 1).ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
                     Dim textRect As SdoRectangleShape = CType(CType(textShape.Tag, SdoRectangleShape), SdoRectangleShape)
 
                     If num = 0 Then
@@ -421,7 +421,7 @@ Namespace DialogObjects
                     pinTop = unitShape.Pin
                     pinTop.Offset(0, unitShape.Height / 2 * -1 + 10)
 
-                    textShape = AddTextShape(pinTop, textHeight, "U" + (num + 1).ToString, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2, rectRegion:=True)
+                    textShape = AddTextShape(pinTop, textHeight, "U" + (num + 1).ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
                     Dim textRect As SdoRectangleShape = CType(CType(textShape.Tag, SdoRectangleShape), SdoRectangleShape)
 
                     If num = 0 Then
@@ -527,7 +527,7 @@ Namespace DialogObjects
             Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topController.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
 
             ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
-            unitShape.PinType = SdoShapePinTypes.Center
+            unitShape.PinType = SdoShapePinTypes.CenterMiddle
             unitShape.Refresh()
 
             ' キャプション文字列の作成
@@ -536,12 +536,12 @@ Namespace DialogObjects
                 captionText &= "(" & topController.Number.ToString & ")"
             End If
             ' キャプション(テキスト)オブジェクトの作成
-            Dim textShape As SdoTextShape = AddTextShape(New SdoPoint(unitShape.Pin.X, unitShape.RectRegion.Y1), Terminal_Width, captionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CneterBottom, margin:=0, rectRegion:=False)
+            Dim textShape As SdoTextShape = AddTextShape(New SdoPoint(unitShape.Pin.X, unitShape.RectRegion.Y1), Terminal_Width, captionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterBottom, margin:=0, rectRegion:=False)
 
             ' The caption was placed from the unit's extent before InitUnitImage resizes it, so
             ' moving the resize earlier shifts the caption. The caption is then re-anchored at its
             ' centre, half its height less in Y.
-            textShape.PinType = SdoShapePinTypes.Center
+            textShape.PinType = SdoShapePinTypes.CenterMiddle
             textShape.Pin = New SdoPoint(textShape.Pin.X, textShape.Pin.Y - textShape.Height / 2)
             textShape.Refresh()
 
@@ -584,18 +584,18 @@ Namespace DialogObjects
                         softList.Add(DirectCast(child.RelatedObject, FixedPAIMSSoftware))
                     Case CentralControllerNodeTypes.PA_Line
                         ' USB-RS485変換器
-                        Dim converterShape As SdoTextShape = AddTextShape(nextPin, Terminal_Height, "USB-RS485" & vbCrLf & "Converter", SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.Center, margin:=2)
+                        Dim converterShape As SdoTextShape = AddTextShape(nextPin, Terminal_Height, "USB-RS485" & vbCrLf & "Converter", SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2)
                         Dim textRect As SdoRectangleShape = DirectCast(converterShape.Tag, SdoRectangleShape)
 
                         'Modify Connection Line Name of ConverterUSB to RS485_Y2
-                        Dim textLine As SdoTextShape = AddTextShape(New SdoPoint(converterShape.RectRegion.X1, converterShape.RectRegion.Y2), Terminal_Width, child.NodeText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
-                        textLine.PinType = SdoShapePinTypes.Center
+                        Dim textLine As SdoTextShape = AddTextShape(New SdoPoint(converterShape.RectRegion.X1, converterShape.RectRegion.Y2), Terminal_Width, child.NodeText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
+                        textLine.PinType = SdoShapePinTypes.CenterMiddle
                         textLine.Pin = New SdoPoint(textLine.Pin.X, textLine.Pin.Y + textLine.Height / 2)
                         textLine.Refresh()
 
                         'Add the "集中制御系統図" text which is red color
                         Dim TextLineKey As String = _root.TextManager.GetText(TextResourceKeys.画面_集中制御系統図, 0)
-                        Dim textLine1 As SdoTextShape = AddTextShape(New SdoPoint(converterShape.Pin.X, converterShape.RectRegion.Y1), Terminal_Width, TextLineKey, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CneterBottom, margin:=0, rectRegion:=False)
+                        Dim textLine1 As SdoTextShape = AddTextShape(New SdoPoint(converterShape.Pin.X, converterShape.RectRegion.Y1), Terminal_Width, TextLineKey, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterBottom, margin:=0, rectRegion:=False)
                         textLine1.PinType = SdoShapePinTypes.CenterTop
                         textLine1.Pin = New SdoPoint(textLine1.Pin.X, textLine1.Pin.Y - textLine1.Height)
                         textLine1.TextColor = Color.Red
@@ -633,7 +633,7 @@ Namespace DialogObjects
 
                             ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
                             Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(nextPinX, _imageManager.GetImage(DirectCast(branch.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
-                            unitShapeEx.PinType = SdoShapePinTypes.Center
+                            unitShapeEx.PinType = SdoShapePinTypes.CenterMiddle
 
                             ' 機器を調整
                             InitUnitImage(unitShapeEx, ImageTypes.Adaptor)
@@ -659,7 +659,7 @@ Namespace DialogObjects
                             End If
 
                             'RS 485 端子
-                            AddTextShape(New SdoPoint(unitShapeEx.RectRegion.X1, unitShapeEx.RectRegion.Y2), Terminal_Width, captionTextEx, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
+                            AddTextShape(New SdoPoint(unitShapeEx.RectRegion.X1, unitShapeEx.RectRegion.Y2), Terminal_Width, captionTextEx, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
                             Dim pinRS485 As SdoPoint = DirectCast(unitShapeEx.Tag, TerminalInformation).Terminals(TerminalTypes.RS485)
 
                             '機器（RS485）の座標（上下）（左右）
@@ -709,7 +709,7 @@ Namespace DialogObjects
                 TextSoft = TextSoft & vbCrLf & "・" & softList(txt).Name & vbCrLf & "　(" & softList(txt).ModelNumber & ")"
             Next
             ' Placed at X = 10, 20 less in Y than the top caption's Y1 edge.
-            Dim textSws As SdoTextShape = AddTextShape(New SdoPoint(10, textShape.RectRegion.Y1 - 20), Terminal_Width, TextSoft, SdoTextHAlignTypes.Left, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftBottom, margin:=0, rectRegion:=False)
+            Dim textSws As SdoTextShape = AddTextShape(New SdoPoint(10, textShape.RectRegion.Y1 - 20), Terminal_Width, TextSoft, SdoTextHAlignTypes.左揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftBottom, margin:=0, rectRegion:=False)
 
             Return True
         End Function
@@ -733,7 +733,7 @@ Namespace DialogObjects
             ' The pin is set again after InitUnitImage resized the image, then anchored at the
             ' centre.
             unitShape.Pin = pin
-            unitShape.PinType = SdoShapePinTypes.Center
+            unitShape.PinType = SdoShapePinTypes.CenterMiddle
             unitShape.Refresh()
 
             ' キャプション(テキスト)オブジェクトの作成
@@ -743,8 +743,8 @@ Namespace DialogObjects
             End If
 
             'Modify Get Master infomation
-            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
-            AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, FixedIntelligentController).CategoryName, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, FixedIntelligentController).CategoryName, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
 
             ' 機器の周りに端子を設定
             Dim LinkList As New List(Of Integer)
@@ -775,7 +775,7 @@ Namespace DialogObjects
                         adapterPin.Offset(ControllerWidth * 4, 0)
                         ' 機器オブジェクトの作成
                         Dim disUnitShape As SdoImageShape = _page.Shapes.AddImage(adapterPin, _imageManager.GetImage(DirectCast(Child.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
-                        disUnitShape.PinType = SdoShapePinTypes.Center
+                        disUnitShape.PinType = SdoShapePinTypes.CenterMiddle
 
                         ' 機器を調整
                         InitUnitImage(disUnitShape, ImageTypes.Adaptor)
@@ -796,7 +796,7 @@ Namespace DialogObjects
                         If Child.Number > 0 Then
                             disCaptionText &= "(" & Child.Number.ToString & ")"
                         End If
-                        AddTextShape(New SdoPoint(disUnitShape.RectRegion.X1, disUnitShape.RectRegion.Y2), Terminal_Width, disCaptionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
+                        AddTextShape(New SdoPoint(disUnitShape.RectRegion.X1, disUnitShape.RectRegion.Y2), Terminal_Width, disCaptionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
 
                         '機器（RS485）の座標（上下）（左右）
                         Dim pinRSY As SdoPoint = DirectCast(disUnitShape.Tag, TerminalInformation).Terminals(TerminalTypes.RS485)
@@ -857,7 +857,7 @@ Namespace DialogObjects
             ' 機器を調整
             InitUnitImage(unitShape, ImageTypes.System)
             unitShape.Pin = pin
-            unitShape.PinType = SdoShapePinTypes.Center
+            unitShape.PinType = SdoShapePinTypes.CenterMiddle
             unitShape.Refresh()
 
             ' キャプション(テキスト)オブジェクトの作成
@@ -866,8 +866,8 @@ Namespace DialogObjects
                 captionText &= "(" & topcontroller.Number.ToString & ")"
             End If
             'Modify to New Map rule
-            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
-            AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, FixedSystemController).CategoryName, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, FixedSystemController).CategoryName, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
 
             ' 機器の周りに端子を設定
             Dim LinkList As New List(Of Integer)
@@ -898,7 +898,7 @@ Namespace DialogObjects
             InitUnitImage(unitShape, ImageTypes.SmartCloud)
 
             unitShape.Pin = pin
-            unitShape.PinType = SdoShapePinTypes.Center
+            unitShape.PinType = SdoShapePinTypes.CenterMiddle
             unitShape.Refresh()
 
             ' キャプション(テキスト)オブジェクトの作成
@@ -907,8 +907,8 @@ Namespace DialogObjects
                 captionText &= "(" & topcontroller.Number.ToString & ")"
             End If
             'Modify to New Map rule
-            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
-            AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, FixedCloudController).CategoryName, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, FixedCloudController).CategoryName, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
 
             ' 機器の周りに端子を設定
             Dim LinkList As New List(Of Integer)
@@ -949,7 +949,7 @@ Namespace DialogObjects
             InitUnitImage(unitShape, ImageTypes.ThirdParty)
 
             unitShape.Pin = pin
-            unitShape.PinType = SdoShapePinTypes.Center
+            unitShape.PinType = SdoShapePinTypes.CenterMiddle
             unitShape.Refresh()
 
             ' キャプション(テキスト)オブジェクトの作成
@@ -958,10 +958,10 @@ Namespace DialogObjects
                 captionText &= "(" & topcontroller.Number.ToString & ")"
             End If
             'Modify to New Map rule
-            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
-            Dim thirdLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, Fixed3rdPartyController).CategoryName, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            Dim maasterLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, unitShape.RectRegion.Y2), Terminal_Width, captionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            Dim thirdLine As SdoTextShape = AddTextShape(New SdoPoint(pageBox.Left + 10, maasterLine.RectRegion.Y2), Terminal_Width, DirectCast(topcontroller.RelatedObject, Fixed3rdPartyController).CategoryName, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
             ' The red annotation sits 20 right of the category line.
-            Dim sdoText As SdoTextShape = AddTextShape(New SdoPoint(thirdLine.Pin.X + thirdLine.Width + 20, thirdLine.Pin.Y), Terminal_Width, DirectCast(topcontroller.RelatedObject, Fixed3rdPartyController).AnnotationText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
+            Dim sdoText As SdoTextShape = AddTextShape(New SdoPoint(thirdLine.Pin.X + thirdLine.Width + 20, thirdLine.Pin.Y), Terminal_Width, DirectCast(topcontroller.RelatedObject, Fixed3rdPartyController).AnnotationText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False)
             sdoText.TextColor = Color.Red
             sdoText.Refresh()
 
@@ -1018,7 +1018,7 @@ Namespace DialogObjects
             Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
 
             ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
-            unitShape.PinType = SdoShapePinTypes.Center
+            unitShape.PinType = SdoShapePinTypes.CenterMiddle
 
             ' 機器を調整
             InitUnitImage(unitShape, ImageTypes.RemoteStation)
@@ -1027,16 +1027,16 @@ Namespace DialogObjects
             ' キャプション文字列の作成
             Dim captionText As String = DirectCast(topcontroller.RelatedObject, FixedCentralControllerBase).CategoryName
             ' キャプション(テキスト)オブジェクトの作成
-            Dim textShape1 As SdoTextShape = AddTextShape(New SdoPoint(unitShape.Pin.X, unitShape.RectRegion.Y1), Terminal_Width, captionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CneterBottom, margin:=0, rectRegion:=False)
+            Dim textShape1 As SdoTextShape = AddTextShape(New SdoPoint(unitShape.Pin.X, unitShape.RectRegion.Y1), Terminal_Width, captionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterBottom, margin:=0, rectRegion:=False)
 
 
-            textShape1.PinType = SdoShapePinTypes.Center
+            textShape1.PinType = SdoShapePinTypes.CenterMiddle
             textShape1.Pin = New SdoPoint(textShape1.Pin.X, textShape1.Pin.Y - textShape1.Height / 2)
             textShape1.Refresh()
 
             'Add the "集中制御系統図" text which is red color
             Dim TextLineKey As String = _root.TextManager.GetText(TextResourceKeys.画面_集中制御系統図, 0)
-            Dim textShape As SdoTextShape = AddTextShape(New SdoPoint(textShape1.Pin.X, textShape1.RectRegion.Y1), Terminal_Width, TextLineKey, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CneterBottom, margin:=0, rectRegion:=False)
+            Dim textShape As SdoTextShape = AddTextShape(New SdoPoint(textShape1.Pin.X, textShape1.RectRegion.Y1), Terminal_Width, TextLineKey, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterBottom, margin:=0, rectRegion:=False)
             textShape.PinType = SdoShapePinTypes.CenterTop
             textShape.Pin = New SdoPoint(textShape.Pin.X, textShape.Pin.Y - textShape.Height)
             textShape.TextColor = Color.Red
@@ -1061,7 +1061,7 @@ Namespace DialogObjects
                 nextPin.Offset(200, 0)
                 ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
                 Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(nextPin, _imageManager.GetImage(DirectCast(child.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
-                unitShapeEx.PinType = SdoShapePinTypes.Center
+                unitShapeEx.PinType = SdoShapePinTypes.CenterMiddle
                 ' 機器を調整
                 InitUnitImage(unitShapeEx, ImageTypes.Adaptor)
                 unitShapeEx.Refresh()
@@ -1073,7 +1073,7 @@ Namespace DialogObjects
                 If child.Number > 0 Then
                     tmpTextTitle = tmpTextTitle & "(" & child.Number.ToString & ")"
                 End If
-                Dim textSws As SdoTextShape = AddTextShape(New SdoPoint(unitShapeEx.RectRegion.X1, unitShapeEx.RectRegion.Y2), Terminal_Width, tmpTextTitle, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
+                Dim textSws As SdoTextShape = AddTextShape(New SdoPoint(unitShapeEx.RectRegion.X1, unitShapeEx.RectRegion.Y2), Terminal_Width, tmpTextTitle, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterTop, margin:=0, rectRegion:=False)
 
                 ' TopTerminal exists only because AddTerminals was called with needIOController
                 ' True.
@@ -1119,7 +1119,7 @@ Namespace DialogObjects
                 ' indoor counts.
                 If linkItem.Type = CentralControllerNodeTypes.系統 Then
                     Dim linkText As String = linkItem.RelatedObject.ToString
-                    Dim textShape As SdoTextShape = AddTextShape(linkPin, 20, linkText, SdoTextHAlignTypes.Left, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftBottom, 0, False)
+                    Dim textShape As SdoTextShape = AddTextShape(linkPin, 20, linkText, SdoTextHAlignTypes.左揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftBottom, 0, False)
 
                     ' The text is wrapped to 160, the same width as the white frame drawn behind
                     ' it.
@@ -1148,7 +1148,7 @@ Namespace DialogObjects
                     Dim indoorNum As Integer = DirectCast(linkItem.RelatedObject, TubingSystem).IndoorUnits.Count + DirectCast(linkItem.RelatedObject, TubingSystem).ControllerAdaptors.Count
                     Dim tmpTextShape As String = unitNum.ToString & " " & _root.TextManager.GetText(TextResourceKeys.画面_集中制御系統図, 3) & "：" & indoorNum.ToString & " " & _root.TextManager.GetText(TextResourceKeys.画面_集中制御系統図, 4)
 
-                    AddTextShape(New SdoPoint(transparent.RectRegion.X1, transparent.RectRegion.Y1), Terminal_Width, tmpTextShape, SdoTextHAlignTypes.Left, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftBottom, margin:=0, rectRegion:=False).Refresh()
+                    AddTextShape(New SdoPoint(transparent.RectRegion.X1, transparent.RectRegion.Y1), Terminal_Width, tmpTextShape, SdoTextHAlignTypes.左揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftBottom, margin:=0, rectRegion:=False).Refresh()
 
                     slushDistance = slushDistance + 10
 
@@ -1186,7 +1186,7 @@ Namespace DialogObjects
 
                     Dim textPin As New SdoPoint(linkPin.X + 30, linkPin.Y - unitShapeEx.Height / 2 - 40)
                     unitShapeEx.Pin = textPin
-                    unitShapeEx.PinType = SdoShapePinTypes.Left
+                    unitShapeEx.PinType = SdoShapePinTypes.LeftMiddle
                     ' Tag holds Terminal_Height, an Integer, not a TerminalInformation, so
                     ' terminal lookups must never be made on these shapes.
                     unitShapeEx.Tag = Terminal_Height
@@ -1197,16 +1197,16 @@ Namespace DialogObjects
                         tmpTextTitle = tmpTextTitle & "(" & linkItem.Number.ToString & ")"
                     End If
 
-                    Dim tmpTextShape As SdoTextShape = AddTextShape(New SdoPoint(unitShapeEx.RectRegion.X1, unitShapeEx.RectRegion.Y1), Terminal_Width, tmpTextTitle, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftBottom, 0, False)
-                    tmpTextShape.PinType = SdoShapePinTypes.Center
+                    Dim tmpTextShape As SdoTextShape = AddTextShape(New SdoPoint(unitShapeEx.RectRegion.X1, unitShapeEx.RectRegion.Y1), Terminal_Width, tmpTextTitle, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftBottom, 0, False)
+                    tmpTextShape.PinType = SdoShapePinTypes.CenterMiddle
                     tmpTextShape.Pin = New SdoPoint(tmpTextShape.Pin.X + tmpTextShape.Width / 2, tmpTextShape.Pin.Y - tmpTextShape.Height / 2)
                     tmpTextShape.Refresh()
 
                     slushDistance = slushDistance + 10
 
                     Dim expansionText As String = DirectCast(linkItem.RelatedObject, FixedCentralControllerBase).ExpansionText
-                    Dim tmpExpShape As SdoTextShape = AddTextShape(New SdoPoint(tmpTextShape.RectRegion.X1, tmpTextShape.RectRegion.Y1), Terminal_Height, expansionText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftBottom, 0, False)
-                    tmpExpShape.PinType = SdoShapePinTypes.Center
+                    Dim tmpExpShape As SdoTextShape = AddTextShape(New SdoPoint(tmpTextShape.RectRegion.X1, tmpTextShape.RectRegion.Y1), Terminal_Height, expansionText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftBottom, 0, False)
+                    tmpExpShape.PinType = SdoShapePinTypes.CenterMiddle
                     tmpExpShape.Pin = New SdoPoint(tmpExpShape.Pin.X + tmpExpShape.Width / 2, tmpExpShape.Pin.Y - tmpExpShape.Height / 2)
                     tmpExpShape.Refresh()
 
@@ -1243,7 +1243,7 @@ Namespace DialogObjects
 
             Dim strText As String = FixedDatas.CentralControllerCategories(CentralControllerTypes.PulseMeter) & " x " & pulseMeterCount.ToString
 
-            AddTextShape(New SdoPoint(shape.Pin.X + 30, shape.RectRegion.Y2), Terminal_Width, strText, SdoTextHAlignTypes.Center, SdoTextVAlignTypes.Center, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False).Refresh()
+            AddTextShape(New SdoPoint(shape.Pin.X + 30, shape.RectRegion.Y2), Terminal_Width, strText, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.LeftTop, margin:=0, rectRegion:=False).Refresh()
 
         End Sub
 

@@ -83,7 +83,7 @@ Partial Friend Class CommentSettingsDialog
         Dim img As Belnedex.DrawingObjects.SdoImageShape = _sdoPage.Shapes.AddImage(New SdoPoint(100, 100), _root.ImageManager.GetImage(outdoorUnit.ImageKey), -1)
         _sdoWrapper.RefreshImageShapeImage(img, Lorvolin.FixedDataObjects.FixedDatas.OutdoorUnits.ItemAt(0).ImageKey)
         img.LayerKey = 10
-        img.PinType = SdoShapePinTypes.MiddleRight 'まん中右端
+        img.PinType = SdoShapePinTypes.RightMiddle 'まん中右端
         img.Refresh()
         ' The pin is read after PinType and Refresh are applied, so the model name is offset from
         ' the image pin rather than from (100, 100).
@@ -102,7 +102,7 @@ Partial Friend Class CommentSettingsDialog
             modelName = String.Concat(modelName, outdoorUnit.Text)
         End If
         Dim sdoShape_1 As SdoTextShape = _sdoPage.Shapes.AddText(pt.X, pt.Y, modelName, 100)
-        sdoShape_1.PinType = SdoShapePinTypes.MiddleLeft
+        sdoShape_1.PinType = SdoShapePinTypes.LeftMiddle
         sdoShape_1.TextFontName = _root.RootRunArgs.InformationFontName
         sdoShape_1.TextFontHeight = CShort(_root.RootRunArgs.NormalTextBaseHeight)
         sdoShape_1.Refresh()
@@ -139,7 +139,7 @@ Partial Friend Class CommentSettingsDialog
         _sdoWrapper.RefreshImageShapeImage(img, Lorvolin.FixedDataObjects.FixedDatas.IndoorUnits.ItemAt(0).ImageKey)
 
         img.LayerKey = 11
-        img.PinType = SdoShapePinTypes.MiddleRight 'まん中右端
+        img.PinType = SdoShapePinTypes.RightMiddle 'まん中右端
         img.Refresh()
         'モデル名
         pos = _root.AppConfig(AppConfig.TextOffsetKeys.IndoorUnit_ModelName)

@@ -162,8 +162,8 @@ Namespace DialogObjects
             Select Case e.Button
                 Case Windows.Forms.MouseButtons.Right
                     ' The menu is offered only when no other operation or action is in progress.
-                    If _sdoActivePage.OperationMode = SdoOperationModes.SdoOperationNormal And _
-                            _sdoActivePage.ActionMode = SdoActionModes.SdoStandby Then
+                    If _sdoActivePage.OperationMode = SdoOperationModes.None And _
+                            _sdoActivePage.ActionMode = SdoActionModes.None Then
                         ' No menu appears while the left button is also held.
                         If (System.Windows.Forms.Control.MouseButtons And Windows.Forms.MouseButtons.Left) = 0 Then
                             RaiseEvent ShowPopupMenu(e.Location)
@@ -177,7 +177,7 @@ Namespace DialogObjects
         ''' </summary>
         Private Sub _sdoActivePage_ShapeAdded(ByVal sender As Object, ByVal e As SdoShapesEventArgs) Handles _sdoActivePage.ShapeAdded
             ' Returns to standby after a paste.
-            _sdoActivePage.ActionMode = SdoActionModes.SdoStandby
+            _sdoActivePage.ActionMode = SdoActionModes.None
 
             ' Builds one box spanning every pasted shape. ShapeList must hold at least one shape.
             Dim shpRect As New SdoRectRegion

@@ -64,7 +64,7 @@ Public Class DrawingPaperSizeDialog
 
         ' A None key means a user-defined size. Neither orientation is checked, so
         ' GetPaperOrientation reports Landscape, and the size boxes become editable.
-        If paper.Key = SdoPaperKeys.None Then
+        If paper.Key = SdoPaperKeys.Original Then
 
             Me._paperOrientationLandscapeRadioButton.Enabled = False
             Me._paperOrientationLandscapeRadioButton.Checked = False
@@ -122,7 +122,7 @@ Public Class DrawingPaperSizeDialog
 
     Private Function GetPaperOrientation() As SdoPaperOrientations
         Dim paperOrientation As SdoPaperOrientations = SdoPaperOrientations.Landscape
-        If _paperOrientationPortraitRadioButton.Checked Then paperOrientation = SdoPaperOrientations.Portrate
+        If _paperOrientationPortraitRadioButton.Checked Then paperOrientation = SdoPaperOrientations.Portrait
         Return paperOrientation
     End Function
 
@@ -140,7 +140,7 @@ Public Class DrawingPaperSizeDialog
         page.PaperOrientation = GetPaperOrientation()
         ' For a listed paper the boxes only mirror the paper's dimensions, so they are not written
         ' back.
-        If page.PaperKey = SdoPaperKeys.None Then
+        If page.PaperKey = SdoPaperKeys.Original Then
             page.PaperOriginalSize = GetPaperOriginalSize()
         End If
         page.PaperScale = GetPaperScale()

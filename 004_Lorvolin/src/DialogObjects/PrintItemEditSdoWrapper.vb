@@ -148,7 +148,7 @@ Namespace DialogObjects
                 Case Windows.Forms.MouseButtons.Right '右クリック時にコンテキストメニュー
                     ' The menu is only offered when the page is in normal operation and action
                     ' mode.
-                    If Me._sdoActivePage.OperationMode = SdoOperationModes.Normal And Me._sdoActivePage.ActionMode = SdoActionModes.Normal Then
+                    If Me._sdoActivePage.OperationMode = SdoOperationModes.None And Me._sdoActivePage.ActionMode = SdoActionModes.None Then
                         ' The menu is not raised while the left button is also held.
                         If (Control.MouseButtons And Windows.Forms.MouseButtons.Left) = 0 Then
                             RaiseEvent ShowPopupMenu(e.Location)
@@ -161,7 +161,7 @@ Namespace DialogObjects
         Private Sub _sdoActivePage_ShapeAdded(sender As Object, e As SdoShapesEventArgs) Handles _sdoActivePage.ShapeAdded
 
             ' 動作モード標準
-            Me._sdoActivePage.ActionMode = SdoActionModes.Normal
+            Me._sdoActivePage.ActionMode = SdoActionModes.None
 
             '貼り付けブロックの左上座標を求める
             Dim minRect As New SdoRectRegion

@@ -85,7 +85,7 @@ Public Class TextShapeEditDialog
                 ' the old text.
                 If _editUndoAdd Then
                     '文字列編集のUNDO情報登録処理
-                    _sourceTextShape.OwnerCollection.Page.UndoBuffers.Add.AddShape(SdoUndoActionTypes.shapeTextChange, _sourceTextShape.Key, False, False)
+                    _sourceTextShape.OwnerCollection.Page.UndoBuffers.Add.AddShape(SdoUndoActionTypes.Edit, _sourceTextShape.Key, False, False)
                 End If
 
                 If _isNew Then

@@ -154,7 +154,7 @@ Namespace DialogObjects
                 Case Windows.Forms.MouseButtons.Right
                     ' The menu opens only in Action mode with no action running and the left
                     ' button not held, so a right-click during a drag or edit does nothing.
-                    If (_sdoActivePage.OperationMode = SdoOperationModes.Action And _sdoActivePage.ActionMode = SdoActionModes.None) AndAlso (Control.MouseButtons And Windows.Forms.MouseButtons.Left) = Windows.Forms.MouseButtons.None Then
+                    If (_sdoActivePage.OperationMode = SdoOperationModes.None And _sdoActivePage.ActionMode = SdoActionModes.None) AndAlso (Control.MouseButtons And Windows.Forms.MouseButtons.Left) = Windows.Forms.MouseButtons.None Then
                         RaiseEvent ShowPopupMenu(e.Location)
                     End If
                 Case Else

@@ -412,7 +412,7 @@ Partial Friend Class tubingDetailDialog
                     InitLineShape(mainLine)
                     textArray.Add(textArray.Count + 1, New TextOutputInfo(tempString,
                                                                             New SdoPoint(locByPinX.Values(i).Shape.Pin.X - 20, locByPinX.Values(i).Shape.Pin.Y - 40),
-                                                                            SdoShapePinTypes.ArcSharp))
+                                                                            SdoShapePinTypes.CenterBottom))
 
                     'targetPoint位置から上昇している枝管を描画
                     mainLine = page.Shapes.AddLine(targetPoint.X, targetPoint.Y, targetPoint.X, locByPinX.Values(i).Shape.Pin.Y, 1)

@@ -1209,7 +1209,7 @@ Namespace DocumentObjects
             ' Records a clone of the original shape before its vertices are cut, and only when the
             ' shape is on the page being edited.
             If undoBuffer IsNot Nothing AndAlso page.Shapes.Contains(tb.Shape.Key) Then
-                undoBuffer.AddShape(SdoUndoActionTypes.Clone, tb.Shape.Key, False, False)
+                undoBuffer.AddShape(SdoUndoActionTypes.Edit, tb.Shape.Key, False, False)
             End If
 
             Dim splitPipeInfo As New List(Of SizeUpInfoPipeSet)

@@ -1418,7 +1418,7 @@ Namespace DocumentObjects
                     addO.Shape.Image = image
                     addO.Shape.Width = 80
                     addO.Shape.Height = 60
-                    addO.Shape.PinTypeDirect = Belnedex.DrawingObjects.SdoShapePinTypes.Center
+                    addO.Shape.PinTypeDirect = Belnedex.DrawingObjects.SdoShapePinTypes.CenterMiddle
                     addO.Shape.Pin = pin
                     addO.Shape.Angle = 0
                     addO.Shape.Refresh()
@@ -1466,15 +1466,15 @@ Namespace DocumentObjects
                     addI.Shape.Image = image
                     addI.Shape.Width = 80
                     addI.Shape.Height = 60
-                    addI.Shape.PinTypeDirect = Belnedex.DrawingObjects.SdoShapePinTypes.Center
+                    addI.Shape.PinTypeDirect = Belnedex.DrawingObjects.SdoShapePinTypes.CenterMiddle
                     addI.Shape.Pin = pin
                     addI.Shape.Angle = 0
                     ' The two points replace whatever Shape.Import copied; the special layouts end
                     ' their inlet lines on them.
                     If setFunctionPointFlg Then
                         addI.Shape.FunctionPoints.Clear()
-                        addI.Shape.FunctionPoints.Add(Belnedex.DrawingObjects.SdoFunctionPointTypes.NormalVertex, addI.Shape.Pin.X - 10, addI.Shape.Pin.Y)
-                        addI.Shape.FunctionPoints.Add(Belnedex.DrawingObjects.SdoFunctionPointTypes.NormalVertex, addI.Shape.Pin.X + 10, addI.Shape.Pin.Y)
+                        addI.Shape.FunctionPoints.Add(Belnedex.DrawingObjects.SdoFunctionPointTypes.ConnectPoint, addI.Shape.Pin.X - 10, addI.Shape.Pin.Y)
+                        addI.Shape.FunctionPoints.Add(Belnedex.DrawingObjects.SdoFunctionPointTypes.ConnectPoint, addI.Shape.Pin.X + 10, addI.Shape.Pin.Y)
                     End If
                     addI.Shape.Refresh()
                     addI.Shape.Tag = addI

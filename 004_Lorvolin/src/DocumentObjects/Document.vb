@@ -1385,7 +1385,7 @@ Public Class Document
 		Dim pY As Integer = ConvertValue.ToInt(XmlTools.GetValue(parent("Pin"), "Y"))
 		Dim pin As New SdoPoint(pX, pY)
 		' With a center pin, the stored Pin X/Y is the shape's center point.
-		Dim pinType As SdoShapePinTypes = SdoShapePinTypes.Center
+		Dim pinType As SdoShapePinTypes = SdoShapePinTypes.CenterMiddle
 		Dim closed As Boolean = CType(XmlTools.GetValue(parent, "Closed"), Boolean)
 		Dim sizeLocked As Boolean = CType(XmlTools.GetValue(parent, "SizeLocked"), Boolean)
 

@@ -60,7 +60,7 @@ Namespace DocumentObjects
                         newFloor.Page.PaperOrientation = _ownerCollection.Document.Floors(floorKey).Page.PaperOrientation
                         newFloor.Page.PaperScale = _ownerCollection.Document.Floors(floorKey).Page.PaperScale
                         'レイヤーをインポート
-                        CType(newFloor.Page.Layers, CountKeyCollectionBase(Of SdoLayerCollection, SdoLayer)).Import(_ownerCollection.Document.Floors(floorKey).Page.Layers)
+                        CType(newFloor.Page.Layers, Belnedex.BaseCollections.CountKeyCollectionBase(Of SdoLayerCollection, SdoLayer)).Import(_ownerCollection.Document.Floors(floorKey).Page.Layers)
                         '基本線関係
                         newFloor.Page.Shapes.StartingPointShapeKeys.Import(_ownerCollection.Document.Floors(floorKey).Page.Shapes.StartingPointShapeKeys)
                         newFloor.Page.Shapes.FunctionPointShapeKeys.Import(_ownerCollection.Document.Floors(floorKey).Page.Shapes.FunctionPointShapeKeys)

@@ -216,8 +216,8 @@ Namespace DocumentObjects
                                             ' as they are, whatever their spacing.
                                             If unit.Shape.FunctionPoints.Count <> 2 Then
                                                 unit.Shape.FunctionPoints.Clear()
-                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Object, unit.Shape.Pin.X - 20, unit.Shape.Pin.Y, 0, False, False, "")
-                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Object, unit.Shape.Pin.X + 20, unit.Shape.Pin.Y, 0, False, False, "")
+                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unit.Shape.Pin.X - 20, unit.Shape.Pin.Y, 0, False, False, "")
+                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unit.Shape.Pin.X + 20, unit.Shape.Pin.Y, 0, False, False, "")
                                                 unit.Shape.Refresh()
                                             End If
                                         Next
@@ -232,8 +232,8 @@ Namespace DocumentObjects
                                         For Each unit As IndoorUnit In _tubingSystem.IndoorUnits
                                             If unit.Shape.FunctionPoints.Count <> 2 Then
                                                 unit.Shape.FunctionPoints.Clear()
-                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Object, unit.Shape.Pin.X - 10, unit.Shape.Pin.Y, 0, False, False, "")
-                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Object, unit.Shape.Pin.X + 10, unit.Shape.Pin.Y, 0, False, False, "")
+                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unit.Shape.Pin.X - 10, unit.Shape.Pin.Y, 0, False, False, "")
+                                                unit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unit.Shape.Pin.X + 10, unit.Shape.Pin.Y, 0, False, False, "")
                                                 unit.Shape.Refresh()
                                             End If
                                         Next
@@ -1495,7 +1495,7 @@ Namespace DocumentObjects
                                             Dim tempSolenoidValveShapeFunctionSdoPoint As SdoPoint
 
                                             Dim tempSolenoidValveShapeFunctionPointNo As Integer = 0
-                                            If TypeOf tempSolenoidValveShapeSdo.Tag Is CompoundSolenoidValve AndAlso tempSolenoidValveShapeSdo.SearchFunctionPoint(p3, SdoFunctionPointTypes.Object, False, False, tempSolenoidValveShapeFunctionPointNo, tempSolenoidValveShapeFunctionSdoPoint) Then
+                                            If TypeOf tempSolenoidValveShapeSdo.Tag Is CompoundSolenoidValve AndAlso tempSolenoidValveShapeSdo.SearchFunctionPoint(p3, SdoFunctionPointTypes.ConnectPoint, False, False, tempSolenoidValveShapeFunctionPointNo, tempSolenoidValveShapeFunctionSdoPoint) Then
 
                                                 Dim tempSolenoidValve As CompoundSolenoidValve = CType(tempSolenoidValveShapeSdo.Tag, CompoundSolenoidValve)
 
@@ -1793,7 +1793,7 @@ Namespace DocumentObjects
                                                     Dim csvShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
                                                     Dim csvFunctionPointNo As Integer = 0
                                                     Dim csvFunctionPoint As SdoPoint
-                                                    If TypeOf csvShape.Tag Is CompoundSolenoidValve AndAlso csvShape.SearchFunctionPoint(newPoint, SdoFunctionPointTypes.Object, False, False, csvFunctionPointNo, csvFunctionPoint) Then
+                                                    If TypeOf csvShape.Tag Is CompoundSolenoidValve AndAlso csvShape.SearchFunctionPoint(newPoint, SdoFunctionPointTypes.ConnectPoint, False, False, csvFunctionPointNo, csvFunctionPoint) Then
                                                         Dim csvItem As CompoundSolenoidValve = CType(csvShape.Tag, CompoundSolenoidValve)
                                                         next_Tube.InItems.Add(csvItem)
                                                         If csvFunctionPointNo = 1 Then
@@ -1932,7 +1932,7 @@ Namespace DocumentObjects
                                         ' The function point the main tube arrives on is returned
                                         ' in index, and it is skipped when looking for the
                                         ' outgoing tube.
-                                        If sdo.SearchFunctionPoint(icePoint, SdoFunctionPointTypes.Object, False, False, index, ip) = True Then
+                                        If sdo.SearchFunctionPoint(icePoint, SdoFunctionPointTypes.ConnectPoint, False, False, index, ip) = True Then
                                             Dim f As Integer
                                             _tubingSystem.MainTube.OutItems.Add(i)
                                             i.InItems.Add(_tubingSystem.MainTube)

@@ -483,7 +483,7 @@ Namespace DocumentObjects
                                 If outT.OutItems.Count > 0 AndAlso GetObjectType(outT.OutItems(0)) = ObjectTypeKeys.分岐菅 Then
                                     Dim outBr As Branch = CType(outT.OutItems(0), Branch)
                                     '分岐に配管が来ており、先の分岐に室外機が来ている場合
-                                    For Each inT In outBr.InItems
+                                    For Each inT As Object In outBr.InItems
                                         If TypeOf (inT) Is Tube Then
                                             Dim inT2 As Tube = CType(inT, Tube)
                                             If inT2.InItems.Count > 0 AndAlso TypeOf (inT2.InItems(0)) Is OutdoorUnit Then

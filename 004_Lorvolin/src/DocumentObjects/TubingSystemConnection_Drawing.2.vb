@@ -258,8 +258,8 @@ Namespace DocumentObjects
                                                 ' points keeps them, wherever they sit.
                                                 If indoorUnit.Shape.FunctionPoints.Count <> 2 Then
                                                     indoorUnit.Shape.FunctionPoints.Clear()
-                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Input, indoorUnit.Shape.Pin.X - 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
-                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Input, indoorUnit.Shape.Pin.X + 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
+                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, indoorUnit.Shape.Pin.X - 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
+                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, indoorUnit.Shape.Pin.X + 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
                                                     indoorUnit.Shape.Refresh()
                                                 End If
                                             Next
@@ -272,8 +272,8 @@ Namespace DocumentObjects
                                             For Each indoorUnit As IndoorUnit In _tubingSystem.IndoorUnits
                                                 If indoorUnit.Shape.FunctionPoints.Count <> 2 Then
                                                     indoorUnit.Shape.FunctionPoints.Clear()
-                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Input, indoorUnit.Shape.Pin.X - 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
-                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.Input, indoorUnit.Shape.Pin.X + 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
+                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, indoorUnit.Shape.Pin.X - 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
+                                                    indoorUnit.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, indoorUnit.Shape.Pin.X + 300, indoorUnit.Shape.Pin.Y, 0.0, False, False, "")
                                                     indoorUnit.Shape.Refresh()
                                                 End If
                                             Next
@@ -1473,7 +1473,7 @@ Namespace DocumentObjects
                                                                     ' SearchFunctionPoint reports which input point of
                                                                     ' the valve the walk hit. For index 0 or 1 the walk
                                                                     ' continues from the valve's function point 0.
-                                                                    If TypeOf shut.Tag Is CompoundSolenoidValve AndAlso shut.SearchFunctionPoint(riserPoint, SdoFunctionPointTypes.Input, False, False, funcIndex, shutoff) = True Then
+                                                                    If TypeOf shut.Tag Is CompoundSolenoidValve AndAlso shut.SearchFunctionPoint(riserPoint, SdoFunctionPointTypes.ConnectPoint, False, False, funcIndex, shutoff) = True Then
                                                                         Dim cSV As CompoundSolenoidValve = DirectCast(shut.Tag, CompoundSolenoidValve)
                                                                         t.InItems.Add(cSV)
                                                                         If funcIndex = 1 Then
@@ -1781,7 +1781,7 @@ Namespace DocumentObjects
                                                                         Dim shut As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, point2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.INTERTERMINAL, Nothing)
                                                                         Dim funcIndex As Integer = 0
                                                                         Dim shutoff As SdoPoint
-                                                                        If TypeOf shut.Tag Is CompoundSolenoidValve AndAlso shut.SearchFunctionPoint(point2, SdoFunctionPointTypes.Input, False, False, funcIndex, shutoff) = True Then
+                                                                        If TypeOf shut.Tag Is CompoundSolenoidValve AndAlso shut.SearchFunctionPoint(point2, SdoFunctionPointTypes.ConnectPoint, False, False, funcIndex, shutoff) = True Then
                                                                             Dim cSV As CompoundSolenoidValve = DirectCast(shut.Tag, CompoundSolenoidValve)
                                                                             obj.InItems.Add(cSV)
                                                                             If funcIndex = 1 Then
@@ -1970,7 +1970,7 @@ Namespace DocumentObjects
                                                     Dim itsu As IceThermalStorageUnit = DirectCast(unitShape.Tag, IceThermalStorageUnit)
                                                     Dim funcIndex As Integer = 0
                                                     Dim hit As SdoPoint
-                                                    If unitShape.SearchFunctionPoint(pointS, SdoFunctionPointTypes.Input, False, False, funcIndex, hit) = True Then
+                                                    If unitShape.SearchFunctionPoint(pointS, SdoFunctionPointTypes.ConnectPoint, False, False, funcIndex, hit) = True Then
                                                         ' The main inlet also gets the storage unit as an
                                                         ' output unless its first output is a riser.
                                                         If Not TypeOf (_tubingSystem.InMainTube.OutItems.Item(0)) Is Riser Then

@@ -101,7 +101,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                         Dim info_value As String = "[0]"
 
                         Dim info_text As SdoTextShape = n_flloor.Page.Shapes.AddText(vertex_point, info_value, 258)
-                        info_text.PinType = SdoShapePinTypes.MidCenter
+                        info_text.PinType = SdoShapePinTypes.CenterMiddle
                         info_text.TextFontName = _root.RootRunArgs.InformationFontName
                         ' The base height times 10 is converted to Short before the capture-mode
                         ' zoom is applied.

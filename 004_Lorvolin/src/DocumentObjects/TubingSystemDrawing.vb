@@ -393,7 +393,7 @@ Namespace DocumentObjects
 							Dim p As New SdoPoint(tp.Shape.Pin.X, tp.Shape.GetLeftBottomPoint.Y + 5)
 
 							Dim shp As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(p, _root.ImageManager.GetImage("cleanless_pipingkit"), PpgGlobalModule.ReservedLayerKeys.MainHeaderBranch)
-							shp.PinType = SdoShapePinTypes.BottomCenter
+							shp.PinType = SdoShapePinTypes.CenterBottom
 							' Fixed at 20×20, with size and move locked.
 							shp.Width = 20
 							shp.Height = 20
@@ -803,7 +803,7 @@ Namespace DocumentObjects
 										' Added with layer -1 and then moved to layer 13, fixed at
 										' 15×15 and centred on the junction.
 										br.LayerKey = 13
-										br.PinType = SdoShapePinTypes.MiddleCenter
+										br.PinType = SdoShapePinTypes.CenterMiddle
 										br.Width = 15
 										br.Height = 15
 										br.SizeLocked = True
@@ -1430,9 +1430,9 @@ Namespace DocumentObjects
 							Dim txt As String = ls.TubingSystem.Text
 							Dim TextShape As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(ls.Shape.Vertexes.Item(1).X, controlPt.Y - 12, txt, ReservedLayerKeys.ControlWiringDecoration)
 							If ls.Direction = 0 Then
-								TextShape.PinType = SdoShapePinTypes.TopRight
+								TextShape.PinType = SdoShapePinTypes.RightTop
 							Else
-								TextShape.PinType = SdoShapePinTypes.TopLeft
+								TextShape.PinType = SdoShapePinTypes.LeftTop
 							End If
 							TextShape.TextFontHeight = 10.0!
 							TextShape.Refresh()
@@ -1560,7 +1560,7 @@ Namespace DocumentObjects
 							imageName = "relayboard_for_indoor"
 
 							img = _tubingSystem.SdoPage.Shapes.AddImage(relayBoardPt, rmSize, _root.ImageManager.GetImage(imageName), ReservedLayerKeys.ControlWiringDecoration)
-							img.PinType = SdoShapePinTypes.MiddleCenter
+							img.PinType = SdoShapePinTypes.CenterMiddle
 							img.Pin = relayBoardPt
 							img.Refresh()
 						End If
@@ -1578,7 +1578,7 @@ Namespace DocumentObjects
 								imageName = "safety_shutoff_valve_kit_Horizontal"
 							End If
 							img = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, ssvpt, imageName, PpgGlobalModule.ObjectTypeKeys.安全しゃ断弁キット_配線, PpgGlobalModule.ReservedLayerKeys.ControlWiringDecoration)
-							img.PinType = SdoShapePinTypes.MiddleCenter
+							img.PinType = SdoShapePinTypes.CenterMiddle
 							img.Pin = ssvpt
 							img.Refresh()
 
@@ -1597,7 +1597,7 @@ Namespace DocumentObjects
 							str.TextFontName = _root.RootRunArgs.InformationFontName
 							str.TextFontHeight = 8.0!
 							str.TextColor = Drawing.Color.Red
-							str.PinType = SdoShapePinTypes.MiddleCenter
+							str.PinType = SdoShapePinTypes.CenterMiddle
 							str.Refresh()
 
 							pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
@@ -1670,7 +1670,7 @@ Namespace DocumentObjects
 						imageName = "relayboard_for_outdoor"
 
 						img = _tubingSystem.SdoPage.Shapes.AddImage(relayBoardPt, rmSize, _root.ImageManager.GetImage(imageName), ReservedLayerKeys.ControlWiringDecoration)
-						img.PinType = SdoShapePinTypes.MiddleCenter
+						img.PinType = SdoShapePinTypes.CenterMiddle
 						img.Pin = relayBoardPt
 						img.Refresh()
 					End If
@@ -1711,7 +1711,7 @@ Namespace DocumentObjects
 							imageName = "s_link_adapter"
 
 							img = _tubingSystem.SdoPage.Shapes.AddImage(adpPt, rmSize, _root.ImageManager.GetImage(imageName), ReservedLayerKeys.ControlWiringDecoration)
-							img.PinType = SdoShapePinTypes.MiddleCenter
+							img.PinType = SdoShapePinTypes.CenterMiddle
 							img.Pin = adpPt
 							img.Tag = "s_link_adapter"
 							img.ZOrder(SdoShapeZOrderConstants.sdoSendToBack)
@@ -1749,13 +1749,13 @@ Namespace DocumentObjects
 						img = _tubingSystem.SdoPage.Shapes.AddImage(scdpt, _root.ImageManager.GetImage("amy_terminal"), ReservedLayerKeys.ControlWiringDecoration)
 						img.Width = 30
 						img.Height = 30
-						img.PinType = SdoShapePinTypes.BottomCenter
+						img.PinType = SdoShapePinTypes.CenterBottom
 						img.Refresh()
 
 						Dim txt As String = _root.TextManager.GetText(TextResourceKeys.印刷_操作配線系統図, 50)
 
 						Dim TextShape As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(scdpt.X, scdpt.Y + 30, txt, ReservedLayerKeys.ControlWiringDecoration)
-						TextShape.PinType = SdoShapePinTypes.BottomCenter
+						TextShape.PinType = SdoShapePinTypes.CenterBottom
 						TextShape.TextFontHeight = _root.RootRunArgs.InfomationTextBaseHeight
 						TextShape.Refresh()
 					End If
@@ -1857,7 +1857,7 @@ Namespace DocumentObjects
 									img.Width = 50 * img.Width / img.Height
 									img.Height = 50
 								End If
-								img.PinType = SdoShapePinTypes.MiddleCenter
+								img.PinType = SdoShapePinTypes.CenterMiddle
 								img.Pin = New SdoPoint(pwrInfoPt.X + img.Width / 2, pwrInfoPt.Y)
 								_tubingSystem.SdoPage.Shapes.SetOrderFront(img, otp.Shape)
 								img.Refresh()
@@ -1871,7 +1871,7 @@ Namespace DocumentObjects
 
 								amperTxt.TextFontName = _root.RootRunArgs.InformationFontName
 								amperTxt.TextFontHeight = 5.0!
-								amperTxt.PinType = SdoShapePinTypes.BottomLeft
+								amperTxt.PinType = SdoShapePinTypes.LeftBottom
 								amperTxt.Refresh()
 
 								amperInformation = otp.Master.VoltInformation
@@ -1879,7 +1879,7 @@ Namespace DocumentObjects
 								amperTxt = _tubingSystem.SdoPage.Shapes.AddText(amperInfoPt, amperInformation, ReservedLayerKeys.PowerInformation)
 								amperTxt.TextFontName = _root.RootRunArgs.InformationFontName
 								amperTxt.TextFontHeight = 5.0!
-								amperTxt.PinType = SdoShapePinTypes.BottomLeft
+								amperTxt.PinType = SdoShapePinTypes.LeftBottom
 								amperTxt.Refresh()
 
 							End If
@@ -2021,7 +2021,7 @@ Namespace DocumentObjects
 								img.Width = 50 * img.Width / img.Height
 								img.Height = 50
 							End If
-							img.PinType = SdoShapePinTypes.MiddleCenter
+							img.PinType = SdoShapePinTypes.CenterMiddle
 							img.Pin = New SdoPoint(pwrInfoPt.X + img.Width / 2, pwrInfoPt.Y)
 							_tubingSystem.SdoPage.Shapes.SetOrderFront(img, iu.Shape)
 							img.Refresh()
@@ -2033,7 +2033,7 @@ Namespace DocumentObjects
 
 							amperTxt.TextFontName = _root.RootRunArgs.InformationFontName
 							amperTxt.TextFontHeight = 5.0!
-							amperTxt.PinType = SdoShapePinTypes.BottomLeft
+							amperTxt.PinType = SdoShapePinTypes.LeftBottom
 							amperTxt.Refresh()
 
 							amperInformation = iu.Master.VoltInformation
@@ -2041,7 +2041,7 @@ Namespace DocumentObjects
 							amperTxt = _tubingSystem.SdoPage.Shapes.AddText(amperInfoPt, amperInformation, ReservedLayerKeys.PowerInformation)
 							amperTxt.TextFontName = _root.RootRunArgs.InformationFontName
 							amperTxt.TextFontHeight = 5.0!
-							amperTxt.PinType = SdoShapePinTypes.BottomLeft
+							amperTxt.PinType = SdoShapePinTypes.LeftBottom
 							amperTxt.Refresh()
 
 						End If
@@ -2075,7 +2075,7 @@ Namespace DocumentObjects
 								' The power image is 40×50 with its right edge on the adaptor's
 								' left edge.
 								img = _tubingSystem.SdoPage.Shapes.AddImage(pwrInfoPt_left, normalrmSize, _root.ImageManager.GetImage(imageName), ReservedLayerKeys.PowerInformation)
-								img.PinType = SdoShapePinTypes.MiddleCenter
+								img.PinType = SdoShapePinTypes.CenterMiddle
 								img.Pin = New SdoPoint(pwrInfoPt_left.X - img.Width / 2, pwrInfoPt_left.Y)
 								_tubingSystem.SdoPage.Shapes.SetOrderFront(img, cpt.Shape)
 								img.Refresh()
@@ -2099,7 +2099,7 @@ Namespace DocumentObjects
 							racsize = New SdoSize(40 * img_rac.Width / img_rac.Height, 40)
 						End If
 						racshp = _tubingSystem.SdoPage.Shapes.AddImage(rac_pt, racsize, img_rac, 3)
-						racshp.PinType = SdoShapePinTypes.MiddleCenter
+						racshp.PinType = SdoShapePinTypes.CenterMiddle
 						racshp.Refresh()
 
 						' Rac　基板の描画
@@ -2133,14 +2133,14 @@ Namespace DocumentObjects
 								End If
 
 								Dim optShp As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pacOptPt, optsize, img_opt, 3)
-								optShp.PinType = SdoShapePinTypes.MiddleCenter
+								optShp.PinType = SdoShapePinTypes.CenterMiddle
 								optShp.Refresh()
 
 								Dim optModelPt As New SdoPoint(pacOptPt.X, pacOptPt.Y - 20 - 4)
 								Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(optModelPt.X, optModelPt.Y, cptOpt.ModelNumber, 3)
 								Txt.TextFontName = _root.RootRunArgs.InformationFontName
 								Txt.TextFontHeight = 8.0!
-								Txt.PinType = SdoShapePinTypes.MiddleCenter
+								Txt.PinType = SdoShapePinTypes.CenterMiddle
 								Txt.Refresh()
 
 
@@ -2190,7 +2190,7 @@ Namespace DocumentObjects
 
 							If imageName <> "" Then
 								img = _tubingSystem.SdoPage.Shapes.AddImage(pwrInfoPt_right, normalrmSize, _root.ImageManager.GetImage(imageName), ReservedLayerKeys.PowerInformation)
-								img.PinType = SdoShapePinTypes.MiddleCenter
+								img.PinType = SdoShapePinTypes.CenterMiddle
 								img.Pin = New SdoPoint(pwrInfoPt_right.X - img.Width / 2, pwrInfoPt_right.Y)
 								_tubingSystem.SdoPage.Shapes.SetOrderFront(img, racshp)
 								img.Refresh()
@@ -2252,13 +2252,13 @@ Namespace DocumentObjects
 
 											Dim pt_Center As New SdoPoint(po_mid.X, po_mid.Y + rr / 2)
 											Dim imgS As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt_Center, sz_Ctrl, img_Ctr1, 3)
-											imgS.PinType = SdoShapePinTypes.MiddleCenter
+											imgS.PinType = SdoShapePinTypes.CenterMiddle
 											imgS.Refresh()
 
 											Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pt_Center.X + rangeVal, pt_Center.Y, "CZ-CAPRA1", 3)
 											Txt.TextFontName = _root.RootRunArgs.InformationFontName
 											Txt.TextFontHeight = 6.0!
-											Txt.PinType = SdoShapePinTypes.MiddleLeft
+											Txt.PinType = SdoShapePinTypes.LeftMiddle
 											Txt.Refresh()
 
 											Dim modTerm02_01 As New SdoPoint(po_mid.X - modify, po_mid.Y + modify)
@@ -2313,7 +2313,7 @@ Namespace DocumentObjects
 											Txt2.TextFontName = _root.RootRunArgs.InformationFontName
 											Txt2.TextFontHeight = 5.0!
 											Txt2.TextColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
-											Txt2.PinType = SdoShapePinTypes.MiddleRight
+											Txt2.PinType = SdoShapePinTypes.RightMiddle
 											Txt2.Refresh()
 
 											' Only the first matching node is drawn, so each
@@ -2383,7 +2383,7 @@ Namespace DocumentObjects
 												Txt2.TextFontName = _root.RootRunArgs.InformationFontName
 												Txt2.TextFontHeight = 5.0!
 												Txt2.TextColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
-												Txt2.PinType = SdoShapePinTypes.MiddleRight
+												Txt2.PinType = SdoShapePinTypes.RightMiddle
 												Txt2.Refresh()
 
 												Exit For
@@ -2440,7 +2440,7 @@ Namespace DocumentObjects
 											Txt.TextFontName = _root.RootRunArgs.InformationFontName
 											Txt.TextFontHeight = 6.0!
 											Txt.TextColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
-											Txt.PinType = SdoShapePinTypes.MiddleCenter
+											Txt.PinType = SdoShapePinTypes.CenterMiddle
 											Txt.Refresh()
 
 											Exit For
@@ -2479,7 +2479,7 @@ Namespace DocumentObjects
 			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, rm.ModelNumber, 3)
 			Txt.TextFontName = _root.RootRunArgs.InformationFontName
 			Txt.TextFontHeight = 8.0!
-			Txt.PinType = SdoShapePinTypes.MiddleCenter
+			Txt.PinType = SdoShapePinTypes.CenterMiddle
 			Txt.Refresh()
 		End Sub
 
@@ -2494,7 +2494,7 @@ Namespace DocumentObjects
 			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, modelNumber, 3)
 			Txt.TextFontName = _root.RootRunArgs.InformationFontName
 			Txt.TextFontHeight = 8.0!
-			Txt.PinType = SdoShapePinTypes.MiddleCenter
+			Txt.PinType = SdoShapePinTypes.CenterMiddle
 			Txt.Refresh()
 		End Sub
 
@@ -2705,7 +2705,7 @@ Namespace DocumentObjects
 				sdosize = New SdoSize(30 * image.Width / image.Height, 30)
 			End If
 			Dim img As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt, sdosize, image, 3)
-			img.PinType = SdoShapePinTypes.MiddleCenter
+			img.PinType = SdoShapePinTypes.CenterMiddle
 			img.Refresh()
 			Return img
 		End Function
@@ -2715,7 +2715,7 @@ Namespace DocumentObjects
 			' adjustY is 0.
 			Dim sdosize As New SdoSize(60 * image.Width / image.Height, 60 - adjustY)
 			Dim img As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt, sdosize, image, 3)
-			img.PinType = SdoShapePinTypes.MiddleCenter
+			img.PinType = SdoShapePinTypes.CenterMiddle
 			img.Refresh()
 			Return img
 		End Function
@@ -2724,7 +2724,7 @@ Namespace DocumentObjects
 			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, rm.ModelNumber, 3)
 			Txt.TextFontName = _root.RootRunArgs.InformationFontName
 			Txt.TextFontHeight = 5.0!
-			Txt.PinType = SdoShapePinTypes.MiddleCenter
+			Txt.PinType = SdoShapePinTypes.CenterMiddle
 			Txt.Refresh()
 		End Sub
 
@@ -2738,7 +2738,7 @@ Namespace DocumentObjects
 			sdorect.LineWidth = 1
 			sdorect.FillDraw = True
 			sdorect.FillColor = Drawing.Color.White
-			sdorect.PinType = SdoShapePinTypes.MiddleCenter
+			sdorect.PinType = SdoShapePinTypes.CenterMiddle
 			sdorect.Refresh()
 			Return sdorect
 		End Function
@@ -2755,7 +2755,7 @@ Namespace DocumentObjects
 			If tcText.Length >= 5 Then
 				sdoText.TextFontHeight = 6 + sizeDiff
 			End If
-			sdoText.PinType = SdoShapePinTypes.MiddleCenter
+			sdoText.PinType = SdoShapePinTypes.CenterMiddle
 			sdoText.Refresh()
 
 			Return sdoText
@@ -2952,7 +2952,7 @@ Namespace DocumentObjects
 							Dim txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(basPt.X, basPt.Y, "*" + n1.ToString, 104)
 							txt.TextFontName = _root.RootRunArgs.InformationFontName
 							txt.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
-							txt.PinType = SdoShapePinTypes.TopCenter
+							txt.PinType = SdoShapePinTypes.CenterTop
 							txt.Refresh()
 
 							n_line = _tubingSystem.SdoPage.Shapes.AddLine(nowPt.X, nowPt.Y, nowPt.X - 30, nowPt.Y - 30, 104)
@@ -2977,7 +2977,7 @@ Namespace DocumentObjects
 								Dim txt2 As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(basPt.X, basPt.Y, "*" + n1.ToString, 104)
 								txt2.TextFontName = _root.RootRunArgs.InformationFontName
 								txt2.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
-								txt2.PinType = SdoShapePinTypes.TopCenter
+								txt2.PinType = SdoShapePinTypes.CenterTop
 								txt2.Refresh()
 							End If
 FirstFg:

@@ -219,7 +219,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 									FindPoints.Add(Pin)
 									Dim b2 As SdoImageShape = f.Page.Shapes.AddImage(Pin, BranchTopImage, -1)
 									b2.LayerKey = 13
-									b2.PinType = SdoShapePinTypes.sdoCenter
+									b2.PinType = SdoShapePinTypes.CenterMiddle
 									b2.Width = 350
 									b2.Height = 350
 									b2.SizeLocked = True

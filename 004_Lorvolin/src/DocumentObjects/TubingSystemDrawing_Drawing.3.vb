@@ -1647,12 +1647,12 @@ SKIP_SSVK_:
                                             ibuout_point.X = ibuout_point.X - 50
                                             text.Pin = ibuout_point
                                             text.PinType = SdoShapePinTypes.RightBottom
-                                            text.TextHAligin = SdoTextHAlignTypes.Right
+                                            text.TextHAligin = SdoTextHAlignTypes.右揃え
                                         Else
                                             ibuout_point.X = ibuout_point.X + 50
                                             text.Pin = ibuout_point
                                             text.PinType = SdoShapePinTypes.LeftBottom
-                                            text.TextHAligin = SdoTextHAlignTypes.Left
+                                            text.TextHAligin = SdoTextHAlignTypes.左揃え
                                         End If
                                     End If
 

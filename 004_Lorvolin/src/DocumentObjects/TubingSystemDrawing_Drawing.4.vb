@@ -355,7 +355,7 @@ Namespace DocumentObjects
                             Dim txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(textPoint.X, textPoint.Y, "*" & groupNumber.ToString, 104)
                             txt.TextFontName = _root.RootRunArgs.InformationFontName
                             txt.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
-                            txt.PinType = SdoShapePinTypes.MiddleCenter
+                            txt.PinType = SdoShapePinTypes.CenterMiddle
                             txt.Refresh()
 
                             'グループ頭出し配線の作成（受け線とグループ番号）
@@ -380,7 +380,7 @@ Namespace DocumentObjects
                                 txt = _tubingSystem.SdoPage.Shapes.AddText(textPoint.X, textPoint.Y, "*" & groupNumber.ToString, 104)
                                 txt.TextFontName = _root.RootRunArgs.InformationFontName
                                 txt.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
-                                txt.PinType = SdoShapePinTypes.MiddleCenter
+                                txt.PinType = SdoShapePinTypes.CenterMiddle
                                 txt.Refresh()
                             End If
                         End If

@@ -347,7 +347,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                     ' the unit's bottom edge.
                     Dim p As New SdoPoint(outdoor.Shape.Pin.X, outdoor.Shape.GetLeftBottomPoint.Y + 5)
                     Dim newShape As SdoImageShape = ck.Floor.Page.Shapes.AddImage(p, Me._root.ImageManager.GetImage("cleanless_pipingkit"), 13)
-                    newShape.PinType = SdoShapePinTypes.CenterCenter
+                    newShape.PinType = SdoShapePinTypes.CenterMiddle
                     newShape.Width = 200
                     newShape.Height = 200
                     newShape.SizeLocked = True

@@ -13,7 +13,7 @@ Namespace DocumentObjects
 
         Public Sub New(ByVal ts As TubingSystem)
             _tubingSystem = ts
-            _root = ts.OwnerCollection.Root
+            _root = ts.Root
         End Sub
 
 #Region "エラーチェック"

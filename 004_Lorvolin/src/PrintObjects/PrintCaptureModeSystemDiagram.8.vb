@@ -655,7 +655,7 @@ Namespace PrintObjects
                     Dim sdo As SdoTextShape = shapes.AddText(keyValue.RectRegion.X1, keyValue.RectRegion.Y2, _
                                                      floor.FloorName, ReservedLayerKeys.None)
                     sdo.Pin = New SdoPoint(sdo.Pin.X, sdo.Pin.Y)
-                    sdo.PinType = SdoShapePinTypes.BottomLeft '左下基準
+                    sdo.PinType = SdoShapePinTypes.LeftBottom '左下基準
                     sdo.TextFontName = Me._root.RootRunArgs.InformationFontName
                     ' The text height is one hundredth of the drawing height, so a height of 800
                     ' gives 8.

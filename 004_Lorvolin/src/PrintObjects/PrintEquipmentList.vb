@@ -28,10 +28,14 @@ Namespace PrintObjects
             MasterModelNameText
         End Enum
 
-        ''' <summary>Outdoor division groups whose units take an address on the DIP switches.</summary>
+        ''' <summary>
+        ''' Outdoor division groups whose units take an address on the DIP switches. They are
+        ''' compared with the division's GroupKey, so they start at 1001, clear of the values of
+        ''' OutdoorUnitGroupKeys; a division of one of these groups carries that number as GroupKey.
+        ''' </summary>
         Public Enum DivisionGroupKeys
             None
-            CityMultiR2
+            CityMultiR2 = 1001
             CityMultiR3
             CityR2
             CityR3
