@@ -168,7 +168,7 @@ Public Class SdoUndoBuffer
     ''' state and tag are captured at call time. With shapeKey -1 only the type and action are
     ''' stored, and -1 still goes into the key set.
     ''' </summary>
-    Public Sub AddShape(ByVal undoAction As SdoUndoActionTypes, ByVal shapeKey As Integer, ByVal childAdd As Boolean, Optional ByVal isClipboardCopy As Boolean = False)
+    Public Sub AddShape(ByVal undoAction As SdoUndoActionTypes, ByVal shapeKey As Integer, Optional ByVal childAdd As Boolean = False, Optional ByVal isClipboardCopy As Boolean = False)
         If _ownerCollection.Enabled Then
             Dim bufferItem As New SdoUndoBufferItem
             Dim shapes = _ownerCollection.Page.Shapes

@@ -693,7 +693,7 @@ Public Class PPGDSSdoWrapper_JP
                     If hb.InItems.Count = 0 Then
                         Dim sp As SdoShape = Nothing
                         For i As HRBoxFunctionPointKeys = 0 To HRBoxFunctionPointKeys.Function_Point_Output
-                            sp = MyBase.SearchSdoShapeEx(_sdoActivePage, hb.Shape.FunctionPoints(i).Location, ReservedLayerKeys.Pipings, SdoShapeTypes.Polygon, Nothing)
+                            sp = MyBase.SearchSdoShapeEx(_sdoActivePage, hb.Shape.FunctionPoints(i).Location, ReservedLayerKeys.Pipings, SdoShapeTypes.直角ポリライン, Nothing)
                             If sp IsNot Nothing AndAlso sp.Tag IsNot Nothing AndAlso TypeOf sp.Tag Is Tube Then
                                 tb = CType(sp.Tag, Tube)
                                 Exit For

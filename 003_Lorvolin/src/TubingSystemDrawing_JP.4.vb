@@ -1783,7 +1783,7 @@ Partial Public Class TubingSystemDrawing_JP
                 ' Only text shapes on the pipe-size and object-text layers whose Comment has
                 ' lost its owner are removed here. The Comment objects themselves are not
                 ' taken out of Comments by this loop.
-                If sh.ShapeType = SdoShapeTypes.TextShape AndAlso (sh.LayerKey = DefineLayerNos.PipeSizeText OrElse sh.LayerKey = DefineLayerNos.DrawingObjectTextLayer) Then
+                If sh.ShapeType = SdoShapeTypes.テキスト AndAlso (sh.LayerKey = DefineLayerNos.PipeSizeText OrElse sh.LayerKey = DefineLayerNos.DrawingObjectTextLayer) Then
                     If TypeOf sh.Tag Is Comment AndAlso DirectCast(sh.Tag, Comment).OwnerObject Is Nothing Then
                         Me._tubingSystem.SdoPage.Shapes.Remove(sh, True)
                         is_remove = True

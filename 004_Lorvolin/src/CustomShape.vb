@@ -12,7 +12,7 @@ Public Class CustomShape
 	' 描画縮尺
 	Private _paperScale As Double = DefaultPaperScale
 	' 図形
-	Protected _shapes As New Belnedex.DrawingObjects.SdoShapeCollection()
+	Protected _shapes As New Belnedex.DrawingObjects.SdoShapeCollection(Nothing)
 	' 図形イメージ
 	Protected _imageSaved As Boolean = True
 
@@ -63,40 +63,40 @@ Public Class CustomShape
 
 		If shape Is Nothing = False Then
 			Select Case shape.ShapeType
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Line
+				Case Belnedex.DrawingObjects.SdoShapeTypes.線分
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.単線
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Arc
+				Case Belnedex.DrawingObjects.SdoShapeTypes.円弧
 
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.円弧
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Spline
+				Case Belnedex.DrawingObjects.SdoShapeTypes.スプライン
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.スプライン
-				Case Belnedex.DrawingObjects.SdoShapeTypes.RightAnglePolyline
+				Case Belnedex.DrawingObjects.SdoShapeTypes.直角ポリライン
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.直角ポリライン
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Polyline
+				Case Belnedex.DrawingObjects.SdoShapeTypes.ポリライン
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.ポリライン
 
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Rectangle
+				Case Belnedex.DrawingObjects.SdoShapeTypes.長方形
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.長方形
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Circle
+				Case Belnedex.DrawingObjects.SdoShapeTypes.円
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.円
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Ellipse
+				Case Belnedex.DrawingObjects.SdoShapeTypes.楕円
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.楕円
 
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Point
+				Case Belnedex.DrawingObjects.SdoShapeTypes.点
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.点
-				Case Belnedex.DrawingObjects.SdoShapeTypes.StartingPoint
+				Case Belnedex.DrawingObjects.SdoShapeTypes.図面間表示位置同期点
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.図面間表示位置同期点
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Breakerline
+				Case Belnedex.DrawingObjects.SdoShapeTypes.領域
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.領域
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Text
+				Case Belnedex.DrawingObjects.SdoShapeTypes.テキスト
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.テキスト
 
-				Case Belnedex.DrawingObjects.SdoShapeTypes.RightAngleRectangle
+				Case Belnedex.DrawingObjects.SdoShapeTypes.長方形
 					' A RightAngleRectangle counts as Rectangle, so it is kept when the mode is
 					' Rectangle.
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.長方形
 
-				Case Belnedex.DrawingObjects.SdoShapeTypes.Group
+				Case Belnedex.DrawingObjects.SdoShapeTypes.グループ
 					' Any type not listed, and a Nothing shape, gives Line.
 					resultMode = Belnedex.DrawingObjects.SdoActionModes.None
 			End Select
@@ -199,7 +199,7 @@ Public Class CustomShape
 				Case Belnedex.DrawingObjects.SdoActionModes.図面間表示位置同期点
 					Me.Shapes.AddStartingPoint(0, 0)
 				Case Belnedex.DrawingObjects.SdoActionModes.領域
-					Me.Shapes.Add(Belnedex.DrawingObjects.SdoShapeTypes.Breakerline)
+					Me.Shapes.Add(Belnedex.DrawingObjects.SdoShapeTypes.領域)
 
 				Case Belnedex.DrawingObjects.SdoActionModes.テキスト
 					Me.Shapes.AddText(0, 0, "")
@@ -335,7 +335,7 @@ Public Class CustomShape
 			Case Belnedex.DrawingObjects.SdoActionModes.長方形の線分
 				' Redraws the line as a rectangle over its bounding region so the corners join.
 				' The default line (0,1000)-(1000,0) gives 0..1000 on both axes.
-				If page.Shapes.First.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Line Then
+				If page.Shapes.First.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.線分 Then
 					' 矩形で線の場合
 					' 隅角部の断線の修正
 					Dim shape As Belnedex.DrawingObjects.SdoShape = page.Shapes.First
@@ -348,7 +348,7 @@ Public Class CustomShape
 					page.Shapes.Remove(shape, True)
 				End If
 			Case Belnedex.DrawingObjects.SdoActionModes.領域
-				If page.Shapes.First.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Breakerline Then
+				If page.Shapes.First.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.領域 Then
 					' 外形線のグレー化
 					Dim shape As Belnedex.DrawingObjects.SdoShape = page.Shapes.First
 					' A breakerline with no outline is drawn dim gray and dotted so the icon is

@@ -59,9 +59,9 @@ Public Class DeleteCommand : Inherits CommandBase
 			If _page Is Nothing = False Then
 				' Enabled only for exactly one selected shape of type Bmp, Dxf or Gizo.
 				If 1 = _page.Selection.Count Then
-					If Belnedex.DrawingObjects.SdoShapeTypes.Bmp = _page.Selection.Item(0).ShapeType Then
+					If Belnedex.DrawingObjects.SdoShapeTypes.イメージ = _page.Selection.Item(0).ShapeType Then
 						ret = True
-					ElseIf Belnedex.DrawingObjects.SdoShapeTypes.Dxf = _page.Selection.Item(0).ShapeType Then
+					ElseIf Belnedex.DrawingObjects.SdoShapeTypes.CADページ = _page.Selection.Item(0).ShapeType Then
 						ret = True
 					ElseIf Belnedex.DrawingObjects.SdoShapeTypes.Gizo = _page.Selection.Item(0).ShapeType Then
 						ret = True

@@ -47,7 +47,7 @@ Partial Public Class MainWindow
         ' at the time of the click.
         worldPoint = _refreshEditMenuWorldPoint
 
-        tubingShape = _sdoWrapper.SearchSdoShapeEx(_sdoActivePage, worldPoint, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Polyline, Nothing)
+        tubingShape = _sdoWrapper.SearchSdoShapeEx(_sdoActivePage, worldPoint, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
         If tubingShape IsNot Nothing Then
             ' Each pass tests the segment from vertex i to vertex i + 1. A line with fewer than
             ' two vertices has no segments and nothing is added.
@@ -92,7 +92,7 @@ Partial Public Class MainWindow
 
         worldPoint = _refreshEditMenuWorldPoint
 
-        tubingShape = _sdoWrapper.SearchSdoShapeEx(_sdoActivePage, worldPoint, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Polyline, Nothing)
+        tubingShape = _sdoWrapper.SearchSdoShapeEx(_sdoActivePage, worldPoint, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
         If tubingShape IsNot Nothing Then
             nearDistance = Double.MaxValue
             nearPointIndex = -1
@@ -184,7 +184,7 @@ Partial Public Class MainWindow
             For Each shape As SdoShape In _sdoWrapper.ActivePage.Selection
                 ' Only comment shapes whose owner is a Tube are handled. AndAlso keeps the Comment
                 ' cast from running on other shape types.
-                If shape.ShapeType = SdoShapeTypes.Comment AndAlso TypeOf (CType(shape.Tag, Comment).OwnerObject) Is Tube Then
+                If shape.ShapeType = SdoShapeTypes.テキスト AndAlso TypeOf (CType(shape.Tag, Comment).OwnerObject) Is Tube Then
                     Dim ownerTube As Tube = CType(CType(shape.Tag, Comment).OwnerObject, Tube)
 
                     ' Connected objects are detached while the tube's shape is still on the page.

@@ -397,7 +397,7 @@ Partial Public Class MainWindow
                     For Each shp In flr.Page.Shapes
                         ' Only image shapes tagged with an outdoor or indoor unit get a new image.
                         ' Other tagged images are left as they are.
-                        If shp.ShapeType = SdoShapeTypes.Image AndAlso shp.Tag IsNot Nothing Then
+                        If shp.ShapeType = SdoShapeTypes.イメージ AndAlso shp.Tag IsNot Nothing Then
                             Dim cadImageName As String = ""
                             If TypeOf (shp.Tag) Is OutdoorUnit Then
                                 cadImageName = DirectCast(shp.Tag, OutdoorUnit).Master.CadImageName

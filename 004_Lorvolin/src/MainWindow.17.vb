@@ -543,7 +543,7 @@ Partial Public Class MainWindow
         ' Only straight and curved CAD shapes tagged with a Tube are considered. Other
         ' selected shapes are ignored.
         For Each sdoShape As SdoShape In Me._sdoActivePage.Selection
-            If sdoShape.ShapeType = SdoShapeTypes.CadStraight OrElse sdoShape.ShapeType = SdoShapeTypes.CadCurve Then
+            If sdoShape.ShapeType = SdoShapeTypes.直角ポリライン OrElse sdoShape.ShapeType = SdoShapeTypes.ポリライン Then
                 If TypeOf sdoShape.Tag Is Tube Then
 
                     Dim tube As Tube = CType(sdoShape.Tag, Tube)
@@ -627,7 +627,7 @@ Partial Public Class MainWindow
         ' Only the first selected controller shape whose tag is one of the four controller
         ' classes is used. Further matches are ignored.
         For Each sdoShape As SdoShape In Me._sdoActivePage.Selection
-            If sdoShape.ShapeType = SdoShapeTypes.Controller AndAlso
+            If sdoShape.ShapeType = SdoShapeTypes.イメージ AndAlso
                 (TypeOf sdoShape.Tag Is IntelligentController Or
                 TypeOf sdoShape.Tag Is MultiController Or
                 TypeOf sdoShape.Tag Is SystemController Or

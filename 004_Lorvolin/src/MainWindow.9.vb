@@ -115,7 +115,7 @@ Partial Public Class MainWindow
             Dim managerFlg As Boolean = False
 
             For Each sdoShape As SdoShape In sdoPage.Selection
-                If sdoShape.ShapeType = SdoShapeTypes.SdoDevice Then
+                If sdoShape.ShapeType = SdoShapeTypes.イメージ Then
                     Dim obj As ObjectTypeKeys = GetObjectType(sdoShape.Tag)
                     If Not objectTypes.Contains(obj) Then
                         objectTypes.Add(obj)
@@ -136,7 +136,7 @@ Partial Public Class MainWindow
                     If _root.HRBoxSupported AndAlso obj = ObjectTypeKeys.HRBox Then
                         mayHRBox = True
                     End If
-                ElseIf sdoShape.ShapeType = SdoShapeTypes.SdoBranchObject Then
+                ElseIf sdoShape.ShapeType = SdoShapeTypes.グループ Then
                     ' Riser and UpDown kinds are added without the Contains check, so objectTypes
                     ' may hold them more than once.
                     If sdoShape.Tag IsNot Nothing AndAlso TypeOf sdoShape.Tag Is Riser Then
@@ -147,12 +147,12 @@ Partial Public Class MainWindow
                         objectTypes.Add(GetObjectType(sdoShape.Tag))
                         mayInputProperty = True
                     End If
-                ElseIf sdoShape.ShapeType = SdoShapeTypes.SdoLine Then
+                ElseIf sdoShape.ShapeType = SdoShapeTypes.直角ポリライン Then
                     Dim obj As ObjectTypeKeys = GetObjectType(sdoShape.Tag)
                     If Not objectTypes.Contains(obj) Then
                         objectTypes.Add(obj)
                     End If
-                ElseIf sdoShape.ShapeType = SdoShapeTypes.SdoText Then
+                ElseIf sdoShape.ShapeType = SdoShapeTypes.テキスト Then
                     Dim objectType As ObjectTypeKeys = GetObjectType(sdoShape.Tag)
                     If Not objectTypes.Contains(objectType) Then
                         objectTypes.Add(objectType)
@@ -250,7 +250,7 @@ Partial Public Class MainWindow
                     Dim wp As SdoPoint = sdoDevice.GetWorldPoint(cursorPoint)
                     Dim sdoPipeline As SdoShape = _sdoWrapper.SearchSdoShapeEx(_sdoActivePage, wp, _
                                                                                ReservedLayerKeys.RefrigerantTubing, _
-                                                                               SdoShapeTypes.SdoPolyline, _
+                                                                               SdoShapeTypes.ポリライン, _
                                                                                Nothing)
                     If sdoPipeline IsNot Nothing Then
                         Dim pipelineFitFlg As Boolean = False
@@ -514,7 +514,7 @@ Partial Public Class MainWindow
             Next
 
             For Each shape As SdoShape In sdoShapes
-                If shape.ShapeType = SdoShapeTypes.SdoText Then
+                If shape.ShapeType = SdoShapeTypes.テキスト Then
                     Dim comment As Comment = TryCast(shape.Tag, Comment)
                     If comment IsNot Nothing Then
                         Select Case comment.Status
@@ -556,7 +556,7 @@ Partial Public Class MainWindow
                                 End If
                         End Select
                     End If
-                ElseIf shape.ShapeType = SdoShapeTypes.SdoBranchObject Then
+                ElseIf shape.ShapeType = SdoShapeTypes.グループ Then
                     If TypeOf shape.Tag Is Riser Then
                         For Each key As Integer In shape.ChildShapeKeys
                             If _sdoActivePage.Selection.Contains(key) Then
@@ -567,7 +567,7 @@ Partial Public Class MainWindow
                         ' this path.
                         _sdoActivePage.Selection.Remove(shape.Key)
                     End If
-                ElseIf shape.ShapeType = SdoShapeTypes.SdoDevice Then
+                ElseIf shape.ShapeType = SdoShapeTypes.イメージ Then
                     If TypeOf shape.Tag Is SolenoidValve OrElse _
                        TypeOf shape.Tag Is HRBox OrElse _
                        TypeOf shape.Tag Is CompoundSolenoidValve OrElse _

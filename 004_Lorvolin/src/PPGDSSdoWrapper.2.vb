@@ -321,7 +321,7 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
     Protected Overridable Function UnitShapePositionCheck(ByVal e As SdoCancelShapesEventArgs) As Boolean
 
         For Each sh As SdoShape In e.ShapeList
-            If sh.ShapeType = SdoShapeTypes.Image Then
+            If sh.ShapeType = SdoShapeTypes.イメージ Then
                 Dim img As SdoImageShape = CType(sh, SdoImageShape)
                 '2015/02/13 バインド座標のチェックよりも自由位置の室内機が少しでもかぶっていたらエラーとする
                 '会議室・コンサートホール・映像・照明制御
@@ -372,13 +372,13 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
                     ' 100 = 500. Integer division truncates toward zero, so X = -50 maps to 100.
                     Dim pp As New SdoPoint(img.Pin.X \ 200 * 200 + 100, img.Pin.Y \ 200 * 200 + 100)
 
-                    Dim hitShape As SdoShape = SearchSdoShapeEx(Me._sdoActivePage, pp, PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.Image, Nothing)
+                    Dim hitShape As SdoShape = SearchSdoShapeEx(Me._sdoActivePage, pp, PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.イメージ, Nothing)
                     'エラーチェック
                     While Not hitShape Is Nothing
                         If Not hitShape Is img Then
                             Exit While
                         Else
-                            hitShape = SearchSdoShapeEx(Me._sdoActivePage, img.Pin, PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.Image, hitShape)
+                            hitShape = SearchSdoShapeEx(Me._sdoActivePage, img.Pin, PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.イメージ, hitShape)
                         End If
                     End While
                     '2017/06/20

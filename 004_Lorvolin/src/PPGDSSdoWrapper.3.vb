@@ -46,13 +46,13 @@ Partial Public Class PPGDSSdoWrapper
                 Dim emptyTube As New List(Of SdoShape)
                 
                 For Each shape In shapes
-                    If shape.ShapeType = SdoShapeTypes.Accessories AndAlso shape.LayerKey = ReservedLayerKeys.Accessories Then
+                    If shape.ShapeType = SdoShapeTypes.イメージ AndAlso shape.LayerKey = ReservedLayerKeys.Accessories Then
                         Select Case GetObjectType(shape.Tag)
                             Case ObjectTypeKeys.電磁弁, ObjectTypeKeys.安全しゃ断弁キット
                                 pPt = shape.Pin
                                 
                                 For Each s In shapes
-                                    If s.ShapeType = SdoShapeTypes.Polyline AndAlso s.LayerKey = ReservedLayerKeys.Tube Then
+                                    If s.ShapeType = SdoShapeTypes.直角ポリライン AndAlso s.LayerKey = ReservedLayerKeys.Tube Then
                                         CutFlg = False
                                         
                                         ' Polylines with fewer than two vertices cannot be tested
@@ -92,7 +92,7 @@ Partial Public Class PPGDSSdoWrapper
         CollectPolylineShapes(shapes, layerKey, undo, undoCancel)
         
         For Each shape In shapes
-            If shape.LayerKey = layerKey AndAlso shape.ShapeType = SdoShapeTypes.Polyline Then
+            If shape.LayerKey = layerKey AndAlso shape.ShapeType = SdoShapeTypes.ポリライン Then
                 
                 i = 1
                 Do Until i > shape.Vertexes.Count - 1
@@ -141,7 +141,7 @@ Partial Public Class PPGDSSdoWrapper
         Do
             combinedFlg = False
             For Each shape In shapes
-                If shape.LayerKey = layerKey AndAlso shape.ShapeType = SdoShapeTypes.Polyline Then
+                If shape.LayerKey = layerKey AndAlso shape.ShapeType = SdoShapeTypes.ポリライン Then
                     
                     ' Each endpoint, the start when h is 0 and the end when h is 1, is tested
                     ' against every other polyline on the layer. Every polyline needs at least one
@@ -153,7 +153,7 @@ Partial Public Class PPGDSSdoWrapper
                         pPt = If(h = 0, shape.Vertexes.Item(0), shape.Vertexes.Item(shape.Vertexes.Count - 1))
                         
                         For Each s In shapes
-                            If s.LayerKey = layerKey AndAlso s.ShapeType = SdoShapeTypes.Polyline AndAlso s IsNot shape Then
+                            If s.LayerKey = layerKey AndAlso s.ShapeType = SdoShapeTypes.ポリライン AndAlso s IsNot shape Then
                                 ' An endpoint lying inside another polyline splits that polyline
                                 ' at the point. The split tube loses its valve and kit connection
                                 ' flags, and its SizeUpIndex returns to 0.
@@ -184,7 +184,7 @@ Partial Public Class PPGDSSdoWrapper
                         If cShapeCount = 1 Then
                             
                             If _inputMode = InputModeTypes.冷媒配管 Then
-                                Dim accShape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pPt, ReservedLayerKeys.Accessories, SdoShapeTypes.Accessories, Nothing)
+                                Dim accShape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pPt, ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                 ' No merge happens where a SolenoidValve, Reducer or
                                 ' SafetyShutoffValveKit sits on the point. The pieces joined at
                                 ' those accessories stay separate, including the ones

@@ -24,7 +24,7 @@ Partial Public Class PPGDSSdoWrapper
     Protected Overridable Sub AutoCreateUnitConnectControlWire(ByVal shapes As SdoShapeList)
         For Each shape As SdoShape In shapes
             Select Case shape.ShapeType
-                Case SdoShapeTypes.sdoShapePolyline
+                Case SdoShapeTypes.直角ポリライン
                     Dim workPolyline As SdoPolylineShape = CType(shape, SdoPolylineShape)
                     For i As Integer = 0 To workPolyline.Vertexes.Count - 2
                         ' Only horizontal segments (equal Y at both ends) are candidates. A
@@ -35,7 +35,7 @@ Partial Public Class PPGDSSdoWrapper
                                 blnPlusLoopFlag = False
                                 For Each workShape As SdoShape In _sdoActivePage.Shapes
                                     If workShape.LayerKey = LayerKeys.PipeConnect And _
-                                       workShape.ShapeType = SdoShapeTypes.sdoShapeMetafile Then
+                                       workShape.ShapeType = SdoShapeTypes.イメージ Then
                                         Select Case GetObjectType(workShape.Tag)
                                             Case ObjectTypeKeys.室外機, ObjectTypeKeys.室内機
                                                 Dim blnFlag As Boolean = False
@@ -65,7 +65,7 @@ Partial Public Class PPGDSSdoWrapper
                                                         Dim isBranchSameXcoord As Boolean = False
                                                         For Each tmpShape As SdoShape In _sdoActivePage.Shapes
                                                             If tmpShape.LayerKey = LayerKeys.Pipe AndAlso _
-                                                               tmpShape.ShapeType = SdoShapeTypes.sdoShapePolyline Then
+                                                               tmpShape.ShapeType = SdoShapeTypes.直角ポリライン Then
                                                                 Dim tmpWorkPolyline As SdoPolylineShape = CType(tmpShape, SdoPolylineShape)
                                                                 For j As Integer = 0 To tmpWorkPolyline.Vertexes.Count - 2
                                                                     ' Any Pipe-layer polyline segment that overlaps the

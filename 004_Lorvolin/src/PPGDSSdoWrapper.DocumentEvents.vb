@@ -25,10 +25,10 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             Case ShapeEventActionTypes.Delete
                 For Each shape In e.ShapeList
                     Select Case shape.ShapeType
-                        Case SdoShapeTypes.SdoPolylineShape, SdoShapeTypes.SdoSectionShape
+                        Case SdoShapeTypes.ポリライン, SdoShapeTypes.直角ポリライン
                             AddTubeByShape(shape, Nothing)
 
-                        Case SdoShapeTypes.SdoImageShape
+                        Case SdoShapeTypes.イメージ
                             Dim imgShape As SdoImageShape = DirectCast(shape, SdoImageShape)
                             If TypeOf imgShape.Tag Is OutdoorUnit Then
                                 Dim unit As OutdoorUnit = DirectCast(imgShape.Tag, OutdoorUnit)
@@ -85,14 +85,14 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             ElseIf TypeOf imgShape.Tag Is CompoundSolenoidValve Then
 
                             End If
-                        Case SdoShapeTypes.SdoLineShape
+                        Case SdoShapeTypes.線分
 
                     End Select
                 Next
             Case ShapeEventActionTypes.Input
                 For Each shape In e.ShapeList
                     Select Case shape.ShapeType
-                        Case SdoShapeTypes.SdoImageShape
+                        Case SdoShapeTypes.イメージ
                             Dim imgShape As SdoImageShape = DirectCast(shape, SdoImageShape)
                             If TypeOf imgShape.Tag Is OutdoorUnit Then
                                 Dim unit As OutdoorUnit = DirectCast(imgShape.Tag, OutdoorUnit)
@@ -153,7 +153,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             Case ShapeEventActionTypes.Change
                 For Each shape In e.ShapeList
                     Select Case shape.ShapeType
-                        Case SdoShapeTypes.SdoPolylineShape, SdoShapeTypes.SdoSectionShape
+                        Case SdoShapeTypes.ポリライン, SdoShapeTypes.直角ポリライン
                             Dim tube As Tube = TryCast(shape.Tag, Tube)
                             If tube IsNot Nothing Then
                                 ' Holds the length before the refresh. Results are recalculated
@@ -179,7 +179,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 End If
                             End If
 
-                        Case SdoShapeTypes.SdoLineShape
+                        Case SdoShapeTypes.線分
                             Dim com As Comment = TryCast(shape.Tag, Comment)
                             If com IsNot Nothing Then
                             End If
@@ -202,7 +202,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         If _sdoActivePage.ActionMode = SdoActionModes.ポリライン Then
             ' While a polyline is being drawn, input stops once the last point lands on an
             ' existing polyline, so the pipe ends at that connection.
-            Dim connectShape As SdoShape = SearchSdoShapeEx(_sdoActivePage, e.LastLocation, ReservedLayerKeys.None, SdoShapeTypes.SdoPolylineShape, Nothing)
+            Dim connectShape As SdoShape = SearchSdoShapeEx(_sdoActivePage, e.LastLocation, ReservedLayerKeys.None, SdoShapeTypes.ポリライン, Nothing)
             If connectShape IsNot Nothing Then
                 e.Continue = False
 
@@ -390,7 +390,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         Dim connectShape As SdoShape = page.Shapes.Search(searchPt, startShape)
         While (Not connectShape Is Nothing)
             If ((layerKey = ReservedLayerKeys.None Or connectShape.LayerKey = layerKey) AndAlso
-                connectShape.ShapeType = SdoShapeTypes.SdoPolylineShape AndAlso
+                connectShape.ShapeType = SdoShapeTypes.ポリライン AndAlso
                 (connectShape.Vertexes.Item(0).Identical(searchPt) Or
                 connectShape.Vertexes.Item(connectShape.Vertexes.Count - 1).Identical(searchPt))) Then
                     If cancelKeys Is Nothing OrElse Not cancelKeys.Contains(connectShape.Tag) Then

@@ -40,7 +40,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         ' leaves textProperty False.
         For Each shp As SdoShape In _sdoActivePage.Selection
 
-            If shp.ShapeType = SdoShapeTypes.sdoTextShape Then
+            If shp.ShapeType = SdoShapeTypes.テキスト Then
                 textProperty = True
             Else
                 textProperty = False
@@ -85,7 +85,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             Do
                 ended = False
                 For Each shape As SdoShape In _sdoActivePage.Selection
-                    If shape.ShapeType = SdoShapeTypes.sdoImageShape OrElse shape.ShapeType = SdoShapeTypes.sdoGroupShape Then
+                    If shape.ShapeType = SdoShapeTypes.イメージ OrElse shape.ShapeType = SdoShapeTypes.グループ Then
                         Dim objType As ObjectTypeKeys = GetObjectType(shape.Tag)
                         Select Case objType
                             Case ObjectTypeKeys.室外機, ObjectTypeKeys.室内機, ObjectTypeKeys.氷蓄熱ユニット
@@ -118,7 +118,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             ' The first shape's type becomes the target. Any other type turns it into Merge,
             ' because one dialog can edit only one kind of object.
             For Each shape As SdoShape In _sdoActivePage.Selection
-                If shape.ShapeType = SdoShapeTypes.sdoImageShape OrElse shape.ShapeType = SdoShapeTypes.sdoGroupShape Then
+                If shape.ShapeType = SdoShapeTypes.イメージ OrElse shape.ShapeType = SdoShapeTypes.グループ Then
                     Dim objType = GetObjectType(shape.Tag)
                     If editTargetKey = ObjectTypeKeys.None Then
                         editTargetKey = objType

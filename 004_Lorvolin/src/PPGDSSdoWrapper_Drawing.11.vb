@@ -57,7 +57,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         ' replaced by that TopMost shape. The tooltip then describes the riser or up/down object
         ' rather than the drawn symbol.
         If Not targetShape Is Nothing Then
-            If targetShape.ShapeType = SdoShapeTypes.Image OrElse (targetShape.ShapeType = SdoShapeTypes.Tear AndAlso targetShape.FillDraw) Then
+            If targetShape.ShapeType = SdoShapeTypes.イメージ OrElse (targetShape.ShapeType = SdoShapeTypes.Tear AndAlso targetShape.FillDraw) Then
                 If Not targetShape.TopMost Is Nothing Then
                     If TypeOf targetShape.TopMost.Tag Is DocumentObjects.Riser OrElse TypeOf targetShape.TopMost.Tag Is DocumentObjects.UpDown Then
                         targetShape = targetShape.TopMost
@@ -134,7 +134,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ' Parts after a second "|" are not shown.
                 If Not targetShape Is Nothing AndAlso _
                     targetShape.LayerKey = 14 AndAlso _
-                    targetShape.ShapeType = SdoShapeTypes.Comment AndAlso _
+                    targetShape.ShapeType = SdoShapeTypes.テキスト AndAlso _
                     Not targetShape.Tag Is Nothing AndAlso TypeOf (targetShape.Tag) Is String Then
                     Dim values As String() = targetShape.Tag.ToString.Split(New Char() {"|"c})
                     _toolTip.ToolTipTitle = values(0)

@@ -23,17 +23,17 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         Dim objectType As PpgGlobalModule.ObjectTypeKeys = PpgGlobalModule.ObjectTypeKeys.None
 
         For Each shape As Belnedex.DrawingObjects.SdoShape In e.ShapeList
-            If shape.LayerKey = 10 AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Text Then
+            If shape.LayerKey = 10 AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.イメージ Then
                 accessoryAdded = True
             ElseIf shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.PipeLine Then
-                If shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Polyline OrElse shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Polygon Then
+                If shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.ポリライン OrElse shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.直角ポリライン Then
                     branchAdded = True
                     ' Pipe-line polylines and polygons skip the up/down check below, so they only
                     ' mark a branch change.
                     Continue For
                 End If
             End If
-            If shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Ash AndAlso shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.HRBox AndAlso shape.Tag IsNot Nothing AndAlso TypeOf shape.Tag Is DocumentObjects.UpDown Then
+            If shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.グループ AndAlso shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.HRBox AndAlso shape.Tag IsNot Nothing AndAlso TypeOf shape.Tag Is DocumentObjects.UpDown Then
                 upDownAdded = True
             End If
         Next
@@ -43,7 +43,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         If e.ActionType = Belnedex.DrawingObjects.ShapeEventActionTypes.Paste Then
             _sdoActivePage.Selection.Clear()
             For Each shape As Belnedex.DrawingObjects.SdoShape In e.ShapeList
-                If (shape.LayerKey = 10 Or shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.IndoorUnit) AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.Text Then
+                If (shape.LayerKey = 10 Or shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.IndoorUnit) AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.イメージ Then
                     ' Only the first matching text shape sets objectType, so a mixed add is
                     ' treated by the type of that first shape.
                     If objectType = PpgGlobalModule.ObjectTypeKeys.None Then objectType = PpgGlobalModule.GetObjectType(shape.Tag)

@@ -41,7 +41,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         Dim flg_msg As Boolean
 
         For Each shp As SdoShape In e.ShapeList
-            If shp.ShapeType = SdoShapeTypes.Polyline AndAlso shp.LayerKey = 1 Then
+            If shp.ShapeType = SdoShapeTypes.ポリライン AndAlso shp.LayerKey = 1 Then
                 ' The first polyline on layer 1 triggers one tube and riser connection check, made
                 ' on the first shape of the list. True ends the scan, and False cancels the whole
                 ' batch before any other check.
@@ -57,7 +57,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
         '室外機を配置する時、このシステムの室外機が別の階に配置されていれば、警告してキャンセル
         For Each shp As SdoShape In e.ShapeList
-            If shp.ShapeType = SdoShapeTypes.OlePicture AndAlso shp.Tag IsNot Nothing Then
+            If shp.ShapeType = SdoShapeTypes.イメージ AndAlso shp.Tag IsNot Nothing Then
                 Dim isOutdoor As Boolean = False
                 If TypeOf shp.Tag Is OutdoorUnit Then
                     isOutdoor = True
@@ -85,7 +85,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         For Each shape As SdoShape In e.ShapeList
             Select Case shape.ShapeType
 
-                Case SdoShapeTypes.OlePicture
+                Case SdoShapeTypes.イメージ
                     Dim img_shape As SdoImageShape = DirectCast(shape, SdoImageShape)
 
                     If TypeOf img_shape.Tag Is OutdoorUnit Then
@@ -237,7 +237,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         For Each shape As SdoShape In e.ShapeList
             Select Case shape.ShapeType
 
-                Case SdoShapeTypes.OlePicture
+                Case SdoShapeTypes.イメージ
                     Dim img_shape As SdoShape = shape
                     ' A ShapeTagItem tag marks a new symbol from a palette. Any other tag is a
                     ' model object carried by a copied or edited shape; the Else branch rebinds
@@ -500,7 +500,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 ' The valve must sit on a refrigerant tubing polyline found at its
                                 ' pin. Without one, only this valve is refused; the chain-stop
                                 ' flag is not set.
-                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.ポリライン, Nothing)
                                 If Not conect_siran_line Is Nothing Then
                                     If conect_siran_line.Tag IsNot Nothing AndAlso TypeOf conect_siran_line.Tag Is Tube Then
                                         Dim tube As Tube = DirectCast(conect_siran_line.Tag, Tube)
@@ -567,7 +567,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             Case PpgGlobalModule.ObjectTypeKeys.安全しゃ断弁キット
 
                                 Dim pnt As New Belnedex.DrawingObjects.SdoPoint(shape.Pin.X, shape.Pin.Y)
-                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.ポリライン, Nothing)
 
                                 If Not conect_siran_line Is Nothing Then
                                     If conect_siran_line.Tag IsNot Nothing AndAlso TypeOf conect_siran_line.Tag Is Tube Then
@@ -691,7 +691,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 ' Reducers need a refrigerant tubing polyline at the pin but,
                                 ' unlike valves, keep the pin unchanged.
                                 Dim pnt As SdoPoint = shape.Pin
-                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                                Dim conect_siran_line As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, pnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.ポリライン, Nothing)
                                 If Not conect_siran_line Is Nothing Then
                                     Dim br As Reducer = _activeSystem.Reducers.Add
                                     br.Floor = _activeSystem.ActiveFloor
@@ -1062,7 +1062,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                     '__________________________________________________________________________________________
 
-                Case SdoShapeTypes.Text
+                Case SdoShapeTypes.テキスト
                     Dim del_flg As Boolean = False
                     '--------------------------------------------------
                     'アクションタイプがUserが修正した場合
@@ -1131,7 +1131,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             shape.ZOrder(0)
                         End If
                     End If
-                Case SdoShapeTypes.Line, SdoShapeTypes.Polyline
+                Case SdoShapeTypes.直角ポリライン, SdoShapeTypes.ポリライン
                     ' Closed lines and polylines are not turned into tubes.
                     If shape.Closed = False Then
                         InitializeSpgSdoPolylineShape(shape, InputModeTypes.None, 0)
@@ -1170,7 +1170,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         End If
                     End If
 
-                Case SdoShapeTypes.GroupShape
+                Case SdoShapeTypes.グループ
                     Dim shp As SdoShape = shape '2006.01.13LineからGroupへ
 
                     '__________________________________________________________________________________________
@@ -1294,7 +1294,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     cc.Refresh()
                                     _sdoActivePage.Draw()
 
-                                    shp_org = SearchSdoShapeEx(_sdoActivePage, mpnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Polyline, Nothing)
+                                    shp_org = SearchSdoShapeEx(_sdoActivePage, mpnt, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
                                     If Not shp_org Is Nothing Then
                                         Dim org_org As SdoPolylineShape = DirectCast(shp_org, SdoPolylineShape)
                                         ' The up/down must lie on the tube but not on its first or
@@ -1355,7 +1355,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         If TypeOf shp.Tag Is UpDown Then
                             ' A copied or edited up/down must sit on a refrigerant tube; otherwise
                             ' message 27 is shown and the shape cancelled.
-                            Dim shp2 As SdoShape = SearchSdoShapeEx(_sdoActivePage, shp.Pin, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.Polyline, Nothing)
+                            Dim shp2 As SdoShape = SearchSdoShapeEx(_sdoActivePage, shp.Pin, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Belnedex.DrawingObjects.SdoShapeTypes.ポリライン, Nothing)
                             If shp2 Is Nothing Then
                                 Dim msg As String = _root.TextManager.GetText(TextResourceKeys.全般, 27)
                                 MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)

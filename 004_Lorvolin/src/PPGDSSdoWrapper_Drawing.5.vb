@@ -33,7 +33,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             For Each _shape As SdoShape In e.ShapeList
                                 ' Only outdoor units that are members of the hybrid set are
                                 ' counted.
-                                If _shape.ShapeType = SdoShapeTypes.OutdoorUnit AndAlso TypeOf _shape.Tag Is DocumentObjects.OutdoorUnit AndAlso _activeSystem.SetOutdoorUnit.SetOutdoorUnits.Contains(CType(_shape.Tag, DocumentObjects.OutdoorUnit).Key) Then
+                                If _shape.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf _shape.Tag Is DocumentObjects.OutdoorUnit AndAlso _activeSystem.SetOutdoorUnit.SetOutdoorUnits.Contains(CType(_shape.Tag, DocumentObjects.OutdoorUnit).Key) Then
                                     hybridCnt += 1
                                 End If
                             Next
@@ -57,7 +57,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             ' Unlike the domestic branch, this counts every selected outdoor unit,
                             ' not only members of the set. The deletion passes only when the
                             ' number of selected outdoor units equals the set size.
-                            If _shape.ShapeType = SdoShapeTypes.OutdoorUnit AndAlso TypeOf _shape.Tag Is DocumentObjects.OutdoorUnit Then
+                            If _shape.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf _shape.Tag Is DocumentObjects.OutdoorUnit Then
                                 hybridCnt += 1
                             End If
                         Next
@@ -75,7 +75,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ' Equipment and controllers all share the OutdoorUnit shape type and are told
                 ' apart only by the type of Tag. A tag type not listed here leaves the data
                 ' untouched.
-                Case SdoShapeTypes.OutdoorUnit
+                Case SdoShapeTypes.イメージ
                     If TypeOf _shape.Tag Is DocumentObjects.OutdoorUnit Then
                         Dim _outdoor As DocumentObjects.OutdoorUnit = TryCast(_shape.Tag, DocumentObjects.OutdoorUnit)
                         If _activeSystem.OutdoorUnits.Contains(_outdoor.Key) Then
@@ -167,7 +167,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         Dim _kit As DocumentObjects.CleanlessPipingKit = TryCast(_shape.Tag, DocumentObjects.CleanlessPipingKit)
                         If _activeSystem.CleanlessPipingKits.Contains(_kit.Key) Then _activeSystem.CleanlessPipingKits.Remove(_kit.Key)
                     End If
-                Case SdoShapeTypes.UpDown
+                Case SdoShapeTypes.グループ
                     If TypeOf _shape.Tag Is DocumentObjects.Riser Then
                         Dim _riser As DocumentObjects.Riser = TryCast(_shape.Tag, DocumentObjects.Riser)
                         ' Keys are collected first because removing from Risers while enumerating
@@ -192,7 +192,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         Dim _updown As DocumentObjects.UpDown = TryCast(_shape.Tag, DocumentObjects.UpDown)
                         If _activeSystem.UpDowns.Contains(_updown.Key) Then _activeSystem.UpDowns.Remove(_updown.Key)
                     End If
-                Case SdoShapeTypes.Comment
+                Case SdoShapeTypes.テキスト
                     If TypeOf _shape.Tag Is DocumentObjects.Comment Then
                         Dim _comment As DocumentObjects.Comment = TryCast(_shape.Tag, DocumentObjects.Comment)
                         ' Deleting the system name comment clears the system's reference to it.
@@ -218,7 +218,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         End Select
                         If _activeSystem.Comments.Contains(_comment.Key) Then _activeSystem.Comments.Remove(_comment.Key)
                     End If
-                Case SdoShapeTypes.Pipe, SdoShapeTypes.Cable
+                Case SdoShapeTypes.ポリライン, SdoShapeTypes.直角ポリライン
                     RemoveLineWithConnectedObjects(_shape)
 
                     If _shape.Tag IsNot Nothing AndAlso TypeOf _shape.Tag Is DocumentObjects.Tube Then
@@ -282,7 +282,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
         For Each _shape As SdoShape In e.ShapeList
             ' Only layer 10 outdoor-unit shapes trigger a toolbox refresh.
-            If _shape.LayerKey = 10 AndAlso _shape.ShapeType = SdoShapeTypes.OutdoorUnit Then
+            If _shape.LayerKey = 10 AndAlso _shape.ShapeType = SdoShapeTypes.イメージ Then
                 refreshToolbox = True
                 If TypeOf _shape.Tag Is DocumentObjects.OutdoorUnit Then
                     ' Deleting any outdoor unit drops the hybrid set, not only when a set member
@@ -297,7 +297,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ElseIf TypeOf _shape.Tag Is DocumentObjects.IndoorUnit Then
                     refIndUnit = True
                 End If
-            ElseIf _shape.LayerKey = 1 AndAlso (_shape.ShapeType = SdoShapeTypes.Pipe OrElse _shape.ShapeType = SdoShapeTypes.Cable) Then
+            ElseIf _shape.LayerKey = 1 AndAlso (_shape.ShapeType = SdoShapeTypes.ポリライン OrElse _shape.ShapeType = SdoShapeTypes.直角ポリライン) Then
                 refreshBranch = True
             ElseIf TypeOf _shape.Tag Is DocumentObjects.Reducer Then
                 'REDUCER接続配管削除後
@@ -310,7 +310,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         refreshReducerTube = True
                     End If
                 End If
-            ElseIf _shape.LayerKey = 11 AndAlso _shape.ShapeType = SdoShapeTypes.UpDown AndAlso _shape.Tag IsNot Nothing AndAlso TypeOf _shape.Tag Is DocumentObjects.UpDown Then
+            ElseIf _shape.LayerKey = 11 AndAlso _shape.ShapeType = SdoShapeTypes.グループ AndAlso _shape.Tag IsNot Nothing AndAlso TypeOf _shape.Tag Is DocumentObjects.UpDown Then
 
                 Dim up As DocumentObjects.UpDown = DirectCast(_shape.Tag, DocumentObjects.UpDown)
                 ' When an up/down is deleted, the attachments of the incoming (down) tube carry

@@ -24,7 +24,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
     ''' Die Eventargs mit den Positionen
     ''' </param>
     Protected Overrides Sub _sdoActivePage_ShapeEditHandleMoving(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoCancelShapeEditHandleEventArgs) Handles _sdoActivePage.ShapeEditHandleMoving
-        If e.Shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso (e.Shape.ShapeType = SdoShapeTypes.Line OrElse e.Shape.ShapeType = SdoShapeTypes.PolyLine) Then
+        If e.Shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso (e.Shape.ShapeType = SdoShapeTypes.直角ポリライン OrElse e.Shape.ShapeType = SdoShapeTypes.ポリライン) Then
             If e.Shape.Tag IsNot Nothing AndAlso TypeOf e.Shape.Tag Is Tube Then
                 Dim tubeObj As Tube = CType(e.Shape.Tag, Tube)
                 ' The handle's target position is newBasePoint (current point plus offset).
@@ -35,14 +35,14 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ' This looks for a riser at the handle's current position. If one is found,
                 ' the tube end is being dragged off that riser, so the target is checked both
                 ' for other parts and for the paired riser on the connected floor.
-                Dim acssShp = SearchSdoShapeEx(tubeObj.Floor.Page, newBasePoint2, ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                Dim acssShp = SearchSdoShapeEx(tubeObj.Floor.Page, newBasePoint2, ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                 If acssShp IsNot Nothing AndAlso acssShp.TopMost().Tag IsNot Nothing AndAlso TypeOf acssShp.TopMost.Tag Is Riser Then
                     Dim acss As SdoShape = acssShp.TopMost
                     Dim shps As List(Of SdoShape) = SeachShapePin(newBasePoint, tubeObj.Floor.Page, 0)
                     For Each shp As SdoShape In shps
                         ' A hit inside a group is replaced by its top-most shape, so that the
                         ' tag tested below is the group owner's tag.
-                        If shp.ShapeType = SdoShapeTypes.Group Then shp = shp.TopMost()
+                        If shp.ShapeType = SdoShapeTypes.グループ Then shp = shp.TopMost()
                         ' Background layers and the riser under the handle are not counted.
                         ' Any other indoor unit, branch, header or riser pinned at the target
                         ' rejects the move.
@@ -67,7 +67,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ' The target point is searched separately. A riser in the intermediate-floor
                 ' state there always rejects the drop, whether or not the handle started on a
                 ' riser.
-                Dim riserShp = SearchSdoShapeEx(tubeObj.Floor.Page, newBasePoint, ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                Dim riserShp = SearchSdoShapeEx(tubeObj.Floor.Page, newBasePoint, ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                 If riserShp IsNot Nothing AndAlso riserShp.TopMost().Tag IsNot Nothing AndAlso TypeOf riserShp.TopMost.Tag Is Riser Then
                     Dim riserobj As Riser = riserShp.TopMost.Tag
                     If riserobj.State = RiserStateKeys.中間階 Then
@@ -102,7 +102,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
     ''' <param name="e">Event arguments with Shape, EditHandleIndex, OffsetX and OffsetY.</param>
     Protected Overrides Sub _sdoActivePage_ShapeEditHandleMoved(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapeEditHandleEventArgs) Handles _sdoActivePage.ShapeEditHandleMoved
         Dim mainItemChangeFlg As Boolean = False
-        If e.Shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso (e.Shape.ShapeType = SdoShapeTypes.Line OrElse e.Shape.ShapeType = SdoShapeTypes.PolyLine) Then
+        If e.Shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso (e.Shape.ShapeType = SdoShapeTypes.直角ポリライン OrElse e.Shape.ShapeType = SdoShapeTypes.ポリライン) Then
             mainItemChangeFlg = True
             If e.Shape.Tag IsNot Nothing AndAlso TypeOf e.Shape.Tag Is Tube Then
                 Dim tubeObj As Tube = CType(e.Shape.Tag, Tube)
@@ -189,7 +189,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         For Each shape As SdoShape In e.ShapeList
             ' A moved outdoor-unit rectangle only sets continueFlg. It later forces the
             ' main-tube size-up refresh and the control-wiring decoration refresh.
-            If shape.Layer.Background = False AndAlso shape.LayerKey = ReservedLayerKeys.OutdoorUnit AndAlso shape.ShapeType = SdoShapeTypes.Rectangle Then
+            If shape.Layer.Background = False AndAlso shape.LayerKey = ReservedLayerKeys.OutdoorUnit AndAlso shape.ShapeType = SdoShapeTypes.長方形 Then
                 continueFlg = True
                 Continue For
             Else
@@ -202,7 +202,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     End If
                 End If
 
-                If shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso (shape.ShapeType = SdoShapeTypes.Line OrElse shape.ShapeType = SdoShapeTypes.PolyLine) Then
+                If shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso (shape.ShapeType = SdoShapeTypes.直角ポリライン OrElse shape.ShapeType = SdoShapeTypes.ポリライン) Then
                     mainItemChangeFlg = True
                     Continue For
                 End If
@@ -307,7 +307,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 If TypeOf (e.ShapeList(0).Tag) Is SolenoidValve Then
                     ' A solenoid valve must be dropped onto a refrigerant polyline. Dropping
                     ' it elsewhere cancels the move.
-                    Dim moveShape = SearchSdoShapeEx(Me._sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.PolyLine, Nothing)
+                    Dim moveShape = SearchSdoShapeEx(Me._sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
                     If moveShape Is Nothing Then
                         MessageBox.Show(_root.TextManager.GetText(TextResourceKeys.全般, 11), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         e.Cancel = True
@@ -325,7 +325,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     End If
                 End If
                 If TypeOf (e.ShapeList(0).Tag) Is SafetyShutoffValveKit Then
-                    Dim moveShape = SearchSdoShapeEx(Me._sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.PolyLine, Nothing)
+                    Dim moveShape = SearchSdoShapeEx(Me._sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
                     If moveShape Is Nothing Then
                         MessageBox.Show(_root.TextManager.GetText(TextResourceKeys.全般, 11), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         e.Cancel = True
@@ -389,7 +389,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
             For Each sdoobj In e.ShapeList
                 Dim sdoType As SdoShapeTypes = sdoobj.ShapeType
-                If sdoType = SdoShapeTypes.PolyLine Then
+                If sdoType = SdoShapeTypes.ポリライン Then
                     If sdoobj.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso sdoobj.Tag IsNot Nothing AndAlso TypeOf sdoobj.Tag Is Tube Then
                         Dim tubeX As Tube = DirectCast(sdoobj.Tag, Tube)
                         tubeX.SizeTextResetFlg = True
@@ -400,11 +400,11 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     ' A key of -1 or 0 means no group, so no other parts are pulled along.
                     Dim refGrpKey As Integer = -1
                     Dim FloorKey As Integer = -1
-                    If sdoobj.ShapeType = SdoShapeTypes.PolyLine AndAlso sdoobj.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso TypeOf sdoobj.Tag Is Tube Then
+                    If sdoobj.ShapeType = SdoShapeTypes.ポリライン AndAlso sdoobj.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso TypeOf sdoobj.Tag Is Tube Then
                         Dim ref As Tube = CType(sdoobj.Tag, Tube)
                         refGrpKey = ref.GenerateGroupKey
                         FloorKey = ref.Floor.Key
-                    ElseIf sdoobj.ShapeType = SdoShapeTypes.Connector AndAlso sdoobj.LayerKey = ReservedLayerKeys.Accessories AndAlso TypeOf sdoobj.Tag Is Riser Then
+                    ElseIf sdoobj.ShapeType = SdoShapeTypes.グループ AndAlso sdoobj.LayerKey = ReservedLayerKeys.Accessories AndAlso TypeOf sdoobj.Tag Is Riser Then
                         Dim riserObj As Riser = CType(sdoobj.Tag, Riser)
                         refGrpKey = riserObj.GenerateGroupKey
                         FloorKey = riserObj.Floor.Key
@@ -415,7 +415,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             e.Cancel = True
                             Return
                         End If
-                    ElseIf sdoobj.ShapeType = SdoShapeTypes.Connector AndAlso sdoobj.LayerKey = ReservedLayerKeys.Accessories AndAlso TypeOf sdoobj.Tag Is UpDown Then
+                    ElseIf sdoobj.ShapeType = SdoShapeTypes.グループ AndAlso sdoobj.LayerKey = ReservedLayerKeys.Accessories AndAlso TypeOf sdoobj.Tag Is UpDown Then
                         Dim upDownObj As UpDown = CType(sdoobj.Tag, UpDown)
                         refGrpKey = upDownObj.GenerateGroupKey
                         FloorKey = upDownObj.Floor.Key

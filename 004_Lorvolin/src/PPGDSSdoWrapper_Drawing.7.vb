@@ -26,10 +26,10 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         If Me._sdoActivePage.Selection.Count <> 1 Then Exit Sub
 
         Dim shp As SdoShape = Me._sdoActivePage.Selection.ItemAt(0)
-        If shp.ShapeType = SdoShapeTypes.dsSdoSplinePolylineShape Then
+        If shp.ShapeType = SdoShapeTypes.ポリライン Then
             Me.EditTubingLength(shp)
             Exit Sub
-        ElseIf shp.ShapeType = SdoShapeTypes.dsSdoRectShape AndAlso
+        ElseIf shp.ShapeType = SdoShapeTypes.グループ AndAlso
             TypeOf shp.Tag Is Riser Then
             Dim sourceRiser As Riser = CType(shp.Tag, Riser)
             ' Tab updates are held until EndUpdate so the floor switch, zoom change and centring
@@ -80,7 +80,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             If Me._sdoActivePage.Selection.Count <> 0 Then
                                 Dim selectBoxCount As Integer = 0
                                 For Each shape As SdoShape In Me._sdoActivePage.Selection
-                                    If shape.ShapeType = SdoShapeTypes.dsSdoImageShape AndAlso
+                                    If shape.ShapeType = SdoShapeTypes.イメージ AndAlso
                                         TypeOf shape.Tag Is HRBox Then
                                         selectBoxCount += 1
                                     End If
@@ -93,7 +93,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             If sameHRBoxCount Then
                                 For Each shp As SdoShape In Me._sdoActivePage.Selection
-                                    If shp.ShapeType = SdoShapeTypes.dsSdoImageShape AndAlso
+                                    If shp.ShapeType = SdoShapeTypes.イメージ AndAlso
                                        TypeOf shp.Tag Is HRBox Then
                                         Me.RotateHRBox(CType(shp, SdoImageShape))
                                     End If
@@ -196,7 +196,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     Dim n As New SdoPoint(Math.Round(m.X / 10) * 10, Math.Round(m.Y / 10) * 10)
                     '配管上にあるかどうかをチェック
                     Dim blnSelect As Boolean = False
-                    Dim selectedShape As SdoShape = Me.SearchSdoShapeEx(Me._sdoActivePage, n, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.dsSdoSplinePolylineShape, Nothing)
+                    Dim selectedShape As SdoShape = Me.SearchSdoShapeEx(Me._sdoActivePage, n, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
                     Dim rfTube As Tube = Nothing
                     If (selectedShape IsNot Nothing) AndAlso (TypeOf selectedShape.Tag Is Tube) Then
                         rfTube = CType(selectedShape.Tag, Tube)
@@ -308,7 +308,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         Dim resultLinkSystem As SdoShape = Nothing
                         ' Hit-test on the unit layer. Only an outdoor unit counts as a place to
                         ' start a link output.
-                        Dim resultControlWiring As SdoShape = Me.SearchSdoShapeEx(Me._sdoActivePage, n, ReservedLayerKeys.Unit, SdoShapeTypes.dsSdoImageShape, Nothing)
+                        Dim resultControlWiring As SdoShape = Me.SearchSdoShapeEx(Me._sdoActivePage, n, ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                         If (resultControlWiring IsNot Nothing) _
                             AndAlso (TypeOf resultControlWiring.Tag Is OutdoorUnit) Then
                             '制御配線で囲まれている場合
@@ -324,7 +324,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         ' warning.
                         If (result = 0 Or result = 2) Then
                             'リンク系統の線上をクリックした場合
-                            resultLinkSystem = Me.SearchSdoShapeEx(Me._sdoActivePage, n, ReservedLayerKeys.ControlWiring, SdoShapeTypes.dsSdoSplinePolylineShape, Nothing)
+                            resultLinkSystem = Me.SearchSdoShapeEx(Me._sdoActivePage, n, ReservedLayerKeys.ControlWiring, SdoShapeTypes.直角ポリライン, Nothing)
                             If (resultLinkSystem IsNot Nothing) _
                                 AndAlso (TypeOf resultLinkSystem.Tag Is LinkSystem) Then
                                 result = 3
@@ -441,7 +441,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         Dim selectedShape As SdoShape = Me.SearchSdoShapeEx(Me._sdoActivePage, _
                                                                             Me._sdoActivePage.ScreenDevice.GetWorldPoint(e.Location), _
                                                                             ReservedLayerKeys.FreeText, _
-                                                                            SdoShapeTypes.dsSdoFreeTextShape, _
+                                                                            SdoShapeTypes.テキスト, _
                                                                             Nothing)
                         If selectedShape IsNot Nothing Then
                         End If

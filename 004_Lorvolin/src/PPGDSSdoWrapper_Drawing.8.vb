@@ -504,8 +504,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         Dim ret As Boolean = False
         For Each sdoc As SdoShape In shapes
             Select Case sdoc.ShapeType
-                Case SdoShapeTypes.Group
-                Case SdoShapeTypes.Line
+                Case SdoShapeTypes.グループ
+                Case SdoShapeTypes.線分
                     Dim chs As SdoShape = sdoc.TopMost
                     If chs IsNot Nothing Then
                         If pt.Identical(chs.Pin) Then
@@ -513,7 +513,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             Exit For
                         End If
                     End If
-                Case SdoShapeTypes.Polyline
+                Case SdoShapeTypes.ポリライン
                     For Each rpt As SdoFunctionPoint In sdoc.FunctionPoints
                         If rpt.Type = SdoFunctionPointTypes.ConnectPoint Then
                             If rpt.Type = SdoFunctionPointTypes.ConnectPoint Then

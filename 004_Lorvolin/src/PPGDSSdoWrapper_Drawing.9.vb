@@ -16,7 +16,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         For Each cancelShape In e.ShapeList
 
             ' ユニット
-            If cancelShape.ShapeType = SdoShapeTypes.Image Then
+            If cancelShape.ShapeType = SdoShapeTypes.イメージ Then
                 Dim imageShape As SdoImageShape = CType(cancelShape, SdoImageShape)
                 Dim isUnitSymbol As Boolean = False
                 ' A typed tag and a plain tag are classified by different lists: 給湯器シンボル counts as
@@ -96,7 +96,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     For Each flowShape In seachFlowList
                         ' In this branch only group shapes are considered, and they are judged by
                         ' their topmost group, not by the member hit.
-                        If flowShape.ShapeType = SdoShapeTypes.Group Then
+                        If flowShape.ShapeType = SdoShapeTypes.グループ Then
                             flowShape = flowShape.TopMost
                             If flowShape.Layer.Background = False Then
                                 If flowShape IsNot cancelShape Then
@@ -130,7 +130,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             End If
 
             ' ライザー
-            If cancelShape.ShapeType = SdoShapeTypes.GroupMember Then
+            If cancelShape.ShapeType = SdoShapeTypes.グループ Then
                 ' A group member is always judged through its topmost group, so the cast assumes
                 ' TopMost is a group shape.
                 Dim groupShape As SdoGroupShape = CType(cancelShape.TopMost, SdoGroupShape)
@@ -153,7 +153,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 For Each flowShape In seachFlowList
                     ' Unlike the unit branch, non-group shapes are checked here too. Only group
                     ' shapes are swapped for their topmost group.
-                    If flowShape.ShapeType = SdoShapeTypes.Group Then
+                    If flowShape.ShapeType = SdoShapeTypes.グループ Then
                         flowShape = flowShape.TopMost
                     End If
                     If flowShape.Layer.Background = False Then
@@ -207,7 +207,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         ' 対象のシンボルのPINの中心にユニット、ライザーが存在しているかチェック
         Dim seachFlowList As List(Of SdoShape) = SeachShapePin(pt, fl.Page, seachOffset)
         For Each flowShape In seachFlowList
-            If flowShape.ShapeType = SdoShapeTypes.Group Then
+            If flowShape.ShapeType = SdoShapeTypes.グループ Then
                 flowShape = flowShape.TopMost
             End If
             If flowShape.Layer.Background = False Then

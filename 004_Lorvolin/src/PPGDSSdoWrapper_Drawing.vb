@@ -130,7 +130,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
     Public Sub CleanGarbageTubeLengthComment()
         Dim shapeList As New List(Of Belnedex.DrawingObjects.SdoShape)
         For Each sdoShape As Belnedex.DrawingObjects.SdoShape In _sdoActivePage.Shapes
-            If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.TextShape AndAlso sdoShape.LayerKey = 102 AndAlso TypeOf sdoShape.Tag Is Comment Then
+            If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.テキスト AndAlso sdoShape.LayerKey = 102 AndAlso TypeOf sdoShape.Tag Is Comment Then
                 If CType(sdoShape.Tag, Comment).OwnerObject Is Nothing Then
                     shapeList.Add(sdoShape)
                 End If
@@ -152,7 +152,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                                            ByVal list As List(Of Belnedex.DrawingObjects.SdoPoint))
         For Each sdoShape As Belnedex.DrawingObjects.SdoShape In shapes
             Select Case sdoShape.ShapeType
-                Case Belnedex.DrawingObjects.SdoShapeTypes.UnitCell
+                Case Belnedex.DrawingObjects.SdoShapeTypes.イメージ
                     Dim buffer As Belnedex.DrawingObjects.SdoShape = sdoShape
                     ' A nested unit cell whose parent is in the same collection contributes the
                     ' pin of its topmost shape instead of its own pin.
@@ -162,7 +162,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                     If buffer IsNot Nothing AndAlso Not list.Contains((buffer.Pin)) Then
                         list.Add(buffer.Pin)
                     End If
-                Case Belnedex.DrawingObjects.SdoShapeTypes.LinkShape
+                Case Belnedex.DrawingObjects.SdoShapeTypes.グループ
                     For Each subShape As Belnedex.DrawingObjects.SdoFunctionPoint In sdoShape.FunctionPoints
                         If subShape.Type = Belnedex.DrawingObjects.SdoFunctionPointTypes.LocationPoint AndAlso _
                             subShape.Type = Belnedex.DrawingObjects.SdoFunctionPointTypes.LocationPoint AndAlso _
@@ -212,14 +212,14 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                 For Each sdoShape As Belnedex.DrawingObjects.SdoShape In shapes
                     ' Valves are link shapes on layer 11 tagged as a solenoid valve or a safety
                     ' shutoff valve kit.
-                    If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.LinkShape AndAlso sdoShape.LayerKey = 11 Then
+                    If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.グループ AndAlso sdoShape.LayerKey = 11 Then
                         Dim valveType As PpgGlobalModule.ObjectTypeKeys = PpgGlobalModule.GetObjectType(sdoShape.Tag)
                         If valveType = PpgGlobalModule.ObjectTypeKeys.電磁弁 OrElse valveType = PpgGlobalModule.ObjectTypeKeys.安全しゃ断弁キット Then
                             Dim valvePin As Belnedex.DrawingObjects.SdoPoint = sdoShape.Pin
                             For Each targetShape As Belnedex.DrawingObjects.SdoShape In shapes
                                 ' Layer 1 is the refrigerant tube layer assigned in
                                 ' InitializeSpgSdoPolylineShape.
-                                If targetShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.PolylineShape AndAlso targetShape.LayerKey = 1 Then
+                                If targetShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.ポリライン AndAlso targetShape.LayerKey = 1 Then
                                     Dim flg As Boolean = False
                                     ' Tubes with fewer than two vertices are only collected here.
                                     ' They are removed from Tubes and the page after the scan.
@@ -258,8 +258,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
             For Each sdoShape As Belnedex.DrawingObjects.SdoShape In shapes
                 If sdoShape.LayerKey = layerKey Then
                     Select Case sdoShape.ShapeType
-                        Case Belnedex.DrawingObjects.SdoShapeTypes.PolylineShape,
-                             Belnedex.DrawingObjects.SdoShapeTypes.LineShape
+                        Case Belnedex.DrawingObjects.SdoShapeTypes.ポリライン,
+                             Belnedex.DrawingObjects.SdoShapeTypes.直角ポリライン
                             ' Index 0 checks the start vertex and index 1 checks the end vertex.
                             For i As Integer = 0 To 1
                                 Dim targetShape As Belnedex.DrawingObjects.SdoShape = Nothing    '共通点を持つShape
@@ -271,8 +271,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                                 For Each sdoShape3rd As Belnedex.DrawingObjects.SdoShape In shapes
                                     If sdoShape3rd IsNot sdoShape AndAlso sdoShape3rd.LayerKey = layerKey Then
                                         Select Case sdoShape3rd.ShapeType
-                                            Case Belnedex.DrawingObjects.SdoShapeTypes.PolylineShape,
-                                                 Belnedex.DrawingObjects.SdoShapeTypes.LineShape
+                                            Case Belnedex.DrawingObjects.SdoShapeTypes.ポリライン,
+                                                 Belnedex.DrawingObjects.SdoShapeTypes.直角ポリライン
                                                 'ユニットの図形リストに含まれない点を渡された場合のみ結合処理を行う
                                                 'a = ユニット内の配管同士の結合
                                                 'b = mdlEditLine.コンバイン:結合点がユニット内の配管かつ，配管分割後の点が他の配管を跨ぐ場合の結合
@@ -408,8 +408,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
         For Each sdoShape As Belnedex.DrawingObjects.SdoShape In shapes
             If sdoShape.LayerKey = layerKey Then
                 Select Case sdoShape.ShapeType
-                    Case Belnedex.DrawingObjects.SdoShapeTypes.PolylineShape,
-                         Belnedex.DrawingObjects.SdoShapeTypes.LineShape
+                    Case Belnedex.DrawingObjects.SdoShapeTypes.ポリライン,
+                         Belnedex.DrawingObjects.SdoShapeTypes.直角ポリライン
                         Dim i As Integer = 1
                         ' i is not advanced after a removal, so the vertex that moves into slot i
                         ' is tested again. Count is re-read on every pass.

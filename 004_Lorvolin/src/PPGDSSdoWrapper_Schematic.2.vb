@@ -34,7 +34,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             'チューブの水平直線の下に室外機があるか確認し、あればチューブを延長
             For Each ssh As SdoShape In shapes
                 Select Case ssh.ShapeType
-                    Case SdoShapeTypes.Polyline
+                    Case SdoShapeTypes.直角ポリライン
                         '冷媒チューブ配管
                         Dim tsh As SdoPolylineShape = CType(ssh, SdoPolylineShape)
                         ' Only horizontal segments, whose two vertices have equal Y, are extended
@@ -51,7 +51,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                     flag = False
 
                                     For Each sh As SdoShape In _sdoActivePage.Shapes
-                                        If sh.LayerKey = ReservedLayerKeys.SymbolTubingUnit And sh.ShapeType = SdoShapeTypes.Cell Then
+                                        If sh.LayerKey = ReservedLayerKeys.SymbolTubingUnit And sh.ShapeType = SdoShapeTypes.イメージ Then
                                             ' VB's And binds tighter than Or, so this tests two X
                                             ' ranges. The unit's pin must lie within the segment's
                                             ' X span, whichever vertex is on the left. Both And
@@ -87,7 +87,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                                                 ' created.
                                                                 For Each acp_line_sh As SdoShape In _sdoActivePage.Shapes
                                                                     If acp_line_sh.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso
-                                                                        acp_line_sh.ShapeType = SdoShapeTypes.Polyline Then
+                                                                        acp_line_sh.ShapeType = SdoShapeTypes.直角ポリライン Then
                                                                         Dim acp_line_psh As SdoPolylineShape = CType(acp_line_sh, SdoPolylineShape)
                                                                         For ci As Integer = 0 To acp_line_psh.Vertexes.Count - 2
                                                                             Dim vtx0 As SdoPoint = acp_line_psh.Vertexes.Item(ci)
@@ -141,7 +141,7 @@ SkipCreateTube:
 
         For Each ssh As SdoShape In shapes
             Select Case ssh.ShapeType
-                Case SdoShapeTypes.Polyline
+                Case SdoShapeTypes.直角ポリライン
                     Dim tsh As SdoPolylineShape = CType(ssh, SdoPolylineShape)
                     ' Unlike the tube version, there is no check that the pin X falls within the
                     ' segment's span. Only the side test and the 90.0 distance limit select a
@@ -154,7 +154,7 @@ SkipCreateTube:
                                 flag = False
 
                                 For Each sh As SdoShape In _sdoActivePage.Shapes
-                                    If sh.LayerKey = ReservedLayerKeys.SymbolTubingUnit And sh.ShapeType = SdoShapeTypes.Cell Then
+                                    If sh.LayerKey = ReservedLayerKeys.SymbolTubingUnit And sh.ShapeType = SdoShapeTypes.イメージ Then
                                         Select Case GetObjectType(sh.Tag)
                                             Case ObjectTypeKeys.室外機, ObjectTypeKeys.室内機
                                                 Dim fl As Boolean = False
@@ -175,7 +175,7 @@ SkipCreateTube:
                                                             ' Only control wiring polylines count as an existing
                                                             ' overlap here.
                                                             If acp_line_sh.LayerKey = ReservedLayerKeys.ControlWiring AndAlso
-                                                                acp_line_sh.ShapeType = SdoShapeTypes.Polyline Then
+                                                                acp_line_sh.ShapeType = SdoShapeTypes.直角ポリライン Then
                                                                 Dim acp_line_psh As SdoPolylineShape = CType(acp_line_sh, SdoPolylineShape)
                                                                 For ci As Integer = 0 To acp_line_psh.Vertexes.Count - 2
                                                                     Dim vtx0 As SdoPoint = acp_line_psh.Vertexes.Item(ci)
@@ -256,9 +256,9 @@ SkipCreateTube:
         Dim objectType As ObjectTypeKeys = ObjectTypeKeys.None
 
         For Each sh As SdoShape In e.ShapeList
-            If sh.LayerKey = ReservedLayerKeys.SymbolTubingUnit AndAlso sh.ShapeType = SdoShapeTypes.Cell Then
+            If sh.LayerKey = ReservedLayerKeys.SymbolTubingUnit AndAlso sh.ShapeType = SdoShapeTypes.イメージ Then
                 refreshToolBox = True
-            ElseIf sh.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso sh.ShapeType = SdoShapeTypes.Polyline Then
+            ElseIf sh.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso sh.ShapeType = SdoShapeTypes.直角ポリライン Then
                 hasBranch = True
             End If
         Next
@@ -268,7 +268,7 @@ SkipCreateTube:
             _sdoActivePage.Selection.Clear()
             For Each sh As SdoShape In e.ShapeList
                 If (sh.LayerKey = ReservedLayerKeys.SymbolTubingUnit Or sh.LayerKey = ReservedLayerKeys.SymbolControlUnit) AndAlso
-                    sh.ShapeType = SdoShapeTypes.Cell Then
+                    sh.ShapeType = SdoShapeTypes.イメージ Then
                     ' objectType keeps the type of the first unit or controller cell in the list,
                     ' even when that cell falls into Case Else below.
                     If objectType = ObjectTypeKeys.None Then

@@ -60,7 +60,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             ' loaded master data.
             For Each shape As SdoShape In e.ShapeList
                 Select Case shape.ShapeType
-                    Case SdoShapeTypes.Image
+                    Case SdoShapeTypes.イメージ
                         Dim shape_image As SdoImageShape = shape
                         If TypeOf shape_image.Tag Is OutdoorUnit Then
                             Dim outdoor_unit As OutdoorUnit = shape_image.Tag
@@ -224,13 +224,13 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             For Each child_shape As SdoShape In e.ShapeList
                 Select Case child_shape.ShapeType
                     ' Plain figures are added to the page as they are, without a model object.
-                    Case SdoShapeTypes.Rectangle, _
-                            SdoShapeTypes.Oval, _
+                    Case SdoShapeTypes.長方形, _
+                            SdoShapeTypes.楕円, _
                             SdoShapeTypes.Diamond
                         '図形を置くモード
                         'そのまま
 
-                    Case SdoShapeTypes.Image
+                    Case SdoShapeTypes.イメージ
 
                         Dim shape_Image As SdoImageShape = child_shape
                         'イメージが図形化されている場合
@@ -509,7 +509,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                     ' sit on a refrigerant line at its snapped position, not
                                     ' at its drop position.
                                     Dim pin As New SdoPoint(Math.Round(shape_Image.Pin.X / 10) * 10, Math.Round(shape_Image.Pin.Y / 10) * 10)
-                                    Dim shape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line, Nothing)
+                                    Dim shape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                                     If shape IsNot Nothing Then
                                         ' If the found line carries no Tube, the valve is
                                         ' registered without the stacking and capacity checks.
@@ -595,7 +595,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                     ' kit group key, the kit's own stacking check, and
                                     ' messages 2, 1 and 0 of the triple tubing text.
                                     Dim pin As New SdoPoint(Math.Round(shape_Image.Pin.X / 10) * 10, Math.Round(shape_Image.Pin.Y / 10) * 10)
-                                    Dim shape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line, Nothing)
+                                    Dim shape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                                     If shape IsNot Nothing Then
                                         If TypeOf shape.Tag Is Tube Then
                                             Dim target_tube As Tube = shape.Tag
@@ -708,7 +708,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                     Dim pin As New SdoPoint(Math.Round(shape_Image.Pin.X / 10) * 10, Math.Round(shape_Image.Pin.Y / 10) * 10)
                                     ' A reducer only needs some line on the refrigerant layer
                                     ' at the snapped point; the line's tag is not checked.
-                                    Dim shape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line, Nothing)
+                                    Dim shape As SdoShape = SearchSdoShapeEx(_sdoActivePage, pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                                     If shape IsNot Nothing Then
                                         Dim new_reducer As Reducer = _activeSystem.Reducers.Add()
                                         new_reducer.Shape = shape_Image
@@ -1207,7 +1207,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         End If
                         shape_Image.Refresh()
 
-                    Case SdoShapeTypes.FreeText
+                    Case SdoShapeTypes.テキスト
                         Dim trSkip As Boolean = False
 
                         ' On ShapeChildAdded, a connection indication owned by a Tube is
@@ -1275,7 +1275,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             End If
                         End If
 
-                    Case SdoShapeTypes.Line
+                    Case SdoShapeTypes.直角ポリライン
                         ' The line is initialised before the mode check, so it is prepared
                         ' even in modes that create no model object.
                         InitializeSpgSdoPolylineShape(child_shape, InputModeTypes.None, 0)
@@ -1303,7 +1303,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
                         child_shape.ZOrder(1)
 
-                    Case SdoShapeTypes.ElectricBranch
+                    Case SdoShapeTypes.ポリライン
                         ' Electric branches become wires only in control or power wiring mode;
                         ' otherwise they are neither initialised nor registered.
                         Select Case _inputMode

@@ -42,7 +42,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         ' This loop only decides which follow-up work is needed. The model objects were
         ' already removed in ShapeDeleting.
         For Each shape As SdoShape In e.ShapeList
-            If shape.LayerKey = ReservedLayerKeys.IndoorOutdoorUnit AndAlso shape.ShapeType = SdoShapeTypes.sdoPictureDraw Then
+            If shape.LayerKey = ReservedLayerKeys.IndoorOutdoorUnit AndAlso shape.ShapeType = SdoShapeTypes.イメージ Then
                 fKCUtube = True
                 If TypeOf shape.Tag Is OutdoorUnit Then
                     '室外機シンボルの場合
@@ -56,7 +56,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     fRemoveIndoorUnit = True
                 End If
 
-            ElseIf shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso shape.ShapeType = SdoShapeTypes.sdoPolyline Then
+            ElseIf shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso shape.ShapeType = SdoShapeTypes.直角ポリライン Then
                 '配管の場合
                 fRefreshMainTubeSizeUp = True
             ElseIf TypeOf shape.Tag Is Reducer Then
@@ -154,7 +154,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         ' ahead.
                         Dim setOutdoorUnitCount As Integer = 0
                         For Each shape As SdoShape In e.ShapeList
-                            If shape.ShapeType = SdoShapeTypes.sdoPictureDraw AndAlso TypeOf shape.Tag Is OutdoorUnit Then
+                            If shape.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf shape.Tag Is OutdoorUnit Then
                                 Dim setUnit As OutdoorUnit = DirectCast(shape.Tag, OutdoorUnit)
                                 If _activeSystem.SetOutdoorUnit.SetOutdoorUnits.Contains(setUnit.Key) Then
                                     setOutdoorUnitCount += 1
@@ -179,7 +179,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         ' Only the pin of the first shape in the list is used to find the
                         ' refrigerant tube at that point. When no tube is found, the capacity
                         ' check is skipped.
-                        Dim tempSdoShape As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, e.ShapeList.Item(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.sdoPolyline, Nothing)
+                        Dim tempSdoShape As Belnedex.DrawingObjects.SdoShape = SearchSdoShapeEx(_sdoActivePage, e.ShapeList.Item(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                         If tempSdoShape IsNot Nothing Then
                             Dim branchTube As Tube = DirectCast(tempSdoShape.Tag, Tube)
                             ' The capacity is rounded to 2 decimals, with halves going away
@@ -217,7 +217,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     ' counted here, whether or not it belongs to the set.
                     Dim setOutdoorUnitCount As Integer = 0
                     For Each shape As SdoShape In e.ShapeList
-                        If shape.ShapeType = SdoShapeTypes.sdoPictureDraw AndAlso TypeOf shape.Tag Is OutdoorUnit Then
+                        If shape.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf shape.Tag Is OutdoorUnit Then
                             setOutdoorUnitCount += 1
                         End If
                     Next
@@ -236,13 +236,13 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         ' the shapes. The Deleted handler then only sets refresh flags.
         For Each shape As SdoShape In e.ShapeList
             Select Case shape.ShapeType
-                Case SdoShapeTypes.sdoPolyline, SdoShapeTypes.sdoLine
+                Case SdoShapeTypes.直角ポリライン, SdoShapeTypes.ポリライン
                     ' 線の場合
                     ' 接続オブジェクトと一緒に線分オブジェクトは削除
                     RemoveLineWithConnectedObjects(shape)
 
                     'ユニットシンボルの場合
-                Case SdoShapeTypes.sdoPictureDraw
+                Case SdoShapeTypes.イメージ
                     If TypeOf shape.Tag Is OutdoorUnit Then
                         '室外機シンボルの場合
                         Dim deletedOutdoorUnit As OutdoorUnit = DirectCast(shape.Tag, OutdoorUnit)
@@ -449,7 +449,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     End If
 
                     ' コメント図形の場合
-                Case SdoShapeTypes.sdoTextComment
+                Case SdoShapeTypes.テキスト
 
                     ' A tube comment whose tube is still in the system and is not itself being
                     ' deleted cancels the whole deletion.
@@ -496,7 +496,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         ' symbols are not checked here.
         Dim fBranchShapeMoved As Boolean = False
         ' 室内機接続台数の更新(分岐線が移動された時に更新する)
-        If e.Shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso e.Shape.ShapeType = SdoShapeTypes.sdoPolyline Then
+        If e.Shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso e.Shape.ShapeType = SdoShapeTypes.直角ポリライン Then
             fBranchShapeMoved = True
         End If
 
@@ -566,9 +566,9 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         Dim fBranchShapeMoved As Boolean = False
         For Each movedShape As SdoShape In e.ShapeList
             ' 屋内機、屋外機移動したのかを判定
-            If movedShape.LayerKey = ReservedLayerKeys.IndoorOutdoorUnit AndAlso movedShape.ShapeType = SdoShapeTypes.sdoPictureDraw Then
+            If movedShape.LayerKey = ReservedLayerKeys.IndoorOutdoorUnit AndAlso movedShape.ShapeType = SdoShapeTypes.イメージ Then
                 fIndoorOutdoorUnitMoved = True
-            ElseIf movedShape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso movedShape.ShapeType = SdoShapeTypes.sdoPolyline Then
+            ElseIf movedShape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso movedShape.ShapeType = SdoShapeTypes.直角ポリライン Then
                 fBranchShapeMoved = True
             ElseIf movedShape.LayerKey = ReservedLayerKeys.Decoration AndAlso TypeOf movedShape.Tag Is ControllerAdaptor Then
                 'コントローラーアダプタシンボルの場合

@@ -33,7 +33,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         If e.ShapeList.Count = 1 Then
             If TypeOf e.ShapeList(0).Tag Is SolenoidValve = True Then
                 '電磁弁
-                Dim tubeShape As SdoShape = Me.SearchSdoShapeEx(_sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line, Nothing)
+                Dim tubeShape As SdoShape = Me.SearchSdoShapeEx(_sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                 ' The valve must sit on a refrigerant tubing line. Otherwise the move is
                 ' cancelled.
                 If tubeShape Is Nothing Then
@@ -68,7 +68,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                 End If
             ElseIf TypeOf e.ShapeList(0).Tag Is SafetyShutoffValveKit = True Then
                 '安全しゃ断弁
-                Dim tubeShape As SdoShape = Me.SearchSdoShapeEx(_sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line, Nothing)
+                Dim tubeShape As SdoShape = Me.SearchSdoShapeEx(_sdoActivePage, e.ShapeList(0).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                 If tubeShape Is Nothing Then
                     MessageBox.Show(_root.TextManager.GetText(TextResourceKeys.全般, 11), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     e.Cancel = True
@@ -117,7 +117,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
         For Each shape As SdoShape In e.ShapeList
             Select Case shape.ShapeType
-                Case SdoShapeTypes.Symbol
+                Case SdoShapeTypes.イメージ
                     ' ShapeTagItem symbols are skipped here. Only symbols carrying a model
                     ' object can trigger the group snap.
                     If TypeOf shape.Tag Is ShapeTagItem = False Then
@@ -167,7 +167,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                 shape.Refresh()
             Else
                 Select Case shape.ShapeType
-                    Case SdoShapeTypes.Output, SdoShapeTypes.Line, SdoShapeTypes.Arc
+                    Case SdoShapeTypes.ポリライン, SdoShapeTypes.直角ポリライン, SdoShapeTypes.円弧
                         If shape.LayerKey <> ReservedLayerKeys.Framework Then
                             ' Snaps the first vertex, not the pin, to the nearest 10, then
                             ' moves the whole shape by the same amount. For example, a vertex
@@ -181,7 +181,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             End If
                         End If
 
-                    Case SdoShapeTypes.Symbol
+                    Case SdoShapeTypes.イメージ
                         If TypeOf shape.Tag Is ShapeTagItem Then
                             Select Case CType(shape.Tag, ShapeTagItem).ItemType
                                 Case ObjectTypeKeys.室外機, ObjectTypeKeys.室内機, ObjectTypeKeys.コントローラアダプタ
@@ -292,9 +292,9 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     Protected Overrides Sub _sdoActivePage_MouseDoubleClick(sender As Object, e As SdoMouseEventArgs)
         ' A double-click acts only on a single selected shape.
         If Me._sdoActivePage.Selection.Count = 1 Then
-            If Me._sdoActivePage.Selection.Item(0).ShapeType = SdoShapeTypes.Line Then
+            If Me._sdoActivePage.Selection.Item(0).ShapeType = SdoShapeTypes.直角ポリライン Then
                 Me.EditTubingLength(Me._sdoActivePage.Selection.Item(0))
-            ElseIf Me._sdoActivePage.Selection.Item(0).ShapeType = SdoShapeTypes.Text AndAlso TypeOf CType(Me._sdoActivePage.Selection.Item(0).Tag, Comment).OwnerObject Is Tube Then
+            ElseIf Me._sdoActivePage.Selection.Item(0).ShapeType = SdoShapeTypes.テキスト AndAlso TypeOf CType(Me._sdoActivePage.Selection.Item(0).Tag, Comment).OwnerObject Is Tube Then
                 Dim value As SdoShape = CType(CType(Me._sdoActivePage.Selection.Item(0).Tag, Comment).OwnerObject, Tube).Shape
                 Me._sdoActivePage.Selection.Clear()
                 Me._sdoActivePage.Selection.Add(value)
@@ -319,7 +319,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             If _sdoActivePage.Selection.Count <> 0 Then
                                 Dim hrboxCount As Integer = 0
                                 For Each shape As SdoShape In _sdoActivePage.Selection
-                                    If shape.ShapeType = SdoShapeTypes.Symbol AndAlso TypeOf shape.Tag Is HRBox Then
+                                    If shape.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf shape.Tag Is HRBox Then
                                         hrboxCount += 1
                                     End If
                                 Next
@@ -330,7 +330,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         End If
                         If only_HRBox Then
                             For Each sds As SdoShape In _sdoActivePage.Selection
-                                If sds.ShapeType = SdoShapeTypes.Symbol AndAlso TypeOf sds.Tag Is HRBox Then
+                                If sds.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf sds.Tag Is HRBox Then
                                     Dim newShape As SdoImageShape = DirectCast(sds, SdoImageShape)
                                     Me.RotateHRBox(newShape)
                                 End If

@@ -17,7 +17,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     ' 130.
                     Dim tf As New SdoPoint(Math.Round(worldPoint.X / 10) * 10, Math.Round(worldPoint.Y / 10) * 10)
                     Dim onTube As Boolean = False
-                    Dim tubeShape As SdoShape = SearchSdoShapeEx(_sdoActivePage, tf, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Polyline, Nothing)
+                    Dim tubeShape As SdoShape = SearchSdoShapeEx(_sdoActivePage, tf, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                     Dim targetTube As Tube = Nothing
                     If tubeShape IsNot Nothing AndAlso TypeOf tubeShape.Tag Is Tube Then
                         targetTube = CType(tubeShape.Tag, Tube)
@@ -119,7 +119,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         Dim tf As New SdoPoint(System.Math.Round(ap.X / 10) * 10, System.Math.Round(ap.Y / 10) * 10)
                         Dim e1 As Integer = 0
                         Dim sgn As SdoShape = Nothing
-                        Dim ou As SdoShape = SearchSdoShapeEx(_sdoActivePage, tf, ReservedLayerKeys.Unit, SdoShapeTypes.Image, Nothing)
+                        Dim ou As SdoShape = SearchSdoShapeEx(_sdoActivePage, tf, ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                         If ou IsNot Nothing Then
                             If TypeOf ou.Tag Is OutdoorUnit Then
                                 ' e1 classifies the click: 0 is nothing relevant, 1 is an outdoor
@@ -137,7 +137,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         ' warning. It does not take priority over a new link from an outdoor unit
                         ' that still has room.
                         If e1 = 0 Or e1 = 2 Then
-                            sgn = SearchSdoShapeEx(_sdoActivePage, tf, ReservedLayerKeys.ControlWiring, SdoShapeTypes.Polyline, Nothing)
+                            sgn = SearchSdoShapeEx(_sdoActivePage, tf, ReservedLayerKeys.ControlWiring, SdoShapeTypes.直角ポリライン, Nothing)
                             If sgn IsNot Nothing Then
                                 If TypeOf sgn.Tag Is LinkSystem Then
                                     e1 = 3
@@ -285,7 +285,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             Case PPGDSSdoWrapper.SdoWrapperActionModeKeys.テキスト入力
                 Select Case e.Button
                     Case System.Windows.Forms.MouseButtons.Left
-                        If SearchSdoShapeEx(_sdoActivePage, _sdoActivePage.ScreenDevice.GetWorldPoint(e.Location), ReservedLayerKeys.FreeText, SdoShapeTypes.Group, Nothing) IsNot Nothing Then
+                        If SearchSdoShapeEx(_sdoActivePage, _sdoActivePage.ScreenDevice.GetWorldPoint(e.Location), ReservedLayerKeys.FreeText, SdoShapeTypes.グループ, Nothing) IsNot Nothing Then
                         End If
                     Case System.Windows.Forms.MouseButtons.Right
                         SdoWrapperActionMode = SdoWrapperActionModeKeys.Normal
@@ -308,9 +308,9 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         If e.ActionType = ShapeEventActionTypes.Delete Then
             For Each sh As SdoShape In e.ShapeList
                 Select Case sh.ShapeType
-                    Case SdoShapeTypes.Polyline
+                    Case SdoShapeTypes.直角ポリライン
                         AddTubeByShape(sh)
-                    Case SdoShapeTypes.Image
+                    Case SdoShapeTypes.イメージ
                         Dim imgsh As SdoImageShape = CType(sh, SdoImageShape)
                         If TypeOf imgsh.Tag Is OutdoorUnit Then
                             Dim o1 As OutdoorUnit = CType(imgsh.Tag, OutdoorUnit)
@@ -362,7 +362,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         ElseIf e.ActionType = ShapeEventActionTypes.Input Then
             For Each sh As SdoShape In e.ShapeList
                 Select Case sh.ShapeType
-                    Case SdoShapeTypes.Image
+                    Case SdoShapeTypes.イメージ
                         Dim imgsh As SdoImageShape = CType(sh, SdoImageShape)
                         If TypeOf imgsh.Tag Is OutdoorUnit Then
                             Dim o1 As OutdoorUnit = CType(imgsh.Tag, OutdoorUnit)
@@ -413,7 +413,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         ElseIf e.ActionType = ShapeEventActionTypes.Change Then
             For Each sh As SdoShape In e.ShapeList
                 Select Case sh.ShapeType
-                    Case SdoShapeTypes.Polyline
+                    Case SdoShapeTypes.直角ポリライン
                         ' Editing a tube drops its size text. The text shape and comment are
                         ' removed only while the comment is still registered, but the tube
                         ' reference is cleared either way.
@@ -429,7 +429,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                 tb.SizeText = Nothing
                             End If
                         End If
-                    Case SdoShapeTypes.Group
+                    Case SdoShapeTypes.グループ
                         If TypeOf sh.Tag Is Comment Then
                         End If
                 End Select
@@ -453,7 +453,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     Protected Overrides Sub _sdoActivePage_ShapeQueryContinueInput(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapeQueryContinueInputEventArgs)
 
         If _sdoActivePage.ActionMode = SdoActionModes.直角ポリライン Then
-            Dim sh As SdoShape = SearchSdoShapeEx(_sdoActivePage, e.LastLocation, ReservedLayerKeys.None, SdoShapeTypes.Polyline, Nothing)
+            Dim sh As SdoShape = SearchSdoShapeEx(_sdoActivePage, e.LastLocation, ReservedLayerKeys.None, SdoShapeTypes.直角ポリライン, Nothing)
             If sh IsNot Nothing Then
                 e.Continue = False
             End If

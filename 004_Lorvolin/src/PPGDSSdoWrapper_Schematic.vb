@@ -49,7 +49,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             ' textFlg ends up True only when every selected shape is text. The first non-text
             ' shape ends the scan, and an empty selection leaves it False.
             For Each shpTxt As SdoShape In Me._sdoActivePage.Selection
-                If shpTxt.ShapeType = SdoShapeTypes.Text Then
+                If shpTxt.ShapeType = SdoShapeTypes.テキスト Then
                     textFlg = True
                 Else
                     textFlg = False
@@ -90,7 +90,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                 ' collection while it is being enumerated would break the loop. The outer loop
                 ' repeats until a full pass removes nothing.
                 For Each shp As SdoShape In Me._sdoActivePage.Selection
-                    If shp.ShapeType = SdoShapeTypes.ShapeBlock Then
+                    If shp.ShapeType = SdoShapeTypes.イメージ Then
                         Dim shpTag As PpgGlobalModule.ObjectTypeKeys = PpgGlobalModule.GetObjectType(shp.Tag)
                         If shpTag = PpgGlobalModule.ObjectTypeKeys.室外機 OrElse shpTag = PpgGlobalModule.ObjectTypeKeys.室内機 OrElse shpTag = PpgGlobalModule.ObjectTypeKeys.氷蓄熱ユニット OrElse _
                            shpTag = PpgGlobalModule.ObjectTypeKeys.インテリジェントコントローラ OrElse shpTag = PpgGlobalModule.ObjectTypeKeys.マルチコントローラ OrElse shpTag = PpgGlobalModule.ObjectTypeKeys.システムコントローラ OrElse _
@@ -108,7 +108,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             For Each shp As SdoShape In Me._sdoActivePage.Selection
                 ' A single object type across the selection picks its dialog. Any second type
                 ' turns tempTag into Merge, which is refused below with a warning.
-                If shp.ShapeType = SdoShapeTypes.ShapeBlock Then
+                If shp.ShapeType = SdoShapeTypes.イメージ Then
                     objTag = PpgGlobalModule.GetObjectType(shp.Tag)
                     If tempTag = PpgGlobalModule.ObjectTypeKeys.None Then
                         tempTag = objTag
@@ -420,7 +420,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         Dim MaxYPoint As Double = 0
 
         For Each eitShape As SdoShape In e.ShapeList
-            If eitShape.ShapeType = SdoShapeTypes.ShapeBlock Then
+            If eitShape.ShapeType = SdoShapeTypes.イメージ Then
                 Dim sdoImage As SdoImageShape
                 sdoImage = CType(eitShape, SdoImageShape)
 
@@ -455,7 +455,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     Dim objs As SdoShape
 
                     objs = SearchSdoShapeEx(Me._sdoActivePage, New SdoPoint(GradPinX, GradPinY), _
-                                            PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.ShapeBlock, Nothing)
+                                            PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.イメージ, Nothing)
 
                     ' The first hit may be the dragged shape itself. In that case the search
                     ' continues from that hit, so only another shape block stops the drop.
@@ -463,7 +463,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         If Not objs Is eitShape Then
                             Exit Do
                         Else
-                            objs = SearchSdoShapeEx(Me._sdoActivePage, eitShape.Pin, PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.ShapeBlock, objs)
+                            objs = SearchSdoShapeEx(Me._sdoActivePage, eitShape.Pin, PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.イメージ, objs)
                         End If
                     Loop
                     If Not objs Is Nothing AndAlso objs IsNot eitShape Then

@@ -319,7 +319,7 @@ Public Class SdoWrapperBase
         'マスタグリッドの表示
         If SpgDrawingConfig.PageCenterColor <> Color.Empty Then
             For dir As Integer = 0 To 1
-                gridShape = CType(page.Shapes.Add(SdoShapeTypes.Line, gridKey, -1), SdoLineShape)
+                gridShape = CType(page.Shapes.Add(SdoShapeTypes.線分, gridKey, -1), SdoLineShape)
                 ' Only the vertical centre line (dir = 0) is stored as LastGridShape.
                 If dir = 0 And Not (ts Is Nothing) Then ts.LastGridShape = gridShape
 
@@ -359,7 +359,7 @@ Public Class SdoWrapperBase
                     ' so that no line is drawn twice. For a 2000-unit side this gives 11 major and
                     ' 190 minor lines per direction.
                     If dd = 0 Or (dd = 1 And gridPos Mod 200 > 0) Then
-                        gridShape = CType(page.Shapes.Add(SdoShapeTypes.Line, gridKey, -1), SdoLineShape)
+                        gridShape = CType(page.Shapes.Add(SdoShapeTypes.線分, gridKey, -1), SdoLineShape)
 
                         With gridShape
                             .LayerKey = ReservedLayerKeys.Grid
@@ -484,7 +484,7 @@ Public Class SdoWrapperBase
         ' vertex.
         Dim foundShape As SdoShape = page.Shapes.Search(searchPt, startShape)
         Do While Not foundShape Is Nothing
-            If (layerKey = ReservedLayerKeys.None Or foundShape.LayerKey = layerKey) AndAlso foundShape.ShapeType = SdoShapeTypes.Polyline AndAlso _
+            If (layerKey = ReservedLayerKeys.None Or foundShape.LayerKey = layerKey) AndAlso foundShape.ShapeType = SdoShapeTypes.直角ポリライン AndAlso _
                 (foundShape.Vertexes.Item(0).Identical(searchPt) Or foundShape.Vertexes.Item(foundShape.Vertexes.Count - 1).Identical(searchPt)) Then
                 ' A polyline whose Tag is in cancelKeys is skipped and the search goes on.
                 If cancelKeys Is Nothing OrElse cancelKeys.Contains(foundShape.Tag) = False Then
@@ -535,19 +535,19 @@ Public Class SdoWrapperBase
 
         '各種レイヤーを優先度順に後方に並べる
         For Each drawShape As SdoShape In shapes
-            If drawShape.ShapeType = SdoShapeTypes.Circle Then
+            If drawShape.ShapeType = SdoShapeTypes.円 Then
                 grp.Add(drawShape)
             End If
 
-            If drawShape.ShapeType = SdoShapeTypes.Polygon Then
+            If drawShape.ShapeType = SdoShapeTypes.直角ポリライン Then
                 sleepLampGroup.Add(drawShape)
             End If
 
-            If drawShape.ShapeType = SdoShapeTypes.Image OrElse drawShape.ShapeType = SdoShapeTypes.Freetext Then
+            If drawShape.ShapeType = SdoShapeTypes.イメージ OrElse drawShape.ShapeType = SdoShapeTypes.テキスト Then
                 remoteCtrWires.Add(drawShape)
             End If
 
-            If drawShape.ShapeType = SdoShapeTypes.Freeline OrElse drawShape.ShapeType = SdoShapeTypes.Polyline Then
+            If drawShape.ShapeType = SdoShapeTypes.ポリライン OrElse drawShape.ShapeType = SdoShapeTypes.直角ポリライン Then
                 remoteCtrLinks.Add(drawShape)
             End If
 
@@ -905,7 +905,7 @@ Public Class SdoWrapperBase
                 shape.LayerKey = startShape.LayerKey AndAlso _
                 GetObjectType(startShape.Tag) = GetObjectType(shape.Tag) Then
                 Dim shapePosition As SdoPoint
-                If shape.ShapeType = SdoShapeTypes.Polyline Then
+                If shape.ShapeType = SdoShapeTypes.直角ポリライン Then
                     shapePosition = GetSdoPolylineHalfPoint(shape)
                 Else
                     shapePosition = shape.Pin

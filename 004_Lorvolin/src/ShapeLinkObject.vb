@@ -426,7 +426,7 @@ Public MustInherit Class ShapeLinkObject
 
                     ' Only the two end vertices of each line-type shape are added; inner vertices
                     ' are not connection candidates.
-                    If ownShape.ShapeType <> SdoShapeTypes.ShapeGroup Then
+                    If ownShape.ShapeType <> SdoShapeTypes.グループ Then
 
                         '図面縁端点の入力を行うため両端点のみ処理を行う。v3.0.0.2
                         For Each item As SdoShape In shapeList
@@ -690,7 +690,7 @@ Public MustInherit Class ShapeLinkObject
                     ' removed slot.
                     For i = targetList.Count - 1 To 0 Step -1
                         Dim item = targetList(i)
-                        If item.ShapeType = SdoShapeTypes.ShapeGroup OrElse _
+                        If item.ShapeType = SdoShapeTypes.グループ OrElse _
                             item.ShapeType = SdoShapeTypes.BackShape Then
                             targetList.RemoveAt(i)
                         End If
@@ -768,7 +768,7 @@ Public MustInherit Class ShapeLinkObject
     Protected Overridable Function GetFirstBodyShape() As SdoShape
 
         Dim bodyShape As SdoShape = Me.Shape
-        If Not bodyShape Is Nothing AndAlso bodyShape.ShapeType = SdoShapeTypes.ShapeGroup Then
+        If Not bodyShape Is Nothing AndAlso bodyShape.ShapeType = SdoShapeTypes.グループ Then
             ' Returns the first child that is not a back shape. If every child is a back shape,
             ' the group itself is returned.
             For Each checkShape As SdoShape In bodyShape.GetAllChildShapeList
@@ -997,7 +997,7 @@ Public Class ShapeLinkObjectSelecter
                 ' A page-link shape marks the list but keeps scanning. A tagged shape ends the
                 ' scan. An empty list, or one whose first shape's page belongs to no floor,
                 ' returns False.
-                If shape.ShapeType = SdoShapeTypes.PageLink Then
+                If shape.ShapeType = SdoShapeTypes.図面間表示位置同期点 Then
                     ret = True
                 ElseIf TypeOf shape.Tag Is ShapeTagData Then
                     ret = True

@@ -1998,7 +1998,7 @@ Public Class TubingSystemDrawing_OS
             unitTitleTextShapeRemove = False
             For Each sdoShapeItem As SdoShape In _tubingSystem.SdoPage.Shapes
                 'テキストシェイプか？
-                If sdoShapeItem.ShapeType = SdoShapeTypes.Text Then
+                If sdoShapeItem.ShapeType = SdoShapeTypes.テキスト Then
                     '所属レイヤーは？
                     If sdoShapeItem.LayerKey = ReservedLayerKeys.TubingPipeDiameter OrElse sdoShapeItem.LayerKey = ReservedLayerKeys.TubingSystemBranchMicroSwitch Then
                         'コメントが設定されていて、そのコメントに所属オブジェクトがない。つまり、所属オブジェクトが消されている

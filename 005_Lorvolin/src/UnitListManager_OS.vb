@@ -737,7 +737,7 @@ Public Class UnitListManager_OS
     ' @Create
     ' @Modify 2021/12/10 Change return type Int64 -> Integer
     '=========================================================================================================================
-    Public Overrides Function GetTubeKey(ByVal tubeType As Integer, ByVal key As Integer, Optional ByVal addCharge As Integer = 0) As Integer
+    Public Overrides Function GetTubeKey(ByVal tubeType As Integer, ByVal key As Integer, ByVal addCharge As Integer) As Integer
         ' Packs three fields into one Integer by decimal place: tubeType 2, key 15 and
         ' addCharge 0 give 2 * 100000 + 15 * 1000 + 0 = 215000. Keys stay distinct only while
         ' key is below 100 and addCharge is below 1000; larger values run into the next field.

@@ -37,9 +37,13 @@ Namespace MasterDataTests
             ' LoadDatas reads SystemData.xml next to the running executable (under dotnet test, the
             ' test host) and shows a message box when it is missing.
             Dim systemData As String = Path.Combine(Application.StartupPath, "SystemData.xml")
-            If Not File.Exists(systemData) Then File.Copy(Path.Combine(dataFolder, "SystemData.xml"), systemData)
-
-            FixedDatas.Load(root, Path.Combine(dataFolder, "MasterData", "master.mdb"))
+            Dim copied As Boolean = Not File.Exists(systemData)
+            If copied Then File.Copy(Path.Combine(dataFolder, "SystemData.xml"), systemData)
+            Try
+                FixedDatas.Load(root, Path.Combine(dataFolder, "MasterData", "master.mdb"))
+            Finally
+                If copied Then File.Delete(systemData)
+            End Try
 
             Assert.True(FixedDatas.OutdoorUnits.Count > 0)
             Assert.True(FixedDatas.IndoorUnits.Count > 0)

@@ -501,7 +501,7 @@ Partial Public Class BackgroundImportDialogEx
                 ' shapes are also not copied to the source page.
                 If targetShape.Layer.OwnerData <> -1 AndAlso targetShape.ShapeType <> SdoShapeTypes.KeyIn Then
 
-                    If targetShape.ShapeType = SdoShapeTypes.CadPage Then
+                    If targetShape.ShapeType = SdoShapeTypes.CADページ Then
                         Dim p As Belnedex.CadDrawing.CadPageShape = CType(targetShape, Belnedex.CadDrawing.CadPageShape)
                     Else
 

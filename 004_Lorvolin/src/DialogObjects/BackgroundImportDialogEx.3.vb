@@ -580,7 +580,7 @@ Partial Public Class BackgroundImportDialogEx
                 For Each fromShape As SdoShape In dxfImportPage.Shapes
                     ' Text shapes are dropped only when ExcludeText is set. Every other shape is
                     ' copied.
-                    If cadImportSettings.ExcludeText = False OrElse fromShape.ShapeType <> SdoShapeTypes.Text Then
+                    If cadImportSettings.ExcludeText = False OrElse fromShape.ShapeType <> SdoShapeTypes.テキスト Then
                         Dim shape As SdoShape = page.Shapes.Add(fromShape.ShapeType, -1, -1)
                         shape.Import(fromShape)
                         ' 257 must match the key of the CAD background layer above. The group

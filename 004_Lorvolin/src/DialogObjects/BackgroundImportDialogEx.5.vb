@@ -241,7 +241,7 @@ Namespace DialogObjects
                 Case ShapeEventActionTypes.Input
                     ' Only the first shape of the list is checked. Cancelling the text edit dialog
                     ' cancels the add, so no empty text shape stays on the page.
-                    If e.ShapeList(0).ShapeType = SdoShapeTypes.Text Then
+                    If e.ShapeList(0).ShapeType = SdoShapeTypes.テキスト Then
                         Dim textShape As SdoTextShape = CType(e.ShapeList(0), SdoTextShape)
                         Dim screenDevice As SdoDevice
 
@@ -754,12 +754,12 @@ Namespace DialogObjects
 
                 While sibling IsNot Nothing
                     Select Case sibling.ShapeType
-                        Case SdoShapeTypes.CadPage
+                        Case SdoShapeTypes.CADページ
                             Dim cadShape As CadPageShape = CType(sibling, CadPageShape)
-                        Case SdoShapeTypes.Image
+                        Case SdoShapeTypes.イメージ
                             Dim cadShape = CType(sibling, SdoImageShape)
                             cadShape.AlphaRatio = CType(opacityDouble, Single)
-                        Case SdoShapeTypes.Text
+                        Case SdoShapeTypes.テキスト
                             Dim cadShape = CType(sibling, SdoTextShape)
                             ' Color.FromArgb(alpha, baseColor) keeps the red, green and blue of
                             ' the existing colour and replaces only alpha. The 0 to 1 range above

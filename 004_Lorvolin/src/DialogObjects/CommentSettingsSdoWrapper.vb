@@ -68,7 +68,7 @@ Namespace DialogObjects
             If PpgGlobalModule.SpgDrawingConfig.PageCenterColor <> Color.Empty Then
                 For i As Integer = 0 To 1
                     'グリッド作成
-                    newShape = CType(page.Shapes.Add(SdoShapeTypes.Line, sdoZOrder, -1), SdoLineShape)
+                    newShape = CType(page.Shapes.Add(SdoShapeTypes.線分, sdoZOrder, -1), SdoLineShape)
                     If i = 0 And Not ts Is Nothing Then
                         ts.LastGridShape = newShape
                     End If
@@ -108,7 +108,7 @@ Namespace DialogObjects
                         ' drawn. On a 2000-unit side this gives 11 major and 190 minor lines.
                         If drawType = 0 Or (drawType = 1 And i Mod 200 > 0) Then
                             'グリッド作成
-                            newShape = CType(page.Shapes.Add(SdoShapeTypes.Line, sdoZOrder, -1), SdoLineShape)
+                            newShape = CType(page.Shapes.Add(SdoShapeTypes.線分, sdoZOrder, -1), SdoLineShape)
                             With newShape
                                 .LayerKey = CInt(ReservedLayerKeys.Grid)
                                 .Closed = False

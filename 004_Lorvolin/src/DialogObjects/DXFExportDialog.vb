@@ -470,12 +470,12 @@ Partial Friend Class DXFExportDialog
         Continue For
       End If
 
-      If sh.ShapeType = SdoShapeTypes.CustomCircle Then Continue For
+      If sh.ShapeType = SdoShapeTypes.円 Then Continue For
       Dim shape As SdoShape = shapes.Add(sh.ShapeType, -1, -1)
       shape.Import(sh)
 
       shape.Pin = New SdoPoint(shape.Pin.X + offset.X, shape.Pin.Y + offset.Y)
-      If shape.ShapeType = SdoShapeTypes.Text Then
+      If shape.ShapeType = SdoShapeTypes.テキスト Then
         Dim sdoText As SdoTextShape = TryCast(shape, SdoTextShape)
         If Not sdoText.Tag Is Nothing AndAlso TypeOf sdoText.Tag Is Comment Then
           Dim ownerComment As Comment = DirectCast(sdoText.Tag, Comment)
@@ -495,7 +495,7 @@ Partial Friend Class DXFExportDialog
     ' Text is reordered only after all shapes are copied, so the ordering applies against the full
     ' set.
     For Each shape As SdoShape In list
-      If shape.ShapeType = SdoShapeTypes.Text Then
+      If shape.ShapeType = SdoShapeTypes.テキスト Then
         shape.ZOrder(0)
       End If
     Next
@@ -579,7 +579,7 @@ Partial Friend Class DXFExportDialog
               Do
                 removed = False
                 For Each sh As SdoShape In page.Shapes
-                  If sh.ShapeType = SdoShapeTypes.Image Then
+                  If sh.ShapeType = SdoShapeTypes.イメージ Then
                     Dim imageShape As SdoImageShape = DirectCast(sh, SdoImageShape)
                     If imageShape.Image.Tag IsNot Nothing Then
                       Dim offsetX As Double = sh.Pin.X
@@ -704,7 +704,7 @@ Partial Friend Class DXFExportDialog
               Do
                 removed = False
                 For Each sh As SdoShape In page.Shapes
-                  If sh.ShapeType = SdoShapeTypes.Image Then
+                  If sh.ShapeType = SdoShapeTypes.イメージ Then
                     Dim imageShape As SdoImageShape = DirectCast(sh, SdoImageShape)
                     Dim offsetX As Double = sh.Pin.X
                     Dim offsetY As Double = sh.Pin.Y
@@ -740,12 +740,12 @@ Partial Friend Class DXFExportDialog
                       For Each unitShape As SdoShape In unitPage.Shapes
                         If imageShape.Angle <> 0 Then
                           Select Case unitShape.ShapeType
-                            Case SdoShapeTypes.Arc
+                            Case SdoShapeTypes.円弧
                               Dim arc As SdoArcShape = DirectCast(unitShape, SdoArcShape)
                               arc.Center = SdoTools.GetRotationPoint(arc.Center, rotationCenter, radian)
                               arc.StartAngle += radian
                               arc.EndAngle += radian
-                            Case SdoShapeTypes.Circle
+                            Case SdoShapeTypes.円
                               unitShape.Center = SdoTools.GetRotationPoint(unitShape.Center, rotationCenter, radian)
                             Case Else
                               For i As Integer = 0 To unitShape.Vertexes.Count - 1
@@ -794,12 +794,12 @@ Partial Friend Class DXFExportDialog
                             For Each importedShape As SdoShape In importedShapes
                               If imageShape.Angle <> 0 Then
                                 Select Case importedShape.ShapeType
-                                  Case SdoShapeTypes.Arc
+                                  Case SdoShapeTypes.円弧
                                     Dim arc As SdoArcShape = DirectCast(importedShape, SdoArcShape)
                                     arc.Center = SdoTools.GetRotationPoint(arc.Center, pin, radian)
                                     arc.StartAngle += radian
                                     arc.EndAngle += radian
-                                  Case SdoShapeTypes.Circle
+                                  Case SdoShapeTypes.円
                                     importedShape.Center = SdoTools.GetRotationPoint(importedShape.Center, pin, radian)
                                   Case Else
                                     For i As Integer = 0 To importedShape.Vertexes.Count - 1
@@ -906,7 +906,7 @@ Partial Friend Class DXFExportDialog
           Do
             removed = False
             For Each sh As SdoShape In page.Shapes
-              If sh.ShapeType = SdoShapeTypes.Image Then
+              If sh.ShapeType = SdoShapeTypes.イメージ Then
                 Dim imageShape As SdoImageShape = DirectCast(sh, SdoImageShape)
                 If imageShape.Image.Tag IsNot Nothing Then
                   Dim offsetX As Double = sh.Pin.X
@@ -952,7 +952,7 @@ Partial Friend Class DXFExportDialog
               sh.ChangeScale(New SdoPoint(0, 0), rate, rate)
               sh.Refresh()
             End If
-            If sh.ShapeType = SdoShapeTypes.Text Then
+            If sh.ShapeType = SdoShapeTypes.テキスト Then
               Dim textShape As SdoTextShape = DirectCast(sh, SdoTextShape)
               ' This runs after scaling and applies to every text shape, including child shapes.
               ' Example: a height of 10 becomes 6.

@@ -53,7 +53,7 @@ Namespace DialogObjects
                 Dim lastGridShape As TubingSystem = Nothing
 
                 For j = 0 To 1
-                    gridLineShape = page.Shapes.Add(SdoShapeTypes.Line, showLayerKey, -1)
+                    gridLineShape = page.Shapes.Add(SdoShapeTypes.線分, showLayerKey, -1)
                     If j = 0 And lastGridShape IsNot Nothing Then lastGridShape.LastGridShape = gridLineShape
                     With gridLineShape
                         .LayerKey = ReservedLayerKeys.Grid
@@ -100,7 +100,7 @@ Namespace DialogObjects
                     ' The far edge is included, so 2000 units gives 11 lines per direction.
                     Do While p <= pagePoint
                         If i = 0 Or (i = 1 And p Mod 200 > 0) Then
-                            gridLineShape = page.Shapes.Add(SdoShapeTypes.Line, showLayerKey, -1)
+                            gridLineShape = page.Shapes.Add(SdoShapeTypes.線分, showLayerKey, -1)
                             With gridLineShape
                                 .LayerKey = ReservedLayerKeys.Grid
                                 .Closed = False
@@ -217,7 +217,7 @@ Namespace DialogObjects
             Dim moveOffset As New SdoPoint
             For Each shape As SdoShape In e.ShapeList
                 Select Case shape.ShapeType
-                    Case SdoShapeTypes.Body
+                    Case SdoShapeTypes.イメージ
                         ' Body shapes tagged with ShapeTagItem are skipped here and snapped one by
                         ' one below.
                         If shape.Tag IsNot Nothing AndAlso TypeOf shape.Tag Is ShapeTagItem Then
@@ -235,12 +235,12 @@ Namespace DialogObjects
                                 Exit For
                         End Select
 
-                    Case SdoShapeTypes.Group
+                    Case SdoShapeTypes.グループ
                         '親機詳細図を含んだグループの場合
                         If shape.ChildShapeKeys.Count <= 0 Then Continue For
                         For i = 0 To shape.ChildShapeKeys.Count - 1
                             Dim childShape As SdoShape = _sdoActivePage.Shapes(shape.ChildShapeKeys.Item(i))
-                            If childShape.ShapeType = SdoShapeTypes.Body Then
+                            If childShape.ShapeType = SdoShapeTypes.イメージ Then
                                 'グループの子シェイプが親機詳細図の場合
                                 Dim oyakiTypeKey As ObjectTypeKeys = GetObjectType(childShape.Tag)
                                 Select Case oyakiTypeKey
@@ -264,7 +264,7 @@ Namespace DialogObjects
                     shape.Refresh()
                 Else
                     Select Case shape.ShapeType
-                        Case SdoShapeTypes.Line, SdoShapeTypes.PolyLine, SdoShapeTypes.Polygon
+                        Case SdoShapeTypes.線分, SdoShapeTypes.ポリライン, SdoShapeTypes.直角ポリライン
                             ' Snaps the first vertex to the nearest multiple of 10 and shifts the
                             ' whole shape by the same amount, so its form is kept. For example, X
                             ' 23 gives (23 + 5) \ 10 * 10 = 20, so Pin.X drops by 3.
@@ -272,7 +272,7 @@ Namespace DialogObjects
                             shape.Pin = New SdoPoint(shape.Pin.X - vertOrg.X, shape.Pin.Y - vertOrg.Y)
                             shape.Refresh()
 
-                        Case SdoShapeTypes.Body
+                        Case SdoShapeTypes.イメージ
                             If Not TypeOf shape.Tag Is ShapeTagItem Then
                                 Dim familyKey As ObjectTypeKeys = GetObjectType(shape.Tag)
                                 If familyKey = ObjectTypeKeys.ヒートポンプ室外機 Or familyKey = ObjectTypeKeys.ヒートポンプ室内機 Or familyKey = ObjectTypeKeys.氷蓄熱システム Then

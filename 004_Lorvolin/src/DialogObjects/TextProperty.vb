@@ -426,7 +426,7 @@ Partial Friend Class TextProperty
         ' category. Only the text stays per shape.
         If drawingInformationCommentShapeExist Then
             For Each shape As SdoShape In _root.ActiveDocument.ActiveSystem.SdoPage.Shapes
-                If (shape.ShapeType = SdoShapeTypes.UserTextShape) AndAlso _
+                If (shape.ShapeType = SdoShapeTypes.テキスト) AndAlso _
                    (shape.LayerKey = ReservedLayerKeys.InfoOutdoorUnit) Then
 
                     Dim textShape As SdoTextShape = DirectCast(shape, SdoTextShape)
@@ -465,7 +465,7 @@ Partial Friend Class TextProperty
 
         If reviseCommentShapeExist Then
             For Each shape As SdoShape In _root.ActiveDocument.ActiveSystem.SdoPage.Shapes
-                If (shape.ShapeType = SdoShapeTypes.UserTextShape) AndAlso _
+                If (shape.ShapeType = SdoShapeTypes.テキスト) AndAlso _
                    (shape.LayerKey = ReservedLayerKeys.CommentRevised) Then
 
                     Dim textShape As SdoTextShape = DirectCast(shape, SdoTextShape)

@@ -70,7 +70,7 @@ Namespace DialogObjects
             If SpgDrawingConfig.PageCenterColor <> System.Drawing.Color.Empty Then
                 'ページ中央セント線を描画する
                 For i As Integer = 0 To 1
-                    line = page.Shapes.Add(SdoShapeTypes.Line, primaryKey, -1) '[Add]メソッドで図形を追加する。
+                    line = page.Shapes.Add(SdoShapeTypes.線分, primaryKey, -1) '[Add]メソッドで図形を追加する。
                     If (i = 0 And Not tubingSys Is Nothing) Then
                         tubingSys.LastGridShape = line
                     End If
@@ -106,7 +106,7 @@ Namespace DialogObjects
                         ' Minor positions that fall on a multiple of 200 are skipped so no line is
                         ' drawn over a major line.
                         If (j = 0 Or (j = 1 And (width2 Mod 200.0#) > 0.0#)) Then
-                            line = page.Shapes.Add(SdoShapeTypes.Line, primaryKey, -1) '[Add]メソッドで図形を追加する。
+                            line = page.Shapes.Add(SdoShapeTypes.線分, primaryKey, -1) '[Add]メソッドで図形を追加する。
                             With line
                                 .LayerKey = 255
                                 .Closed = False

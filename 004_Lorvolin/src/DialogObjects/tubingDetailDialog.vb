@@ -550,7 +550,7 @@ Partial Friend Class tubingDetailDialog
         With page.Shapes
             For Each sp As SdoShape In _ts.SdoPage.Shapes
                 Dim jointFlg As Boolean = False
-                If sp.ShapeType = SdoShapeTypes.Text Then
+                If sp.ShapeType = SdoShapeTypes.テキスト Then
                     '分岐関連の文字には関しては、コピーする
                     Select Case sp.LayerKey
                         ' Text shapes are copied only from these layers. All other text on the

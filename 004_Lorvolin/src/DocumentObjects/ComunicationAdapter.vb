@@ -51,7 +51,7 @@ Namespace DocumentObjects
                 If _shape Is Nothing Then
                     ' The shape goes on this adapter's own tubing system page, so TubingSystem
                     ' must be set before importing with shapeImport True.
-                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(Belnedex.DrawingObjects.SdoShapeTypes.image, -1, -1), Belnedex.DrawingObjects.SdoImageShape)
+                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(Belnedex.DrawingObjects.SdoShapeTypes.イメージ, -1, -1), Belnedex.DrawingObjects.SdoImageShape)
                 End If
                 _shape.Import(item.Shape)
                 _shape.Refresh()

@@ -314,7 +314,7 @@ Namespace DocumentObjects
                 For Each xelItem As XmlElement In shapeItems.ChildNodes
                     ' AppendXml writes group shapes too, but they are skipped here and not
                     ' re-created.
-                    If ToInt(XmlTools.GetAttributeValue(xelItem, "ShapeType")) = SdoShapeTypes.Group Then
+                    If ToInt(XmlTools.GetAttributeValue(xelItem, "ShapeType")) = SdoShapeTypes.グループ Then
                         'グループでここに来る場合ベクターファイル関連 他はSdoIOを信頼
                     Else
                         Dim shape As SdoShape = Page.Shapes.Add(xelItem, XmlTools.SdoReadXmlIOArgs)

@@ -67,7 +67,7 @@ Namespace DocumentObjects
                 '配管－Shape作成
                 If _shape Is Nothing = True Then
                     '最後に追加
-                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.sdoImage, _
+                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.イメージ, _
                                                                     -1, -1), SdoImageShape)
                 End If
                 '上段配管をインポート

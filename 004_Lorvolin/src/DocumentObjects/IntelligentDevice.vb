@@ -80,7 +80,7 @@ Namespace DocumentObjects
                 If _shape Is Nothing Then
                     ' TubingSystem must already be set, because a missing shape is added to that
                     ' system's page.
-                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.圧縮ImageShape), SdoImageShape)
+                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.イメージ), SdoImageShape)
                 End If
                 _shape.Import(item.Shape)
                 _shape.Refresh()
@@ -234,7 +234,7 @@ Namespace DocumentObjects
 
             If shapeImport Then
                 If _shape Is Nothing Then
-                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.圧縮ImageShape), SdoImageShape)
+                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.イメージ), SdoImageShape)
                 End If
                 _shape.Import(item.Shape)
                 _shape.Refresh()
@@ -485,7 +485,7 @@ Namespace DocumentObjects
             _direction = ConvertValue.ToInt(XmlTools.GetValue(parent, "Direction"))
 
             If parent.Item("Shape") IsNot Nothing Then
-                _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape")), SdoPolylineShape)
+                _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoPolylineShape)
             End If
             _shape.Tag = Me
             ' Every loaded link is set up as a 操作配線 polyline through the main window's SdoWrapper,

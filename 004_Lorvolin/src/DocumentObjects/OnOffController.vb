@@ -29,7 +29,7 @@ Namespace DocumentObjects
                 If _shape Is Nothing Then
                     ' An empty image shape is created on this controller's tubing-system page, so
                     ' TubingSystem must be set first; Import then fills it from the source.
-                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.Image, -1, -1), SdoImageShape)
+                    _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.イメージ, -1, -1), SdoImageShape)
                 End If
                 _shape.Import(item.Shape)
                 _shape.Refresh()

@@ -317,7 +317,7 @@ Namespace DocumentObjects
             If parent("Shape") IsNot Nothing Then
                 If _ownerCollection.TubingSystem.DrawingMode = TubingSystem.DrawingModeKeys.PPG Then
                     '計算書作成用はこちら
-                    _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape")), SdoImageShape)
+                    _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
                     ' The tag is set before the image is replaced and the shape is resized.
                     _shape.Tag = Me
 
@@ -330,7 +330,7 @@ Namespace DocumentObjects
 
                 ElseIf _floor IsNot Nothing Then
                     '機器図面作成用はこちら
-                    _shape = CType(_floor.Page.Shapes.Add(parent("Shape")), SdoImageShape)
+                    _shape = CType(_floor.Page.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
                     ' Floor drawings take the master's CAD image for the shape's layer instead of
                     ' the stored image.
                     _shape.Image = GetImageFromDxfFile(_master.CadImageName, _shape.Layer)

@@ -245,7 +245,7 @@ Namespace DocumentObjects
         If _shape Is Nothing Then
           ' When no shape exists yet, TubingSystem must be set beforehand, because the new shape
           ' is added to its page.
-          _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.Image, -1, -1), SdoImageShape)
+          _shape = CType(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.イメージ, -1, -1), SdoImageShape)
         End If
         _shape.Import(item.Shape)
         _shape.Refresh()
@@ -588,11 +588,11 @@ Namespace DocumentObjects
                      ReservedLayerKeys.DrawingSchematicBalanceTube,
                      ReservedLayerKeys.DrawingCaptureBalanceTube
                   Select Case newShape.ShapeType
-                    Case SdoShapeTypes.Polyline
+                    Case SdoShapeTypes.ポリライン
                       CType(newShape, SdoPolylineShape).LineColor = Color.Black
-                    Case SdoShapeTypes.Line
+                    Case SdoShapeTypes.線分
                       CType(newShape, SdoLineShape).LineColor = Color.Black
-                    Case SdoShapeTypes.RightAnglePolyline
+                    Case SdoShapeTypes.直角ポリライン
                       CType(newShape, SdoRightAnglePolylineShape).LineColor = Color.Black
                   End Select
                 Case ReservedLayerKeys.ControlWiring
@@ -601,7 +601,7 @@ Namespace DocumentObjects
                   'ここが表題のテーブル
                 Case Else
                   Select Case newShape.ShapeType
-                    Case SdoShapeTypes.Text
+                    Case SdoShapeTypes.テキスト
                       CType(newShape, SdoTextShape).TextColor = Color.Black
                   End Select
               End Select
@@ -614,7 +614,7 @@ Namespace DocumentObjects
         ' Text shapes get ZOrder(0) only after every copy has been added, so those additions
         ' cannot change their order afterwards.
         For Each shape As SdoShape In slist
-          If shape.ShapeType = SdoShapeTypes.Text Then
+          If shape.ShapeType = SdoShapeTypes.テキスト Then
             shape.ZOrder(0)
           End If
         Next

@@ -347,7 +347,7 @@ Namespace DocumentObjects
                 If _shape Is Nothing Then
                     ' A new shape matches the kind of the source shape. item.Shape must be set
                     ' whenever shapeImport is True.
-                    If item.Shape.ShapeType = SdoShapeTypes.dbRightAnglePolyLine Then
+                    If item.Shape.ShapeType = SdoShapeTypes.直角ポリライン Then
                         _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.AddRightAnglePolylineShape(-1)
                     Else
                         _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.AddPolyline(-1)

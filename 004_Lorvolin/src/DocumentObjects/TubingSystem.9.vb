@@ -375,7 +375,7 @@ Namespace DocumentObjects
             RefreshHeightAboveFloor()
             TubeJudgement()
 
-            Drawing.RefreshInformationLayer(SdoWrapperActionModeKeys.Normal)
+            Drawing.RefreshInformationLayer(PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal)
             If Not _sdoPage Is Nothing Then
                 ' Only runs when a page exists, so a system with no page still opens.
                 _root.MainWindow.SdoWrapper.CollectShapeOrder(_sdoPage.Shapes)
@@ -409,7 +409,7 @@ Namespace DocumentObjects
 
 
             If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
-                Drawing.RefreshInformationLayer(SdoWrapperActionModeKeys.Normal)
+                Drawing.RefreshInformationLayer(PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal)
                 If _tubes IsNot Nothing Then
                     For Each tube As Tube In _tubes
                         '読み出しに失敗した物を復旧する

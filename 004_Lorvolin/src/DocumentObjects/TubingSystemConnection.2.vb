@@ -256,7 +256,7 @@ Namespace DocumentObjects
 
                     For Each unit As OutdoorUnit In _tubingSystem.OutdoorUnits
                         ' 室外機のファンクションポイントと重なる管を検索する
-                        Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, unit.Shape.Pin, reservedLayerKey, SdoShapeTypes.Polyline, Nothing)
+                        Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, unit.Shape.Pin, reservedLayerKey, SdoShapeTypes.直角ポリライン, Nothing)
 
                         If Not tubeShape Is Nothing AndAlso TypeOf tubeShape.Tag Is Tube Then
                             Dim t As Tube = CType(tubeShape.Tag, Tube)
@@ -271,7 +271,7 @@ Namespace DocumentObjects
                                 tpt = tubeShape.Vertexes.Item(tubeShape.Vertexes.Count - 1)
                             End If
                             '管に接する室内機の検索
-                            Dim indoorShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, tpt, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.PlacedBlock, Nothing)
+                            Dim indoorShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, tpt, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                             If Not indoorShape Is Nothing AndAlso TypeOf indoorShape.Tag Is IndoorUnit Then
                                 Dim indoor As IndoorUnit = CType(indoorShape.Tag, IndoorUnit)
                                 If indoor.InItems.Contains(t) = False Then
@@ -300,7 +300,7 @@ Namespace DocumentObjects
                         Dim brn As Branch = Nothing
                         For Each fp As SdoFunctionPoint In indoor.Shape.FunctionPoints
                             '管の検索
-                            Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, fp.Location, reservedLayerKey, SdoShapeTypes.Polyline, Nothing)
+                            Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, fp.Location, reservedLayerKey, SdoShapeTypes.直角ポリライン, Nothing)
                             If Not tubeShape Is Nothing AndAlso TypeOf tubeShape.Tag Is Tube Then
                                 Dim tb As Tube = CType(tubeShape.Tag, Tube)
                                 tb.OutItems.Add(indoor)       '配管の下流に室内機
@@ -421,7 +421,7 @@ Namespace DocumentObjects
 
                                 '最後の配管に室外機(もしくは、複数の室外機)が接続している場合
                                 For Each unit As OutdoorUnit In _tubingSystem.OutdoorUnits
-                                    Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, unit.Shape.Pin, reservedLayerKey, SdoShapeTypes.Polyline, Nothing)
+                                    Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, unit.Shape.Pin, reservedLayerKey, SdoShapeTypes.直角ポリライン, Nothing)
                                     If Not tubeShape Is Nothing AndAlso TypeOf tubeShape.Tag Is Tube Then
                                         Dim t As Tube = CType(tubeShape.Tag, Tube)
                                         t.IsConnectOutdoorUnit = True
@@ -469,7 +469,7 @@ Namespace DocumentObjects
                                                     tmpTube = t
                                                     tmpBranch.InItems.Add(t)
                                                     t.OutItems.Add(tmpBranch)
-                                                    Dim nextBranchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, tPoint, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.PlacedBlock, Nothing)
+                                                    Dim nextBranchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, tPoint, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                     If Not nextBranchShape Is Nothing AndAlso Not nextBranchShape.Tag Is Nothing AndAlso TypeOf nextBranchShape.Tag Is Branch Then
                                                         tmpBranch = CType(nextBranchShape.Tag, Branch)
                                                         tmpBranch.OutItems.Add(t)
@@ -509,7 +509,7 @@ Namespace DocumentObjects
                 ' an open end.
                 For Each unit As OutdoorUnit In _tubingSystem.OutdoorUnits
                     ' 室外機のファンクションポイントと重なる管を検索する
-                    Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, unit.Shape.Pin, reservedLayerKey, SdoShapeTypes.Polyline, Nothing)
+                    Dim tubeShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, unit.Shape.Pin, reservedLayerKey, SdoShapeTypes.直角ポリライン, Nothing)
                     If Not tubeShape Is Nothing AndAlso TypeOf tubeShape.Tag Is Tube Then
                         Dim t As Tube = CType(tubeShape.Tag, Tube)
                         unit.OutItems.Add(t)
@@ -551,7 +551,7 @@ Namespace DocumentObjects
 
                             Dim c As PpgGlobalModule.SdoPointAndCount = sdoPointAndCountArray.Item(i)
                             If c.Count = 2 Then
-                                Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.PlacedBlock, Nothing)
+                                Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                 If Not branchShape Is Nothing Then
                                     If TypeOf branchShape.Tag Is Branch Then
                                         Dim brn As Branch = CType(branchShape.Tag, Branch)
@@ -603,7 +603,7 @@ Namespace DocumentObjects
                                             If directIndoorFT Then
 
                                                 '室内機を接続
-                                                Dim indoor As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.PlacedBlock, Nothing)
+                                                Dim indoor As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                                 If Not indoor Is Nothing Then
                                                     If TypeOf indoor.Tag Is IndoorUnit Then
                                                         Dim unit As IndoorUnit = CType(indoor.Tag, IndoorUnit)
@@ -622,7 +622,7 @@ Namespace DocumentObjects
                                     End If
                                 End If
                             ElseIf c.Count = 1 Then
-                                Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                 If Not accessoriesShape Is Nothing AndAlso TypeOf accessoriesShape.Tag Is Reducer Then
                                     Dim red As Reducer = CType(accessoriesShape.Tag, Reducer)
                                     For Each obj As Object In c.Tags
@@ -688,7 +688,7 @@ Namespace DocumentObjects
 
                             Dim c As PpgGlobalModule.SdoPointAndCount = sdoPointAndCountArray.Item(i)
                             If c.Count = 1 Then
-                                Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                 If Not accessoriesShape Is Nothing AndAlso TypeOf accessoriesShape.Tag Is Reducer Then
                                     Dim red As Reducer = CType(accessoriesShape.Tag, Reducer)
                                     For Each obj As Object In c.Tags
@@ -734,7 +734,7 @@ Namespace DocumentObjects
                 '室外機のレデューサー接続を設定する
                 If _tubingSystem.OutdoorUnitDivision.AutoCreationReducer Then
                     For Each shape As Reducer In _tubingSystem.Reducers
-                        Dim tbS As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, shape.Shape.Pin, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Polyline, Nothing)
+                        Dim tbS As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, shape.Shape.Pin, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.直角ポリライン, Nothing)
                         ' 管にレデューサがある場合を指定する
                         If Not tbS Is Nothing AndAlso TypeOf tbS.Tag Is Tube Then
                             Dim tmpTube As Tube = CType(tbS.Tag, Tube)
@@ -776,7 +776,7 @@ Namespace DocumentObjects
                             Else
                                 p2 = ts.Vertexes.Item(0)
                             End If
-                            Dim u As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.PlacedBlock, Nothing)
+                            Dim u As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                             ' A tube from an outdoor unit into a triple branch becomes MainTube in
                             ' 国内 mode. The unit's outputs are replaced by this tube alone when it
                             ' is not already among them.
@@ -807,7 +807,7 @@ Namespace DocumentObjects
                                 Else
                                     p2 = ts.Vertexes.Item(0)
                                 End If
-                                Dim u As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.PlacedBlock, Nothing)
+                                Dim u As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                 ' An indoor unit fed from a triple branch outlet loses any other
                                 ' inputs; only this tube remains upstream of it.
                                 If Not u Is Nothing AndAlso TypeOf u.Tag Is IndoorUnit Then
@@ -863,7 +863,7 @@ Namespace DocumentObjects
                                                 ' valve or safety shutoff valve kit at the far end
                                                 ' of a header joint input.
                                                 Case 10038, 15027
-                                                    Dim sol As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                    Dim sol As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                     If Not sol Is Nothing Then
                                                         If TypeOf sol.Tag Is SolenoidValve Then
                                                             Dim solv As SolenoidValve = CType(sol.Tag, SolenoidValve)
@@ -916,7 +916,7 @@ Namespace DocumentObjects
                                     End Select
 
                                     ' ヘッダージョイントの先にレデューサーがある場合
-                                    Dim redShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                    Dim redShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                     If Not redShape Is Nothing AndAlso TypeOf redShape.Tag Is Reducer Then
                                         Dim red As Reducer = CType(redShape.Tag, Reducer)
                                         red.OutItems.Add(t)
@@ -1072,7 +1072,7 @@ Namespace DocumentObjects
                                                 ' In 海外版 mode, a reducer at the far end is crossed,
                                                 ' and at most one more reducer after it, as for
                                                 ' header joints.
-                                                Dim foradea As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                Dim foradea As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                 If Not foradea Is Nothing AndAlso TypeOf foradea.Tag Is Reducer Then
                                                     Dim solv As Reducer = CType(foradea.Tag, Reducer)
                                                     solv.OutItems.Add(tubeWork)
@@ -1194,7 +1194,7 @@ Namespace DocumentObjects
                         For Each indoor As IndoorUnit In _tubingSystem.IndoorUnits
                             ' The tube must start or end on the indoor pin. A tube that only
                             ' passes through the pin is ignored.
-                            Dim indoorShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, indoor.Shape.Pin, reservedLayerKey, SdoShapeTypes.Polyline, Nothing)
+                            Dim indoorShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, indoor.Shape.Pin, reservedLayerKey, SdoShapeTypes.直角ポリライン, Nothing)
                             ' A shape with fewer than two vertexes has no far end and is skipped.
                             If Not indoorShape Is Nothing AndAlso indoorShape.Vertexes.Count >= 2 Then
                                 Dim t As Tube = Nothing
@@ -1212,7 +1212,7 @@ Namespace DocumentObjects
                                         End If
                                         'アクセサリー処理
 
-                                        Dim foradea As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                        Dim foradea As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                         If Not foradea Is Nothing Then
                                             If TypeOf foradea.Tag Is SolenoidValve Then
                                                 Dim solv As SolenoidValve = CType(foradea.Tag, SolenoidValve)
@@ -1230,7 +1230,7 @@ Namespace DocumentObjects
                                                     Else
                                                         p3 = p4.Vertexes.Item(0)
                                                     End If
-                                                    Dim foradeaRed As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                    Dim foradeaRed As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                     If Not foradeaRed Is Nothing AndAlso TypeOf foradeaRed.Tag Is Reducer Then
                                                         Dim redc As Reducer = CType(foradeaRed.Tag, Reducer)
 
@@ -1338,7 +1338,7 @@ Namespace DocumentObjects
                                                             p3 = p4.Vertexes.Item(0)
                                                         End If
 
-                                                        Dim foradeaRed As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                        Dim foradeaRed As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                         If Not foradeaRed Is Nothing AndAlso TypeOf foradeaRed.Tag Is Reducer Then
                                                             Dim redc As Reducer = CType(foradeaRed.Tag, Reducer)
 
@@ -1491,7 +1491,7 @@ Namespace DocumentObjects
 
                                         '複合電磁弁に繋がる配管の時は、複合電磁弁を越えた配管まで進める
                                         If tempTubeListInit.Contains(t) Then
-                                            Dim tempSolenoidValveShapeSdo As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                            Dim tempSolenoidValveShapeSdo As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                             Dim tempSolenoidValveShapeFunctionSdoPoint As SdoPoint
 
                                             Dim tempSolenoidValveShapeFunctionPointNo As Integer = 0
@@ -1558,7 +1558,7 @@ Namespace DocumentObjects
                                     If c.Count = 2 Then
 
                                         ' 分岐管を探す
-                                        Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.PlacedBlock, Nothing)
+                                        Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                         If Not branchShape Is Nothing AndAlso TypeOf branchShape.Tag Is Branch Then
                                             ' 分岐管が見つかった
                                             Dim brn As Branch = CType(branchShape.Tag, Branch)
@@ -1594,7 +1594,7 @@ Namespace DocumentObjects
                                                 ' one reducer followed by one more reducer, valve or
                                                 ' kit. The last tube reached becomes the new open
                                                 ' end.
-                                                Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                 If Not accessoriesShape Is Nothing AndAlso Not accessoriesShape.Tag Is Nothing Then
 
                                                     ' 電磁弁がアクセサリとして繋がる
@@ -1620,7 +1620,7 @@ Namespace DocumentObjects
                                                             End If
 
                                                             ' 電磁弁の先のレデューサー
-                                                            Dim redShape1 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                            Dim redShape1 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                             If Not redShape1 Is Nothing AndAlso PpgGlobalModule.GetObjectType(redShape1.Tag) = PpgGlobalModule.ObjectTypeKeys.レデューサー Then
                                                                 Dim red1 As Reducer = CType(redShape1.Tag, Reducer)
                                                                 next_Tube.InItems.Add(red1)
@@ -1635,7 +1635,7 @@ Namespace DocumentObjects
                                                                     Else
                                                                         newPoint = next_Tube3.Vertexes.Item(0)
                                                                     End If
-                                                                    Dim redShape2 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                                    Dim redShape2 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                                     If Not redShape2 Is Nothing AndAlso PpgGlobalModule.GetObjectType(redShape2.Tag) = PpgGlobalModule.ObjectTypeKeys.レデューサー Then
                                                                         Dim red2 As Reducer = CType(redShape2.Tag, Reducer)
                                                                         next_Tube.InItems.Add(red2)
@@ -1678,7 +1678,7 @@ Namespace DocumentObjects
                                                             End If
 
                                                             ' 安全遮断弁の先のレデューサー
-                                                            Dim redShape1 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                            Dim redShape1 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                             If Not redShape1 Is Nothing AndAlso PpgGlobalModule.GetObjectType(redShape1.Tag) = PpgGlobalModule.ObjectTypeKeys.レデューサー Then
                                                                 Dim red1 As Reducer = CType(redShape1.Tag, Reducer)
                                                                 next_Tube.InItems.Add(red1)
@@ -1693,7 +1693,7 @@ Namespace DocumentObjects
                                                                     Else
                                                                         newPoint = next_Tube3.Vertexes.Item(0)
                                                                     End If
-                                                                    Dim redShape2 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                                    Dim redShape2 As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                                     If Not redShape2 Is Nothing AndAlso PpgGlobalModule.GetObjectType(redShape2.Tag) = PpgGlobalModule.ObjectTypeKeys.レデューサー Then
                                                                         Dim red2 As Reducer = CType(redShape2.Tag, Reducer)
                                                                         next_Tube.InItems.Add(red2)
@@ -1741,7 +1741,7 @@ Namespace DocumentObjects
                                                             End If
 
                                                             ' レデューサーの先のアクセサリー
-                                                            Dim nextAccessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                            Dim nextAccessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                             If Not nextAccessoriesShape Is Nothing Then
                                                                 Dim connectShape As SdoShape = Nothing
                                                                 Select Case PpgGlobalModule.GetObjectType(nextAccessoriesShape.Tag)
@@ -1790,7 +1790,7 @@ Namespace DocumentObjects
 
                                                 '複合電磁弁に繋がる配管の時
                                                 If tempTubeListInit.Contains(next_Tube) Then
-                                                    Dim csvShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.PlacedBlock, Nothing)
+                                                    Dim csvShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, newPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
                                                     Dim csvFunctionPointNo As Integer = 0
                                                     Dim csvFunctionPoint As SdoPoint
                                                     If TypeOf csvShape.Tag Is CompoundSolenoidValve AndAlso csvShape.SearchFunctionPoint(newPoint, SdoFunctionPointTypes.ConnectPoint, False, False, csvFunctionPointNo, csvFunctionPoint) Then
@@ -1924,7 +1924,7 @@ Namespace DocumentObjects
                                     ElseIf TypeOf _tubingSystem.MainTube.InItems.Item(0) Is OutdoorUnit Then
                                         icePoint = If(CType(_tubingSystem.MainTube.InItems.Item(0), OutdoorUnit).Shape.Pin.Identical(_tubingSystem.MainTube.Shape.Vertexes.Item(0)), _tubingSystem.MainTube.Shape.Vertexes.Item(_tubingSystem.MainTube.Shape.Vertexes.Count - 1), _tubingSystem.MainTube.Shape.Vertexes.Item(0))
                                     End If
-                                    sdo = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, icePoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.PlacedBlock, Nothing)
+                                    sdo = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, icePoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                     If Not sdo Is Nothing AndAlso TypeOf sdo.Tag Is IceThermalStorageUnit Then
                                         Dim i As IceThermalStorageUnit = CType(sdo.Tag, IceThermalStorageUnit)
                                         Dim index As Integer
@@ -1983,7 +1983,7 @@ Namespace DocumentObjects
                                     iceUnit.InItems.Clear()
                                     iceUnit.OutItems.Clear()
                                     ' 氷蓄熱ユニットにファンクションポイントが存在するか調べる
-                                    Dim iceShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, iceUnit.Shape.Pin, reservedLayerKey, SdoShapeTypes.Polyline, Nothing)
+                                    Dim iceShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, iceUnit.Shape.Pin, reservedLayerKey, SdoShapeTypes.直角ポリライン, Nothing)
                                     ' 氷蓄熱ユニットに接する管が見つかる
                                     If Not iceShape Is Nothing AndAlso TypeOf iceShape.Tag Is Tube Then
                                         Dim t As Tube = CType(iceShape.Tag, Tube)
@@ -2011,7 +2011,7 @@ Namespace DocumentObjects
                                             Dim c As PpgGlobalModule.SdoPointAndCount = sdoPointAndCountArray.Item(i)
                                             If c.Count = 2 Then
                                                 ' 2つの管が重なるこの位置には分岐管があった
-                                                Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.PlacedBlock, Nothing)
+                                                Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, c.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                 If Not branchShape Is Nothing AndAlso TypeOf branchShape.Tag Is Branch Then
                                                     Dim brn As Branch = CType(branchShape.Tag, Branch)
                                                     ' Countが2なので、２つの配管は分岐管に入っている
@@ -2064,7 +2064,7 @@ Namespace DocumentObjects
                                     ' the ice tube. It also receives mainT when mainT ends on its
                                     ' pin. The tube at the pin that is not one of its inputs
                                     ' becomes its output.
-                                    Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, iceNextPoint, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.PlacedBlock, Nothing)
+                                    Dim branchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, iceNextPoint, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                     If Not branchShape Is Nothing Then
                                         If TypeOf branchShape.Tag Is Branch Then
                                             Dim brn As Branch = CType(branchShape.Tag, Branch)
@@ -2312,7 +2312,7 @@ Namespace DocumentObjects
                                             Dim branchList As New List(Of Branch)
 
                                             For Each keyValue As KeyValuePair(Of Tube, SdoPoint) In left_TargetTube
-                                                Dim left_TargetBranchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, keyValue.Value, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.PlacedBlock, Nothing)
+                                                Dim left_TargetBranchShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, keyValue.Value, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                 If Not left_TargetBranchShape Is Nothing AndAlso TypeOf left_TargetBranchShape.Tag Is Branch Then
                                                     Dim brn As Branch = CType(left_TargetBranchShape.Tag, Branch)
                                                     keyValue.Key.OutItems.Add(brn)

@@ -28,7 +28,7 @@ Namespace DocumentObjects
                 Dim br As Branch = Nothing
                 ' Only circles and text strings on the branch layer count, and only when the
                 ' shape's Tag is a Branch. Any other hit leaves every link unchanged.
-                Dim shape As SdoShape = _tubingSystem.Root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, pt, ReservedLayerKeys.Branch, SdoShapeTypes.IzCircle Or SdoShapeTypes.IzTextString, Nothing)
+                Dim shape As SdoShape = _tubingSystem.Root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, pt, ReservedLayerKeys.Branch, SdoShapeTypes.円 Or SdoShapeTypes.テキスト, Nothing)
                 If shape IsNot Nothing Then
                     If TypeOf shape.Tag Is Branch Then
                         br = DirectCast(shape.Tag, Branch)

@@ -311,7 +311,7 @@ Namespace DocumentObjects
                                         bottomTubeVertex = tube.Vertexes.Item(tube.Vertexes.Count - 1)
                                     End If
                                     If SetRiserToDownstream(shapeWrapper, riserTube, page, bottomTubeVertex) Then
-                                        Dim targetUnit As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, bottomTubeVertex, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                        Dim targetUnit As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, bottomTubeVertex, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                         If targetUnit IsNot Nothing AndAlso (TypeOf targetUnit.Tag Is IndoorUnit) Then
                                             Dim indoorUnit As IndoorUnit = DirectCast(targetUnit.Tag, IndoorUnit)
                                             ' The indoor side is guarded against a duplicate link;
@@ -518,7 +518,7 @@ Namespace DocumentObjects
                                                         If page Is Nothing Then
                                                             page = tube.Floor.Page
                                                         End If
-                                                        Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, bottomTubeVertex, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                        Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, bottomTubeVertex, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                         If branchShape IsNot Nothing Then
                                                             If branchShape.Tag IsNot Nothing Then
                                                                 If TypeOf branchShape.Tag Is Branch Then
@@ -613,7 +613,7 @@ Namespace DocumentObjects
                                             ' tag is skipped and stays in the list, so it is
                                             ' looked at again on every pass.
                                             If sdoPointAndCount.Count = 2 Then
-                                                Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, sdoPointAndCount.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, sdoPointAndCount.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                 If branchShape Is Nothing OrElse TypeOf branchShape.Tag IsNot Branch Then
                                                     Continue For
                                                 End If
@@ -652,7 +652,7 @@ Namespace DocumentObjects
                                                         ' With isQuad set, an indoor unit sitting at the new
                                                         ' end is linked directly to the tube.
                                                         If isQuad Then
-                                                            Dim targetUnit As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, riserBottomPoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                            Dim targetUnit As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, riserBottomPoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                                             If targetUnit IsNot Nothing AndAlso TypeOf targetUnit.Tag Is IndoorUnit Then
                                                                 Dim indoorUnit As IndoorUnit = DirectCast(targetUnit.Tag, IndoorUnit)
                                                                 indoorUnit.InItems.Add(tobj)
@@ -824,7 +824,7 @@ Namespace DocumentObjects
                                             riserPoint = tube1.Vertexes.Item(0)
                                         End If
                                         If SetRiserToUpstream(shapeWrapper, t, page, riserPoint) Then
-                                            Dim riserShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, riserPoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                            Dim riserShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, riserPoint, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                             If Not riserShape Is Nothing Then
                                                 If TypeOf riserShape.Tag Is OutdoorUnit Then
                                                     ' The main run is started from this tube only in 国内
@@ -858,7 +858,7 @@ Namespace DocumentObjects
                                                 riserPoint2 = tube1.Vertexes.Item(0)
                                             End If
                                             If SetRiserToDownstream(shapeWrapper, t, page, pointIn) Then
-                                                Dim indoorUnitShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, riserPoint2, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                Dim indoorUnitShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, riserPoint2, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                                 If Not indoorUnitShape Is Nothing Then
                                                     If TypeOf indoorUnitShape.Tag Is IndoorUnit Then
                                                         Dim indoorUnit As IndoorUnit = DirectCast(indoorUnitShape.Tag, IndoorUnit)
@@ -918,7 +918,7 @@ Namespace DocumentObjects
                                                             ' the header end from being recorded as well.
                                                             Select Case _tubingSystem.OutdoorUnitDivisionID
                                                                 Case 10038, 15027
-                                                                    Dim ShutoffShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(pageBase, riserPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                                    Dim ShutoffShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(pageBase, riserPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                                                     If Not (ShutoffShape Is Nothing) Then
                                                                         If TypeOf ShutoffShape.Tag Is SolenoidValve Then
                                                                             Dim shutoffTube As SolenoidValve = DirectCast(ShutoffShape.Tag, SolenoidValve)
@@ -1220,7 +1220,7 @@ Namespace DocumentObjects
                                                             riserPoint = tube1.Vertexes.Item(0)
                                                         End If
                                                         If SetRiserToUpstream(shapeWrapper, t, page3, riserPoint) Then
-                                                            Dim accessoryShape As SdoShape = shapeWrapper.SearchSdoShapeEx(page3, riserPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                            Dim accessoryShape As SdoShape = shapeWrapper.SearchSdoShapeEx(page3, riserPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                                             ' The reducer-only search in the final Else runs
                                                             ' only when an accessory shape is found here whose
                                                             ' tag is neither valve type. With no accessory shape
@@ -1467,7 +1467,7 @@ Namespace DocumentObjects
                                                             ' on a valve's 3-way points.
                                                             If SetRiserToUpstream(shapeWrapper, t, page3, riserPoint) Then
                                                                 If shutoffTubes.Contains(t) Then
-                                                                    Dim shut As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page3, riserPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                                    Dim shut As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page3, riserPoint, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                                                     Dim funcIndex As Integer = 0
                                                                     Dim shutoff As SdoPoint
                                                                     ' SearchFunctionPoint reports which input point of
@@ -1535,7 +1535,7 @@ Namespace DocumentObjects
                                                 For pointCount As Integer = 0 To p.Count - 1
                                                     Dim sdoPointAndCount As PpgGlobalModule.SdoPointAndCount = p.Item(pointCount)
                                                     If sdoPointAndCount.Count = 2 Then
-                                                        Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, sdoPointAndCount.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                        Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, sdoPointAndCount.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                         If branchShape Is Nothing OrElse TypeOf branchShape.Tag IsNot Branch Then
                                                             Continue For
                                                         End If
@@ -1565,7 +1565,7 @@ Namespace DocumentObjects
                                                                 ' passed and then one more reducer, solenoid valve
                                                                 ' or kit, chosen by GetObjectType. With no accessory
                                                                 ' shape the walk stops at the feed tube.
-                                                                Dim child As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, point2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                                Dim child As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, point2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                                                 If child IsNot Nothing AndAlso child.Tag IsNot Nothing Then
                                                                     If TypeOf child.Tag Is SolenoidValve Then
                                                                         Dim solenoidValve As SolenoidValve = DirectCast(child.Tag, SolenoidValve)
@@ -1725,7 +1725,7 @@ Namespace DocumentObjects
                                                                                     point2 = otube.Vertexes.Item(0)
                                                                                 End If
                                                                                 If SetRiserToUpstream(shapeWrapper, obj, page, point2) Then
-                                                                                    Dim accessory As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, point2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                                                    Dim accessory As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, point2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                                                                     If accessory IsNot Nothing Then
                                                                                         Dim nextTube As Belnedex.DrawingObjects.SdoShape = Nothing
                                                                                         Select Case PpgGlobalModule.GetObjectType(accessory.Tag)
@@ -1778,7 +1778,7 @@ Namespace DocumentObjects
                                                                 ' to the tube at its function point 0.
                                                                 If SetRiserToUpstream(shapeWrapper, obj, page, point2) Then
                                                                     If shutoffTubes.Contains(obj) Then
-                                                                        Dim shut As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, point2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                                        Dim shut As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, point2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                                                         Dim funcIndex As Integer = 0
                                                                         Dim shutoff As SdoPoint
                                                                         If TypeOf shut.Tag Is CompoundSolenoidValve AndAlso shut.SearchFunctionPoint(point2, SdoFunctionPointTypes.ConnectPoint, False, False, funcIndex, shutoff) = True Then
@@ -1965,7 +1965,7 @@ Namespace DocumentObjects
                                                 ' The storage unit is found by its shape at pointS
                                                 ' on the Unit layer. Any other tag there leaves the
                                                 ' storage unit unconnected for this rebuild.
-                                                Dim unitShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(pageS, pointS, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                Dim unitShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(pageS, pointS, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                                 If Not (unitShape Is Nothing) AndAlso TypeOf (unitShape.Tag) Is IceThermalStorageUnit Then
                                                     Dim itsu As IceThermalStorageUnit = DirectCast(unitShape.Tag, IceThermalStorageUnit)
                                                     Dim funcIndex As Integer = 0
@@ -2083,7 +2083,7 @@ Namespace DocumentObjects
                                                             ' in the outdoor-side merge, with the storage flags
                                                             ' instead of the outdoor ones.
                                                             If sdoPointAndCount.Count = 2 Then
-                                                                Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, sdoPointAndCount.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                                Dim branchShape As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page, sdoPointAndCount.Point, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                                 If branchShape Is Nothing OrElse TypeOf branchShape.Tag IsNot Branch Then
                                                                     Continue For
                                                                 End If
@@ -2129,7 +2129,7 @@ Namespace DocumentObjects
                                             ' merged, this is Nothing and no storage link to the
                                             ' main run is made.
                                             If topConnectedMainTube IsNot Nothing Then
-                                                Dim t As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(topConnectedMainTube.Floor.Page, riserBottomPoint, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                Dim t As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(topConnectedMainTube.Floor.Page, riserBottomPoint, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                 If Not t Is Nothing AndAlso TypeOf t.Tag Is Branch Then
                                                     Dim b As Branch = DirectCast(t.Tag, Branch)
                                                     ' A branch already fed from an outdoor unit is not
@@ -2427,7 +2427,7 @@ Namespace DocumentObjects
                                                             Dim p As SdoPoint = pair.Value
                                                             Dim page1 As SdoPage = pair.Key.Floor.Page
                                                             If SetRiserToDownstream(shapeWrapper, pair.Key, page1, p) Then
-                                                                Dim b As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page1, p, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.INTERTERMINAL, Nothing)
+                                                                Dim b As Belnedex.DrawingObjects.SdoShape = shapeWrapper.SearchSdoShapeEx(page1, p, PpgGlobalModule.ReservedLayerKeys.Branch, SdoShapeTypes.イメージ, Nothing)
                                                                 If Not b Is Nothing AndAlso TypeOf b.Tag Is Branch Then
                                                                     Dim br As Branch = DirectCast(b.Tag, Branch)
                                                                     pair.Key.OutItems.Add(br)

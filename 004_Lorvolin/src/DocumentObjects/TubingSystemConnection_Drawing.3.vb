@@ -154,7 +154,7 @@ Namespace DocumentObjects
                     Continue For
                 End If
 
-                Dim sdoShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.ActiveFloor.Page, DirectCast(ri.Shape, SdoShape).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line)
+                Dim sdoShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.ActiveFloor.Page, DirectCast(ri.Shape, SdoShape).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン)
 
                 If sdoShape IsNot Nothing Then
                     If sdoShape.Tag IsNot Nothing AndAlso
@@ -189,7 +189,7 @@ Namespace DocumentObjects
                 ' that riser's pin, the loop ends and returns False even though the links from
                 ' earlier passes are kept.
                 result = False
-                Dim accessoriesShape As SdoShape = sdoWrapper.SearchSdoShapeEx(page, nextPoint, ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                Dim accessoriesShape As SdoShape = sdoWrapper.SearchSdoShapeEx(page, nextPoint, ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                 If accessoriesShape IsNot Nothing Then
                     Dim accessoriesParent As SdoShape = accessoriesShape.TopMost
                     If accessoriesParent IsNot Nothing Then
@@ -328,7 +328,7 @@ Namespace DocumentObjects
                 loop_flg = False
                 result = False
                 ' ''connect Riser or up down
-                Dim accessoriesShape As SdoShape = sdoWrapper.SearchSdoShapeEx(page, nextPoint, ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                Dim accessoriesShape As SdoShape = sdoWrapper.SearchSdoShapeEx(page, nextPoint, ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                 If accessoriesShape IsNot Nothing Then
                     Dim accessoriesParent As SdoShape = accessoriesShape.TopMost
                     If accessoriesParent IsNot Nothing Then
@@ -367,7 +367,7 @@ Namespace DocumentObjects
                                             End If
                                             ' The unit search runs on the paired riser's floor,
                                             ' because the next tube belongs to that floor.
-                                            Dim targetShape As SdoShape = sdoWrapper.SearchSdoShapeEx(ri.Floor.Page, nextTube_pt, ReservedLayerKeys.Unit, SdoShapeTypes.Unit, Nothing)
+                                            Dim targetShape As SdoShape = sdoWrapper.SearchSdoShapeEx(ri.Floor.Page, nextTube_pt, ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                             If targetShape IsNot Nothing AndAlso
                                              TypeOf targetShape.Tag Is IndoorUnit Then
                                                 result = True
@@ -416,7 +416,7 @@ Namespace DocumentObjects
 
                                     ' For an UpDown, the next tube is on the same page, so page is
                                     ' neither searched elsewhere nor changed.
-                                    Dim targetShape As SdoShape = sdoWrapper.SearchSdoShapeEx(page, next_pt, ReservedLayerKeys.Unit, SdoShapeTypes.Unit, Nothing)
+                                    Dim targetShape As SdoShape = sdoWrapper.SearchSdoShapeEx(page, next_pt, ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                     If targetShape IsNot Nothing AndAlso
                                         TypeOf targetShape.Tag Is IndoorUnit Then
                                         result = True
@@ -462,7 +462,7 @@ Namespace DocumentObjects
 
             ' Vertex 0 is tried first. The last vertex is searched only when vertex 0 has no riser
             ' or UpDown, so the run is followed from one end only.
-            accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, tube.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+            accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, tube.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
             If accessoriesShape IsNot Nothing Then
                 accessoriesParent = accessoriesShape.TopMost
                 If accessoriesParent IsNot Nothing Then
@@ -472,7 +472,7 @@ Namespace DocumentObjects
                 End If
             End If
             If targetObject Is Nothing Then
-                accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, tube.Shape.Vertexes.Item(tube.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, tube.Shape.Vertexes.Item(tube.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                 If accessoriesShape IsNot Nothing Then
                     accessoriesParent = accessoriesShape.TopMost
                     If accessoriesParent IsNot Nothing Then
@@ -505,7 +505,7 @@ Namespace DocumentObjects
                                 Else
                                     nextTube_pt = nextRiser_shape.Vertexes.Item(0)
                                 End If
-                                accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, nextTube_pt, ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                                accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, nextTube_pt, ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                 If accessoriesShape IsNot Nothing Then
                                     accessoriesParent = accessoriesShape.TopMost
                                     If accessoriesParent IsNot Nothing Then
@@ -536,7 +536,7 @@ Namespace DocumentObjects
                                 Else
                                     nextTube_pt = nextUpDown_shape.Vertexes.Item(0)
                                 End If
-                                accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, nextTube_pt, ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                                accessoriesShape = sdoWrapper.SearchSdoShapeEx(tube.Floor.Page, nextTube_pt, ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                                 If accessoriesShape IsNot Nothing Then
                                     accessoriesParent = accessoriesShape.TopMost
                                     If accessoriesParent IsNot Nothing Then
@@ -566,13 +566,13 @@ Namespace DocumentObjects
             For Each tb As Tube In _tubingSystem.Tubes
                 If targetTb IsNot tb Then
                     If targetTb.Floor Is tb.Floor Then
-                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                         If accessoriesShape IsNot Nothing Then
                             If accessoriesShape.TopMost Is targetRi.Shape Then
                                 Return False
                             End If
                         End If
-                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(tb.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(tb.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                         If accessoriesShape IsNot Nothing Then
                             If accessoriesShape.TopMost Is targetRi.Shape Then
                                 Return False
@@ -594,13 +594,13 @@ Namespace DocumentObjects
             For Each tb As Tube In _tubingSystem.Tubes
                 If targetTb1 IsNot tb AndAlso targetTb2 IsNot tb Then
                     If targetTb1.Floor Is tb.Floor Then
-                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                         If accessoriesShape IsNot Nothing Then
                             If accessoriesShape.TopMost Is targetUd.Shape Then
                                 Return False
                             End If
                         End If
-                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(tb.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, SdoShapeTypes.Group, Nothing)
+                        accessoriesShape = sdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(tb.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, SdoShapeTypes.グループ, Nothing)
                         If accessoriesShape IsNot Nothing Then
                             If accessoriesShape.TopMost Is targetUd.Shape Then
                                 Return False
@@ -625,7 +625,7 @@ Namespace DocumentObjects
                 '出力品目が存在しない場合
                 Dim targetBranch As Branch = Nothing
 
-                Dim sdoShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(page, pt, ReservedLayerKeys.Branch, SdoShapeTypes.Unit)
+                Dim sdoShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(page, pt, ReservedLayerKeys.Branch, SdoShapeTypes.イメージ)
                 If sdoShape IsNot Nothing Then
                     If TypeOf sdoShape.Tag Is Branch Then
                         targetBranch = CType(sdoShape.Tag, Branch)

@@ -200,7 +200,7 @@ Partial Public Class TubingSystemDrawing_Drawing
         Do
             findConnect = False
             For Each n_shape As SdoShape In _tubingSystem.SdoPage.Shapes
-                If n_shape.LayerKey = ReservedLayerKeys.Wires AndAlso n_shape.ShapeType = SdoShapeTypes.SdoLineID Then
+                If n_shape.LayerKey = ReservedLayerKeys.Wires AndAlso n_shape.ShapeType = SdoShapeTypes.直角ポリライン Then
                     If n_shape.Vertexes.Count >= 2 Then
                         For con_point_loop As Integer = 0 To 1
                             Dim find_count As Integer = 1
@@ -229,7 +229,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                             End If
 
                             For Each crossLineShape As SdoShape In _tubingSystem.SdoPage.Shapes
-                                If crossLineShape.LayerKey = ReservedLayerKeys.Wires AndAlso crossLineShape.ShapeType = SdoShapeTypes.SdoLineID AndAlso crossLineShape IsNot n_shape Then
+                                If crossLineShape.LayerKey = ReservedLayerKeys.Wires AndAlso crossLineShape.ShapeType = SdoShapeTypes.直角ポリライン AndAlso crossLineShape IsNot n_shape Then
                                     Dim crossPoints(1) As SdoPoint
                                     If connect_point.Identical(crossLineShape.Vertexes.Item(0)) = True Then
                                         find_count += 1

@@ -757,7 +757,7 @@ Namespace DocumentObjects
 				For Each shp As SdoShape In _tubingSystem.SdoPage.Shapes
 					' Only polylines on layer 1 with at least one vertex take part. Each one is
 					' checked at its first and its last vertex.
-					If (shp.LayerKey = 1 AndAlso shp.ShapeType = SdoShapeTypes.Polyline AndAlso shp.Vertexes.Count > 0) Then
+					If (shp.LayerKey = 1 AndAlso shp.ShapeType = SdoShapeTypes.直角ポリライン AndAlso shp.Vertexes.Count > 0) Then
 						' ポリライン
 						For index As Integer = 0 To 1
 							' The count starts at 1 for shp itself, so 3 means exactly two other
@@ -765,7 +765,7 @@ Namespace DocumentObjects
 							Dim v_count As Integer = 1
 							Dim v_point As SdoPoint = IIf(index = 0, shp.Vertexes.Item(0), shp.Vertexes.Item(shp.Vertexes.Count - 1))
 							For Each s As SdoShape In _tubingSystem.SdoPage.Shapes
-								If (s.LayerKey = 1 AndAlso s.ShapeType = SdoShapeTypes.Polyline AndAlso (Not s Is shp) AndAlso s.Vertexes.Count > 0) Then
+								If (s.LayerKey = 1 AndAlso s.ShapeType = SdoShapeTypes.直角ポリライン AndAlso (Not s Is shp) AndAlso s.Vertexes.Count > 0) Then
 									Dim checkPt As SdoPoint() = New SdoPoint(1) {}
 									If (v_point.Identical(s.Vertexes.Item(0))) Then
 										v_count += 1
@@ -786,7 +786,7 @@ Namespace DocumentObjects
 								' Walks every shape found at the point, looking for an image. An
 								' existing fitting there blocks a new branch.
 								While (Not sh Is Nothing)
-									If sh.ShapeType = SdoShapeTypes.Image Then
+									If sh.ShapeType = SdoShapeTypes.イメージ Then
 										Exit While
 									End If
 									sh = _tubingSystem.SdoPage.Shapes.Search(v_point, sh)
@@ -890,7 +890,7 @@ Namespace DocumentObjects
 
 				For Each shp As SdoShape In _tubingSystem.SdoPage.Shapes
 					' At least two vertexes are needed, because the neighbour of each end is read.
-					If (shp.LayerKey = ReservedLayerKeys.ControlWire AndAlso shp.ShapeType = SdoShapeTypes.Polyline AndAlso shp.Vertexes.Count >= 2) Then
+					If (shp.LayerKey = ReservedLayerKeys.ControlWire AndAlso shp.ShapeType = SdoShapeTypes.直角ポリライン AndAlso shp.Vertexes.Count >= 2) Then
 						Dim i As Integer = 0
 						Do
 							Dim v_count As Integer = 1
@@ -927,7 +927,7 @@ Namespace DocumentObjects
 							' Other control-wire polylines touching v_point are sorted into W, E,
 							' N or S by the direction of their next vertex from the junction.
 							For Each s As SdoShape In _tubingSystem.SdoPage.Shapes
-								If (s.LayerKey = ReservedLayerKeys.ControlWire AndAlso s.ShapeType = SdoShapeTypes.Polyline AndAlso (s Is shp = False)) Then
+								If (s.LayerKey = ReservedLayerKeys.ControlWire AndAlso s.ShapeType = SdoShapeTypes.直角ポリライン AndAlso (s Is shp = False)) Then
 									Dim chkPt(1) As SdoPoint
 									If (v_point.Identical(s.Vertexes.Item(0))) Then
 										v_count += 1
@@ -972,11 +972,11 @@ Namespace DocumentObjects
 
 									' Unit images are searched first, then controller images.
 									Dim cmu As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, _
-											N8_fp, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.Image, Nothing)
+											N8_fp, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
 
 									If cmu Is Nothing Then
 										cmu = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, _
-												N8_fp, PpgGlobalModule.ReservedLayerKeys.Controllers, SdoShapeTypes.Image, Nothing)
+												N8_fp, PpgGlobalModule.ReservedLayerKeys.Controllers, SdoShapeTypes.イメージ, Nothing)
 									End If
 
 									If Not cmu Is Nothing Then
@@ -1019,11 +1019,11 @@ Namespace DocumentObjects
 									End If
 
 									Dim cmu As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, _
-											S8_fp, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.Image, Nothing)
+											S8_fp, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
 
 									If cmu Is Nothing Then
 										cmu = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, _
-												S8_fp, PpgGlobalModule.ReservedLayerKeys.Controllers, SdoShapeTypes.Image, Nothing)
+												S8_fp, PpgGlobalModule.ReservedLayerKeys.Controllers, SdoShapeTypes.イメージ, Nothing)
 									End If
 
 									If Not cmu Is Nothing Then
@@ -1055,11 +1055,11 @@ Namespace DocumentObjects
 										N8_fp = n8_shp.Vertexes.Item(0)
 									End If
 									Dim cmu As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, _
-											N8_fp, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.Image, Nothing)
+											N8_fp, PpgGlobalModule.ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
 
 									If cmu Is Nothing Then
 										cmu = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, _
-												N8_fp, PpgGlobalModule.ReservedLayerKeys.Controllers, SdoShapeTypes.Image, Nothing)
+												N8_fp, PpgGlobalModule.ReservedLayerKeys.Controllers, SdoShapeTypes.イメージ, Nothing)
 									End If
 
 									If Not cmu Is Nothing Then

@@ -148,7 +148,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 			Dim FindPoints = New List(Of SdoPoint)
 			Dim TargetTubeShapes = New List(Of SdoShape)
 			For Each s As SdoShape In f.Page.Shapes
-				If s.LayerKey = 1 AndAlso s.ShapeType = SdoShapeTypes.sdoNewline AndAlso s.Vertexes.Count > 0 AndAlso PpgGlobalModule.GetTubeInstalledFloor(s) Is f Then
+				If s.LayerKey = 1 AndAlso s.ShapeType = SdoShapeTypes.ポリライン AndAlso s.Vertexes.Count > 0 AndAlso PpgGlobalModule.GetTubeInstalledFloor(s) Is f Then
 					TargetTubeShapes.Add(s)
 				End If
 			Next
@@ -201,7 +201,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 							Do Until OwnerShape Is Nothing
 								' A joint already exists if a non-background text shape is at the
 								' pin, or an extern-file shape whose tag is a 分岐菅.
-								If OwnerShape.Layer.Background = False AndAlso ((OwnerShape.ShapeType = SdoShapeTypes.sdoExternfile OrElse OwnerShape.ShapeType = SdoShapeTypes.sdoText) AndAlso (OwnerShape.ShapeType = SdoShapeTypes.sdoText OrElse (OwnerShape.Tag IsNot Nothing AndAlso PpgGlobalModule.GetObjectType(OwnerShape.Tag) = PpgGlobalModule.ObjectTypeKeys.分岐菅))) Then
+								If OwnerShape.Layer.Background = False AndAlso ((OwnerShape.ShapeType = SdoShapeTypes.イメージ OrElse OwnerShape.ShapeType = SdoShapeTypes.テキスト) AndAlso (OwnerShape.ShapeType = SdoShapeTypes.テキスト OrElse (OwnerShape.Tag IsNot Nothing AndAlso PpgGlobalModule.GetObjectType(OwnerShape.Tag) = PpgGlobalModule.ObjectTypeKeys.分岐菅))) Then
 									Exit Do
 								End If
 								OwnerShape = f.Page.Shapes.Search(Pin, OwnerShape)

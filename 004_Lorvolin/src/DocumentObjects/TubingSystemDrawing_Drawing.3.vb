@@ -2468,7 +2468,7 @@ SKIP_SSVK_:
                     flg = False
                     For Each floorItem As Floor In _tubingSystem.FloorList.Values
                         For Each sdoDrawOBJ As SdoShape In floorItem.Page.Shapes
-                            If sdoDrawOBJ.ShapeType = SdoShapeTypes.TextShape Then
+                            If sdoDrawOBJ.ShapeType = SdoShapeTypes.テキスト Then
                                 ' 102 and &H105 are the layers used for the tube, up/down, riser
                                 ' and branch labels above.
                                 If sdoDrawOBJ.LayerKey = 102 _

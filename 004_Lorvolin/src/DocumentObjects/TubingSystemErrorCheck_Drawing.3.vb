@@ -160,7 +160,7 @@ Partial Public Class TubingSystemErrorCheck_Drawing
         '//立上り立下りが配管上に配置されていない                    
         For Each targetUpDown As UpDown In _tubingSystem.UpDowns
             ' Only lines on the refrigerant tubing layer of the unit's own page are searched.
-            Dim tubeShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(targetUpDown.Floor.Page, DirectCast(targetUpDown.Shape, SdoShape).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line, Nothing)
+            Dim tubeShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(targetUpDown.Floor.Page, DirectCast(targetUpDown.Shape, SdoShape).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
             Dim hit As Boolean = False
 
             If Not tubeShape Is Nothing Then
@@ -214,7 +214,7 @@ Partial Public Class TubingSystemErrorCheck_Drawing
             ' Intermediate-floor risers are skipped, as in the height check.
             If Not targetRiser.State = RiserStateKeys.中間階 Then
 
-                Dim tubeShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(targetRiser.Floor.Page, DirectCast(targetRiser.Shape, SdoShape).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.Line, Nothing)
+                Dim tubeShape As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(targetRiser.Floor.Page, DirectCast(targetRiser.Shape, SdoShape).Pin, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)
                 Dim hit As Boolean = False
 
                 If Not tubeShape Is Nothing Then

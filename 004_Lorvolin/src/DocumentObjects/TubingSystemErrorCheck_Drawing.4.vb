@@ -64,7 +64,7 @@ Namespace DocumentObjects
             If Not e Is Nothing Then
                 Dim u As Object = Nothing
                 For Each sd As SdoShape In e
-                    If sd.ShapeType = SdoShapeTypes.GroupingETC Then
+                    If sd.ShapeType = SdoShapeTypes.イメージ Then
                         If TypeOf (sd.Tag) Is ShapeTagItem Then
                             u = CType(sd.Tag, ShapeTagItem).Item
                         ElseIf TypeOf (sd.Tag) Is IndoorUnit Then
@@ -160,7 +160,7 @@ Namespace DocumentObjects
                 Dim u As Object = Nothing
 
                 For Each sd As SdoShape In e
-                    If sd.ShapeType = SdoShapeTypes.GroupingETC Then
+                    If sd.ShapeType = SdoShapeTypes.イメージ Then
                         If TypeOf (sd.Tag) Is ShapeTagItem Then
                             u = CType(sd.Tag, ShapeTagItem).Item
                         ElseIf TypeOf (sd.Tag) Is IndoorUnit Then
@@ -297,7 +297,7 @@ Namespace DocumentObjects
             If Not e Is Nothing Then
                 Dim u As Object = Nothing
                 For Each sd As SdoShape In e
-                    If sd.ShapeType = SdoShapeTypes.GroupingETC Then
+                    If sd.ShapeType = SdoShapeTypes.イメージ Then
                         If TypeOf (sd.Tag) Is ShapeTagItem Then
                             u = CType(sd.Tag, ShapeTagItem).Item
                         ElseIf TypeOf (sd.Tag) Is IndoorUnit Then

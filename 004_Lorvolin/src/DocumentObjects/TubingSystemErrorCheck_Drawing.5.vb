@@ -70,7 +70,7 @@ Partial Public Class TubingSystemErrorCheck_Drawing
 
             For Each sdoShape As SdoShape In e
 
-                If sdoShape.ShapeType = SdoShapeTypes.IndoorUnit Then
+                If sdoShape.ShapeType = SdoShapeTypes.イメージ Then
 
                     'TagがShapeTagItemの場合
                     If TypeOf sdoShape.Tag Is ShapeTagItem Then

@@ -617,7 +617,7 @@ Namespace PrintObjects
                     ' A group itself is not copied. Its children are copied into a scratch
                     ' collection with their parent link cleared, so each child is imported as a
                     ' standalone shape.
-                    If sds.ShapeType = SdoShapeTypes.Group Then
+                    If sds.ShapeType = SdoShapeTypes.グループ Then
                         '■グループなら子を調べる
                         Dim sdg As SdoGroupShape = CType(sds, SdoGroupShape)
                         For Each childKey As Integer In sdg.ChildShapeKeys
@@ -685,7 +685,7 @@ Namespace PrintObjects
                     sdo.Refresh() 'コピーしてからだと軌跡が描かれないとき無情報
 
                     '簡易メトリクス
-                    If sdo.ShapeType = SdoShapeTypes.TextCopy Then
+                    If sdo.ShapeType = SdoShapeTypes.テキスト Then
                         metrix.Add(sdo)
                     End If
 
