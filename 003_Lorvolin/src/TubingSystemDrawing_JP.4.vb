@@ -45,10 +45,10 @@ Partial Public Class TubingSystemDrawing_JP
         End If
 
         ' 設置単位オフセット
-        Dim ConstructionUnitOffset As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.ConstructionUnit)
+        Dim ConstructionUnitOffset As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_ModelName)
 
         ' 日本の表示オフセット
-        Dim numberOffset As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Number)
+        Dim numberOffset As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber)
 
 
         Dim Counter As Integer = 0
@@ -88,7 +88,7 @@ Partial Public Class TubingSystemDrawing_JP
                 ' it.
                 Me._tubingSystem.NameComment = Me._tubingSystem.Comments.Add()
                 Me._tubingSystem.NameComment.Shape = nameText
-                Me._tubingSystem.NameComment.Status = CommentStatusKeys.SystemName
+                Me._tubingSystem.NameComment.Status = CommentStatusKeys.TS_Name
                 nameText.Tag = Me._tubingSystem.NameComment
             Else
                 nameText = Me._tubingSystem.NameComment.Shape
@@ -117,10 +117,10 @@ Partial Public Class TubingSystemDrawing_JP
                 For Each cmt As Comment In Me._tubingSystem.Comments
                     Select Case cmt.Status
 
-                        Case CommentStatusKeys.TubeNumber
+                        Case CommentStatusKeys.OU_DrawingNo
                             If cmt.OwnerObject Is ODU Then NumberComment = cmt
 
-                        Case CommentStatusKeys.TubeModels
+                        Case CommentStatusKeys.OU_ModelNumber
                             If cmt.OwnerObject Is ODU Then ModelComment = cmt
 
                     End Select
@@ -185,7 +185,7 @@ Partial Public Class TubingSystemDrawing_JP
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
                     ModelComment = Me._tubingSystem.Comments.Add()
                     ModelComment.Shape = ModelText_AddMode
-                    ModelComment.Status = CommentStatusKeys.TubeModels
+                    ModelComment.Status = CommentStatusKeys.OU_ModelNumber
                     ModelComment.OwnerObject = ODU
                     ModelText_AddMode.Tag = ModelComment
                 Else
@@ -199,12 +199,12 @@ Partial Public Class TubingSystemDrawing_JP
                 If ODU.DrawingNumber.Length > 0 Then
                     If NumberComment Is Nothing Then
                         UnitPoint = ODU.Shape.Pin
-                        UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Number).X
-                        UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Number).Y
+                        UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber).X
+                        UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber).Y
                         ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ODU.DrawingNumber, DefineLayerNos.PipeNumberWarning)
                         NumberComment = Me._tubingSystem.Comments.Add()
                         NumberComment.Shape = ModelText_AddMode
-                        NumberComment.Status = CommentStatusKeys.TubeNumber
+                        NumberComment.Status = CommentStatusKeys.OU_DrawingNo
                         NumberComment.OwnerObject = ODU
                         ModelText_AddMode.Tag = NumberComment
                         ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
@@ -250,7 +250,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                 For Each cmt As Comment In Me._tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.LKSComment
+                        Case CommentStatusKeys.SU_ModelNumber
                             If cmt.OwnerObject Is i Then NumberComment = cmt
                     End Select
                     If NumberComment IsNot Nothing Then Exit For
@@ -275,7 +275,7 @@ Partial Public Class TubingSystemDrawing_JP
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
                     NumberComment = Me._tubingSystem.Comments.Add()
                     NumberComment.Shape = ModelText_AddMode
-                    NumberComment.Status = CommentStatusKeys.LKSComment
+                    NumberComment.Status = CommentStatusKeys.SU_ModelNumber
                     NumberComment.OwnerObject = i
                     ModelText_AddMode.Tag = NumberComment
                 Else
@@ -304,8 +304,8 @@ Partial Public Class TubingSystemDrawing_JP
 
         ' 室内機の文字を追加
         ' レイアウトの設定値が変わったため最新にする
-        ConstructionUnitOffset = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit)
-        Dim modelOffset As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Model)
+        ConstructionUnitOffset = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_ModelName)
+        Dim modelOffset As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber)
         Dim indoorUnitNumberKey As Char() = {"-"c, "0"c, "1"c, "2"c, "3"c, "4"c, "5"c, "6"c, "7"c, "8"c, "9"c}
 
         ' From here on ConstructionUnitOffset holds the indoor-unit offset, and both its X and
@@ -324,11 +324,11 @@ Partial Public Class TubingSystemDrawing_JP
                 ' cleanup Select below.
                 For Each cmt As Comment In Me._tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.NameText
+                        Case CommentStatusKeys.IU_RoomName
                             If cmt.OwnerObject Is IDU Then aliasComment = cmt
-                        Case CommentStatusKeys.UnitText
+                        Case CommentStatusKeys.IU_DrawingNo
                             If cmt.OwnerObject Is IDU Then NameComment = cmt
-                        Case CommentStatusKeys.Extension
+                        Case CommentStatusKeys.IU_ModelNumber
                             If cmt.OwnerObject Is IDU Then ModelComment = cmt
                     End Select
                     If NameComment IsNot Nothing And aliasComment IsNot Nothing And ModelComment IsNot Nothing Then Exit For
@@ -378,7 +378,7 @@ Partial Public Class TubingSystemDrawing_JP
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
                     ModelComment = Me._tubingSystem.Comments.Add()
                     ModelComment.Shape = ModelText_AddMode
-                    ModelComment.Status = CommentStatusKeys.Extension
+                    ModelComment.Status = CommentStatusKeys.IU_ModelNumber
                     ModelComment.OwnerObject = IDU
                     ModelText_AddMode.Tag = ModelComment
                 Else
@@ -408,12 +408,12 @@ Partial Public Class TubingSystemDrawing_JP
                     ' name becomes empty, the label and its comment are deleted.
                     If aliasComment Is Nothing Then
                         UnitPoint = IDU.Shape.Pin
-                        UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Name).X
-                        UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Name).Y
+                        UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_RoomName).X
+                        UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_RoomName).Y
                         ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, IDU.RoomName, DefineLayerNos.PipeNumberWarning)
                         aliasComment = Me._tubingSystem.Comments.Add()
                         aliasComment.Shape = ModelText_AddMode
-                        aliasComment.Status = CommentStatusKeys.NameText
+                        aliasComment.Status = CommentStatusKeys.IU_RoomName
                         aliasComment.OwnerObject = IDU
                         ModelText_AddMode.Tag = aliasComment
                         ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
@@ -437,12 +437,12 @@ Partial Public Class TubingSystemDrawing_JP
                     ' becomes empty, the label and its comment are deleted.
                     If NameComment Is Nothing Then
                         UnitPoint = IDU.Shape.Pin
-                        UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Model).X
-                        UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Model).Y
+                        UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber).X
+                        UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber).Y
                         ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, IDU.DrawingNumber, DefineLayerNos.PipeNumberWarning)
                         NameComment = Me._tubingSystem.Comments.Add()
                         NameComment.Shape = ModelText_AddMode
-                        NameComment.Status = CommentStatusKeys.UnitText
+                        NameComment.Status = CommentStatusKeys.IU_DrawingNo
                         NameComment.OwnerObject = IDU
                         ModelText_AddMode.Tag = NameComment
                         ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
@@ -497,7 +497,7 @@ Partial Public Class TubingSystemDrawing_JP
                 Dim NumberComment As Comment = Nothing
                 For Each cmt As Comment In Me._tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.BranchNumber
+                        Case CommentStatusKeys.Br_Information
                             If cmt.OwnerObject Is i Then
                                 NumberComment = cmt
                                 Exit For
@@ -527,7 +527,7 @@ Partial Public Class TubingSystemDrawing_JP
                     Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DrawingObjectTextLayer)
                     NumberComment = Me._tubingSystem.Comments.Add()
                     NumberComment.Shape = newText
-                    NumberComment.Status = CommentStatusKeys.BranchNumber
+                    NumberComment.Status = CommentStatusKeys.Br_Information
                     NumberComment.OwnerObject = i
                     newText.Tag = NumberComment
                     ' Near the left page edge (pin X under 30) the number goes 5 to the right
@@ -1062,7 +1062,7 @@ Partial Public Class TubingSystemDrawing_JP
                         newCommentS = Me._tubingSystem.Comments.Add()
                         newCommentS.Shape = newSizeText
                         newCommentS.OwnerObject = Tube
-                        newCommentS.Status = CommentStatusKeys.PipeSize
+                        newCommentS.Status = CommentStatusKeys.Tube_LengthText
                         newSizeText.Tag = newCommentS
                         Tube.SizeText = newCommentS
                         newSizeText.PinType = SdoShapePinTypes.LeftBottom
@@ -1075,7 +1075,7 @@ Partial Public Class TubingSystemDrawing_JP
                             newCommentG = Me._tubingSystem.Comments.Add()
                             newCommentG.Shape = newGaZSizeText
                             newCommentG.OwnerObject = Tube
-                            newCommentG.Status = CommentStatusKeys.GasSize
+                            newCommentG.Status = CommentStatusKeys.Tube_RenewalGaz
                             newGaZSizeText.Tag = newCommentG
                             Tube.GazSizeText = newCommentG
                         Else
@@ -1097,7 +1097,7 @@ Partial Public Class TubingSystemDrawing_JP
                                 newCommentD = Me._tubingSystem.Comments.Add()
                                 newCommentD.Shape = DischargePipSizeText
                                 newCommentD.OwnerObject = Tube
-                                newCommentD.Status = CommentStatusKeys.DischargeSize
+                                newCommentD.Status = CommentStatusKeys.Tube_RenewalDischarge
                                 DischargePipSizeText.Tag = newCommentD
                                 Tube.DischargeText = newCommentD
                             Else
@@ -1124,7 +1124,7 @@ Partial Public Class TubingSystemDrawing_JP
                             newCommentL = Me._tubingSystem.Comments.Add()
                             newCommentL.Shape = newLiquidSizeText
                             newCommentL.OwnerObject = Tube
-                            newCommentL.Status = CommentStatusKeys.LiquidSize
+                            newCommentL.Status = CommentStatusKeys.Tube_RenewalLiquid
                             newLiquidSizeText.Tag = newCommentL
                             Tube.LiquidSizeText = newCommentL
                         Else
@@ -1141,7 +1141,7 @@ Partial Public Class TubingSystemDrawing_JP
                     Else
 
                         '登録されている場合はそのまま
-                        Tube.SizeText.Status = CommentStatusKeys.PipeSize
+                        Tube.SizeText.Status = CommentStatusKeys.Tube_LengthText
 
                         ' The status is set again on every refresh, so a size label always
                         ' carries PipeSize.
@@ -1168,7 +1168,7 @@ Partial Public Class TubingSystemDrawing_JP
                             newCommentG = Me._tubingSystem.Comments.Add()
                             newCommentG.Shape = newGaZSizeText
                             newCommentG.OwnerObject = Tube
-                            newCommentG.Status = CommentStatusKeys.GasSize
+                            newCommentG.Status = CommentStatusKeys.Tube_RenewalGaz
                             newGaZSizeText.Tag = newCommentG
                             Tube.GazSizeText = newCommentG
                         Else
@@ -1192,7 +1192,7 @@ Partial Public Class TubingSystemDrawing_JP
                                 newCommentD = Me._tubingSystem.Comments.Add()
                                 newCommentD.Shape = DischargePipSizeText
                                 newCommentD.OwnerObject = Tube
-                                newCommentD.Status = CommentStatusKeys.DischargeSize
+                                newCommentD.Status = CommentStatusKeys.Tube_RenewalDischarge
                                 DischargePipSizeText.Tag = newCommentD
                                 Tube.DischargeText = newCommentD
                             Else
@@ -1233,7 +1233,7 @@ Partial Public Class TubingSystemDrawing_JP
                             newCommentL = Me._tubingSystem.Comments.Add()
                             newCommentL.Shape = newLiquidSizeText
                             newCommentL.OwnerObject = Tube
-                            newCommentL.Status = CommentStatusKeys.LiquidSize
+                            newCommentL.Status = CommentStatusKeys.Tube_RenewalLiquid
                             newLiquidSizeText.Tag = newCommentL
                             Tube.LiquidSizeText = newCommentL
                         Else
@@ -1383,7 +1383,7 @@ Partial Public Class TubingSystemDrawing_JP
                         newCommentS = Me._tubingSystem.Comments.Add()
                         newCommentS.Shape = newSizeText
                         newCommentS.OwnerObject = Tube
-                        newCommentS.Status = CommentStatusKeys.PipeSize
+                        newCommentS.Status = CommentStatusKeys.Tube_LengthText
                         newSizeText.Tag = newCommentS
                         Tube.SizeText = newCommentS
 
@@ -1420,7 +1420,7 @@ Partial Public Class TubingSystemDrawing_JP
                             newCommentG = Me._tubingSystem.Comments.Add()
                             newCommentG.Shape = newGaZSizeText
                             newCommentG.OwnerObject = Tube
-                            newCommentG.Status = CommentStatusKeys.GasSize
+                            newCommentG.Status = CommentStatusKeys.Tube_RenewalGaz
                             newGaZSizeText.Tag = newCommentG
                             Tube.GazSizeText = newCommentG
                             ' The liquid text sits two GL font heights from the main pin,
@@ -1441,13 +1441,13 @@ Partial Public Class TubingSystemDrawing_JP
                             newCommentL = Me._tubingSystem.Comments.Add()
                             newCommentL.Shape = newLiquidSizeText
                             newCommentL.OwnerObject = Tube
-                            newCommentL.Status = CommentStatusKeys.LiquidSize
+                            newCommentL.Status = CommentStatusKeys.Tube_RenewalLiquid
                             newLiquidSizeText.Tag = newCommentL
                             Tube.LiquidSizeText = newCommentL
                         End If
                     Else
                         '登録されている場合はそのまま
-                        Tube.SizeText.Status = CommentStatusKeys.PipeSize
+                        Tube.SizeText.Status = CommentStatusKeys.Tube_LengthText
 
                         newSizeText = Tube.SizeText.Shape
                         newSizeText.TextFontName = If(Me._tubingSystem.OperationMode = OperationModeKeys.Renewal, CommentGLFontName, CommentFontName)
@@ -1512,7 +1512,7 @@ Partial Public Class TubingSystemDrawing_JP
                                 newCommentG = Me._tubingSystem.Comments.Add()
                                 newCommentG.Shape = newGaZSizeText
                                 newCommentG.OwnerObject = Tube
-                                newCommentG.Status = CommentStatusKeys.GasSize
+                                newCommentG.Status = CommentStatusKeys.Tube_RenewalGaz
                                 newGaZSizeText.Tag = newCommentG
                                 Tube.GazSizeText = newCommentG
                             Else
@@ -1559,7 +1559,7 @@ Partial Public Class TubingSystemDrawing_JP
                                 newCommentL = Me._tubingSystem.Comments.Add()
                                 newCommentL.Shape = newLiquidSizeText
                                 newCommentL.OwnerObject = Tube
-                                newCommentL.Status = CommentStatusKeys.LiquidSize
+                                newCommentL.Status = CommentStatusKeys.Tube_RenewalLiquid
                                 newLiquidSizeText.Tag = newCommentL
                                 Tube.LiquidSizeText = newCommentL
                             Else
@@ -1658,7 +1658,7 @@ Partial Public Class TubingSystemDrawing_JP
         End If
 
         '制御機器アダプタ
-        Dim ConstructionUnitOffsetAdopt As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit)
+        Dim ConstructionUnitOffsetAdopt As SdoPoint = Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_ModelName)
         ' Adaptors use the indoor-unit offset. Their master text is shown in full, with no
         ' prefix stripping.
         For Each Adaptor As ControllerAdaptor In Me._tubingSystem.ControllerAdaptors
@@ -1668,7 +1668,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                 For Each cmt As Comment In Me._tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.ControllerAdapter
+                        Case CommentStatusKeys.Adaptor_ModelNumber
                             If cmt.OwnerObject Is Adaptor Then
                                 NameComment = cmt
                             End If
@@ -1695,7 +1695,7 @@ Partial Public Class TubingSystemDrawing_JP
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
                     NameComment = Me._tubingSystem.Comments.Add()
                     NameComment.Shape = ModelText_AddMode
-                    NameComment.Status = CommentStatusKeys.ControllerAdapter
+                    NameComment.Status = CommentStatusKeys.Adaptor_ModelNumber
                     NameComment.OwnerObject = Adaptor
                     ModelText_AddMode.Tag = NameComment
                 Else
@@ -1720,7 +1720,7 @@ Partial Public Class TubingSystemDrawing_JP
             ' here.
             If (cmt.OwnerObject IsNot Nothing) Then
                 Select Case cmt.Status
-                    Case CommentStatusKeys.TubeNumber, CommentStatusKeys.RenewalImposibility, CommentStatusKeys.TubeModels
+                    Case CommentStatusKeys.OU_DrawingNo, CommentStatusKeys.OU_Comment, CommentStatusKeys.OU_ModelNumber
                         ' Each status implies the owner's type. If a comment with one of these
                         ' statuses is owned by another type, CType throws
                         ' InvalidCastException. Removal is decided by whether the owner's Key
@@ -1732,8 +1732,8 @@ Partial Public Class TubingSystemDrawing_JP
                             is_remove = True
                         End If
 
-                    Case CommentStatusKeys.UnitText, CommentStatusKeys.Elevation, CommentStatusKeys.NameText,
-                         CommentStatusKeys.Extension
+                    Case CommentStatusKeys.IU_DrawingNo, CommentStatusKeys.IU_Comment, CommentStatusKeys.IU_RoomName,
+                         CommentStatusKeys.IU_ModelNumber
                         Dim IDU As IndoorUnit = CType(cmt.OwnerObject, IndoorUnit)
                         If (Not Me._tubingSystem.IndoorUnits.Contains(IDU.Key)) Then
                             Me._tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
@@ -1741,7 +1741,7 @@ Partial Public Class TubingSystemDrawing_JP
                             is_remove = True
                         End If
 
-                    Case CommentStatusKeys.LKSComment
+                    Case CommentStatusKeys.SU_ModelNumber
                         Dim ICS As IceThermalStorageUnit = CType(cmt.OwnerObject, IceThermalStorageUnit)
                         If (Not Me._tubingSystem.IceThermalStorageUnits.Contains(ICS.Key)) Then
                             Me._tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
@@ -1749,7 +1749,7 @@ Partial Public Class TubingSystemDrawing_JP
                             is_remove = True
                         End If
 
-                    Case CommentStatusKeys.ControllerAdapter
+                    Case CommentStatusKeys.Adaptor_ModelNumber
                         Dim CA As ControllerAdaptor = CType(cmt.OwnerObject, ControllerAdaptor)
                         If (Not Me._tubingSystem.ControllerAdaptors.Contains(CA.Key)) Then
                             Me._tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
@@ -1757,7 +1757,7 @@ Partial Public Class TubingSystemDrawing_JP
                             is_remove = True
                         End If
 
-                    Case CommentStatusKeys.BranchNumber
+                    Case CommentStatusKeys.Br_Information
                         Dim br As Branch = CType(cmt.OwnerObject, Branch)
                         If (Not Me._tubingSystem.Branches.Contains(br.Key)) Then
                             Me._tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)

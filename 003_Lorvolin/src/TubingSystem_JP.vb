@@ -82,15 +82,15 @@ Public Class TubingSystem_JP
                         , OutdoorUnitGroupKeys.CSB503, OutdoorUnitGroupKeys.CSA506
                         '組合台数
                         If Me.OutdoorUnits.Count = 4 Then
-                            _lengthCheckItems.Add(TubingLengthCheckItemKeys.ã¡ã¤ã³éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.ã¡ã¤ã³éç®¡é·))
+                            _lengthCheckItems.Add(TubingLengthCheckItemKeys.メイン配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.メイン配管長))
                         End If
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡é·))
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管長))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外室内高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外室内高低差))
                         result = True
                     Case OutdoorUnitGroupKeys.HA2C152, OutdoorUnitGroupKeys.HA2C155, OutdoorUnitGroupKeys.HA2C162 _
                         , OutdoorUnitGroupKeys.CSTypeK5, OutdoorUnitGroupKeys.CSTypeB5, OutdoorUnitGroupKeys.CSTypeH5
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡é·))
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管長))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外室内高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外室内高低差))
                         result = True
                 End Select
             End If
@@ -99,10 +99,10 @@ Public Class TubingSystem_JP
             Or Me.GroupKey = OutdoorUnitGroupKeys.RA2B060 Or Me.GroupKey = OutdoorUnitGroupKeys.RA2B080 Or Me.GroupKey = OutdoorUnitGroupKeys.MC0B082) Then
                 '組合台数の項目を判定
                 If Me.GroupKey = OutdoorUnitGroupKeys.RA2B060 Then
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.ã¡ã¤ã³éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.ã¡ã¤ã³éç®¡é·))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.メイン配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.メイン配管長))
                 End If
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡é·))
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管長))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外室内高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外室内高低差))
             ElseIf Not result Then
                 If Me.MaxOutdoorUnits > 1 Then
                     Select Case OutdoorUnitDivision.GroupKey
@@ -115,42 +115,42 @@ Public Class TubingSystem_JP
                         Case Else
                             '組合台数
                             If Not OutdoorUnitDivision.MainTubeLengthCheckCancelFlg Then
-                                _lengthCheckItems.Add(TubingLengthCheckItemKeys.ã¡ã¤ã³éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.ã¡ã¤ã³éç®¡é·))
+                                _lengthCheckItems.Add(TubingLengthCheckItemKeys.メイン配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.メイン配管長))
                             End If
                     End Select
                 End If
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡é·))
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管長))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管相当長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管相当長))
                 ' Relay units get only the outdoor-to-first-branch check. They skip the spread
                 ' and furthest-branch checks.
                 If isFourAa4U Then
                     If _outdoorUnits.Count > 1 Then
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§, New TubingLengthCheckItem(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.各室外機から第一分岐最大, New TubingLengthCheckItem(TubingLengthCheckItemKeys.各室外機から第一分岐最大))
                     End If
                 Else
                     If isFourHei AndAlso _outdoorUnits.Count > 1 Then
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§, New TubingLengthCheckItem(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.各室外機から第一分岐最大, New TubingLengthCheckItem(TubingLengthCheckItemKeys.各室外機から第一分岐最大))
                     End If
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­, New TubingLengthCheckItem(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.第一分岐から最長最短, New TubingLengthCheckItem(TubingLengthCheckItemKeys.第一分岐から最長最短))
                     If OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.CDTypeJ AndAlso Me.IndoorUnits.Count = 4 Then
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããå®¤åæ©æå¤§, New TubingLengthCheckItem(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããå®¤åæ©æå¤§))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.第一分岐から室内機最大, New TubingLengthCheckItem(TubingLengthCheckItemKeys.第一分岐から室内機最大))
                     ElseIf OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.CDTypeL OrElse OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.ChAdaptor Then
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.åå²_é»ç£å¼_å®¤å, New TubingLengthCheckItem(TubingLengthCheckItemKeys.åå²_é»ç£å¼_å®¤å))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.分岐_電磁弁_室内, New TubingLengthCheckItem(TubingLengthCheckItemKeys.分岐_電磁弁_室内))
                     Else
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.åå²ããå®¤åæ©, New TubingLengthCheckItem(TubingLengthCheckItemKeys.åå²ããå®¤åæ©))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.分岐から室内機, New TubingLengthCheckItem(TubingLengthCheckItemKeys.分岐から室内機))
                     End If
                 End If
                 ' The check is added when either division has a positive limit. The MaxValue
                 ' fallback in the Main_EquipLength14 case follows the same order.
                 If OutdoorUnitDivision.MaxOutdoorPipingLongestShortest > 0 Then
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤å¤æ¥ç¶éç®¡æé·æç­, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤æ¥ç¶éç®¡æé·æç­))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外接続配管最長最短, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外接続配管最長最短))
                 ElseIf Not Me.SetOutdoorUnit Is Nothing AndAlso Me.SetOutdoorUnit.Division.MaxOutdoorPipingLongestShortest > 0 Then
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤å¤æ¥ç¶éç®¡æé·æç­, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤æ¥ç¶éç®¡æé·æç­))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外接続配管最長最短, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外接続配管最長最短))
                 End If
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外室内高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外室内高低差))
                 If Me.MaxIndoorUnits > 1 Then
                     '室内機台数が2台以上の場合
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤åéé«ä½å·®, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤åéé«ä½å·®))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.室内間高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室内間高低差))
                 End If
                 ' Triple indoor checks apply only to business divisions that allow triples,
                 ' and only with exactly four indoor units.
@@ -158,19 +158,19 @@ Public Class TubingSystem_JP
                     Select Case OutdoorUnitDivision.GroupKey
                         Case OutdoorUnitGroupKeys.WACommercialRefrigerat, OutdoorUnitGroupKeys.WTypeM
                         Case Else
-                            _lengthCheckItems.Add(TubingLengthCheckItemKeys.ç¬¬äºåå²ããå®¤åæ©, New TubingLengthCheckItem(TubingLengthCheckItemKeys.ç¬¬äºåå²ããå®¤åæ©))
+                            _lengthCheckItems.Add(TubingLengthCheckItemKeys.第二分岐から室内機, New TubingLengthCheckItem(TubingLengthCheckItemKeys.第二分岐から室内機))
                     End Select
                 End If
                 If OutdoorUnitDivision.Type <> EnergyTypes.Gha Then
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.ç·åé·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.ç·åé·))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.総和長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.総和長))
                 End If
                 If OutdoorUnitDivision.SafetyShutoffValveKitGroupKey > 0 Then
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®å¨ããæ­å¼ã­ãã_å®¤åæ©, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®å¨ããæ­å¼ã­ãã_å®¤åæ©))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.安全しゃ断弁キット_室内機, New TubingLengthCheckItem(TubingLengthCheckItemKeys.安全しゃ断弁キット_室内機))
                 End If
                 '制約（冷媒量）
                 If OutdoorUnitDivision Is Nothing OrElse Not OutdoorUnitDivision.LimitDensityDisableFlag Then
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.éçæ¿åº¦, New TubingLengthCheckItem(TubingLengthCheckItemKeys.éçæ¿åº¦))
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é, New TubingLengthCheckItem(TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.限界濃度, New TubingLengthCheckItem(TubingLengthCheckItemKeys.限界濃度))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.限界濃度_最下階, New TubingLengthCheckItem(TubingLengthCheckItemKeys.限界濃度_最下階))
                 End If
 
                 Select Case OutdoorUnitDivision.GroupKey
@@ -185,10 +185,10 @@ Public Class TubingSystem_JP
                     , OutdoorUnitGroupKeys.CS3A221 _
                     , OutdoorUnitGroupKeys.CSB600, OutdoorUnitGroupKeys.CST600
                         If OutdoorUnitDivision.Type <> EnergyTypes.Gha Then
-                            _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§å·åªé, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§å·åªé))
+                            _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大冷媒量))
                         End If
                     Case OutdoorUnitGroupKeys.CSB500, OutdoorUnitGroupKeys.CSA507, OutdoorUnitGroupKeys.CSTypeK1, OutdoorUnitGroupKeys.CSTypeB2
-                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§å·åªé, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§å·åªé))
+                        _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大冷媒量))
 
                 End Select
 
@@ -200,7 +200,7 @@ Public Class TubingSystem_JP
                 Dim item As TubingLengthCheckItem = _lengthCheckItems.Item(lenCheckItem.Key)
 
                 Select Case item.ItemType
-                    Case TubingLengthCheckItemKeys.ã¡ã¤ã³éç®¡é·
+                    Case TubingLengthCheckItemKeys.メイン配管長
                         '主管配管長
 
                         If Me.GroupKey = OutdoorUnitGroupKeys.RA2B060 Then
@@ -337,7 +337,7 @@ Public Class TubingSystem_JP
                         End If
 
 
-                    Case TubingLengthCheckItemKeys.æå¤§éç®¡é·, TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·
+                    Case TubingLengthCheckItemKeys.最大配管長, TubingLengthCheckItemKeys.最大配管相当長
                         Dim maxLen As Double = 0
 
                         '室内機からの最大長をとる
@@ -358,7 +358,7 @@ Public Class TubingSystem_JP
 
                         item.Value = maxLen
 
-                        If item.ItemType = TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é· Then
+                        If item.ItemType = TubingLengthCheckItemKeys.最大配管相当長 Then
                             ' BranchCount3 is the same longest run turned into an equivalent
                             ' length. A coefficient of 0 counts as 1. Example: 80 m with 1.2
                             ' gives 96.
@@ -383,7 +383,7 @@ Public Class TubingSystem_JP
                             Next
                         End If
 
-                    Case TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­
+                    Case TubingLengthCheckItemKeys.第一分岐から最長最短
                         If Not _mainTube Is Nothing AndAlso _mainTube.OutItems.Count > 0 Then
                             Dim maxLen As Double = 0
                             Dim minLen As Double = Double.MaxValue
@@ -410,7 +410,7 @@ Public Class TubingSystem_JP
 
                         riserRouteLength = item.Value
 
-                    Case TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããå®¤åæ©æå¤§
+                    Case TubingLengthCheckItemKeys.第一分岐から室内機最大
                         If Not _mainTube Is Nothing AndAlso _mainTube.OutItems.Count > 0 Then
                             Dim maxLen As Double = 0
 
@@ -434,7 +434,7 @@ Public Class TubingSystem_JP
                             item.MaxValue = OutdoorUnitDivision.MaxBranchToIndoor
                         End If
 
-                    Case TubingLengthCheckItemKeys.åå²ããå®¤åæ©, TubingLengthCheckItemKeys.ç¬¬äºåå²ããå®¤åæ©
+                    Case TubingLengthCheckItemKeys.分岐から室内機, TubingLengthCheckItemKeys.第二分岐から室内機
                         Dim maxLen As Double = 0
 
                         For Each indoorUnit As IndoorUnit In _indoorUnits
@@ -467,7 +467,7 @@ Public Class TubingSystem_JP
 
                         item.Value = maxLen
 
-                        If item.ItemType = TubingLengthCheckItemKeys.åå²ããå®¤åæ© Then
+                        If item.ItemType = TubingLengthCheckItemKeys.分岐から室内機 Then
                             If Me.OutdoorUnits.Typical.Master.MaxBranchToIndoor > 0 Then
                                 item.MaxValue = Me.OutdoorUnits.Typical.Master.MaxBranchToIndoor
                             Else
@@ -477,7 +477,7 @@ Public Class TubingSystem_JP
                             item.MaxValue = Me.OutdoorUnits.Typical.Master.MaxUpper2ndBranchToIndoorUnit
                         End If
 
-                    Case TubingLengthCheckItemKeys.åå²_é»ç£å¼_å®¤å
+                    Case TubingLengthCheckItemKeys.分岐_電磁弁_室内
 
                         Dim maxLen As Double = 0
 
@@ -522,7 +522,7 @@ Public Class TubingSystem_JP
 
                         item.MaxValue = 30
 
-                    Case TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®
+                    Case TubingLengthCheckItemKeys.室外室内高低差
                         Dim maxElevation As Double = 0
                         Dim maxIndoorUnit As IndoorUnit = Nothing
                         Dim diff As Double = 0.0
@@ -561,7 +561,7 @@ Public Class TubingSystem_JP
                             item.Mark = _root.TextManager.GetText(TextResourceKeys.Gensoku_ConnectiveSacrificing_Climbs, 3)
                         End If
 
-                    Case TubingLengthCheckItemKeys.å®¤åéé«ä½å·®
+                    Case TubingLengthCheckItemKeys.室内間高低差
                         '室内機の最大段差
                         Dim riserFlag As Boolean = False
                         ' This limit starts at 0 so that a mode which sets nothing leaves 0,
@@ -641,9 +641,9 @@ Public Class TubingSystem_JP
                             ' This is skipped when the riser limit above is in force. It reads
                             ' the MainTotal2 value, so that item must already have been
                             ' computed in this pass.
-                            If Not riserFlag AndAlso Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­) Then
+                            If Not riserFlag AndAlso Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.第一分岐から最長最短) Then
 
-                                Dim HI As Double = _lengthCheckItems(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­).Value
+                                Dim HI As Double = _lengthCheckItems(TubingLengthCheckItemKeys.第一分岐から最長最短).Value
                                 Dim L1 As Double = 0
                                 ' L1 is 15 while the indoor height spread is within 15. Beyond
                                 ' that it is 30 for a MainTotal2 spread up to 30, and then
@@ -674,7 +674,7 @@ Public Class TubingSystem_JP
 
                         End If
 
-                    Case TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§
+                    Case TubingLengthCheckItemKeys.各室外機から第一分岐最大
                         item.MaxValue = 10
 
                         ' Starting from Double.MinValue makes the first unit's length the
@@ -691,7 +691,7 @@ Public Class TubingSystem_JP
 
                         item.Value = maxLen
 
-                    Case TubingLengthCheckItemKeys.ç·åé·
+                    Case TubingLengthCheckItemKeys.総和長
 
                         item.Value = totalTubeLength
 
@@ -700,7 +700,7 @@ Public Class TubingSystem_JP
                         Else
                             item.MaxValue = Me.OutdoorUnits.Typical.Master.MaxTotalTubeLength
                         End If
-                    Case TubingLengthCheckItemKeys.å®å¨ããæ­å¼ã­ãã_å®¤åæ©
+                    Case TubingLengthCheckItemKeys.安全しゃ断弁キット_室内機
                         '安全シャットオフ弁 から 室内機 までのチューブ長
                         If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso IsUXEquipment1600 Then
                             Dim svLen As Decimal = 0D
@@ -724,15 +724,15 @@ Public Class TubingSystem_JP
                                 item.MaxValue = Me.OutdoorUnits.Typical.Master.Max_SSV_IU_TubeLength
                             End If
                         End If
-                    Case TubingLengthCheckItemKeys.éçæ¿åº¦
+                    Case TubingLengthCheckItemKeys.限界濃度
                         '密度制約(上限)
                         item.Value = CalcLimitDensity()
                         item.MaxValue = ConvertValue.ToDouble(FixedDataObjects.FixedDatas.LimitValues.Item(LimitValueKeys.Limit))
-                    Case TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é
+                    Case TubingLengthCheckItemKeys.限界濃度_最下階
                         '密度制約(下限)
                         item.Value = CalcBottomLimitDensity()
                         item.MaxValue = ConvertValue.ToDouble(FixedDataObjects.FixedDatas.LimitValues.Item(LimitValueKeys.Bottom_Limit))
-                    Case TubingLengthCheckItemKeys.æå¤§å·åªé
+                    Case TubingLengthCheckItemKeys.最大冷媒量
                         ' The early exit above guarantees at least one outdoor unit, so the
                         ' index is at least 0. Counts above 4 use the four-unit limit.
                         Dim icount As Integer = Me._outdoorUnits.Count
@@ -758,7 +758,7 @@ Public Class TubingSystem_JP
                             End If
                         End If
                         item.Value = GetRefrigerantAmount(False, 0)
-                    Case TubingLengthCheckItemKeys.å®¤å¤æ¥ç¶éç®¡æé·æç­
+                    Case TubingLengthCheckItemKeys.室外接続配管最長最短
 
                         Dim maxLen2 As Double = Double.MinValue
                         Dim minLen2 As Double = Double.MaxValue
@@ -798,21 +798,21 @@ Public Class TubingSystem_JP
             ' The Equipment1600 split checks each of the two subsystems separately.
             ' RefreshEq1600TubesAndBranches must fill the subsystem tubes and units before
             ' these items are computed.
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡é·))
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·))
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§, New TubingLengthCheckItem(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§))
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®))
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.éçæ¿åº¦, New TubingLengthCheckItem(TubingLengthCheckItemKeys.éçæ¿åº¦))
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é, New TubingLengthCheckItem(TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é))
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.æå¤§å·åªé, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§å·åªé))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管長))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管相当長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管相当長))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.各室外機から第一分岐最大, New TubingLengthCheckItem(TubingLengthCheckItemKeys.各室外機から第一分岐最大))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外室内高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外室内高低差))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.限界濃度, New TubingLengthCheckItem(TubingLengthCheckItemKeys.限界濃度))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.限界濃度_最下階, New TubingLengthCheckItem(TubingLengthCheckItemKeys.限界濃度_最下階))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大冷媒量))
 
-            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.æå¤§éç®¡é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡é·))
-            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·))
-            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§, New TubingLengthCheckItem(TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§))
-            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®, New TubingLengthCheckItem(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®))
-            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.éçæ¿åº¦, New TubingLengthCheckItem(TubingLengthCheckItemKeys.éçæ¿åº¦))
-            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é, New TubingLengthCheckItem(TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é))
-            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.æå¤§å·åªé, New TubingLengthCheckItem(TubingLengthCheckItemKeys.æå¤§å·åªé))
+            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.最大配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管長))
+            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.最大配管相当長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管相当長))
+            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.各室外機から第一分岐最大, New TubingLengthCheckItem(TubingLengthCheckItemKeys.各室外機から第一分岐最大))
+            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.室外室内高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外室内高低差))
+            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.限界濃度, New TubingLengthCheckItem(TubingLengthCheckItemKeys.限界濃度))
+            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.限界濃度_最下階, New TubingLengthCheckItem(TubingLengthCheckItemKeys.限界濃度_最下階))
+            _eqLengthCheckItems2.Add(TubingLengthCheckItemKeys.最大冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大冷媒量))
 
             For i As Integer = 1 To 2
 
@@ -840,7 +840,7 @@ Public Class TubingSystem_JP
                     Dim item As TubingLengthCheckItem = checkItems.Item(lenCheckItem.Key)
 
                     Select Case item.ItemType
-                        Case TubingLengthCheckItemKeys.æå¤§éç®¡é·, TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é·
+                        Case TubingLengthCheckItemKeys.最大配管長, TubingLengthCheckItemKeys.最大配管相当長
                             Dim maxLen As Double = 0
 
                             '室内機からの最大長をとる
@@ -863,7 +863,7 @@ Public Class TubingSystem_JP
 
                             item.Value = maxLen
 
-                            If item.ItemType = TubingLengthCheckItemKeys.æå¤§éç®¡ç¸å½é· Then
+                            If item.ItemType = TubingLengthCheckItemKeys.最大配管相当長 Then
                                 Dim coef As Double = _measureCoefficient
                                 If coef = 0 Then
                                     coef = 1
@@ -883,7 +883,7 @@ Public Class TubingSystem_JP
                                 Next
                             End If
 
-                        Case TubingLengthCheckItemKeys.åå®¤å¤æ©ããç¬¬ä¸åå²æå¤§
+                        Case TubingLengthCheckItemKeys.各室外機から第一分岐最大
                             item.MaxValue = 10
 
                             Dim maxLen As Double = 0
@@ -900,7 +900,7 @@ Public Class TubingSystem_JP
 
                             item.Value = maxLen
 
-                        Case TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®
+                        Case TubingLengthCheckItemKeys.室外室内高低差
                             Dim maxElevation As Double = 0
                             Dim maxIndoorUnit As IndoorUnit = Nothing
                             Dim diff As Double = 0.0
@@ -933,15 +933,15 @@ Public Class TubingSystem_JP
                                 item.Mark = _root.TextManager.GetText(TextResourceKeys.Gensoku_ConnectiveSacrificing_Climbs, 3)
                             End If
 
-                        Case TubingLengthCheckItemKeys.éçæ¿åº¦
+                        Case TubingLengthCheckItemKeys.限界濃度
                             '密度制約(上限)
                             item.Value = CalcLimitDensity()
                             item.MaxValue = ConvertValue.ToDouble(FixedDataObjects.FixedDatas.LimitValues.Item(LimitValueKeys.Limit))
-                        Case TubingLengthCheckItemKeys.éçæ¿åº¦_æä¸é
+                        Case TubingLengthCheckItemKeys.限界濃度_最下階
                             '密度制約(下限)
                             item.Value = CalcBottomLimitDensity()
                             item.MaxValue = ConvertValue.ToDouble(FixedDataObjects.FixedDatas.LimitValues.Item(LimitValueKeys.Bottom_Limit))
-                        Case TubingLengthCheckItemKeys.æå¤§å·åªé
+                        Case TubingLengthCheckItemKeys.最大冷媒量
                             ' Each subsystem is allowed half of the four-unit limit of the
                             ' set's division. SetOutdoorUnit must be set on this path.
                             item.MaxValue = Me.SetOutdoorUnit.Division.MaxRefrigerantAmount(3) / 2
@@ -956,11 +956,11 @@ Public Class TubingSystem_JP
         ' and never the second list used in the Equipment1600 split.
         If Not Me.OutdoorUnitDivision Is Nothing AndAlso Me.OutdoorUnitDivision.PasswordManegement _
         OrElse Me.IsIndoorUnitVerticalInterval30m(Me.OutdoorUnitDivision) Then
-            If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­) AndAlso Me.OutdoorUnitDivision.GroupKey <> OutdoorUnitGroupKeys.ChAdaptor Then
+            If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.第一分岐から最長最短) AndAlso Me.OutdoorUnitDivision.GroupKey <> OutdoorUnitGroupKeys.ChAdaptor Then
 
-                Dim item As TubingLengthCheckItem = _lengthCheckItems(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­)
-                If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.å®¤åéé«ä½å·®) Then
-                    Dim HI As Double = _lengthCheckItems(TubingLengthCheckItemKeys.å®¤åéé«ä½å·®).Value
+                Dim item As TubingLengthCheckItem = _lengthCheckItems(TubingLengthCheckItemKeys.第一分岐から最長最短)
+                If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.室内間高低差) Then
+                    Dim HI As Double = _lengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).Value
                     Dim L1 As Double
                     ' HI here is the IndoorUnitDiff value, not the MainTotal2 value used under
                     ' the same name above. The MainTotal2 limit falls linearly from 50 at HI
@@ -988,16 +988,16 @@ Public Class TubingSystem_JP
         ' is cut to 30 and IndoorUnitDiff to 8. The removal pass below runs later, so an item
         ' it raises out of 0 is kept.
         If Me.IsOver70mTarget(CType(Me.OutdoorUnitDivisionID, OutdoorUnitDivisionKeys)) _
-            AndAlso _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®) _
-            AndAlso _lengthCheckItems(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®).IsError Then
+            AndAlso _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.室外室内高低差) _
+            AndAlso _lengthCheckItems(TubingLengthCheckItemKeys.室外室内高低差).IsError Then
             '最大高低差70m
-            _lengthCheckItems(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®).MaxValue = 70
-            _lengthCheckItems(TubingLengthCheckItemKeys.å®¤å¤å®¤åé«ä½å·®).MaxValue2 = 50
-            If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­) Then
-                _lengthCheckItems(TubingLengthCheckItemKeys.ç¬¬ä¸åå²ããæé·æç­).MaxValue = 30
+            _lengthCheckItems(TubingLengthCheckItemKeys.室外室内高低差).MaxValue = 70
+            _lengthCheckItems(TubingLengthCheckItemKeys.室外室内高低差).MaxValue2 = 50
+            If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.第一分岐から最長最短) Then
+                _lengthCheckItems(TubingLengthCheckItemKeys.第一分岐から最長最短).MaxValue = 30
             End If
-            If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.å®¤åéé«ä½å·®) Then
-                _lengthCheckItems(TubingLengthCheckItemKeys.å®¤åéé«ä½å·®).MaxValue = 8
+            If _lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.室内間高低差) Then
+                _lengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).MaxValue = 8
             End If
 
         End If
@@ -1010,7 +1010,7 @@ Public Class TubingSystem_JP
         ' real limit. The keys are gathered into a list first because a Dictionary cannot be
         ' changed while it is being enumerated.
         For Each key As TubingLengthCheckItemKeys In Me.LengthCheckItems.Keys
-            If Me.LengthCheckItems(key).MaxValue = 0 AndAlso Me.LengthCheckItems(key).MaxValue2 = 0 AndAlso key <> TubingLengthCheckItemKeys.å®¤åéé«ä½å·® Then
+            If Me.LengthCheckItems(key).MaxValue = 0 AndAlso Me.LengthCheckItems(key).MaxValue2 = 0 AndAlso key <> TubingLengthCheckItemKeys.室内間高低差 Then
                 removeKeys.Add(key)
             End If
         Next

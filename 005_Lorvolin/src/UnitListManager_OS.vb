@@ -84,7 +84,7 @@ Public Class UnitListManager_OS
                             ' One size-upped tube flags the whole system. The flag later
                             ' forces a reducer row for it.
                             If tube.SizeUpped Then sizedTS(tubingSystem.Key) = True
-                            key = GetTubeKey(tube.Master.TubeType, tube.Master.Key)
+                            key = GetTubeKey(tube.Master.TubeType, tube.Master.Key, 0)
                             If _tubeList.ContainsKey(key) = False Then
                                 _tubeList.Add(key, New UnitListItem(tube.Master.Text, tube.Master.GetTubingSizeMergedText("x", False, False), _root))
                                 _tubeList(key).LinkObject = tube.Master
@@ -111,7 +111,7 @@ Public Class UnitListManager_OS
                                 If riser.InItems.Count > 0 AndAlso TypeOf riser.InItems(0) Is Tube Then
                                     Dim tube As Tube = riser.InItems(0)
                                     If tube.Master IsNot Nothing Then
-                                        key = GetTubeKey(tube.Master.TubeType, tube.Master.Key)
+                                        key = GetTubeKey(tube.Master.TubeType, tube.Master.Key, 0)
                                         If _tubeList.ContainsKey(key) = False Then
                                             _tubeList.Add(key, New UnitListItem(tube.Master.Text, tube.Master.GetTubingSizeMergedText("x", False, False), _root))
                                             _tubeList(key).LinkObject = tube.Master
@@ -124,7 +124,7 @@ Public Class UnitListManager_OS
                                 If cRiser.OutItems.Count > 0 AndAlso TypeOf cRiser.OutItems(0) Is Tube Then
                                     Dim tube As Tube = cRiser.OutItems(0)
                                     If tube.Master IsNot Nothing Then
-                                        key = GetTubeKey(tube.Master.TubeType, tube.Master.Key)
+                                        key = GetTubeKey(tube.Master.TubeType, tube.Master.Key, 0)
                                         If _tubeList.ContainsKey(key) = False Then
                                             _tubeList.Add(key, New UnitListItem(tube.Master.Text, tube.Master.GetTubingSizeMergedText("x", False, False), _root))
                                             _tubeList(key).LinkObject = tube.Master
@@ -148,7 +148,7 @@ Public Class UnitListManager_OS
 
                                 If tube IsNot Nothing Then
                                     If tube.Master IsNot Nothing Then
-                                        key = GetTubeKey(tube.Master.TubeType, tube.Master.Key)
+                                        key = GetTubeKey(tube.Master.TubeType, tube.Master.Key, 0)
                                         If _tubeList.ContainsKey(key) = False Then
                                             _tubeList.Add(key, New UnitListItem(tube.Master.Text, tube.Master.GetTubingSizeMergedText("x", False, False), _root))
                                             _tubeList(key).LinkObject = tube.Master
@@ -172,7 +172,7 @@ Public Class UnitListManager_OS
                             If upDown.InItems.Count > 0 AndAlso TypeOf upDown.InItems(0) Is Tube Then
                                 Dim tube As Tube = upDown.InItems(0)
                                 If tube.Master IsNot Nothing Then
-                                    key = GetTubeKey(tube.Master.TubeType, tube.Master.Key)
+                                    key = GetTubeKey(tube.Master.TubeType, tube.Master.Key, 0)
                                     If _tubeList.ContainsKey(key) = False Then
                                         _tubeList.Add(key, New UnitListItem(tube.Master.Text, tube.Master.GetTubingSizeMergedText("x", False, False), _root))
                                         _tubeList(key).LinkObject = tube.Master
@@ -183,7 +183,7 @@ Public Class UnitListManager_OS
                             If upDown.OutItems.Count > 0 AndAlso TypeOf upDown.OutItems(0) Is Tube Then
                                 Dim tube As Tube = upDown.OutItems(0)
                                 If tube.Master IsNot Nothing Then
-                                    key = GetTubeKey(tube.Master.TubeType, tube.Master.Key)
+                                    key = GetTubeKey(tube.Master.TubeType, tube.Master.Key, 0)
                                     If _tubeList.ContainsKey(key) = False Then
                                         _tubeList.Add(key, New UnitListItem(tube.Master.Text, tube.Master.GetTubingSizeMergedText("x", False, False), _root))
                                         _tubeList(key).LinkObject = tube.Master
@@ -202,7 +202,7 @@ Public Class UnitListManager_OS
                             End If
                             If tube IsNot Nothing Then
                                 If tube.Master IsNot Nothing Then
-                                    key = GetTubeKey(tube.Master.TubeType, tube.Master.Key)
+                                    key = GetTubeKey(tube.Master.TubeType, tube.Master.Key, 0)
                                     If _tubeList.ContainsKey(key) = False Then
                                         _tubeList.Add(key, New UnitListItem(tube.Master.Text, tube.Master.GetTubingSizeMergedText("x", False, False), _root))
                                         _tubeList(key).LinkObject = tube.Master
