@@ -87,6 +87,14 @@ Public Class SdoPointCollection
 			Return _count
 		End Get
 	End Property
+	Default Public Property Point(ByVal index As Integer) As SdoPoint
+		Get
+			Return Me.Item(index)
+		End Get
+		Set(ByVal value As SdoPoint)
+			Me.Item(index) = value
+		End Set
+	End Property
 	''' <summary>
 	''' The whole backing array is copied, including spare slots, and then Count is taken. The
 	''' points are structure values, so later edits to either collection do not affect the

@@ -512,11 +512,11 @@ Partial Public Class TubingSystemDrawing_JP
                 ' With NonDisplay the text is empty, but the comment is still created, so
                 ' switching the mode later only needs a text update.
                 Select Case Me._tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
-                    Case TextDisplayModes.FixedNumber
+                    Case TextDisplayModes.Code
                         ModelText = "[" & (i.Master.IndexOf + 1).ToString & "]"
-                    Case TextDisplayModes.RenewalModel
+                    Case TextDisplayModes.Model
                         ModelText = "[" & i.Master.ModelName.ToString & "]"
-                    Case TextDisplayModes.NonDisplay
+                    Case TextDisplayModes.Hide
                 End Select
 
                 ' 分岐管番号の追加
@@ -747,19 +747,19 @@ Partial Public Class TubingSystemDrawing_JP
                 If i.Master.Count > 1 AndAlso i.Master.ReferKey1 <> 0 Then
                     Dim rm = FixedDatas.SolenoidValves(i.Master.ReferKey1)
                     Select Case Me._tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
-                        Case TextDisplayModes.FixedNumber
+                        Case TextDisplayModes.Code
                             ModelText = "<" & (rm.IndexOf + 1).ToString & ">x2"
-                        Case TextDisplayModes.RenewalModel
+                        Case TextDisplayModes.Model
                             ModelText = "<" & rm.ModelName.ToString & ">x2"
-                        Case TextDisplayModes.NonDisplay
+                        Case TextDisplayModes.Hide
                     End Select
                 Else
                     Select Case Me._tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
-                        Case TextDisplayModes.FixedNumber
+                        Case TextDisplayModes.Code
                             ModelText = "<" & (i.Master.IndexOf + 1).ToString & ">"
-                        Case TextDisplayModes.RenewalModel
+                        Case TextDisplayModes.Model
                             ModelText = "<" & i.Master.ModelName.ToString & ">"
-                        Case TextDisplayModes.NonDisplay
+                        Case TextDisplayModes.Hide
                     End Select
                 End If
 
@@ -801,19 +801,19 @@ Partial Public Class TubingSystemDrawing_JP
                 If i.Master.Count > 1 AndAlso i.Master.ReferKey1 <> 0 Then
                     Dim rm = FixedDatas.SafetyShutoffValveKits(i.Master.ReferKey1)
                     Select Case Me._tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
-                        Case TextDisplayModes.FixedNumber
+                        Case TextDisplayModes.Code
                             ModelText = "<" & (rm.IndexOf + 1).ToString & ">x2"
-                        Case TextDisplayModes.RenewalModel
+                        Case TextDisplayModes.Model
                             ModelText = "<" & rm.ModelName.ToString & ">x2"
-                        Case TextDisplayModes.NonDisplay
+                        Case TextDisplayModes.Hide
                     End Select
                 Else
                     Select Case Me._tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
-                        Case TextDisplayModes.FixedNumber
+                        Case TextDisplayModes.Code
                             ModelText = "<" & (i.Master.IndexOf + 1).ToString & ">"
-                        Case TextDisplayModes.RenewalModel
+                        Case TextDisplayModes.Model
                             ModelText = "<" & i.Master.ModelName.ToString & ">"
-                        Case TextDisplayModes.NonDisplay
+                        Case TextDisplayModes.Hide
                     End Select
                 End If
 
@@ -857,7 +857,7 @@ Partial Public Class TubingSystemDrawing_JP
 
         '①流量の設定
         'メニュー　→　システム設定　→　流量（初期値：3方弁、ユーザー設定：2方弁）
-        Dim Is_3way As Boolean = (Me._tubingSystem.OperationMode = OperationModeKeys.Renewal) _
+        Dim Is_3way As Boolean = (Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル) _
             AndAlso Me._tubingSystem.OutdoorUnitDivision IsNot Nothing _
             AndAlso Me._tubingSystem.OutdoorUnitDivision.Is3way
 
@@ -884,7 +884,7 @@ Partial Public Class TubingSystemDrawing_JP
                     CommentFontName = wkComment.TextFontName
                     CommentFontHeight = wkComment.TextFontHeight
                     CommentGLFontHeight = wkComment.TextFontHeight
-                    If Me._tubingSystem.OperationMode = OperationModeKeys.Normal Then
+                    If Me._tubingSystem.OperationMode = OperationModeKeys.通常 Then
                         If wkComment.TextColor <> CommentFontColor Then
                             CommentFontColor = wkComment.TextColor
                         End If
@@ -924,21 +924,21 @@ Partial Public Class TubingSystemDrawing_JP
                 Dim LenText As String = ""
                 ' The length is shown only when its display is enabled and the length is above
                 ' zero. Example: 12.34 gives "[12.3]".
-                If Me._tubingSystem.OwnerCollection.Document.Properties.PipeLengthDisplayMode <> TextDisplayModes.NonDisplay AndAlso
+                If Me._tubingSystem.OwnerCollection.Document.Properties.PipeLengthDisplayMode <> TextDisplayModes.Hide AndAlso
                     Tube.Length > 0 Then
                     LenText = "[" & Tube.Length.ToString("0.0") & "]"
                 End If
 
                 '表示しない--------------------------
                 Select Case Me._tubingSystem.OwnerCollection.Document.Properties.PipeDisplayMode
-                    Case TextDisplayModes.NonDisplay
+                    Case TextDisplayModes.Hide
                         LinesizeStg = LenText
 
                         '型式表示--------------------------
-                    Case TextDisplayModes.FixedNumber
+                    Case TextDisplayModes.Code
                         ' In renewal mode the main label shows only the length. Sizes are then
                         ' shown by the separate gas, liquid and discharge texts.
-                        If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                        If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                             LinesizeStg = LenText
                         Else
 
@@ -961,8 +961,8 @@ Partial Public Class TubingSystemDrawing_JP
                         End If
 
                         '管種別表示--------------------------
-                    Case TextDisplayModes.PipeSize
-                        If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                    Case TextDisplayModes.Size
+                        If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                             LinesizeStg = LenText
                         Else
                             ' Control tubes show gas, discharge and liquid sizes in that
@@ -999,7 +999,7 @@ Partial Public Class TubingSystemDrawing_JP
                 End Select
 
                 '管径が入力されたら改行処理を行う
-                If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                     ' Only the 2-way renewal layout appends three empty lines to the main
                     ' label; 3-way labels do not get them.
                     If Not Is_3way Then
@@ -1288,7 +1288,7 @@ Partial Public Class TubingSystemDrawing_JP
                         newSizeText.FillColor = SpgDrawingConfig.PaperColor
                         ' In renewal mode the main label uses the GL font height; otherwise it
                         ' uses the size-label height.
-                        newSizeText.TextFontHeight = If(Me._tubingSystem.OperationMode = OperationModeKeys.Renewal, CommentGLFontHeight, CommentFontHeight)
+                        newSizeText.TextFontHeight = If(Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル, CommentGLFontHeight, CommentFontHeight)
                         newSizeText.TextColor = CommentFontColor
 
                         ' The side placement near the indoor unit replaces the midpoint
@@ -1348,7 +1348,7 @@ Partial Public Class TubingSystemDrawing_JP
                                 Else
                                     ' In renewal mode a vertical branch label moves 14 further
                                     ' left of the tube.
-                                    If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then aMidPoint.X -= 14
+                                    If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then aMidPoint.X -= 14
                                     newSizeText.Pin = New SdoPoint(aMidPoint.X, aMidPoint.Y + 3)
                                     newSizeText.PinType = SdoShapePinTypes.CenterBottom
                                 End If
@@ -1356,12 +1356,12 @@ Partial Public Class TubingSystemDrawing_JP
                                 '水平に配置して紙からはみ出る場合
 
                                 If (aMidPoint.X + 7.5) > Me._tubingSystem.SdoPage.PaperSize.Width Then
-                                    If (Me._tubingSystem.OperationMode = OperationModeKeys.Renewal) Then aMidPoint.Y += 2
+                                    If (Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル) Then aMidPoint.Y += 2
                                     ' The label ends 7.5 before the midpoint. Example:
                                     ' midpoint X 400 and width 40 give pin X 352.5.
                                     newSizeText.Pin = New SdoPoint(aMidPoint.X - newSizeText.Width - 7.5, aMidPoint.Y)
                                 Else
-                                    If (Me._tubingSystem.OperationMode = OperationModeKeys.Renewal) Then
+                                    If (Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル) Then
                                         aMidPoint.Y += 8
                                         ' Paired outdoor-unit tubes move only 1 in Y instead
                                         ' of 8.
@@ -1391,7 +1391,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' are centred. The same label switches anchor when the system's
                         ' operation mode changes. Labels beside an indoor unit keep the anchor
                         ' chosen above.
-                        If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                        If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                             If newSizeText.PinType = SdoShapePinTypes.CenterTop Then newSizeText.PinType = SdoShapePinTypes.LeftTop
                             If newSizeText.PinType = SdoShapePinTypes.CenterBottom Then newSizeText.PinType = SdoShapePinTypes.LeftBottom
                         Else
@@ -1401,7 +1401,7 @@ Partial Public Class TubingSystemDrawing_JP
                             End If
                         End If
 
-                        If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                        If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                             renewSizeText = New SdoPoint(newSizeText.Pin.X, newSizeText.Pin.Y - CommentGLFontHeight)
                             newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(renewSizeText.X, renewSizeText.Y, Tube.textG, DefineLayerNos.PipeSizeText)
                             ' The gas and liquid texts copy the main label's anchor. A
@@ -1450,8 +1450,8 @@ Partial Public Class TubingSystemDrawing_JP
                         Tube.SizeText.Status = CommentStatusKeys.Tube_LengthText
 
                         newSizeText = Tube.SizeText.Shape
-                        newSizeText.TextFontName = If(Me._tubingSystem.OperationMode = OperationModeKeys.Renewal, CommentGLFontName, CommentFontName)
-                        newSizeText.TextFontHeight = If(Me._tubingSystem.OperationMode = OperationModeKeys.Renewal, CommentGLFontHeight, CommentFontHeight)
+                        newSizeText.TextFontName = If(Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル, CommentGLFontName, CommentFontName)
+                        newSizeText.TextFontHeight = If(Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル, CommentGLFontHeight, CommentFontHeight)
                         newSizeText.TextColor = CommentFontColor
                         newSizeText.Text = LinesizeStg
                         ' A zero-length tube's label gets no background fill.
@@ -1459,7 +1459,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                         ' Same anchor switching as for new labels, so an existing label
                         ' follows a change of operation mode.
-                        If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                        If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                             If newSizeText.PinType = SdoShapePinTypes.CenterTop Then newSizeText.PinType = SdoShapePinTypes.LeftTop
                             If newSizeText.PinType = SdoShapePinTypes.CenterBottom Then newSizeText.PinType = SdoShapePinTypes.LeftBottom
                         Else
@@ -1473,7 +1473,7 @@ Partial Public Class TubingSystemDrawing_JP
                             End If
                         End If
 
-                        If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                        If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
 
                             If OutDoorUnitConection Then
 
@@ -1590,7 +1590,7 @@ Partial Public Class TubingSystemDrawing_JP
                 ' newLiquidSizeText: the 3-way paths, the new 2-way path and the existing
                 ' 2-way path. A new renewal branch that skips either one makes these lines
                 ' fail on Nothing.
-                If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+                If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                     newGaZSizeText.FillColor = Color.Transparent
                     newLiquidSizeText.FillColor = Color.Transparent
                     newGaZSizeText.Refresh()
@@ -1648,7 +1648,7 @@ Partial Public Class TubingSystemDrawing_JP
         ' These counters run only after every size label has been rebuilt, and only for
         ' renewal systems when renewal is supported.
         If Me._root.RenewalSupported = True Then
-            If Me._tubingSystem.OperationMode = OperationModeKeys.Renewal Then
+            If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                 '管径別エラーをカウント
                 Me._root.MainWindow.PipseDiamJudgeCountRefresh(Me._tubingSystem.TubingSizeErrorCount)
                 Me._root.MainWindow.AddOilsRefresh()

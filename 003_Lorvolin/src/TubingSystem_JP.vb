@@ -1263,7 +1263,7 @@ Public Class TubingSystem_JP
 
         If br.InItems.Count > 0 AndAlso TypeOf br.InItems(0) Is Tube Then
             Dim tube As Tube = CType(br.InItems(0), Tube)
-            If Me.OperationMode = OperationModeKeys.Normal Then
+            If Me.OperationMode = OperationModeKeys.通常 Then
                 If Not tube.Master Is Nothing AndAlso tube.Master.GasPipeSize > maxGasPipeSize Then
                     maxGasPipeSize = tube.Master.GasPipeSize
                     sizeUp = tube.SizeUpped
@@ -1284,7 +1284,7 @@ Public Class TubingSystem_JP
             For i As Integer = 0 To br.OutItems.Count - 1
                 If TypeOf br.OutItems(i) Is Tube Then
                     Dim tube As Tube = CType(br.OutItems(i), Tube)
-                    If Me.OperationMode = OperationModeKeys.Normal Then
+                    If Me.OperationMode = OperationModeKeys.通常 Then
                         If Not tube.Master Is Nothing AndAlso tube.Master.GasPipeSize > maxGasPipeSize Then
                             maxGasPipeSize = tube.Master.GasPipeSize
                             sizeUp = tube.SizeUpped

@@ -219,6 +219,17 @@ Partial Public Class PPGDSSdoWrapper
 
     End Function
 
+    ''' <summary>
+    ''' 指定のサイズとイメージでシェイプを追加する。ピンはシェイプの中心で、pt に置く
+    ''' (HRBox の左右ポートはピンから ±幅/2)。モデルオブジェクトとの関連付けは呼出し側が行う。
+    ''' </summary>
+    Public Overridable Function SpgAddSdoImageShape(shapes As SdoShapeCollection, pt As SdoPoint, size As SdoSize, image As Image, shapeType As ObjectTypeKeys, layerKey As ReservedLayerKeys, imageName As String) As SdoImageShape
+        Dim shape As SdoImageShape = shapes.AddImage(pt, size, image, layerKey)
+        shape.PinType = SdoShapePinTypes.CenterMiddle
+        shape.Refresh()
+        Return shape
+    End Function
+
     Protected Overridable Sub _toolTip_Draw(sender As Object, e As DrawToolTipEventArgs) Handles _toolTip.Draw
 
     End Sub
