@@ -32,7 +32,7 @@ Public Class ObjectCreator_JP
     End Function
 
     Public Overrides Function CreateTextExportTotalTable(ByVal root As Root, ByVal filePath As String) As TextExportObjects.TextExportTotalTable
-        ' Global makes the nested Lorvolin.Lorvolin path resolve from the root namespace.
+        ' Global makes the path resolve from the global namespace, above the root namespace.
         Return New Global.Lorvolin.TextExportObjects.TextExportTotalTable_JP(root, filePath)
     End Function
 

@@ -70,8 +70,8 @@ Public Class PPGDSSdoWrapper_Drawing_JP
                                                                                     OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.MX7E _
                                                                                     OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.MX5E _
                                                                                     OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.MX3E _
-                                                                                  ) AndAlso tb.InItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.InItems(0)) = PpgGlobalModule.ObjectTypeKeys.Branch _
-                                                                                    AndAlso tb.OutItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.IndoorUnit _
+                                                                                  ) AndAlso tb.InItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.InItems(0)) = PpgGlobalModule.ObjectTypeKeys.分岐菅 _
+                                                                                    AndAlso tb.OutItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.室内機 _
                                                                                   Then
 
                 ' The test is strictly greater than 30, so a tube of exactly 30 is not enlarged.
@@ -109,8 +109,8 @@ Public Class PPGDSSdoWrapper_Drawing_JP
             If _activeSystem.OutdoorUnitDivision IsNot Nothing _
                  AndAlso (_activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.RX3All OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.RX3a6 OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.RX3a8 _
                                                OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.RX4a6 OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.RX4a8 OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.RX6All OrElse _activeSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.RX8All) Then
-                If tb.InItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.InItems(0)) = PpgGlobalModule.ObjectTypeKeys.Branch _
-                                AndAlso tb.OutItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.IndoorUnit _
+                If tb.InItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.InItems(0)) = PpgGlobalModule.ObjectTypeKeys.分岐菅 _
+                                AndAlso tb.OutItems.Count > 0 AndAlso PpgGlobalModule.GetObjectType(tb.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.室内機 _
                                 Then
                     '管路長30m以上の場合
                     If tb.Length > 30 _
@@ -146,7 +146,7 @@ Public Class PPGDSSdoWrapper_Drawing_JP
 
                 ' For a tube between a branch and an HR box, the branch is taken from OutItems(0).
                 ' The cast throws if that item is not a Branch.
-                If _activeSystem.Connection.CheckTubeConnectObject(tb, True) = PpgGlobalModule.ObjectTypeKeys.Branch AndAlso _activeSystem.Connection.CheckTubeConnectObject(tb, False) = PpgGlobalModule.ObjectTypeKeys.HrBox Then
+                If _activeSystem.Connection.CheckTubeConnectObject(tb, True) = PpgGlobalModule.ObjectTypeKeys.分岐菅 AndAlso _activeSystem.Connection.CheckTubeConnectObject(tb, False) = PpgGlobalModule.ObjectTypeKeys.HrBox Then
                     Dim brc As Branch = CType(tb.OutItems(0), Branch)
 
                     ' Only a branch fed by exactly two tubes is matched. The other tube gets this

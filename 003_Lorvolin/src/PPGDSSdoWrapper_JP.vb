@@ -121,8 +121,8 @@ Public Class PPGDSSdoWrapper_JP
                                         ' gets the length rule. The first in item and first
                                         ' out item decide, and an empty item list skips the
                                         ' check.
-                                        If tb.InItems.Count > 0 AndAlso GetObjectType(tb.InItems(0)) = ObjectTypeKeys.Branch _
-                                        AndAlso tb.OutItems.Count > 0 AndAlso GetObjectType(tb.OutItems(0)) = ObjectTypeKeys.IndoorUnit Then
+                                        If tb.InItems.Count > 0 AndAlso GetObjectType(tb.InItems(0)) = ObjectTypeKeys.分岐菅 _
+                                        AndAlso tb.OutItems.Count > 0 AndAlso GetObjectType(tb.OutItems(0)) = ObjectTypeKeys.室内機 Then
                                             ' More than 30 gives the warning and a size-up,
                                             ' while 30 or less quietly undoes an existing
                                             ' size-up. For example, 30.5 warns, and editing it
@@ -163,8 +163,8 @@ Public Class PPGDSSdoWrapper_JP
                                     OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.CoolandHeatHideHalf280 _
                                     OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.CoolandHeatHalf200 _
                                     OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.CoolandHeatHalf100 Then
-                                        If tb.InItems.Count > 0 AndAlso GetObjectType(tb.InItems(0)) = ObjectTypeKeys.Branch _
-                                        AndAlso tb.OutItems.Count > 0 AndAlso GetObjectType(tb.OutItems(0)) = ObjectTypeKeys.IndoorUnit Then
+                                        If tb.InItems.Count > 0 AndAlso GetObjectType(tb.InItems(0)) = ObjectTypeKeys.分岐菅 _
+                                        AndAlso tb.OutItems.Count > 0 AndAlso GetObjectType(tb.OutItems(0)) = ObjectTypeKeys.室内機 Then
                                             If tb.Length > 30 Then
                                                 If tb.SizeUpped = False OrElse (tb.SizeUpIndex = tb.ManualSizeUpIndex AndAlso tb.ManualSizeUpIndex >= 1) Then
                                                     Dim s1 As String = _root.TextManager.GetText(23703)
@@ -182,7 +182,7 @@ Public Class PPGDSSdoWrapper_JP
                                 End If
                                 If _root.HRBoxSupported = True Then
                                     If _activeSystem.HRBoxes.Count > 0 Then
-                                        If _activeSystem.Connection.CheckTubeConnectObject(tb, True) = ObjectTypeKeys.Branch _
+                                        If _activeSystem.Connection.CheckTubeConnectObject(tb, True) = ObjectTypeKeys.分岐菅 _
                                         AndAlso _activeSystem.Connection.CheckTubeConnectObject(tb, False) = ObjectTypeKeys.HRBox Then
                                             ' The first out item is cast to Branch because of
                                             ' the CheckTubeConnectObject test above. If it is
@@ -255,7 +255,7 @@ Public Class PPGDSSdoWrapper_JP
     ''' Sizes the tip before it appears. Most items are sized from their line count, while items
     ''' whose master has several entries get a fixed tall size.
     ''' </summary>
-    Protected Overrides Sub _toolTip_Popup(ByVal sender As Object, ByVal e As System.Windows.Forms.PopupEventArgs) Handles _toolTip.Popup
+    Protected Overrides Sub _toolTip_Popup(ByVal sender As Object, ByVal e As System.Windows.Forms.PopupEventArgs)
         Dim hi As Integer = 100
         Dim wi As Integer = e.ToolTipSize.Width
         Dim slFlag As Boolean = False
@@ -271,7 +271,7 @@ Public Class PPGDSSdoWrapper_JP
         If TypeOf _toolTip.Tag Is SdoShape Then
             Dim sp As SdoShape = CType(_toolTip.Tag, SdoShape)
             Select Case GetObjectType(sp.Tag)
-                Case ObjectTypeKeys.SolenoidValve
+                Case ObjectTypeKeys.電磁弁
                     Dim sv As SolenoidValve = CType(sp.Tag, SolenoidValve)
                     If sv.Master IsNot Nothing Then
                         ' A master with more than one entry switches to the fixed layout with
@@ -281,7 +281,7 @@ Public Class PPGDSSdoWrapper_JP
                             wi = 160
                         End If
                     End If
-                Case ObjectTypeKeys.SafetyShutOffValveKit
+                Case ObjectTypeKeys.安全しゃ断弁キット
                     Dim svk As SafetyShutoffValveKit = CType(sp.Tag, SafetyShutoffValveKit)
                     If svk.Master IsNot Nothing Then
                         If svk.Master.Count > 1 Then
@@ -294,7 +294,7 @@ Public Class PPGDSSdoWrapper_JP
 
                     End If
 
-                Case ObjectTypeKeys.OtherObjects
+                Case ObjectTypeKeys.TagItem
                     Dim stgs As ShapeTagItem = CType(sp.Tag, ShapeTagItem)
                     If TypeOf stgs.SubItem Is Tube Then
                         Dim tb As Tube = CType(stgs.SubItem, Tube)
@@ -365,10 +365,10 @@ Public Class PPGDSSdoWrapper_JP
                     Dim slm As FixedRAPValve = Nothing
                     ' For a RAP valve drawn as a ShapeTagItem, its master is kept in slm for
                     ' the Tag comparison below. SubItem must be a Tube here.
-                    If tp = ObjectTypeKeys.OtherObjects Then
+                    If tp = ObjectTypeKeys.TagItem Then
                         Dim stgs As ShapeTagItem = CType(sp.Tag, ShapeTagItem)
                         Select Case stgs.ItemType
-                            Case ObjectTypeKeys.RAPValve
+                            Case ObjectTypeKeys.ガス管弁キット
                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                 If tb.RAPValveConnected = True Then
                                     If tb.RAPValveMaster IsNot Nothing Then
@@ -399,15 +399,15 @@ Public Class PPGDSSdoWrapper_JP
                         Select Case tp
                             ' Comments get no tip. Tag is already set to this shape, so
                             ' nothing is tried again until the cursor leaves it.
-                            Case ObjectTypeKeys.Comment
+                            Case ObjectTypeKeys.テキスト
 
                             Case Else
 
                                 Select Case tp
-                                    Case ObjectTypeKeys.OtherObjects
+                                    Case ObjectTypeKeys.TagItem
                                         Dim stgs As ShapeTagItem = CType(sp.Tag, ShapeTagItem)
                                         Select Case stgs.ItemType
-                                            Case ObjectTypeKeys.BallValve
+                                            Case ObjectTypeKeys.ボールバルブ
                                                 _toolTip.ToolTipTitle = _root.TextManager.GetText(59010)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.BallValveConnected = True Then
@@ -415,7 +415,7 @@ Public Class PPGDSSdoWrapper_JP
                                                         Modelname = tb.BallValveMaster.ModelName
                                                     End If
                                                 End If
-                                            Case ObjectTypeKeys.RAPValve
+                                            Case ObjectTypeKeys.ガス管弁キット
                                                 _toolTip.ToolTipTitle = _root.TextManager.GetText(59011)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.RAPValveConnected = True Then
@@ -423,7 +423,7 @@ Public Class PPGDSSdoWrapper_JP
                                                         Modelname = tb.RAPValveMaster.ModelName
                                                     End If
                                                 End If
-                                            Case ObjectTypeKeys.EEEValve
+                                            Case ObjectTypeKeys.EEEバルブ
                                                 _toolTip.ToolTipTitle = _root.TextManager.GetText(59012)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.EEEValveConnected = True Then
@@ -431,7 +431,7 @@ Public Class PPGDSSdoWrapper_JP
                                                         Modelname = tb.EEEValveMaster.ModelName
                                                     End If
                                                 End If
-                                            Case ObjectTypeKeys.CleanlessPipingKitValve
+                                            Case ObjectTypeKeys.洗浄レス配管キット
                                                 _toolTip.ToolTipTitle = _root.TextManager.GetText(100001)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.CleanlessPipingKitConnected = True Then
@@ -440,7 +440,7 @@ Public Class PPGDSSdoWrapper_JP
                                                     End If
                                                 End If
                                         End Select
-                                    Case ObjectTypeKeys.OutdoorUnit
+                                    Case ObjectTypeKeys.室外機
                                         Dim ou As OutdoorUnit = CType(sp.Tag, OutdoorUnit)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59001)
                                         If ou.Master IsNot Nothing Then
@@ -466,12 +466,12 @@ Public Class PPGDSSdoWrapper_JP
                                             ' Capacities follow the document's power cycle: 50
                                             ' Hz values for Cycle50Hz and 60 Hz values
                                             ' otherwise.
-                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Cycle50Hz, ou.Master.Cool50Hz, ou.Master.Cool60Hz).ToString & " kW"
+                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, ou.Master.Cool50Hz, ou.Master.Cool60Hz).ToString & " kW"
                                             Modelname = Modelname & vbCrLf & _root.TextManager.GetText(56024) & ": " & vbTab
 
-                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Cycle50Hz, ou.Master.Hot50Hz, ou.Master.Hot60Hz).ToString & " kW"
+                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, ou.Master.Hot50Hz, ou.Master.Hot60Hz).ToString & " kW"
                                         End If
-                                    Case ObjectTypeKeys.IndoorUnit
+                                    Case ObjectTypeKeys.室内機
                                         Dim iu As IndoorUnit = CType(sp.Tag, IndoorUnit)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59002)
                                         If iu.Master IsNot Nothing Then
@@ -479,17 +479,17 @@ Public Class PPGDSSdoWrapper_JP
                                             Modelname = Modelname & vbCrLf & iu.Master.ModelName
                                             Modelname = Modelname & vbCrLf
                                             Modelname = Modelname & vbCrLf & _root.TextManager.GetText(56023) & ": " & vbTab
-                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Cycle50Hz, iu.Master.Cool50Hz, iu.Master.Cool60Hz).ToString & " kW"
+                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, iu.Master.Cool50Hz, iu.Master.Cool60Hz).ToString & " kW"
                                             Modelname = Modelname & vbCrLf & _root.TextManager.GetText(56024) & ": " & vbTab
-                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Cycle50Hz, iu.Master.Hot50Hz, iu.Master.Hot60Hz).ToString & " kW"
+                                            Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, iu.Master.Hot50Hz, iu.Master.Hot60Hz).ToString & " kW"
                                         End If
-                                    Case ObjectTypeKeys.Branch
+                                    Case ObjectTypeKeys.分岐菅
                                         Dim br As Branch = CType(sp.Tag, Branch)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59004)
                                         If br.Master IsNot Nothing Then
                                             Modelname = br.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.Tube
+                                    Case ObjectTypeKeys.配管
                                         Dim tb As Tube = CType(sp.Tag, Tube)
                                         ' Tubes place the tip at the cursor rather than at
                                         ' their bounding box.
@@ -517,49 +517,49 @@ Public Class PPGDSSdoWrapper_JP
                                         ' master, which gives "unknown" followed by the
                                         ' length.
                                         Modelname = Modelname & vbCrLf & tb.Length.ToString(ConvertFormat("0.0")) & " " & _root.TextManager.GetText(56001)
-                                    Case ObjectTypeKeys.BallValve
+                                    Case ObjectTypeKeys.ボールバルブ
                                         Dim bv As BallValve = CType(sp.Tag, BallValve)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59010)
                                         If bv.Master IsNot Nothing Then
                                             Modelname = bv.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.RAPValve
+                                    Case ObjectTypeKeys.ガス管弁キット
                                         Dim rap As RAPValve = CType(sp.Tag, RAPValve)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59011)
                                         If rap.Master IsNot Nothing Then
                                             Modelname = rap.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.TripleBranch
+                                    Case ObjectTypeKeys.トリプル
                                         Dim lj As TripleBranch = CType(sp.Tag, TripleBranch)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59004)
                                         If lj.Master IsNot Nothing Then
                                             Modelname = lj.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.HeaderJoint
+                                    Case ObjectTypeKeys.ヘッダー
                                         Dim hj As HeaderJoint = CType(sp.Tag, HeaderJoint)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59005)
                                         If hj.Master IsNot Nothing Then
                                             Modelname = hj.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.IceThermalStorage
+                                    Case ObjectTypeKeys.氷蓄熱ユニット
                                         Dim its As IceThermalStorageUnit = CType(sp.Tag, IceThermalStorageUnit)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59007)
                                         If its.Master IsNot Nothing Then
                                             Modelname = its.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.SolenoidValve
+                                    Case ObjectTypeKeys.電磁弁
                                         Dim sv As SolenoidValve = CType(sp.Tag, SolenoidValve)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59008)
                                         If sv.Master IsNot Nothing Then
                                             Modelname = sv.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.SafetyShutOffValveKit
+                                    Case ObjectTypeKeys.安全しゃ断弁キット
                                         Dim os As SafetyShutoffValveKit = CType(sp.Tag, SafetyShutoffValveKit)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59019)
                                         If os.Master IsNot Nothing Then
                                             Modelname = os.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.CompoundSolenoidValve
+                                    Case ObjectTypeKeys.集合電磁弁
                                         Dim csv As CompoundSolenoidValve = CType(sp.Tag, CompoundSolenoidValve)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59009)
                                         If csv.Master IsNot Nothing Then
@@ -575,64 +575,64 @@ Public Class PPGDSSdoWrapper_JP
                                             ' box shown here must have one.
                                             Modelname = hb.Master.ModelName
                                         End If
-                                    Case ObjectTypeKeys.Reducer
+                                    Case ObjectTypeKeys.レデューサー
                                         Dim rd As Reducer = CType(sp.Tag, Reducer)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59013)
                                         Modelname = _root.TextManager.GetText(56028)
-                                    Case ObjectTypeKeys.ControlWire
+                                    Case ObjectTypeKeys.操作配線
                                         Dim cn As ControlWire = CType(sp.Tag, ControlWire)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59101)
                                         Modelname = ""
-                                    Case ObjectTypeKeys.Intelligent_TouchController
+                                    Case ObjectTypeKeys.インテリジェントコントローラ
                                         Dim tcc As IntelligentController = CType(sp.Tag, IntelligentController)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59106)
                                         ' Controllers have no master of their own, so sft
                                         ' picks their model name from the "For Printing
                                         ' Diagram" table below.
                                         sft = ForPrintingDiagramKeys.StdTouchController
-                                    Case ObjectTypeKeys.multi_OnOffController
+                                    Case ObjectTypeKeys.マルチコントローラ
                                         Dim mcc As MultiController = CType(sp.Tag, MultiController)
-                                        If mcc.Type = MultiControllerKeys.Multi Then
+                                        If mcc.Type = MultiControllerKeys.MultiController Then
                                             _toolTip.ToolTipTitle = _root.TextManager.GetText(59104)
-                                            sft = ForPrintingDiagramKeys.MultiController
+                                            sft = ForPrintingDiagramKeys.マルチコントローラ
                                         Else
                                             _toolTip.ToolTipTitle = "ON/OFF集中コントローラー"
-                                            sft = ForPrintingDiagramKeys.OnOffController
+                                            sft = ForPrintingDiagramKeys.ONOFF集中コントローラ
 
                                         End If
-                                    Case ObjectTypeKeys.SysController
+                                    Case ObjectTypeKeys.システムコントローラ
                                         Dim ctr As SystemController = CType(sp.Tag, SystemController)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59105)
-                                        sft = ForPrintingDiagramKeys.SystemController
-                                    Case ObjectTypeKeys.GateWay
+                                        sft = ForPrintingDiagramKeys.システムコントローラ
+                                    Case ObjectTypeKeys.ゲートウェイ
                                         Dim gw As GateWay = CType(sp.Tag, GateWay)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59107)
-                                        sft = ForPrintingDiagramKeys.GateWay
-                                    Case ObjectTypeKeys.ScheduleTimer
+                                        sft = ForPrintingDiagramKeys.ＡＭＹアダプター_ゲートウェイ
+                                    Case ObjectTypeKeys.スケジュールタイマー
                                         Dim st As ScheduleTimer = CType(sp.Tag, ScheduleTimer)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59103)
-                                        sft = ForPrintingDiagramKeys.ScheduleTimer
-                                    Case ObjectTypeKeys.ComAdapter
+                                        sft = ForPrintingDiagramKeys.スケジュールタイマー
+                                    Case ObjectTypeKeys.通信アダプタ
                                         Dim ca As ComunicationAdapter = CType(sp.Tag, ComunicationAdapter)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59108)
-                                        sft = ForPrintingDiagramKeys.ComAdapter
-                                    Case ObjectTypeKeys.Link_System
+                                        sft = ForPrintingDiagramKeys.通信アダプタ
+                                    Case ObjectTypeKeys.リンク配線
                                         Dim ls As LinkSystem = CType(sp.Tag, LinkSystem)
                                         _toolTip.ToolTipTitle = "System Link Wire"
                                         Modelname = ""
-                                    Case ObjectTypeKeys.PowerWires
+                                    Case ObjectTypeKeys.電源配線
                                         If _root.PowerWiringSupported = True Then
                                             _toolTip.ToolTipTitle = _root.TextManager.GetText(59201)
                                             Modelname = ""
                                         End If
-                                    Case ObjectTypeKeys.PowerSwitch
+                                    Case ObjectTypeKeys.電源開閉器
                                         If _root.PowerWiringSupported = True Then
                                             Dim ps As PowerSwitch = CType(sp.Tag, PowerSwitch)
                                             _toolTip.ToolTipTitle = _root.TextManager.GetText(59202)
                                             Modelname = ""
                                         End If
 
-                                    Case ObjectTypeKeys.CleanlessPipingKit
+                                    Case ObjectTypeKeys.内蔵式洗浄レス配管キット
                                         Dim cpk As CleanlessPipingKit = CType(sp.Tag, CleanlessPipingKit)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(100000)
                                         If cpk.Master IsNot Nothing Then
@@ -707,7 +707,7 @@ Public Class PPGDSSdoWrapper_JP
                     End If
 
 
-                    If tb IsNot Nothing AndAlso .Connection.GetBottomConnectedObjectType(tb, ObjectTypeKeys.IndoorUnit) Then
+                    If tb IsNot Nothing AndAlso .Connection.GetBottomConnectedObjectType(tb, ObjectTypeKeys.室内機) Then
                         MessageBox.Show("Direct connection of indoor unit just after the HR-BOX is disapproved.", Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         ' The selection is cleared first so that only the offending tube is
                         ' selected when Delete runs.

@@ -6,8 +6,8 @@ Public Class Root_JP
     Inherits Root
 
     Public Sub New(ByVal args As String())
-        ' The mode is always Heavy for this edition. The text export writes its per-system totals
-        ' block above the tube list only in Heavy mode, so changing the mode here changes the
+        ' The mode is always 国内 for this edition. The text export writes its per-system totals
+        ' block above the tube list only in 国内 mode, so changing the mode here changes the
         ' exported table.
         MyBase.New(args, Root.ApplicationModeKeys.国内)
     End Sub

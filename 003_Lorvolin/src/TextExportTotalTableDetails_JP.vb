@@ -2,7 +2,7 @@ Imports Lorvolin.DocumentObjects
 Imports Lorvolin.FixedDataObjects
 
 ''' <summary>
-''' Writes the tubing list. Rows are the per-system charge totals (Heavy mode only), a header, one
+''' Writes the tubing list. Rows are the per-system charge totals (国内 mode only), a header, one
 ''' row per tube with its sizes and each system's length and charge, and then the totals again.
 ''' </summary>
 Friend Class TextExportTotalTableDetails_JP
@@ -29,7 +29,7 @@ Friend Class TextExportTotalTableDetails_JP
 
     Public Overrides Sub ExportTubingList()
 
-        Dim slash_x As String = _root.TextManager.GetText(TextResourceKeys.ExportTotalTableDetails, 26)
+        Dim slash_x As String = _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 26)
         Dim unitsPipingReSize1 As String = ""
 
         ' The table starts at row 3. Every later position is counted from here through _row.
@@ -71,10 +71,10 @@ Friend Class TextExportTotalTableDetails_JP
             ' after the tube list, leaves it out.
             Call TotalResultDisp(totalResults, True)
         End If
-        SetData(_row, TubingListColumnKeys.GasPipeSize, _root.TextManager.GetText(TextResourceKeys.TubingListDetails, TestResourceOffsetKeys.TextExportTubingList, 11))
-        SetData(_row, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.TubingListDetails, TestResourceOffsetKeys.TextExportTubingList, 12))
-        SetData(_row + 1, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.TubingListDetails, TestResourceOffsetKeys.TextExportTubingList, 13))
-        SetData(_row, TubingListColumnKeys.TubeLength, _root.TextManager.GetText(TextResourceKeys.TubingListDetails, TestResourceOffsetKeys.TextExportTubingList, 3))
+        SetData(_row, TubingListColumnKeys.記号, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表_詳細, TestResourceOffsetKeys.Base, 11))
+        SetData(_row, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表_詳細, TestResourceOffsetKeys.Base, 12))
+        SetData(_row + 1, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表_詳細, TestResourceOffsetKeys.Base, 13))
+        SetData(_row, TubingListColumnKeys.数量, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表_詳細, TestResourceOffsetKeys.Base, 3))
         For i As Integer = 0 To _ulm.TubingSystems.Count - 1
             ' System i owns columns 3+2i (length) and 4+2i (charge): system 0 uses 3 and 4, system
             ' 2 uses 7 and 8. The label uses two digits, so system 0 shows as [01].
@@ -85,7 +85,7 @@ Friend Class TextExportTotalTableDetails_JP
         For Each uli As KeyValuePair(Of Integer, UnitListItem) In _ulm.TubeList
             Dim fTube As FixedTube = uli.Value.LinkObject
 
-            SetData(_row, TubingListColumnKeys.GasPipeSize, fTube.Text)
+            SetData(_row, TubingListColumnKeys.記号, fTube.Text)
 
             ' The size text is gas, then liquid, each with two decimals. For example, 15.88 and
             ' 9.52 give "15.88", slash_x, "9.52". GHP tubes append slash_x and the discharge size.
@@ -95,7 +95,7 @@ Friend Class TextExportTotalTableDetails_JP
                 unitsPipingReSize1 = unitsPipingReSize1 & slash_x & fTube.DischargePipeSize.ToString("0.00")
             End If
 
-            SetData(_row, TubingListColumnKeys.SubTotalAddCharge, unitsPipingReSize1)
+            SetData(_row, TubingListColumnKeys.配管サイズ, unitsPipingReSize1)
 
             For i As Integer = 0 To _ulm.TubingSystems.Count - 1
                 Dim strKey As Integer
@@ -121,20 +121,20 @@ Friend Class TextExportTotalTableDetails_JP
         ' Value rows below are counted from this start row, r. Labels sit at r to r+4, the note at
         ' r+5 and the amount label at r+6.
         Dim totalScol As Integer = _row
-        SetData(_row, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.ExportTotalTableDetails, 41))
+        SetData(_row, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 41))
         _row += 1
-        SetData(_row, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.ExportTotalTableDetails, 50))
+        SetData(_row, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 50))
         _row += 1
-        SetData(_row, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.ExportTotalTableDetails, 51))
+        SetData(_row, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 51))
         _row += 1
-        SetData(_row, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.ExportTotalTableDetails, 52))
+        SetData(_row, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 52))
         _row += 1
-        SetData(_row, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.ExportTotalTableDetails, 44))
+        SetData(_row, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 44))
         _row += 1
-        SetData(_row, TubingListColumnKeys.SubTotalAddCharge, "（工場出荷時封入量は含まず）")
+        SetData(_row, TubingListColumnKeys.配管サイズ, "（工場出荷時封入量は含まず）")
         If refrigerantAmountFlg = True Then
             _row += 1
-            SetData(_row, TubingListColumnKeys.SubTotalAddCharge, _root.TextManager.GetText(TextResourceKeys.ExportTotalTableDetails, 55))
+            SetData(_row, TubingListColumnKeys.配管サイズ, _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 55))
             _row += 1
         End If
         ' Column 4 is system 0's charge column. Each system moves two columns right, in line with

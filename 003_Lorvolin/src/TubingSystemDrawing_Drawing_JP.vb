@@ -25,7 +25,7 @@ Public Class TubingSystemDrawing_Drawing_JP
       For Each ou As OutdoorUnit In Me._tubingSystem.OutdoorUnits
         ' Sums cooling capacity over every outdoor unit. This total caps indoor-side branch
         ' capacity further down.
-        mainTotalCapacity = mainTotalCapacity + Convert.ToDouble(ou.GetCapacity(CoolHeatKeys.Cool))
+        mainTotalCapacity = mainTotalCapacity + Convert.ToDouble(ou.GetCapacity(CoolHeatKeys.冷房))
       Next
 
       If Not Me._tubingSystem.MainTube Is Nothing Then
@@ -142,7 +142,7 @@ Public Class TubingSystemDrawing_Drawing_JP
         Dim iceTube As FixedTube = Nothing
         For Each isu As IceThermalStorageUnit In Me._tubingSystem.IceThermalStorageUnits
           If isu.OutItems.Count > 0 Then
-            If GetObjectType(isu.OutItems(0)) = ObjectTypeKeys.Tube Then
+            If GetObjectType(isu.OutItems(0)) = ObjectTypeKeys.配管 Then
               iceTube = DirectCast(isu.OutItems(0), Tube).Master
               Exit For
             End If
@@ -276,7 +276,7 @@ Public Class TubingSystemDrawing_Drawing_JP
           ' capacity for the document's 50 Hz or 60 Hz cycle is used.
           If Not Me._tubingSystem.SetOutdoorUnit Is Nothing AndAlso br.OutItems.Count > 0 AndAlso TypeOf br.OutItems(0) Is Tube AndAlso br.OutItems(0) Is Me._tubingSystem.MainTube Then
             '分岐出ていが主管である　＝　対となるOUが確定している
-            totalCapacity = Convert.ToDouble(If(Me._tubingSystem.OwnerCollection.Document.Properties.Cycle = CycleKeys.Cycle50Hz, Me._tubingSystem.SetOutdoorUnit.Cool50Hz, Me._tubingSystem.SetOutdoorUnit.Cool60Hz))
+            totalCapacity = Convert.ToDouble(If(Me._tubingSystem.OwnerCollection.Document.Properties.Cycle = CycleKeys.Hz50, Me._tubingSystem.SetOutdoorUnit.Cool50Hz, Me._tubingSystem.SetOutdoorUnit.Cool60Hz))
           End If
 
           ' For a Double, Nothing is 0. The top-connected OU capacity is used whenever the
@@ -434,8 +434,8 @@ Public Class TubingSystemDrawing_Drawing_JP
               lineDirectionCP = LineDirectionKeys.Others
             End If
 
-            Dim cleanlessPipingKitShape As SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, kitPos, If(lineDirectionCP = LineDirectionKeys.Vertical, "cleanless_pipingkit", "cleanless_pipingkit_left"), ObjectTypeKeys.CleanessPipingKit, ReservedLayerKeys.AssembleAccessory)
-            Dim tag As New ShapeTagItem(ObjectTypeKeys.CleanessPipingKit, Nothing)
+            Dim cleanlessPipingKitShape As SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, kitPos, If(lineDirectionCP = LineDirectionKeys.Vertical, "cleanless_pipingkit", "cleanless_pipingkit_left"), ObjectTypeKeys.洗浄レス配管キット, ReservedLayerKeys.AssembleAccessory)
+            Dim tag As New ShapeTagItem(ObjectTypeKeys.洗浄レス配管キット, Nothing)
             tag.SubItem = tb
             cleanlessPipingKitShape.Tag = tag
 
@@ -461,8 +461,8 @@ Public Class TubingSystemDrawing_Drawing_JP
 
         'ballvalve.
         If tb.BallValveConnected Then
-          Dim ballValveShape As SdoImageShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, pos, "ballvalve_h", ObjectTypeKeys.BallValve, ReservedLayerKeys.AssembleAccessory)
-          Dim tag As New ShapeTagItem(ObjectTypeKeys.BallValve, Nothing)
+          Dim ballValveShape As SdoImageShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, pos, "ballvalve_h", ObjectTypeKeys.ボールバルブ, ReservedLayerKeys.AssembleAccessory)
+          Dim tag As New ShapeTagItem(ObjectTypeKeys.ボールバルブ, Nothing)
           tag.SubItem = tb
           ballValveShape.Tag = tag
 
@@ -478,8 +478,8 @@ Public Class TubingSystemDrawing_Drawing_JP
 
         'rapvalve.
         If tb.RAPValveConnected Then
-          Dim rapValveShape As SdoImageShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, pos, "rap_valve", ObjectTypeKeys.RAPValve, ReservedLayerKeys.AssembleAccessory)
-          Dim tag As New ShapeTagItem(ObjectTypeKeys.RAPValve, Nothing)
+          Dim rapValveShape As SdoImageShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, pos, "rap_valve", ObjectTypeKeys.ガス管弁キット, ReservedLayerKeys.AssembleAccessory)
+          Dim tag As New ShapeTagItem(ObjectTypeKeys.ガス管弁キット, Nothing)
           tag.SubItem = tb
           rapValveShape.Tag = tag
 
@@ -496,8 +496,8 @@ Public Class TubingSystemDrawing_Drawing_JP
 
         'EEE.
         If tb.EEEValveConnected Then
-          Dim eeeValveShape As SdoImageShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, pos, If(lineDirection = LineDirectionKeys.Vertical, "eeevalve_v", "eeevalve_h"), ObjectTypeKeys.EEEValve, ReservedLayerKeys.AssembleAccessory)
-          Dim tag As New ShapeTagItem(ObjectTypeKeys.EEEValve, Nothing)
+          Dim eeeValveShape As SdoImageShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(tb.Floor.Page.Shapes, pos, If(lineDirection = LineDirectionKeys.Vertical, "eeevalve_v", "eeevalve_h"), ObjectTypeKeys.EEEバルブ, ReservedLayerKeys.AssembleAccessory)
+          Dim tag As New ShapeTagItem(ObjectTypeKeys.EEEバルブ, Nothing)
           tag.SubItem = tb
           eeeValveShape.Tag = tag
 
@@ -514,7 +514,7 @@ Public Class TubingSystemDrawing_Drawing_JP
   Public Overrides Sub RefreshUnitFunctionPoints(mode As InputModeTypes)
     ' Modes with empty cases leave the existing function points unchanged.
     Select Case mode
-      Case InputModeTypes.Tube, InputModeTypes.Transform, InputModeTypes.Text, InputModeTypes.TubeRectangle
+      Case InputModeTypes.冷媒配管, InputModeTypes.Transform, InputModeTypes.テキスト, InputModeTypes.TubeRectangle
       Case InputModeTypes.Tentative
       Case InputModeTypes.Select
       Case InputModeTypes.AirPurgingUnit, InputModeTypes.Branch, InputModeTypes.IceThermalStorageUnit, InputModeTypes.IndoorUnit, InputModeTypes.OutdoorUnit, InputModeTypes.ServiceValve, InputModeTypes.UtilityKit
@@ -533,13 +533,13 @@ Public Class TubingSystemDrawing_Drawing_JP
           ' side in Outside drawing mode.
           If Not iu.MasterDivision Is Nothing AndAlso iu.MasterDivision.TwinOutdoorUnit Then
             Dim offset As Double = 10
-            If Me._tubingSystem.DrawingMode = DrawingModeKeys.Outside Then
+            If Me._tubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
               offset = 300
             End If
 
             shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X - offset, shape.Pin.Y, 0, False, False, "")
             shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X + offset, shape.Pin.Y, 0, False, False, "")
-          ElseIf (Me._tubingSystem.GroupKey = TubingSystemGroupKeys.PHEA OrElse Me._tubingSystem.GroupKey = TubingSystemGroupKeys.PHEA_P) AndAlso Not (Me._tubingSystem.SetOutdoorUnit Is Nothing) Then
+          ElseIf (Me._tubingSystem.GroupKey = 600 OrElse Me._tubingSystem.GroupKey = 610) AndAlso Not (Me._tubingSystem.SetOutdoorUnit Is Nothing) Then
             Select Case Me._tubingSystem.SetOutdoorUnit.UnitSize
               ' A PHEA indoor unit with nothing feeding it gets two points: ±20 for sizes 850,
               ' 1120 and 1400, and ±10 for 1600. In every other PHEA case it is left with no
@@ -564,7 +564,7 @@ Public Class TubingSystemDrawing_Drawing_JP
           shape.Refresh()
           shape = Nothing
         Next
-      Case InputModeTypes.PowerSwitch, InputModeTypes.PowerWire
+      Case InputModeTypes.PowerSwitch, InputModeTypes.電源配線
         For Each ou As OutdoorUnit In Me._tubingSystem.OutdoorUnits
           Dim shape As SdoImageShape = ou.Shape
           shape.FunctionPoints.Clear()
@@ -584,7 +584,7 @@ Public Class TubingSystemDrawing_Drawing_JP
           shape.FunctionPoints.Clear()
 
           'Ver.2.2リリース指摘事項 2014/9/22
-          If iu.Master.PowerSupplyKey = PowerWireTypeKeys.Single Then
+          If iu.Master.PowerSupplyKey = PowerWireTypeKeys.単相 Then
             shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X - 10, shape.Pin.Y, 0, False, False, "")
             shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, shape.Pin.X + 10, shape.Pin.Y, 0, False, False, "")
           Else
@@ -621,7 +621,7 @@ Public Class TubingSystemDrawing_Drawing_JP
       If lineDirection <> LineDirectionKeys.Others Then
         ' Two slashes mark a single-phase wire and three any other type. Wires whose middle is
         ' neither horizontal nor vertical get none.
-        AddSlush(sp, If(pw.Type = PowerWireTypeKeys.Single, 2, 3), ReservedLayerKeys.Dimension, If(pw.Type = PowerWireTypeKeys.Single, SpgDrawingConfig.PowerSupplyWire_Single, SpgDrawingConfig.PowerSupplyWire_Multiple), lineDirection = LineDirectionKeys.Horizontal)
+        AddSlush(sp, If(pw.Type = PowerWireTypeKeys.単相, 2, 3), ReservedLayerKeys.Dimension, If(pw.Type = PowerWireTypeKeys.単相, SpgDrawingConfig.PowerSupplyWire_Single, SpgDrawingConfig.PowerSupplyWire_Multiple), lineDirection = LineDirectionKeys.Horizontal)
       End If
     Next
 

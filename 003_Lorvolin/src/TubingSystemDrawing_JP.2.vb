@@ -28,8 +28,8 @@ Partial Public Class TubingSystemDrawing_JP
         Select Case Me._root.ApplicationMode
             Case Root.ApplicationModeKeys.国内
                 If Me._tubingSystem.OutdoorUnitDivision IsNot Nothing Then
-                    If Me._tubingSystem.OutdoorUnitDivision.Type = EnergyTypes.HeatPump Then
-                        If Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorGroupKeys.GroupKey500 OrElse Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorGroupKeys.GroupKey550 Then
+                    If Me._tubingSystem.OutdoorUnitDivision.Type = EnergyTypes.GHP Then
+                        If Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッドシステム OrElse Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッド_リニューアル Then
                             BPSShapeAdditional = Me._tubingSystem.OutdoorUnits.Count > 1
                         End If
                     Else
@@ -37,7 +37,7 @@ Partial Public Class TubingSystemDrawing_JP
                     End If
                 End If
             Case Root.ApplicationModeKeys.海外版
-                BPSShapeAdditional = (Me._tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso Me._tubingSystem.OutdoorUnitDivision.Type <> EnergyTypes.HeatPump) And Me._tubingSystem.OutdoorUnits.Count > 1
+                BPSShapeAdditional = (Me._tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso Me._tubingSystem.OutdoorUnitDivision.Type <> EnergyTypes.GHP) And Me._tubingSystem.OutdoorUnits.Count > 1
         End Select
         If BPSShapeAdditional Then
             ' A master division with a non-empty balance pipe size is required; without one
@@ -49,7 +49,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' In LatestMode BPSShapeAdditional can only be true when
                         ' OutdoorUnitDivision is not Nothing, so it is read here without a
                         ' check.
-                        If Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorGroupKeys.GroupKey6 OrElse Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorGroupKeys.GroupKey6_1 Then
+                        If Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_UX4_設備用 OrElse Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_UX4_設備用_リニューアル Then
                             If Me._tubingSystem.SetOutdoorUnit IsNot Nothing Then
                                 If Me._tubingSystem.SetOutdoorUnit.UnitSize = 1600 Then
                                     Dim aligned As Boolean = True
@@ -150,7 +150,7 @@ Partial Public Class TubingSystemDrawing_JP
                                             ' centred between the first two units' X and 5 past
                                             ' the run, so X 100 and 300 give X 200.
                                             If xValues.Values.Count > 1 Then
-                                                Dim text = Me._root.TextManager.GetText(TextResourceKeys.PipeSize, 23) & " " & Me._root.TextManager.GetFormattedText(50324, {Me._tubingSystem.OutdoorUnits.Typical.MasterDivision.BalancePipeSize})
+                                                Dim text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 23) & " " & Me._root.TextManager.GetFormattedText(50324, {Me._tubingSystem.OutdoorUnits.Typical.MasterDivision.BalancePipeSize})
                                                 Dim point As Belnedex.DrawingObjects.SdoPoint = New Belnedex.DrawingObjects.SdoPoint((xValues.Values(0) + xValues.Values(1)) / 2, y_1stLineEnd + 5)
 
                                                 Dim sdoTextShapeDebug As Belnedex.DrawingObjects.SdoTextShape = Me._tubingSystem.SdoPage.Shapes.AddText(point.X, point.Y, text, ReservedLayerKeys.BalancePipeSizeShape)
@@ -258,7 +258,7 @@ Partial Public Class TubingSystemDrawing_JP
                                     End If
                                 End If
                             Next
-                            Dim text = Me._root.TextManager.GetText(TextResourceKeys.PipeSize, 23) & " " & Me._root.TextManager.GetFormattedText(50324, {Me._tubingSystem.OutdoorUnits.Typical.MasterDivision.BalancePipeSize})
+                            Dim text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 23) & " " & Me._root.TextManager.GetFormattedText(50324, {Me._tubingSystem.OutdoorUnits.Typical.MasterDivision.BalancePipeSize})
                             ' Index 1 always exists here. This path is reached only with more
                             ' than one outdoor unit, and every unit is in xValues.
                             Dim point As Belnedex.DrawingObjects.SdoPoint = New Belnedex.DrawingObjects.SdoPoint((xValues.Values(0) + xValues.Values(1)) / 2, y_1stLineEnd + 5)
@@ -371,10 +371,10 @@ Partial Public Class TubingSystemDrawing_JP
                             ElseIf inPoint.X = outdoorUnitPoint.X Then
                                 lineDirection = LineDirectionKeys.Vertical
                             Else
-                                lineDirection = LineDirectionKeys.Oblique
+                                lineDirection = LineDirectionKeys.Slant
                             End If
-                            Dim cleanless As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, inPinPoint, If(lineDirection = LineDirectionKeys.Vertical, "cleanless_pipingkit", "cleanless_pipingkit_left"), ObjectTypeKeys.CleanlessPipingKit, ReservedLayerKeys.BalancePipeSize)
-                            Dim cleanlessTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.CleanlessPipingKit, Nothing)
+                            Dim cleanless As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, inPinPoint, If(lineDirection = LineDirectionKeys.Vertical, "cleanless_pipingkit", "cleanless_pipingkit_left"), ObjectTypeKeys.洗浄レス配管キット, ReservedLayerKeys.BalancePipeSize)
+                            Dim cleanlessTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.洗浄レス配管キット, Nothing)
                             cleanlessTagItem.SubItem = tubeItem
                             cleanless.Tag = cleanlessTagItem
                             If halfPointDirection = LineDirectionKeys.Vertical Then
@@ -397,8 +397,8 @@ Partial Public Class TubingSystemDrawing_JP
 
                 ' Symbols are placed in a fixed order: kit, ball valve, RAP valve, EEE valve.
                 If tubeItem.BallValveConnected Then
-                    Dim ballValve As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, pinPoint, If(halfPointDirection = LineDirectionKeys.Vertical, "ballvalve_v", "ballvalve_h"), ObjectTypeKeys.BallValve, ReservedLayerKeys.BalancePipeSize)
-                    Dim ballValveTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.BallValve, Nothing)
+                    Dim ballValve As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, pinPoint, If(halfPointDirection = LineDirectionKeys.Vertical, "ballvalve_v", "ballvalve_h"), ObjectTypeKeys.ボールバルブ, ReservedLayerKeys.BalancePipeSize)
+                    Dim ballValveTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.ボールバルブ, Nothing)
                     ballValveTagItem.SubItem = tubeItem
                     ballValve.Tag = ballValveTagItem
                     If halfPointDirection = LineDirectionKeys.Vertical Then
@@ -409,8 +409,8 @@ Partial Public Class TubingSystemDrawing_JP
                 End If
 
                 If tubeItem.RAPValveConnected Then
-                    Dim rapValue As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, pinPoint, "rap_valve", ObjectTypeKeys.RAPValve, ReservedLayerKeys.BalancePipeSize)
-                    Dim rapValueTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.RAPValve, Nothing)
+                    Dim rapValue As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, pinPoint, "rap_valve", ObjectTypeKeys.ガス管弁キット, ReservedLayerKeys.BalancePipeSize)
+                    Dim rapValueTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.ガス管弁キット, Nothing)
                     rapValueTagItem.SubItem = tubeItem
                     rapValue.Tag = rapValueTagItem
                     If halfPointDirection = LineDirectionKeys.Vertical Then
@@ -426,8 +426,8 @@ Partial Public Class TubingSystemDrawing_JP
                 End If
 
                 If tubeItem.EEEValveConnected Then
-                    Dim eeeValve As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, pinPoint, If(halfPointDirection = LineDirectionKeys.Vertical, "eeevalve_v", "eeevalve_h"), ObjectTypeKeys.EEEValve, ReservedLayerKeys.BalancePipeSize)
-                    Dim eeeValueTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.EEEValve, Nothing)
+                    Dim eeeValve As Belnedex.DrawingObjects.SdoShape = Me._root.MainWindow.SdoWrapper.SpgAddSdoImageShape(Me._tubingSystem.SdoPage.Shapes, pinPoint, If(halfPointDirection = LineDirectionKeys.Vertical, "eeevalve_v", "eeevalve_h"), ObjectTypeKeys.EEEバルブ, ReservedLayerKeys.BalancePipeSize)
+                    Dim eeeValueTagItem As ShapeTagItem = New ShapeTagItem(ObjectTypeKeys.EEEバルブ, Nothing)
                     eeeValueTagItem.SubItem = tubeItem
                     eeeValve.Tag = eeeValueTagItem
                     If halfPointDirection = LineDirectionKeys.Vertical Then

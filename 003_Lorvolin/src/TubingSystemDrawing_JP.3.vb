@@ -47,7 +47,7 @@ Partial Public Class TubingSystemDrawing_JP
                             'ツインで全系統
                             Dim xPos As Double = 10
                             'ツインのモードが別れの場合、室内機の矢印と配管だけを表示する
-                            If Me._tubingSystem.DrawingMode = DrawingModeKeys.Separate Then
+                            If Me._tubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
                                 ' Separate mode spreads the two points 300 either side of the pin,
                                 ' so Pin.X 1000 gives 700 and 1300 instead of 990 and 1010.
                                 xPos = 300

@@ -2,7 +2,7 @@ Imports System.Drawing
 Imports Lorvolin.FixedDataObjects
 Imports Lorvolin.DocumentObjects
 Imports Lorvolin.BaseCollections
-Imports PPGDSSdoWrapper
+Imports Lorvolin.PPGDSSdoWrapper
 Imports Belnedex.DrawingObjects
 
 Partial Public Class TubingSystemDrawing_JP
@@ -37,7 +37,7 @@ Partial Public Class TubingSystemDrawing_JP
         ' division the prefix stays empty.
         Dim Prefix As String = ""
         If Me._tubingSystem.OutdoorUnitDivision IsNot Nothing Then
-            If Me._tubingSystem.OutdoorUnitDivision.Type = EnergyTypes.Ppac Then
+            If Me._tubingSystem.OutdoorUnitDivision.Type = EnergyTypes.PAC Then
                 Prefix = Me._root.RootRunArgs.StockNumberDefaultPrefix_PAC
             Else
                 Prefix = "SGP-"
@@ -172,7 +172,7 @@ Partial Public Class TubingSystemDrawing_JP
                     ' used for outdoor units.
                     UnitPoint.Y += ConstructionUnitOffset.Y
 
-                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, DefineLayerNos.PipeNumberWarning)
+                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, ReservedLayerKeys.PipeNumberWarning)
                     ' Labels wider than 200 are moved right by half the excess, so that the
                     ' label's left edge lands where a 200-wide label's would. Example: width
                     ' 260 moves X by 30. This happens only when the label is created.
@@ -201,7 +201,7 @@ Partial Public Class TubingSystemDrawing_JP
                         UnitPoint = ODU.Shape.Pin
                         UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber).X
                         UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber).Y
-                        ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ODU.DrawingNumber, DefineLayerNos.PipeNumberWarning)
+                        ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ODU.DrawingNumber, ReservedLayerKeys.PipeNumberWarning)
                         NumberComment = Me._tubingSystem.Comments.Add()
                         NumberComment.Shape = ModelText_AddMode
                         NumberComment.Status = CommentStatusKeys.OU_DrawingNo
@@ -232,7 +232,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If ODU.Shape IsNot Nothing Then
                     Dim pst = New SdoPoint(ODU.Shape.RectRegion.X1, ODU.Shape.RectRegion.Y2)
                     Dim pend = New SdoPoint(ODU.Shape.RectRegion.X2, ODU.Shape.RectRegion.Y1)
-                    Dim error_rect = Me._tubingSystem.SdoPage.Shapes.AddRectangle(pst, pend, DefineLayerNos.ExtensionBrakeet)
+                    Dim error_rect = Me._tubingSystem.SdoPage.Shapes.AddRectangle(pst, pend, ReservedLayerKeys.ExtensionBrakeet)
                     error_rect.LineColor = Color.Red
                     error_rect.LinePrintWidth.Items.Clear()
                     error_rect.LineWidth = 3
@@ -269,7 +269,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If NumberComment Is Nothing Then
                     UnitPoint.Y += ConstructionUnitOffset.Y
 
-                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, DefineLayerNos.PipeNumberWarning)
+                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, ReservedLayerKeys.PipeNumberWarning)
                     ModelText_AddMode.PinType = SdoShapePinTypes.LeftBottom
                     ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
@@ -293,7 +293,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If i.Shape IsNot Nothing Then
                     Dim pst = New SdoPoint(i.Shape.RectRegion.X1 - 5, i.Shape.RectRegion.Y2 + 5)
                     Dim pend = New SdoPoint(i.Shape.RectRegion.X2 + 5, i.Shape.RectRegion.Y1 - 5)
-                    Dim error_rect = Me._tubingSystem.SdoPage.Shapes.AddRectangle(pst, pend, DefineLayerNos.ExtensionBrakeet)
+                    Dim error_rect = Me._tubingSystem.SdoPage.Shapes.AddRectangle(pst, pend, ReservedLayerKeys.ExtensionBrakeet)
                     error_rect.LineColor = Color.Red
                     error_rect.LinePrintWidth.Items.Clear()
                     error_rect.LineWidth = 3
@@ -317,9 +317,9 @@ Partial Public Class TubingSystemDrawing_JP
                 Dim aliasComment As Comment = Nothing
                 Dim ModelComment As Comment = Nothing
 
-                ' The status names do not match the variable names. NameText holds the
-                ' room-name label (aliasComment), UnitText the drawing-number label
-                ' (NameComment), and Extension the model label (ModelComment). Keep this
+                ' The status names do not match the variable names. IU_RoomName holds the
+                ' room-name label (aliasComment), IU_DrawingNo the drawing-number label
+                ' (NameComment), and IU_ModelNumber the model label (ModelComment). Keep this
                 ' mapping in step with the Status values assigned further down and in the
                 ' cleanup Select below.
                 For Each cmt As Comment In Me._tubingSystem.Comments
@@ -372,7 +372,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If ModelComment Is Nothing Then
                     UnitPoint.X += ConstructionUnitOffset.X
                     UnitPoint.Y += ConstructionUnitOffset.Y
-                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, DefineLayerNos.PipeNumberWarning)
+                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, ReservedLayerKeys.PipeNumberWarning)
                     ModelText_AddMode.PinType = SdoShapePinTypes.LeftBottom
                     ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
@@ -410,7 +410,7 @@ Partial Public Class TubingSystemDrawing_JP
                         UnitPoint = IDU.Shape.Pin
                         UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_RoomName).X
                         UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_RoomName).Y
-                        ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, IDU.RoomName, DefineLayerNos.PipeNumberWarning)
+                        ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, IDU.RoomName, ReservedLayerKeys.PipeNumberWarning)
                         aliasComment = Me._tubingSystem.Comments.Add()
                         aliasComment.Shape = ModelText_AddMode
                         aliasComment.Status = CommentStatusKeys.IU_RoomName
@@ -439,7 +439,7 @@ Partial Public Class TubingSystemDrawing_JP
                         UnitPoint = IDU.Shape.Pin
                         UnitPoint.X += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber).X
                         UnitPoint.Y += Me._root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber).Y
-                        ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, IDU.DrawingNumber, DefineLayerNos.PipeNumberWarning)
+                        ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, IDU.DrawingNumber, ReservedLayerKeys.PipeNumberWarning)
                         NameComment = Me._tubingSystem.Comments.Add()
                         NameComment.Shape = ModelText_AddMode
                         NameComment.Status = CommentStatusKeys.IU_DrawingNo
@@ -480,7 +480,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If IDU.Shape IsNot Nothing Then
                     Dim pst = New SdoPoint(IDU.Shape.RectRegion.X1 - 5, IDU.Shape.RectRegion.Y2 + 5)
                     Dim pend = New SdoPoint(IDU.Shape.RectRegion.X2 + 5, IDU.Shape.RectRegion.Y1 - 5)
-                    Dim error_rect = Me._tubingSystem.SdoPage.Shapes.AddRectangle(pst, pend, DefineLayerNos.ExtensionBrakeet)
+                    Dim error_rect = Me._tubingSystem.SdoPage.Shapes.AddRectangle(pst, pend, ReservedLayerKeys.ExtensionBrakeet)
                     error_rect.LineColor = Color.Red
                     error_rect.LinePrintWidth.Items.Clear()
                     error_rect.LineWidth = 3
@@ -524,7 +524,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If NumberComment Is Nothing Then
                     ' Position, anchor and font are set only for a new label. An existing
                     ' label keeps its place and only gets new text.
-                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DrawingObjectTextLayer)
+                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, ReservedLayerKeys.DrawingInformation)
                     NumberComment = Me._tubingSystem.Comments.Add()
                     NumberComment.Shape = newText
                     NumberComment.Status = CommentStatusKeys.Br_Information
@@ -567,7 +567,7 @@ Partial Public Class TubingSystemDrawing_JP
                 loc.Y += 15
 
                 Dim ModelText = "[" & (i.Master.IndexOf + 1).ToString & "]"
-                Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
+                Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, ReservedLayerKeys.SizeErrorComment)
                 newText.PinType = SdoShapePinTypes.LeftMiddle
                 newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                 newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
@@ -597,7 +597,7 @@ Partial Public Class TubingSystemDrawing_JP
                     End If
 
                     Dim ModelText = "<" & (i.Master.IndexOf + 1).ToString & ">"
-                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
+                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, ReservedLayerKeys.SizeErrorComment)
                     newText.PinType = SdoShapePinTypes.LeftMiddle
                     newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                     newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
@@ -700,7 +700,7 @@ Partial Public Class TubingSystemDrawing_JP
                         newMlutyTubeText = newMlutyTubeText & ":[" & Me._tubingSystem.HRBoxBetweenLength.ToString & "]"
 
                         Dim coord = New SdoPoint(i.Shape.Pin.X, i.Shape.Pin.Y)
-                        Dim newMlutyTubeNameText = Me._tubingSystem.SdoPage.Shapes.AddText(i.Shape.Pin.X, i.Shape.Pin.Y + 5, newMlutyTubeText, DefineLayerNos.DiameterJudgeErrorLayer)
+                        Dim newMlutyTubeNameText = Me._tubingSystem.SdoPage.Shapes.AddText(i.Shape.Pin.X, i.Shape.Pin.Y + 5, newMlutyTubeText, ReservedLayerKeys.SizeErrorComment)
                         newMlutyTubeNameText.PinType = SdoShapePinTypes.CenterBottom
                         newMlutyTubeNameText.TextFontName = Me._root.RootRunArgs.InformationFontName
                         newMlutyTubeNameText.TextFontHeight = CSng(Me._root.RootRunArgs.DebugTextBaseHeight)
@@ -763,7 +763,7 @@ Partial Public Class TubingSystemDrawing_JP
                     End Select
                 End If
 
-                Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
+                Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, ReservedLayerKeys.SizeErrorComment)
                 newText.PinType = SdoShapePinTypes.RightMiddle
                 newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                 newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
@@ -817,7 +817,7 @@ Partial Public Class TubingSystemDrawing_JP
                     End Select
                 End If
 
-                Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
+                Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, ReservedLayerKeys.SizeErrorComment)
                 newText.PinType = SdoShapePinTypes.RightMiddle
                 newText.TextFontName = Me._root.RootRunArgs.InformationFontName
                 newText.TextFontHeight = CShort(Me._root.RootRunArgs.DebugTextBaseHeight)
@@ -835,7 +835,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If i.Shape IsNot Nothing And i.Master IsNot Nothing Then
                     Dim loc As New SdoPoint(i.Shape.Pin.X, i.Shape.Pin.Y)
                     Dim ModelText = "[" & (i.Master.IndexOf + 1).ToString & "]"
-                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, DefineLayerNos.DiameterJudgeErrorLayer)
+                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(loc.X, loc.Y, ModelText, ReservedLayerKeys.SizeErrorComment)
                     loc.X -= 25
                     loc.Y -= 20
                     newText.PinType = SdoShapePinTypes.LeftBottom
@@ -1053,7 +1053,7 @@ Partial Public Class TubingSystemDrawing_JP
                         End If
                         ' Created on the pipe-size layer and tagged with its Comment. The
                         ' orphan pass at the end relies on that layer and Tag.
-                        newSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(renewSizeText.X, renewSizeText.Y, LinesizeStg, DefineLayerNos.PipeSizeText)
+                        newSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(renewSizeText.X, renewSizeText.Y, LinesizeStg, ReservedLayerKeys.PipeSizeText)
                         newSizeText.PinType = Psp
                         newSizeText.TextFontName = CommentFontName
                         newSizeText.FillColor = SpgDrawingConfig.PaperColor
@@ -1071,7 +1071,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' height on. All three take the main label's width.
                         newPointG = New SdoPoint(newSizeText.Pin.X, newSizeText.Pin.Y - CommentGLFontHeight)
                         If Tube.GazSizeText Is Nothing Then
-                            newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointG.X, newPointG.Y, Tube.textG, DefineLayerNos.PipeSizeText)
+                            newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointG.X, newPointG.Y, Tube.textG, ReservedLayerKeys.PipeSizeText)
                             newCommentG = Me._tubingSystem.Comments.Add()
                             newCommentG.Shape = newGaZSizeText
                             newCommentG.OwnerObject = Tube
@@ -1093,7 +1093,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                             newPointD = New SdoPoint(newSizeText.Pin.X, newPointG.Y - CommentGLFontHeight)
                             If Tube.DischargeText Is Nothing Then
-                                DischargePipSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointD.X, newPointD.Y, Tube.textD, DefineLayerNos.PipeSizeText)
+                                DischargePipSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointD.X, newPointD.Y, Tube.textD, ReservedLayerKeys.PipeSizeText)
                                 newCommentD = Me._tubingSystem.Comments.Add()
                                 newCommentD.Shape = DischargePipSizeText
                                 newCommentD.OwnerObject = Tube
@@ -1120,7 +1120,7 @@ Partial Public Class TubingSystemDrawing_JP
                             newPointL = New SdoPoint(newSizeText.Pin.X, newPointG.Y - CommentGLFontHeight)
                         End If
                         If Tube.LiquidSizeText Is Nothing Then
-                            newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, DefineLayerNos.PipeSizeText)
+                            newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, ReservedLayerKeys.PipeSizeText)
                             newCommentL = Me._tubingSystem.Comments.Add()
                             newCommentL.Shape = newLiquidSizeText
                             newCommentL.OwnerObject = Tube
@@ -1164,7 +1164,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' no discharge line, so its liquid text is at 95.
                         newPointG = New SdoPoint(newSizeText.Pin.X, newSizeText.Pin.Y - CommentGLFontHeight)
                         If Tube.GazSizeText Is Nothing Then
-                            newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointG.X, newPointG.Y, Tube.textG, DefineLayerNos.PipeSizeText)
+                            newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointG.X, newPointG.Y, Tube.textG, ReservedLayerKeys.PipeSizeText)
                             newCommentG = Me._tubingSystem.Comments.Add()
                             newCommentG.Shape = newGaZSizeText
                             newCommentG.OwnerObject = Tube
@@ -1188,7 +1188,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                             newPointD = New SdoPoint(newSizeText.Pin.X, newPointG.Y - CommentGLFontHeight)
                             If Tube.DischargeText Is Nothing Then
-                                DischargePipSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointD.X, newPointD.Y, Tube.textD, DefineLayerNos.PipeSizeText)
+                                DischargePipSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointD.X, newPointD.Y, Tube.textD, ReservedLayerKeys.PipeSizeText)
                                 newCommentD = Me._tubingSystem.Comments.Add()
                                 newCommentD.Shape = DischargePipSizeText
                                 newCommentD.OwnerObject = Tube
@@ -1229,7 +1229,7 @@ Partial Public Class TubingSystemDrawing_JP
                         End If
 
                         If Tube.LiquidSizeText Is Nothing Then
-                            newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, DefineLayerNos.PipeSizeText)
+                            newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, ReservedLayerKeys.PipeSizeText)
                             newCommentL = Me._tubingSystem.Comments.Add()
                             newCommentL.Shape = newLiquidSizeText
                             newCommentL.OwnerObject = Tube
@@ -1283,7 +1283,7 @@ Partial Public Class TubingSystemDrawing_JP
                     ' Only a new label is placed here. Its font is set before its width is
                     ' read, so the right-edge shift below uses the final text size.
                     If Tube.SizeText Is Nothing Then
-                        newSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(aMidPoint.X, aMidPoint.Y, LinesizeStg, DefineLayerNos.PipeSizeText)
+                        newSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(aMidPoint.X, aMidPoint.Y, LinesizeStg, ReservedLayerKeys.PipeSizeText)
                         newSizeText.TextFontName = CommentFontName
                         newSizeText.FillColor = SpgDrawingConfig.PaperColor
                         ' In renewal mode the main label uses the GL font height; otherwise it
@@ -1403,7 +1403,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                         If Me._tubingSystem.OperationMode = OperationModeKeys.リニューアル Then
                             renewSizeText = New SdoPoint(newSizeText.Pin.X, newSizeText.Pin.Y - CommentGLFontHeight)
-                            newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(renewSizeText.X, renewSizeText.Y, Tube.textG, DefineLayerNos.PipeSizeText)
+                            newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(renewSizeText.X, renewSizeText.Y, Tube.textG, ReservedLayerKeys.PipeSizeText)
                             ' The gas and liquid texts copy the main label's anchor. A
                             ' right-top label also makes them right-aligned.
                             Select Case newSizeText.PinType
@@ -1426,7 +1426,7 @@ Partial Public Class TubingSystemDrawing_JP
                             ' The liquid text sits two GL font heights from the main pin,
                             ' below the gas text.
                             newPointL = New SdoPoint(newSizeText.Pin.X, newSizeText.Pin.Y - CommentGLFontHeight * 2)
-                            newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, DefineLayerNos.PipeSizeText)
+                            newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, ReservedLayerKeys.PipeSizeText)
                             Select Case newSizeText.PinType
                                 Case SdoShapePinTypes.LeftTop : newLiquidSizeText.PinType = SdoShapePinTypes.LeftTop
                                 Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.LeftBottom : newLiquidSizeText.PinType = SdoShapePinTypes.LeftBottom
@@ -1508,7 +1508,7 @@ Partial Public Class TubingSystemDrawing_JP
                             End If
 
                             If Tube.GazSizeText Is Nothing Then
-                                newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(renewSizeText.X, renewSizeText.Y, Tube.textG, DefineLayerNos.PipeSizeText)
+                                newGaZSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(renewSizeText.X, renewSizeText.Y, Tube.textG, ReservedLayerKeys.PipeSizeText)
                                 newCommentG = Me._tubingSystem.Comments.Add()
                                 newCommentG.Shape = newGaZSizeText
                                 newCommentG.OwnerObject = Tube
@@ -1555,7 +1555,7 @@ Partial Public Class TubingSystemDrawing_JP
                             End If
 
                             If Tube.LiquidSizeText Is Nothing Then
-                                newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, DefineLayerNos.PipeSizeText)
+                                newLiquidSizeText = Me._tubingSystem.SdoPage.Shapes.AddText(newPointL.X, newPointL.Y, Tube.textL, ReservedLayerKeys.PipeSizeText)
                                 newCommentL = Me._tubingSystem.Comments.Add()
                                 newCommentL.Shape = newLiquidSizeText
                                 newCommentL.OwnerObject = Tube
@@ -1632,7 +1632,7 @@ Partial Public Class TubingSystemDrawing_JP
                         newpoint.X += 25
                         newpoint.Y -= 15
                     End If
-                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(newpoint.X, newpoint.Y, rm, DefineLayerNos.DiameterJudgeErrorLayer)
+                    Dim newText = Me._tubingSystem.SdoPage.Shapes.AddText(newpoint.X, newpoint.Y, rm, ReservedLayerKeys.SizeErrorComment)
 
                     newText.PinType = SdoShapePinTypes.RightMiddle
                     newText.TextFontName = Me._root.RootRunArgs.InformationFontName
@@ -1689,7 +1689,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If NameComment Is Nothing Then
                     UnitPoint.X += ConstructionUnitOffsetAdopt.X
                     UnitPoint.Y += ConstructionUnitOffsetAdopt.Y
-                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, DefineLayerNos.PipeNumberWarning)
+                    ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(UnitPoint.X, UnitPoint.Y, ModelText, ReservedLayerKeys.PipeNumberWarning)
                     ModelText_AddMode.PinType = SdoShapePinTypes.LeftBottom
                     ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
                     ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
@@ -1783,7 +1783,7 @@ Partial Public Class TubingSystemDrawing_JP
                 ' Only text shapes on the pipe-size and object-text layers whose Comment has
                 ' lost its owner are removed here. The Comment objects themselves are not
                 ' taken out of Comments by this loop.
-                If sh.ShapeType = SdoShapeTypes.テキスト AndAlso (sh.LayerKey = DefineLayerNos.PipeSizeText OrElse sh.LayerKey = DefineLayerNos.DrawingObjectTextLayer) Then
+                If sh.ShapeType = SdoShapeTypes.テキスト AndAlso (sh.LayerKey = ReservedLayerKeys.PipeSizeText OrElse sh.LayerKey = ReservedLayerKeys.DrawingInformation) Then
                     If TypeOf sh.Tag Is Comment AndAlso DirectCast(sh.Tag, Comment).OwnerObject Is Nothing Then
                         Me._tubingSystem.SdoPage.Shapes.Remove(sh, True)
                         is_remove = True
@@ -1800,7 +1800,7 @@ Partial Public Class TubingSystemDrawing_JP
         For Each sh In Me._tubingSystem.SdoPage.Shapes
             ' Only tube-layer shapes tagged with a Tube are checked; other shapes on that
             ' layer are left alone.
-            If sh.LayerKey = DefineLayerNos.TubingLayer Then
+            If sh.LayerKey = ReservedLayerKeys.TubingPipe Then
                 Dim tb = TryCast(sh.Tag, Tube)
                 If tb IsNot Nothing Then
                     If Not Me._tubingSystem.Tubes.Contains(tb.Key) Then

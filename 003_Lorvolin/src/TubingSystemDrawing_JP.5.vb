@@ -63,7 +63,7 @@ Partial Public Class TubingSystemDrawing_JP
         ' refresh, then restored to the user's mode.
         If removeWireArray.Count > 0 Then
             Dim inputMode As InputModeTypes = _root.MainWindow.SdoWrapper.InputMode
-            _root.MainWindow.SdoWrapper.InputMode = InputModeTypes.PowerSupplyWire
+            _root.MainWindow.SdoWrapper.InputMode = InputModeTypes.電源配線
 
             If _root.MainWindow.SdoWrapper.ActivePage IsNot Nothing Then
                 _root.MainWindow.SdoWrapper.CollectPolylineShapes(_tubingSystem.SdoPage.Shapes, ReservedLayerKeys.PowerSupplyWires, Nothing, True)
@@ -238,7 +238,7 @@ Partial Public Class TubingSystemDrawing_JP
         ' type before the input mode is restored.
         If flag Then
             Dim inputMode As InputModeTypes = _root.MainWindow.SdoWrapper.InputMode
-            _root.MainWindow.SdoWrapper.InputMode = InputModeTypes.PowerSupplyWire
+            _root.MainWindow.SdoWrapper.InputMode = InputModeTypes.電源配線
 
             If _root.MainWindow.SdoWrapper.ActivePage IsNot Nothing Then
                 _root.MainWindow.SdoWrapper.CollectPolylineShapes(_tubingSystem.SdoPage.Shapes, ReservedLayerKeys.PowerSupplyWires, Nothing, True)
@@ -247,7 +247,7 @@ Partial Public Class TubingSystemDrawing_JP
             Dim powerPointArray As New List(Of Integer)
             _tubingSystem.Connection.RefreshPowerSupplyWiringConnection()
             For Each pw As Lorvolin.DocumentObjects.PowerWire In _tubingSystem.PowerWires
-                _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(pw.Shape, InputModeTypes.PowerSupplyWire, pw.Type)
+                _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(pw.Shape, InputModeTypes.電源配線, pw.Type)
             Next
             _root.MainWindow.SdoWrapper.InputMode = inputMode
         End If
@@ -267,7 +267,7 @@ Partial Public Class TubingSystemDrawing_JP
                 End If
 
                 If direction <> LineDirectionKeys.Slant Then
-                    AddSlush(hokanPoint, If(pw.Type = PowerWireTypeKeys.Single, 2, 3), ReservedLayerKeys.FixingValves, If(pw.Type = PowerWireTypeKeys.Single, PpgGlobalModule.SpgDrawingConfig.PowerSupplyWire_Single, PpgGlobalModule.SpgDrawingConfig.PowerSupplyWire_Multiple), direction = LineDirectionKeys.Vertical)
+                    AddSlush(hokanPoint, If(pw.Type = PowerWireTypeKeys.単相, 2, 3), ReservedLayerKeys.FixingValves, If(pw.Type = PowerWireTypeKeys.単相, PpgGlobalModule.SpgDrawingConfig.PowerSupplyWire_Single, PpgGlobalModule.SpgDrawingConfig.PowerSupplyWire_Multiple), direction = LineDirectionKeys.Vertical)
                 End If
             End If
         Next

@@ -16,7 +16,7 @@ Partial Public Class TubingSystemDrawing_JP
         shape.Tag = ssv
         ssv.Shape = shape
 
-        _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(shape, PpgGlobalModule.InputModeTypes.Power, ssv.Type)
+        _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(shape, PpgGlobalModule.InputModeTypes.電源配線, ssv.Type)
 
         For Each pt In pts
             shape.Vertexes.Add(pt)

@@ -12,7 +12,7 @@ Partial Public Class TubingSystemDrawing_JP
     ''' </summary>
     Public Overrides Sub RefreshModelNumbers()
 
-        Dim sdo As PpgGlobalModule.SdoWrapper = _root.MainWindow.SdoWrapper
+        Dim sdo As PPGDSSdoWrapper = _root.MainWindow.SdoWrapper
         Dim spa As New PpgGlobalModule.SdoPointAndCountArray
 
         ' This holds the sum of the outdoor units' capacities. It caps each branch's downstream
@@ -24,7 +24,7 @@ Partial Public Class TubingSystemDrawing_JP
 
         For Each outdoorUnit As DocumentObjects.OutdoorUnit In _tubingSystem.OutdoorUnits
 
-            indoorUnitTotalCapacity += outdoorUnit.GetCapacity(PpgGlobalModule.CoolHeatKeys.CoolHeat)
+            indoorUnitTotalCapacity += outdoorUnit.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房)
 
         Next
 
@@ -126,7 +126,7 @@ Partial Public Class TubingSystemDrawing_JP
                 ' reference size.
                 For Each iceUnit As DocumentObjects.IceThermalStorageUnit In _tubingSystem.IceThermalStorageUnits
                     If iceUnit.OutItems.Count > 0 _
-                    AndAlso GetObjectType(iceUnit.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.Branch Then
+                    AndAlso GetObjectType(iceUnit.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.分岐菅 Then
                         _tubeIce = CType(iceUnit.OutItems(0), DocumentObjects.Tube).Master
                         Exit For
                     End If
@@ -137,9 +137,9 @@ Partial Public Class TubingSystemDrawing_JP
                         ' A tube with a reducer on both ends gets the gas and liquid size of that
                         ' reference. Its discharge size is 0.0.
                         If tube.InItems.Count > 0 _
-                        AndAlso GetObjectType(tube.InItems(0)) = PpgGlobalModule.ObjectTypeKeys.Reducer _
+                        AndAlso GetObjectType(tube.InItems(0)) = PpgGlobalModule.ObjectTypeKeys.レデューサー _
                         AndAlso tube.OutItems.Count > 0 _
-                        AndAlso GetObjectType(tube.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.Reducer _
+                        AndAlso GetObjectType(tube.OutItems(0)) = PpgGlobalModule.ObjectTypeKeys.レデューサー _
                         Then
                             tube.BaseMaster = FixedDataObjects.FixedDatas.Tubes.Find(_tubeIce.GasPipeSize, _tubeIce.LiquidPipeSize, 0.0)
                         End If
@@ -295,7 +295,7 @@ Partial Public Class TubingSystemDrawing_JP
                         ' outdoor unit's cooling capacity. It picks the 50 Hz or 60 Hz value to
                         ' match the document's cycle.
                         If Branch1.OutItems(0) Is _tubingSystem.MainTube Then
-                            totalCapacity = If(CType(_tubingSystem.OwnerCollection, DocumentObjects.TubingSystems).Document.Properties.Cycle = DocumentObjects.CycleKeys.Frequency50Hz,
+                            totalCapacity = If(CType(_tubingSystem.OwnerCollection, DocumentObjects.TubingSystems).Document.Properties.Cycle = DocumentObjects.CycleKeys.Hz50,
                                                 _tubingSystem.SetOutdoorUnit.Cool50Hz,
                                                 _tubingSystem.SetOutdoorUnit.Cool60Hz _
                                                 )

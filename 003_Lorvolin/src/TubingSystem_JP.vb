@@ -42,7 +42,7 @@ Public Class TubingSystem_JP
             totalTubeLength += tube.Length
         Next
 
-        If Me.DrawingMode = DrawingModeKeys.Multi Then
+        If Me.DrawingMode = DrawingModeKeys.平面図 Then
             For Each riser As Riser In _risers
                 If riser.IsInsideRiser Then
                     totalTubeLength += riser.GetBetweenRiserHeight()
@@ -154,7 +154,7 @@ Public Class TubingSystem_JP
                 End If
                 ' Triple indoor checks apply only to business divisions that allow triples,
                 ' and only with exactly four indoor units.
-                If OutdoorUnitDivision.GlobalCategory = GlobalCategoryKeys.Business AndAlso (OutdoorUnitDivision.AllowTriple And _indoorUnits.Count = 4) Then
+                If OutdoorUnitDivision.GlobalCategory = GlobalCategoryKeys.PAC_Espacio AndAlso (OutdoorUnitDivision.AllowTriple And _indoorUnits.Count = 4) Then
                     Select Case OutdoorUnitDivision.GroupKey
                         Case OutdoorUnitGroupKeys.WACommercialRefrigerat, OutdoorUnitGroupKeys.WTypeM
                         Case Else
@@ -249,17 +249,17 @@ Public Class TubingSystem_JP
                                 ' that run.
                                 mainLen = Me.GetRiserTubeLength(lastTube)
 
-                                If lastTube.OutItems.Count > 0 AndAlso GetObjectType(lastTube.OutItems(0)) = ObjectTypeKeys.Reducer Then
+                                If lastTube.OutItems.Count > 0 AndAlso GetObjectType(lastTube.OutItems(0)) = ObjectTypeKeys.レデューサー Then
 
                                     Dim reducer As Reducer = CType(lastTube.OutItems(0), Reducer)
-                                    If reducer.OutItems.Count > 0 AndAlso GetObjectType(reducer.OutItems(0)) = ObjectTypeKeys.Tube Then
+                                    If reducer.OutItems.Count > 0 AndAlso GetObjectType(reducer.OutItems(0)) = ObjectTypeKeys.配管 Then
                                         mainLen += Me.GetRiserTubeLength(CType(reducer.OutItems(0), DocumentObjects.Tube))
                                         lastTube = CType(reducer.OutItems(0), Tube)
                                     End If
 
                                 End If
 
-                                If lastTube.OutItems.Count > 0 AndAlso GetObjectType(lastTube.OutItems(0)) = ObjectTypeKeys.Branch Then
+                                If lastTube.OutItems.Count > 0 AndAlso GetObjectType(lastTube.OutItems(0)) = ObjectTypeKeys.分岐菅 Then
                                     Dim branch As Branch = CType(lastTube.OutItems(0), Branch)
                                     Dim maxMainLen As Double = 0
 
@@ -314,7 +314,7 @@ Public Class TubingSystem_JP
                                                 If tmpTube.OutItems.Count > 0 Then
                                                     '主管から見て最初のチューブ(室内機までのチューブは無視する)
                                                     Select Case GetObjectType(tmpTube.OutItems(0))
-                                                        Case ObjectTypeKeys.IndoorUnit, ObjectTypeKeys.SolenoidValve
+                                                        Case ObjectTypeKeys.室内機, ObjectTypeKeys.電磁弁
                                                         Case Else
                                                             firstBranchMainLen += GetRiserTubeLength(tmpTube)
                                                     End Select
@@ -450,7 +450,7 @@ Public Class TubingSystem_JP
 
                                 Dim validObj As Boolean = False
                                 Select Case checkObjType
-                                    Case ObjectTypeKeys.Branch, ObjectTypeKeys.Header, ObjectTypeKeys.ExpansionValve, ObjectTypeKeys.Distributor
+                                    Case ObjectTypeKeys.分岐菅, ObjectTypeKeys.ヘッダー, ObjectTypeKeys.電動弁, ObjectTypeKeys.集合分岐
                                         validObj = True
                                     Case Else
                                 End Select
@@ -486,7 +486,7 @@ Public Class TubingSystem_JP
                             Dim flg As Boolean = False
 
                             Dim topObj As Object = Nothing
-                            If Me.Connection.GetTopConnectedObjectType(startObj, ObjectTypeKeys.SolenoidValve, topObj) Then
+                            If Me.Connection.GetTopConnectedObjectType(startObj, ObjectTypeKeys.電磁弁, topObj) Then
                                 flg = True
                             End If
 
@@ -502,7 +502,7 @@ Public Class TubingSystem_JP
                                     ' Distributors are not accepted here, unlike the
                                     ' furthest-branch check above.
                                     Select Case checkObjType
-                                        Case ObjectTypeKeys.Branch, ObjectTypeKeys.Header, ObjectTypeKeys.ExpansionValve
+                                        Case ObjectTypeKeys.分岐菅, ObjectTypeKeys.ヘッダー, ObjectTypeKeys.電動弁
                                             validObj = True
                                         Case Else
                                     End Select
@@ -590,10 +590,10 @@ Public Class TubingSystem_JP
                         End Select
                         If Not riserFlag Then
                             Select Case _outdoorUnits.Typical.Master.MaxElevationMode
-                                Case MaxElevationModeKeys.Normal
+                                Case MaxElevationModeKeys.直接
                                     item.MaxValue = _outdoorUnits.Typical.Master.MaxIndoorUnitsElevation
 
-                                Case MaxElevationModeKeys.AllSystem
+                                Case MaxElevationModeKeys.計算
                                     ' riserRouteLength is only filled once the MainTotal2 item
                                     ' has been handled earlier in the same loop; otherwise it
                                     ' is still 0 and the limit clamps to 15. Example: a spread
@@ -706,7 +706,7 @@ Public Class TubingSystem_JP
                             Dim svLen As Decimal = 0D
                             For Each indoorUnit As IndoorUnit In Me.IndoorUnits
                                 Dim obj As Object = Nothing
-                                If Me.Connection.GetTopConnectedObjectType(indoorUnit, ObjectTypeKeys.SafetyShutoffValve, obj) Then
+                                If Me.Connection.GetTopConnectedObjectType(indoorUnit, ObjectTypeKeys.安全しゃ断弁キット, obj) Then
                                     '最もはなれているものを検索
                                     Dim tubeLen As New Decimal(Me.Connection.GetTopConnectedTubeLength(indoorUnit, obj, False, Nothing))
 
@@ -1143,7 +1143,7 @@ Public Class TubingSystem_JP
                     ' pattern keys take the amount from GetIndoorUnitRefrigerantAmount.
                     If OutdoorUnitDivision.IndoorUnitCorrectionRefrigerantAmountPatternKey = 0 Then
                         For Each indoorUnit As IndoorUnit In _indoorUnits
-                            addLen += indoorUnit.GetCapacity(CoolHeatKeys.Cool) * 0.1
+                            addLen += indoorUnit.GetCapacity(CoolHeatKeys.冷房) * 0.1
                         Next
                         addLen += 0.3
                     Else
@@ -1213,7 +1213,7 @@ Public Class TubingSystem_JP
 
             Dim indoorCharge As Double = 0
             For Each indoorUnit As IndoorUnit In _indoorUnits
-                indoorCharge += indoorUnit.GetCapacity(CoolHeatKeys.Cool) * 0.1
+                indoorCharge += indoorUnit.GetCapacity(CoolHeatKeys.冷房) * 0.1
             Next
 
             ' The indoor charge and the system charge are shared evenly between the two
@@ -1239,7 +1239,7 @@ Public Class TubingSystem_JP
 
         ' Out1 is used only for a branch on the outdoor side of a system with more than one
         ' outdoor unit. Every other branch uses InOut.
-        Dim inout As Integer = If(br.IsConnectOutdoorUnit And _outdoorUnits.Count > 1, FixedDataObjects.FixedBranch.InOutSwitchConstants.Out1, FixedDataObjects.FixedBranch.InOutSwitchConstants.InOut)
+        Dim inout As Integer = If(br.IsConnectOutdoorUnit And _outdoorUnits.Count > 1, 1, 2)
 
         ' A discharge tube on the first inlet, or on the first outlet when there is no inlet,
         ' marks this as a three-way branch. That first item must be a Tube, because CType
@@ -1334,7 +1334,7 @@ Public Class TubingSystem_JP
                         ' A manual branch with fewer than two inlets takes the new branch
                         ' type. The W-multi flag follows whether the model allows more than
                         ' one outdoor unit.
-                        If Me.UseBranchType = UseBranchTypes.Manual AndAlso br.InItems.Count < 2 Then
+                        If Me.UseBranchType = UseBranchTypes.NewBranch AndAlso br.InItems.Count < 2 Then
                             If OutdoorUnits.Typical.Master.MaxOutdoorUnits > 1 Then
                                 selX = (fBr.NewBranchFlg AndAlso fBr.WMultiFlg)
                             Else
@@ -1377,7 +1377,7 @@ Public Class TubingSystem_JP
             If selX Then
                 ' An entry set to None accepts any position. Otherwise its InOut bits must
                 ' overlap the position worked out above.
-                If fBr.InOutSwitch = FixedDataObjects.FixedBranch.InOutSwitchConstants.None _
+                If fBr.InOutSwitch = 0 _
                 Or (fBr.InOutSwitch And inout) > 0 Then
                     If capacity <= fBr.Capacity Then
                         If Me.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.CS2B508 OrElse
@@ -1492,7 +1492,7 @@ Public Class TubingSystem_JP
                     AndAlso OutdoorUnitDivisionID <> OutdoorUnitDivisionKeys.CS0B093P Then
                         Dim capa As Decimal = 0D
                         For Each indoorUnit As IndoorUnit In IndoorUnits
-                            capa += indoorUnit.GetCapacity(CoolHeatKeys.Cool)
+                            capa += indoorUnit.GetCapacity(CoolHeatKeys.冷房)
                         Next
                         If OutdoorUnitDivision.IndoorUnitCorrectionRefrigerantAmountPatternKey = 0 Then
                             ' Math.Round with only a digit count rounds midpoints to even,

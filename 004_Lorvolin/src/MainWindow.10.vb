@@ -761,7 +761,7 @@ Partial Public Class MainWindow
         _sdoWrapper.SetRefreshFlg_AutoRAPValve(True)
         _sdoWrapper.AfterEditProcedure(False, Nothing, Nothing)
 
-        If _activeSystem.DrawingMode = DrawingModeTypes.Normal Then
+        If _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
             Select Case _root.ApplicationMode
                 Case Root.ApplicationModeKeys.国内
                 ' Only 海外版 refreshes the information layer and the tube info, and only in Normal

@@ -93,7 +93,7 @@ Partial Public Class MainWindow
 
             If bClear Then
                 Dim message As String = ""
-                If _activeSystem.DrawingMode = TubingItem.SystemDrawingModeKeys.ByLength Then
+                If _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
                     message = "系統内の配管長を全て0にします。"
                 Else
                     message = "系統内の配管長の直接入力を全て解除します。"
@@ -110,7 +110,7 @@ Partial Public Class MainWindow
                 ' Decimal.Zero is kept when clearing; the value is read only in random mode.
                 If Not bClear Then maxLength = CDec(len)
 
-                If _activeSystem.DrawingMode = TubingItem.SystemDrawingModeKeys.ByLength Then
+                If _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
                     For Each t As Tube In _activeSystem.Tubes
                         If bClear Then
                             t.Length = 0

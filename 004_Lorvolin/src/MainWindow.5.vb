@@ -73,7 +73,7 @@ Partial Public Class MainWindow
 
             '冷媒配管
             '--------------------------------------
-            If _activeSystem.DrawingMode = DrawingModeKeys.構成図 Then
+            If _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
                 tubingNode = equipmentTreeView.Nodes.Add(_root.TextManager.GetText(TextResourceKeys.モード_冷媒配管, TestResourceOffsetKeys.Base, 1))
                 tubingNode.ImageKey = "toolbox_drawline"
                 tubingNode.SelectedImageKey = tubingNode.ImageKey
@@ -477,7 +477,7 @@ Partial Public Class MainWindow
             tubingNode.SelectedImageKey = tubingNode.ImageKey
 
             'ヘッダー
-            If _activeSystem.DrawingMode = DrawingModeKeys.構成図 AndAlso _activeSystem.OutdoorUnitDivision.HeaderBranchGroupKey > 0 Then
+            If _activeSystem.DrawingMode = DrawingModeKeys.系統図 AndAlso _activeSystem.OutdoorUnitDivision.HeaderBranchGroupKey > 0 Then
 
                 ' Only the first header joint of the division's header group is listed.
                 For Each headerJoint As FixedHeaderJoint In Lorvolin.FixedDataObjects.FixedDatas.HeaderJoints
@@ -530,7 +530,7 @@ Partial Public Class MainWindow
                 End If
 
                 'HRBOX
-                If FixedDatas.HRBoxSupported AndAlso _activeSystem.DrawingMode = DrawingModeKeys.構成図 AndAlso _activeSystem.OutdoorUnitDivision.HRBoxGroupKey > 0 Then
+                If FixedDatas.HRBoxSupported AndAlso _activeSystem.DrawingMode = DrawingModeKeys.系統図 AndAlso _activeSystem.OutdoorUnitDivision.HRBoxGroupKey > 0 Then
                     modelNode = tubingNode.Nodes.Add("HR Box")
                     modelNode.ImageKey = "toolbox_hrbox"
                     modelNode.SelectedImageKey = modelNode.ImageKey
@@ -625,7 +625,7 @@ Partial Public Class MainWindow
 
             tubingNode.Expand()
 
-            If _activeSystem.DrawingMode = DrawingModeKeys.構成図 Then
+            If _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
                 'コントローラ
                 tubingNode = equipmentTreeView.Nodes.Add(_root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, 504))
                 tubingNode.ImageKey = "seripara_io"

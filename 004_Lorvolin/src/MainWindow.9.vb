@@ -408,7 +408,7 @@ Partial Public Class MainWindow
         popupRemoveBendPointToolStripMenuItem.Visible = mayCommentOnTube
         popupRemoveBendPointToolStripMenuItem.Enabled = mayInputTubesize
 
-        If _activeSystem IsNot Nothing AndAlso _activeSystem.DrawingMode = DrawingModeKeys.図面作成 Then
+        If _activeSystem IsNot Nothing AndAlso _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
             editInputLineMenuItem.Visible = True
             editInputFreeAngleLineMenuItem.Visible = False
             editInputFreeAngleLineMenuItem.ShortcutKeys = Keys.None

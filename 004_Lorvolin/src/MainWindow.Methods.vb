@@ -402,7 +402,7 @@ Partial Public Class MainWindow
                     ' The horizon and containment checks run only when at least one AHU kit was
                     ' found.
                     If ahuFlg = True Then
-                        If targetSystem.DrawingMode = DrawingModeKeys.Horizon Then
+                        If targetSystem.DrawingMode = DrawingModeKeys.系統図 Then
                             If Not _sdoWrapper.AHUhorizonCheck(targetSystem) Then
                                 Dim itemAhu As ListViewItem = Me.errorListView.Items.Add(targetSystem.SystemName)
                                 itemAhu.SubItems.Add(_root.TextManager.GetText(TextResourceKeys.全般, 34)) 'The outdoor unit shall not be set in AHU kit

@@ -34,7 +34,7 @@ Partial Public Class PPGDSSdoWrapper
                             Do
                                 blnPlusLoopFlag = False
                                 For Each workShape As SdoShape In _sdoActivePage.Shapes
-                                    If workShape.LayerKey = LayerKeys.PipeConnect And _
+                                    If workShape.LayerKey = ReservedLayerKeys.Unit And _
                                        workShape.ShapeType = SdoShapeTypes.イメージ Then
                                         Select Case GetObjectType(workShape.Tag)
                                             Case ObjectTypeKeys.室外機, ObjectTypeKeys.室内機
@@ -64,7 +64,7 @@ Partial Public Class PPGDSSdoWrapper
                                                         '同一座標に っぽい線がなければ作成
                                                         Dim isBranchSameXcoord As Boolean = False
                                                         For Each tmpShape As SdoShape In _sdoActivePage.Shapes
-                                                            If tmpShape.LayerKey = LayerKeys.Pipe AndAlso _
+                                                            If tmpShape.LayerKey = ReservedLayerKeys.ControlWiring AndAlso _
                                                                tmpShape.ShapeType = SdoShapeTypes.直角ポリライン Then
                                                                 Dim tmpWorkPolyline As SdoPolylineShape = CType(tmpShape, SdoPolylineShape)
                                                                 For j As Integer = 0 To tmpWorkPolyline.Vertexes.Count - 2

@@ -37,7 +37,7 @@ Public Class IndoorUnit_OS
                     End If
 
                     If .OutdoorUnits.Count > 0 Then
-                        Dim realTubeType As ObjectTypeKeys = ObjectTypeKeys.Tube
+                        Dim realTubeType As ObjectTypeKeys = ObjectTypeKeys.配管
 
                         If is3way = True Then
                             realTubeType = ObjectTypeKeys.Tube3way
@@ -59,7 +59,7 @@ Public Class IndoorUnit_OS
                                 ElseIf .OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.OC Then
                                     '3Way OUGROUP=217のベストウェイブの場合
                                     '20200903
-                                    If tubeitem.OutItems.Count > 0 AndAlso GetObjectType(tubeitem.OutItems.Item(0)) = ObjectTypeKeys.Tube3way AndAlso tubeitem.InItems.Count > 0 AndAlso GetObjectType(tubeitem.InItems.Item(0)) = ObjectTypeKeys.Reducer Then
+                                    If tubeitem.OutItems.Count > 0 AndAlso GetObjectType(tubeitem.OutItems.Item(0)) = ObjectTypeKeys.Tube3way AndAlso tubeitem.InItems.Count > 0 AndAlso GetObjectType(tubeitem.InItems.Item(0)) = ObjectTypeKeys.レデューサー Then
                                         ' In the OC group, a socket feeding the reducer is
                                         ' counted as part of the run. The walk then ends
                                         ' whether or not that socket exists.
@@ -83,7 +83,7 @@ Public Class IndoorUnit_OS
                                 ' continue.
                                 If tubeitem.InItems.Count > 0 Then
                                     Dim itemType As ObjectTypeKeys = GetObjectType(tubeitem.InItems.Item(0))
-                                    If itemType = ObjectTypeKeys.Reducer OrElse itemType = ObjectTypeKeys.NotTypical OrElse itemType <> ObjectTypeKeys.Tube3way Then
+                                    If itemType = ObjectTypeKeys.レデューサー OrElse itemType = ObjectTypeKeys.NotTypical OrElse itemType <> ObjectTypeKeys.Tube3way Then
                                         Exit For
                                     End If
                                 End If

@@ -58,7 +58,7 @@ Public Class PPGDSSdoWrapper_OS
 
                 '基準点
                 sdotext.Pin = pt
-                sdotext.PinType = SDO.SdoShapePinTypes.LeftBottom
+                sdotext.PinType = SdoShapePinTypes.LeftBottom
                 sdotext.Refresh()
             End If
 
@@ -135,9 +135,9 @@ Public Class PPGDSSdoWrapper_OS
                             ' must be a Branch and the first output an IndoorUnit. The Count
                             ' checks guard the index 0 reads.
                             If sizeTube.InItems.Count > 0 AndAlso _
-                                GetObjectType(sizeTube.InItems(0)) = ObjectTypeKeys.Branch AndAlso _
+                                GetObjectType(sizeTube.InItems(0)) = ObjectTypeKeys.分岐菅 AndAlso _
                                 sizeTube.OutItems.Count > 0 AndAlso _
-                                GetObjectType(sizeTube.OutItems(0)) = ObjectTypeKeys.IndoorUnit Then
+                                GetObjectType(sizeTube.OutItems(0)) = ObjectTypeKeys.室内機 Then
 
                                 ' Exactly 30 is not over the limit. For example, 30.0 goes to
                                 ' the Else branch and undoes a size-up, while 30.1 triggers
@@ -186,8 +186,8 @@ Public Class PPGDSSdoWrapper_OS
                     ' This covers a tube running from an HR box into a Branch with exactly two
                     ' inputs. The other input tube gets the same length, so the pair stays
                     ' equal. Size-up is not rerun for that sibling.
-                    If _activeSystem.Connection.GetTubeConnectObject(sizeTube, InOutKeys.Out) = ObjectTypeKeys.Branch Then
-                        If _activeSystem.Connection.GetTubeConnectObject(sizeTube, InOutKeys.In) = ObjectTypeKeys.HRBox Then
+                    If _activeSystem.Connection.GetTubeConnectObject(sizeTube, InOutKeys.下流) = ObjectTypeKeys.分岐菅 Then
+                        If _activeSystem.Connection.GetTubeConnectObject(sizeTube, InOutKeys.上流) = ObjectTypeKeys.HRBox Then
                             Dim outBranch As Branch = CType(sizeTube.OutItems(0), Branch)
                             If outBranch.InItems.Count = 2 Then
                                 '同一配管
@@ -216,7 +216,7 @@ Public Class PPGDSSdoWrapper_OS
 
         AfterEditProcedure(False, Nothing, Nothing)
 
-        If _inputMode = InputModes.Normal Then
+        If _inputMode = InputModeTypes.冷媒配管 Then
         End If
         _sdoActivePage.Draw()
     End Sub
@@ -255,7 +255,7 @@ Public Class PPGDSSdoWrapper_OS
                 Case ObjectTypeKeys.HRBox
                     If _root.HRBoxSupported = True Then
                     End If
-                Case ObjectTypeKeys.SolenoidValve
+                Case ObjectTypeKeys.電磁弁
                     Dim sv As SolenoidValve = CType(tipShape.Tag, SolenoidValve)
 
                     If sv.Master IsNot Nothing AndAlso sv.Master.Count > 1 Then jointFlg = True
@@ -367,7 +367,7 @@ Public Class PPGDSSdoWrapper_OS
             Dim fmt As ForPrintingDiagramKeys = Nothing
 
             Select Case objectType
-                Case ObjectTypeKeys.Comment
+                Case ObjectTypeKeys.テキスト
                     ' The Tag was already set to the comment shape, so hovering the same
                     ' comment does not re-enter until the pointer leaves.
                     Return
@@ -375,24 +375,24 @@ Public Class PPGDSSdoWrapper_OS
                     Dim sti As ShapeTagItem = CType(hitShape.Tag, ShapeTagItem)
 
                     Select Case sti.ItemType
-                        Case ObjectTypeKeys.BallValve
+                        Case ObjectTypeKeys.ボールバルブ
 
-                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameBallValve)
+                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ボールバルブ)
 
                             Dim subTube As DocumentObjects.Tube = CType(sti.SubItem, DocumentObjects.Tube)
                             If subTube.BallValveConnected AndAlso subTube.BallValveMaster IsNot Nothing Then txt = subTube.BallValveMaster.ModelName
 
                         Case ObjectTypeKeys.SieveTube
 
-                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameRAPValve)
+                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ガス管弁キット)
 
                             Dim subTube As DocumentObjects.Tube = CType(sti.SubItem, DocumentObjects.Tube)
 
                             If subTube.RAPValveConnected AndAlso subTube.RAPValveMaster IsNot Nothing Then txt = subTube.RAPValveMaster.ModelName
 
-                        Case ObjectTypeKeys.ExpandingEquipmentValve
+                        Case ObjectTypeKeys.EEEバルブ
 
-                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameEEValve)
+                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_EEEバルブ)
 
                             Dim subTube As DocumentObjects.Tube = CType(sti.SubItem, DocumentObjects.Tube)
 
@@ -400,11 +400,11 @@ Public Class PPGDSSdoWrapper_OS
 
                     End Select
 
-                Case ObjectTypeKeys.OutdoorUnit
+                Case ObjectTypeKeys.室外機
 
                     Dim ou As OutdoorUnit = CType(hitShape.Tag, OutdoorUnit)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameOutdoorUnit)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_室外機)
 
                     If ou.Master IsNot Nothing Then
                         txt = ""
@@ -413,22 +413,22 @@ Public Class PPGDSSdoWrapper_OS
 
                         txt &= vbCrLf
 
-                        txt &= vbCrLf & ou.Master.HorsePower.ToString & " " & _root.TextManager.GetText(TextResourceKeys.ClassificationName, TestResourceOffsetKeys.HorsePower, 6)
+                        txt &= vbCrLf & ou.Master.HorsePower.ToString & " " & _root.TextManager.GetText(TextResourceKeys.画面_室外機設定, TestResourceOffsetKeys.Label, 6)
 
-                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.CapacityTextCooling) & ": " & vbTab
+                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.冷房) & ": " & vbTab
                         ' Capacities use the 50 Hz or 60 Hz master figures, depending on the
                         ' document cycle setting.
-                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys._50Hz, ou.Master.Cool50Hz, ou.Master.Cool60Hz)).ToString & " kW"
+                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, ou.Master.Cool50Hz, ou.Master.Cool60Hz)).ToString & " kW"
 
-                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.CapacityTextHeating) & ": " & vbTab
-                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys._50Hz, ou.Master.Hot50Hz, ou.Master.Hot60Hz)).ToString & " kW"
+                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.暖房) & ": " & vbTab
+                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, ou.Master.Hot50Hz, ou.Master.Hot60Hz)).ToString & " kW"
                     End If
 
-                Case ObjectTypeKeys.IndoorUnit
+                Case ObjectTypeKeys.室内機
 
                     Dim iu As IndoorUnit = CType(hitShape.Tag, IndoorUnit)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameIndoorUnit)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_室内機)
 
                     If iu.Master IsNot Nothing Then
                         txt = iu.Master.Division.Text
@@ -436,29 +436,29 @@ Public Class PPGDSSdoWrapper_OS
 
                         txt &= vbCrLf
 
-                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.CapacityTextCooling) & ": " & vbTab
-                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys._50Hz, iu.Master.Cool50Hz, iu.Master.Cool60Hz)).ToString & " kW"
+                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.冷房) & ": " & vbTab
+                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, iu.Master.Cool50Hz, iu.Master.Cool60Hz)).ToString & " kW"
 
-                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.CapacityTextHeating) & ": " & vbTab
-                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys._50Hz, iu.Master.Hot50Hz, iu.Master.Hot60Hz)).ToString & " kW"
+                        txt &= vbCrLf & _root.TextManager.GetText(TextResourceKeys.暖房) & ": " & vbTab
+                        txt &= (If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, iu.Master.Hot50Hz, iu.Master.Hot60Hz)).ToString & " kW"
                     End If
 
-                Case ObjectTypeKeys.Branch
+                Case ObjectTypeKeys.分岐菅
 
                     Dim b As Branch = CType(hitShape.Tag, Lorvolin.DocumentObjects.Branch)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameBranch)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_分岐管)
 
                     If b.Master IsNot Nothing Then
                         txt = b.Master.ModelName
                     End If
 
-                Case ObjectTypeKeys.Tube
+                Case ObjectTypeKeys.配管
                     Dim t As Tube = CType(hitShape.Tag, Lorvolin.DocumentObjects.Tube)
 
                     pt = New Point(e.Location.X + 15, e.Location.Y + 15)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameTube)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_配管)
 
                     If t.Master IsNot Nothing Then
                         If _activeSystem.OperationMode = OperationModeKeys.Cooling Then
@@ -474,15 +474,15 @@ Public Class PPGDSSdoWrapper_OS
 
                     ' The length is appended even without a master and rounded to one decimal.
                     ' For example, 12.345 becomes "12.3".
-                    txt &= vbCrLf & (Math.Round(t.Length, 1)).ToString(ConvertFormat("0.0")) & " " & _root.TextManager.GetText(TextResourceKeys.TubeText)
+                    txt &= vbCrLf & (Math.Round(t.Length, 1)).ToString(ConvertFormat("0.0")) & " " & _root.TextManager.GetText(TextResourceKeys.m)
 
-                Case ObjectTypeKeys.BallValve
+                Case ObjectTypeKeys.ボールバルブ
 
                     Dim bv As BallValve = CType(hitShape.Tag, BallValve)
 
                     pt = New Point(e.Location.X + 15, e.Location.Y + 15)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameBallValve)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ボールバルブ)
 
                     If bv.Master IsNot Nothing Then txt = bv.Master.ModelName
 
@@ -492,47 +492,47 @@ Public Class PPGDSSdoWrapper_OS
 
                     pt = New Point(e.Location.X + 15, e.Location.Y + 15)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameRAPValve)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ガス管弁キット)
 
                     If rv.Master IsNot Nothing Then txt = rv.Master.ModelName
-                Case ObjectTypeKeys.TripleBranch
+                Case ObjectTypeKeys.トリプル
                     Dim tb As TripleBranch = CType(hitShape.Tag, Lorvolin.DocumentObjects.TripleBranch)
 
                     pt = New Point(e.Location.X + 15, e.Location.Y + 15)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameBranch)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_分岐管)
 
                     If tb.Master IsNot Nothing Then txt = tb.Master.ModelName
 
-                Case ObjectTypeKeys.HeaderJoint
+                Case ObjectTypeKeys.ヘッダー
 
                     Dim hj As HeaderJoint = CType(hitShape.Tag, Lorvolin.DocumentObjects.HeaderJoint)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameHeader)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ヘッダー)
 
                     If hj.Master IsNot Nothing Then txt = hj.Master.ModelName
 
-                Case ObjectTypeKeys.IceThermalStorageUnit
+                Case ObjectTypeKeys.氷蓄熱ユニット
 
                     Dim ts As IceThermalStorageUnit = CType(hitShape.Tag, Lorvolin.DocumentObjects.IceThermalStorageUnit)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameIceThermalStorageUnit)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_蓄熱槽)
 
                     If ts.Master IsNot Nothing Then txt = ts.Master.ModelName
 
-                Case ObjectTypeKeys.SolenoidValve
+                Case ObjectTypeKeys.電磁弁
 
                     Dim sv As SolenoidValve = CType(hitShape.Tag, Lorvolin.DocumentObjects.SolenoidValve)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameSolenoidValve)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_電磁弁)
 
                     If sv.Master IsNot Nothing Then txt = sv.Master.ModelName
 
-                Case ObjectTypeKeys.CompoundSolenoidValve
+                Case ObjectTypeKeys.集合電磁弁
 
                     Dim csv As CompoundSolenoidValve = CType(hitShape.Tag, CompoundSolenoidValve)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameCSV)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_集合電磁弁)
 
                     If csv.Master IsNot Nothing Then txt = csv.Master.ModelName
 
@@ -541,62 +541,62 @@ Public Class PPGDSSdoWrapper_OS
                         _toolTip.ToolTipTitle = "HRBox"
                         txt = CType(hitShape.Tag, HRBox).Master.ModelName
                     End If
-                Case ObjectTypeKeys.Reducer
+                Case ObjectTypeKeys.レデューサー
                     Dim rd As Reducer = CType(hitShape.Tag, Lorvolin.DocumentObjects.Reducer)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameReducer)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_レデューサー)
 
                     ' A reducer always shows the not-in-catalog text.
-                    txt = _root.TextManager.GetText(TextResourceKeys.NotFoundInTheCatalog)
-                Case ObjectTypeKeys.ControlWire
+                    txt = _root.TextManager.GetText(TextResourceKeys.現地手配)
+                Case ObjectTypeKeys.操作配線
                     Dim cw As ControlWire = CType(hitShape.Tag, ControlWire)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameControlWiring)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_操作配線)
 
                     txt = ""
-                Case ObjectTypeKeys.ICC
+                Case ObjectTypeKeys.インテリジェントコントローラ
                     Dim controller As IntelligentController = CType(hitShape.Tag, IntelligentController)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameIntelligentControlCircuit)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_インテリジェントコントローラ)
 
-                    fmt = ForPrintingDiagramKeys.ICC
-                Case ObjectTypeKeys.MultiController
+                    fmt = ForPrintingDiagramKeys.インテリジェントコントローラ
+                Case ObjectTypeKeys.マルチコントローラ
                     Dim mc As MultiController = CType(hitShape.Tag, MultiController)
 
-                    If mc.Type = MultiControllerKeys.Lorvolin Then
-                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameMultiController)
+                    If mc.Type = MultiControllerKeys.MultiController Then
+                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_マルチコントローラ)
 
-                        fmt = ForPrintingDiagramKeys.MultiController
+                        fmt = ForPrintingDiagramKeys.マルチコントローラ
                     Else
                         _toolTip.ToolTipTitle = "ON/OFF集中コントローラー"
 
                         fmt = ForPrintingDiagramKeys.TimerOnOffType
                     End If
-                Case ObjectTypeKeys.SystemController
+                Case ObjectTypeKeys.システムコントローラ
                     Dim sc As SystemController = CType(hitShape.Tag, SystemController)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameSystemController)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_システムコントローラ)
 
-                    fmt = ForPrintingDiagramKeys.SystemController
-                Case ObjectTypeKeys.GateWay
+                    fmt = ForPrintingDiagramKeys.システムコントローラ
+                Case ObjectTypeKeys.ゲートウェイ
                     Dim dm As GateWay = CType(hitShape.Tag, GateWay)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameGateWay)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ゲートウェイ)
 
-                    fmt = ForPrintingDiagramKeys.GateWay
-                Case ObjectTypeKeys.ScheduleTimer
+                    fmt = ForPrintingDiagramKeys.ＡＭＹアダプター_ゲートウェイ
+                Case ObjectTypeKeys.スケジュールタイマー
                     Dim st As ScheduleTimer = CType(hitShape.Tag, ScheduleTimer)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameScheduleTimer)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_スケジュールタイマー)
 
-                    fmt = ForPrintingDiagramKeys.ScheduleTimer
-                Case ObjectTypeKeys.ComunicationAdapterKeys
+                    fmt = ForPrintingDiagramKeys.スケジュールタイマー
+                Case ObjectTypeKeys.通信アダプタ
                     Dim ca As ComunicationAdapter = CType(hitShape.Tag, ComunicationAdapter)
 
-                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.ObjectNameAB_GBAdapter)
+                    _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_通信アダプタ)
 
                     fmt = ForPrintingDiagramKeys.GtGbAdapter
-                Case ObjectTypeKeys.LinkSystem
+                Case ObjectTypeKeys.リンク配線
                     Dim ls As LinkSystem = CType(hitShape.Tag, LinkSystem)
 
                     _toolTip.ToolTipTitle = "System Link Wire"
@@ -675,14 +675,14 @@ Public Class PPGDSSdoWrapper_OS
 
                 ' An indoor unit at either end of the tube counts as a direct connection.
                 For Each o As Object In targetTube.OutItems
-                    If GetObjectType(o) = ObjectTypeKeys.IndoorUnit Then
+                    If GetObjectType(o) = ObjectTypeKeys.室内機 Then
                         connected = True
                         Exit For
                     End If
                 Next
                 If connected = False Then
                     For Each o As Object In targetTube.InItems
-                        If GetObjectType(o) = ObjectTypeKeys.IndoorUnit Then
+                        If GetObjectType(o) = ObjectTypeKeys.室内機 Then
                             connected = True
                             Exit For
                         End If

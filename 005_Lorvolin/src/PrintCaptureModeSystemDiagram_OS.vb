@@ -37,18 +37,18 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
         ' The columns split the area 47/53. With a width of 1000, they span 0–470 and 470–1000.
         Dim cInfo As ColumnInfo = New ColumnInfo(Me._infoArea.Left, Me._infoArea.Width * 0.47)
         '系統表記
-        col.Add(LimitDensityColumns.TubingSystem, cInfo)
+        col.Add(LimitDensityColumns.記号, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.53)
-        col.Add(LimitDensityColumns.MaxRefrigerant, cInfo)
+        col.Add(LimitDensityColumns.冷媒量_室容量, cInfo)
 
         'データ
         For j As Integer = 0 To Me._usedTubingSystems.Count - 1
             Dim ts As DocumentObjects.TubingSystem = Me._usedTubingSystems.Values(j)
             ' Every enum value from 0 to MaxRefrigerant must be a key in col, or the lookup in
             ' col(k) fails.
-            For k As LimitDensityColumns = 0 To LimitDensityColumns.MaxRefrigerant
+            For k As LimitDensityColumns = 0 To LimitDensityColumns.冷媒量_室容量
                 Select Case k
-                    Case LimitDensityColumns.TubingSystem
+                    Case LimitDensityColumns.記号
                         s = String.Concat("[", (ts.OwnerCollection.IndexOf(ts) + 1).ToString("00"), "] ")
                         ' A zero room capacity skips the density comparison and prints a separate
                         ' text. A density equal to the limit counts as within it.
@@ -61,7 +61,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                 s = String.Concat(s, Me._root.TextManager.GetText(50300, 0, 7))
                             End If
                         End If
-                    Case LimitDensityColumns.MaxRefrigerant
+                    Case LimitDensityColumns.冷媒量_室容量
                         If ts.OutdoorUnitDivision IsNot Nothing Then
                             ' The amount prints with three decimals and the capacity with one.
                             s = Me._root.TextManager.GetFormattedText(50325, New String() {ts.GetRefrigerantAmount(False, 0).ToString("0.000"), ts.RoomCapacity.ToString("0.0")})
@@ -115,22 +115,22 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
         ' where the previous one ends.
         Dim cInfo As ColumnInfo = New ColumnInfo(Me._infoArea.Left, Me._infoArea.Width * 0.1)
         '系統表記
-        col.Add(TubingSizeColumnsHeader.TubingSize, cInfo)
+        col.Add(TubingSizeColumnsHeader.記号, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.3)
         '液管
-        col.Add(TubingSizeColumnsHeader.LiquidTubingSize, cInfo)
+        col.Add(TubingSizeColumnsHeader.配管サイズ, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.15)
         '用途(下#1)
-        col.Add(TubingSizeColumnsHeader.TubingPurpose1, cInfo)
+        col.Add(TubingSizeColumnsHeader._1, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.15)
         '用途(下#2)
-        col.Add(TubingSizeColumnsHeader.TubingPurpose2, cInfo)
+        col.Add(TubingSizeColumnsHeader._2, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.15)
         '用途(下#3)
-        col.Add(TubingSizeColumnsHeader.TubingPurpose3, cInfo)
+        col.Add(TubingSizeColumnsHeader._3, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.15)
         '用途(下#4)
-        col.Add(TubingSizeColumnsHeader.TubingPurpose4, cInfo)
+        col.Add(TubingSizeColumnsHeader._4, cInfo)
 
         Dim row As Integer = 0
         Me._currentTableUnderLine += Me._normalFontHeight / 2.0
@@ -191,24 +191,24 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                 s = Me._root.TextManager.GetText(50300, 0, 19)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 ' The size header is half a row lower, so it sits centred across both header rows.
-                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingSize).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
+                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
 
                 '『液管』の表示
                 s = Me._root.TextManager.GetText(50300, 0, 13)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
-                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.LiquidTubingSize).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
+                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.配管サイズ).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
 
                 '追加冷媒量
                 s = Me._root.TextManager.GetText(50300, 0, 14)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
-                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.LiquidTubingSize).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontMarginTop)
+                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.配管サイズ).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontMarginTop)
 
                 '追充填冷媒量[kg]
                 s = Me._root.TextManager.GetText(50300, 0, 15)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 ' This title is centred across the four charge columns, which all share the width
                 ' of TubingPurpose1.
-                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1).Left + (col(TubingSizeColumnsHeader.TubingPurpose1).Width * 4 - Me._textSize.Width) / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
+                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1).Left + (col(TubingSizeColumnsHeader._1).Width * 4 - Me._textSize.Width) / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
 
                 For z As Integer = 0 To 4 - 1
                     If row <= Me._usedTubingSystems.Count - 1 Then
@@ -223,7 +223,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                             Me._textSize = g.MeasureString(s, Me._normalFont)
                             ' TubingPurpose1 + z requires TubingPurpose1 to TubingPurpose4 to be
                             ' consecutive enum values.
-                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + z).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontMarginTop)
+                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + z).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontMarginTop)
                         End If
                     End If
                     row += 1
@@ -232,7 +232,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
 
                 ' This line starts at the charge columns only, so the two left header cells span
                 ' both header rows.
-                g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader.TubingPurpose1).Left, Me._currentTableTopLine + Me._normalFontHeight, Me._infoArea.Right, Me._currentTableTopLine + Me._normalFontHeight)
+                g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader._1).Left, Me._currentTableTopLine + Me._normalFontHeight, Me._infoArea.Right, Me._currentTableTopLine + Me._normalFontHeight)
                 g.DrawLine(Me._linePen, Me._infoArea.Left, Me._currentTableTopLine + Me._normalFontHeight * 2, Me._infoArea.Right, Me._currentTableTopLine + Me._normalFontHeight * 2)
             End If
 
@@ -249,11 +249,11 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                 If getBlockSize = False Then
                     s = "BT"
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingSize).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
 
                     s = pipeDia
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.LiquidTubingSize).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.配管サイズ).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
 
                     For y As Integer = 0 To 4 - 1
                         If row <= Me._usedTubingSystems.Count - 1 Then
@@ -279,18 +279,18 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                     ' centre. Charges end near the right edge, so each column is
                                     ' split into length and charge halves by the divider drawn
                                     ' later.
-                                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y).Center - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
+                                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y).Center - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
                                 Else
                                     'データなし
                                     s = "-"
                                     Me._textSize = g.MeasureString(s, Me._normalFont)
                                     ' Placeholders sit a quarter column width left or right of the
                                     ' centre, putting them in the middle of each half.
-                                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y).Center - col(TubingSizeColumnsHeader.TubingPurpose1).Width / 4 - Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
+                                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y).Center - col(TubingSizeColumnsHeader._1).Width / 4 - Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
                                 End If
                                 s = "-"
                                 Me._textSize = g.MeasureString(s, Me._normalFont)
-                                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y).Center + col(TubingSizeColumnsHeader.TubingPurpose1).Width / 4 - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
+                                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y).Center + col(TubingSizeColumnsHeader._1).Width / 4 - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
 
                                 Exit For '異なる管径を見付けた場合終了
                             End If
@@ -311,11 +311,11 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                     Dim fixedTube As FixedDataObjects.FixedTube = fixedTubes.Values(y)
                     s = fixedTube.Text
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingSize).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
                     ' The sizes are joined with " x ".
                     s = fixedTube.GetTubingSizeMergedText(" x ", False, False)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.LiquidTubingSize).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.配管サイズ).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
 
                     For y2 As Integer = 0 To 4 - 1
                         If row <= Me._usedTubingSystems.Count - 1 Then
@@ -474,12 +474,12 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                     If length > 0.0 Then
                                         s = length.ToString("0.0")
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y2).Center - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y2).Center - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
                                     Else
                                         'データなし
                                         s = "-"
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y2).Center - col(TubingSizeColumnsHeader.TubingPurpose1).Width / 4 - Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y2).Center - col(TubingSizeColumnsHeader._1).Width / 4 - Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
                                     End If
 
                                     If flag Then
@@ -488,20 +488,20 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                         Dim decDensity As Decimal = (CDec(ts1.OutdoorUnits.Typical.Master.AdditionalCharge) / 1000)
                                         s = decDensity.ToString(PpgGlobalModule.ConvertFormat("0.000"))
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y2).Right - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y2).Right - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
 
                                         addLine(y2) += length * decDensity
 
-                                    ElseIf fixedTube.AddCharge.Item(ts1.OutdoorUnitDivision.AddChargeIndex) > 0.0 Then
-                                        s = fixedTube.AddCharge.Item(ts1.OutdoorUnitDivision.AddChargeIndex).ToString(PpgGlobalModule.ConvertFormat("0.000"))
+                                    ElseIf fixedTube.AddCharge(ts1.OutdoorUnitDivision.AddChargeIndex) > 0.0 Then
+                                        s = fixedTube.AddCharge(ts1.OutdoorUnitDivision.AddChargeIndex).ToString(PpgGlobalModule.ConvertFormat("0.000"))
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y2).Right - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y2).Right - Me._textSize.Width - Me._normalFontWidth / 3, Me._currentY + Me._normalFontMarginTop)
 
-                                        addLine(y2) += length * fixedTube.AddCharge.Item(ts1.OutdoorUnitDivision.AddChargeIndex)
+                                        addLine(y2) += length * fixedTube.AddCharge(ts1.OutdoorUnitDivision.AddChargeIndex)
                                     Else
                                         s = "-"
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingPurpose1 + y2).Center + col(TubingSizeColumnsHeader.TubingPurpose1).Width / 4 - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader._1 + y2).Center + col(TubingSizeColumnsHeader._1).Width / 4 - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
                                     End If
 
                                 End If
@@ -547,15 +547,15 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                 ' The footer divider lies at 57% of the combined width of the first two columns.
                 ' With a 1000-wide area, those columns are 100 + 300 wide, so the divider is 228
                 ' from the left.
-                left = col(TubingSizeColumnsHeader.TubingSize).Left + (col(TubingSizeColumnsHeader.TubingSize).Width + col(TubingSizeColumnsHeader.LiquidTubingSize).Width) * 0.57F
-                g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader.LiquidTubingSize).Left, Me._currentTableTopLine, col(TubingSizeColumnsHeader.LiquidTubingSize).Left, Me._currentY)
+                left = col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width) * 0.57F
+                g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader.配管サイズ).Left, Me._currentTableTopLine, col(TubingSizeColumnsHeader.配管サイズ).Left, Me._currentY)
                 For z As Integer = 0 To 4 - 1
                     ' The first charge column's left line runs from the table top. The others
                     ' start one row down, so the merged charge title is not cut.
-                    g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader.TubingPurpose1 + z).Left, Me._currentTableTopLine + If(z <> 0, Me._normalFontHeight, 0), col(TubingSizeColumnsHeader.TubingPurpose1 + z).Left, Me._currentTableUnderLine)
+                    g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader._1 + z).Left, Me._currentTableTopLine + If(z <> 0, Me._normalFontHeight, 0), col(TubingSizeColumnsHeader._1 + z).Left, Me._currentTableUnderLine)
                     ' Half-column dividers cover only the detail rows, between the header and the
                     ' footer.
-                    g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader.TubingPurpose1 + z).Left + col(TubingSizeColumnsHeader.TubingPurpose1).Width / 2, Me._currentTableTopLine + Me._normalFontHeight * 2, col(TubingSizeColumnsHeader.TubingPurpose1 + z).Left + col(TubingSizeColumnsHeader.TubingPurpose1).Width / 2, Me._currentY)
+                    g.DrawLine(Me._linePen, col(TubingSizeColumnsHeader._1 + z).Left + col(TubingSizeColumnsHeader._1).Width / 2, Me._currentTableTopLine + Me._normalFontHeight * 2, col(TubingSizeColumnsHeader._1 + z).Left + col(TubingSizeColumnsHeader._1).Width / 2, Me._currentY)
                 Next
                 g.DrawLine(Me._linePen, Me._infoArea.Left, Me._currentY, Me._infoArea.Right, Me._currentY)
 
@@ -595,21 +595,21 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                     'データ行
                     s = Me._root.TextManager.GetText(50300, 0, 44)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingSize).Left + (col(TubingSizeColumnsHeader.TubingSize).Width + col(TubingSizeColumnsHeader.LiquidTubingSize).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight * 3 + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight * 3 + Me._normalFontMarginTop)
                 Else
                     'タイトル
                     s = Me._root.TextManager.GetText(50300, 0, 41)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingSize).Left + (col(TubingSizeColumnsHeader.TubingSize).Width + col(TubingSizeColumnsHeader.LiquidTubingSize).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontMarginTop)
 
                     s = Me._root.TextManager.GetText(50300, 0, 42)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingSize).Left + (col(TubingSizeColumnsHeader.TubingSize).Width + col(TubingSizeColumnsHeader.LiquidTubingSize).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight + Me._normalFontMarginTop)
 
                     'データ行
                     s = Me._root.TextManager.GetText(50300, 0, 44)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.TubingSize).Left + (col(TubingSizeColumnsHeader.TubingSize).Width + col(TubingSizeColumnsHeader.LiquidTubingSize).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontMarginTop)
                 End If
 
                 For y As Integer = 0 To 4 - 1
@@ -617,7 +617,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                         Dim ts1 As DocumentObjects.TubingSystem = Me._usedTubingSystems.Values(row)
                         ' Footer numbers are right-aligned to a point a third of a column width
                         ' inside the right edge, plus half a character. "-" is centred instead.
-                        Dim x As Single = col(TubingSizeColumnsHeader.TubingPurpose1 + y).Right - col(TubingSizeColumnsHeader.TubingPurpose1).Width / 3 + Me._normalFontWidth / 2
+                        Dim x As Single = col(TubingSizeColumnsHeader._1 + y).Right - col(TubingSizeColumnsHeader._1).Width / 3 + Me._normalFontWidth / 2
 
                         If ts1.OutdoorUnitDivision IsNot Nothing Then
                             If ts1.OperationMode <> OperationModeKeys.LinkedByRbc Then
@@ -673,7 +673,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                 Me._textSize = g.MeasureString(s, Me._normalFont)
                                 yy = Me._currentY + Me._normalFontMarginTop
                                 If s = "-" Then
-                                    xx = col(TubingSizeColumnsHeader.TubingPurpose1 + y).Center - Me._textSize.Width / 2
+                                    xx = col(TubingSizeColumnsHeader._1 + y).Center - Me._textSize.Width / 2
                                 Else
                                     xx = x - Me._textSize.Width
                                 End If
@@ -686,7 +686,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                 Me._textSize = g.MeasureString(fillString, Me._normalFont)
                                 yy = Me._currentY + Me._normalFontHeight + Me._normalFontMarginTop
                                 If fillString = "-" Then
-                                    xx = col(TubingSizeColumnsHeader.TubingPurpose1 + y).Center - Me._textSize.Width / 2
+                                    xx = col(TubingSizeColumnsHeader._1 + y).Center - Me._textSize.Width / 2
                                 Else
                                     xx = x - Me._textSize.Width
                                 End If
@@ -707,7 +707,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                     Me._textSize = g.MeasureString(systemString, Me._normalFont)
                                     yy = Me._currentY + Me._normalFontHeight * 2 + Me._normalFontMarginTop
                                     If systemString = "-" Then
-                                        xx = col(TubingSizeColumnsHeader.TubingPurpose1 + y).Center - Me._textSize.Width / 2
+                                        xx = col(TubingSizeColumnsHeader._1 + y).Center - Me._textSize.Width / 2
                                     Else
                                         xx = x - Me._textSize.Width
                                     End If
@@ -739,7 +739,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                     yy = Me._currentY + Me._normalFontHeight * 2 + Me._normalFontMarginTop
                                 End If
                                 If remark = "-" Then
-                                    xx = col(TubingSizeColumnsHeader.TubingPurpose1 + y).Center - Me._textSize.Width / 2
+                                    xx = col(TubingSizeColumnsHeader._1 + y).Center - Me._textSize.Width / 2
                                 Else
                                     xx = x - Me._textSize.Width
                                 End If
@@ -801,16 +801,16 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
         ' The columns are 38% plus four times 15.5%, which totals 100%.
         Dim cInfo As ColumnInfo = New ColumnInfo(Me._infoArea.Left, Me._infoArea.Width * 0.38)
         '項目
-        col.Add(TubingLengthColumns.Item, cInfo)
+        col.Add(TubingLengthColumns.許容範囲, cInfo)
         '数値
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.155)
-        col.Add(TubingLengthColumns.Value1, cInfo)
+        col.Add(TubingLengthColumns._1, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.155)
-        col.Add(TubingLengthColumns.Value2, cInfo)
+        col.Add(TubingLengthColumns._2, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.155)
-        col.Add(TubingLengthColumns.Value3, cInfo)
+        col.Add(TubingLengthColumns._3, cInfo)
         cInfo = New ColumnInfo(cInfo.Left + cInfo.Width, Me._infoArea.Width * 0.155)
-        col.Add(TubingLengthColumns.Value4, cInfo)
+        col.Add(TubingLengthColumns._4, cInfo)
 
         For i As Integer = 1 To Me._rowCount
             '初期化
@@ -820,12 +820,12 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
             If getBlockSize = False Then
                 s = Me._root.TextManager.GetText(50300, 0, 27)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
-                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Item).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
+                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.許容範囲).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
 
                 '「室内機連結長」を描画
                 s = Me._root.TextManager.GetText(50300, 0, 29)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
-                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1).Left + (col(TubingLengthColumns.Value1).Width * 4 - Me._textSize.Width) / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
+                g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1).Left + (col(TubingLengthColumns._1).Width * 4 - Me._textSize.Width) / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
 
                 ' Unlike the size table, RBC-linked systems still get a column header here.
                 For z As Integer = 0 To 4 - 1
@@ -835,12 +835,12 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                         Dim tsIndex As Integer = (CType(ts1.OwnerCollection, TubingSystems).IndexOf(ts1) + 1)
                         s += tsIndex.ToString("00") + "]"
                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + z).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontMarginTop)
+                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + z).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontMarginTop)
                     End If
                     row += 1
                 Next
                 row = tA
-                g.DrawLine(Me._linePen, col(TubingLengthColumns.Value1).Left, Me._currentTableTopLine + Me._normalFontHeight, Me._infoArea.Right, Me._currentTableTopLine + Me._normalFontHeight)
+                g.DrawLine(Me._linePen, col(TubingLengthColumns._1).Left, Me._currentTableTopLine + Me._normalFontHeight, Me._infoArea.Right, Me._currentTableTopLine + Me._normalFontHeight)
                 g.DrawLine(Me._linePen, Me._infoArea.Left, Me._currentTableTopLine + Me._normalFontHeight * 2, Me._infoArea.Right, Me._currentTableTopLine + Me._normalFontHeight * 2)
             End If
             Me._currentY = Me._currentTableTopLine + Me._normalFontHeight * 2
@@ -867,7 +867,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                 If getBlockSize = False Then
                     Dim pData As New TubingLengthCheckItem(key)
                     'タイトル
-                    If key = TubingLengthCheckItemKeys.TotalInitialCharge Then
+                    If key = TubingLengthCheckItemKeys.出荷時充填分 Then
                         s = Me._root.TextManager.GetText(pData.TextKey)
                     Else
                         s = String.Concat(Me._root.TextManager.GetText(pData.TextKey), " (", Me._root.TextManager.GetText(CType(pData.TextKey, Integer) + 2), ")")
@@ -875,14 +875,14 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     ' This item's title takes two lines. _currentY moves down one row, so its
                     ' values print on the second line and the item uses two rows.
-                    If key = TubingLengthCheckItemKeys.DischargeAdditionalChargeLimit Then
+                    If key = TubingLengthCheckItemKeys.吐出管追加冷媒量 Then
                         s = "Max. Additional refrigerant amount of"
-                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Item).Left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
+                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.許容範囲).Left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
                         Me._currentY += Me._normalFontHeight
                         s = "discharge tubing (" & Me._root.TextManager.GetText(CType(pData.TextKey, Integer) + 2) & ")"
                     End If
 
-                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Item).Left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
+                    g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.許容範囲).Left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
 
                     '値
                     For y As Integer = 0 To 4 - 1
@@ -896,11 +896,11 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                     Select Case key
                                         ' These items print with two decimals, and all other items
                                         ' with one.
-                                        Case TubingLengthCheckItemKeys.LiquidTubingLength_Max _
-                                             , TubingLengthCheckItemKeys.LiquidTubingLength_Min _
-                                             , TubingLengthCheckItemKeys.AdditionalChargeLimit _
-                                             , TubingLengthCheckItemKeys.SEER _
-                                             , TubingLengthCheckItemKeys.DischargeAdditionalChargeLimit
+                                        Case TubingLengthCheckItemKeys.限界濃度 _
+                                             , TubingLengthCheckItemKeys.限界濃度_最下階 _
+                                             , TubingLengthCheckItemKeys.最大冷媒量 _
+                                             , TubingLengthCheckItemKeys.総冷媒量 _
+                                             , TubingLengthCheckItemKeys.吐出管追加冷媒量
 
                                             minmax_format = "0.00"
                                             val_format = "0.00"
@@ -913,24 +913,24 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                     Dim aResult As TubingSystem.AddChargeResult
                                     Dim addValue As Double = 0.0
 
-                                    If costItem.ItemType = TubingLengthCheckItemKeys.SumHRBoxBetweenLength Then
+                                    If costItem.ItemType = TubingLengthCheckItemKeys.室内最低床面積 Then
                                         ' A SumHRBoxBetweenLength item with a limit of 0 prints
                                         ' "No input" and never gets the error mark. A value of 0
                                         ' prints "- - -".
                                         If costItem.MaxValue = 0 Then
                                             s = "No input"
                                             Me._textSize = g.MeasureString(s, Me._normalFont)
-                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Left + col(TubingLengthColumns.Value1).Width / 3 - Me._textSize.Width + Me._normalFontWidth * 3 / 4 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
+                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Left + col(TubingLengthColumns._1).Width / 3 - Me._textSize.Width + Me._normalFontWidth * 3 / 4 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
                                         Else
                                             s = costItem.MaxValue.ToString(minmax_format)
                                             Me._textSize = g.MeasureString(s, Me._normalFont)
-                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Left + col(TubingLengthColumns.Value1).Width / 3 - Me._textSize.Width + Me._normalFontWidth * 3 / 4 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
+                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Left + col(TubingLengthColumns._1).Width / 3 - Me._textSize.Width + Me._normalFontWidth * 3 / 4 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
                                         End If
 
                                         'minまたはmax
                                         s = Me._root.TextManager.GetText(CType(costItem.TextKey, Integer) + 1)
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Center - Me._textSize.Width / 2 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Center - Me._textSize.Width / 2 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
 
                                         'メイン定義mm
                                         s = costItem.Value.ToString(val_format)
@@ -938,44 +938,44 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                             s = "- - -"
                                         End If
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Right - Me._textSize.Width - Me._normalFontWidth / 3 + Me._normalFontWidth * 1 / 4, Me._currentY + Me._normalFontMarginTop)
-                                    ElseIf costItem.ItemType = TubingLengthCheckItemKeys.TotalInitialCharge Then
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Right - Me._textSize.Width - Me._normalFontWidth / 3 + Me._normalFontWidth * 1 / 4, Me._currentY + Me._normalFontMarginTop)
+                                    ElseIf costItem.ItemType = TubingLengthCheckItemKeys.出荷時充填分 Then
                                         '不足量を求める
                                         aResult = ts1.CalcAddChargeResults(0)
                                         '最大冷媒量-必要冷媒量
-                                        addValue = ts1.LengthCheckItems.Item(TubingLengthCheckItemKeys.AdditionalChargeLimit).Value - CType(aResult.TotalAddCharge, Double) '不足量
+                                        addValue = ts1.LengthCheckItems.Item(TubingLengthCheckItemKeys.最大冷媒量).Value - CType(aResult.TotalAddCharge, Double) '不足量
                                         s = addValue.ToString(minmax_format)
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Right - Me._textSize.Width - Me._normalFontWidth / 3 + Me._normalFontWidth * 1 / 4, Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Right - Me._textSize.Width - Me._normalFontWidth / 3 + Me._normalFontWidth * 1 / 4, Me._currentY + Me._normalFontMarginTop)
                                     Else
                                         'メイン定義mm
                                         s = costItem.Value.ToString(minmax_format)
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Left + col(TubingLengthColumns.Value1).Width / 3 - Me._textSize.Width + Me._normalFontWidth * 3 / 4 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Left + col(TubingLengthColumns._1).Width / 3 - Me._textSize.Width + Me._normalFontWidth * 3 / 4 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
 
                                         'minまたはmax
                                         s = Me._root.TextManager.GetText(CType(costItem.TextKey, Integer) + 1)
                                         Me._textSize = g.MeasureString(s, Me._normalFont)
-                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Center - Me._textSize.Width / 2 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
+                                        g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Center - Me._textSize.Width / 2 + CType(Me._normalFontWidth * 0.4, Single), Me._currentY + Me._normalFontMarginTop)
 
                                         ' SEER shows a value and a min/max word but no limit
                                         ' figure.
-                                        If costItem.ItemType <> TubingLengthCheckItemKeys.SEER Then
+                                        If costItem.ItemType <> TubingLengthCheckItemKeys.総冷媒量 Then
                                             '最大値
                                             s = costItem.MaxValue.ToString(val_format)
                                             Me._textSize = g.MeasureString(s, Me._normalFont)
-                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Right - Me._textSize.Width - Me._normalFontWidth / 3 + Me._normalFontWidth * 1 / 4, Me._currentY + Me._normalFontMarginTop)
+                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Right - Me._textSize.Width - Me._normalFontWidth / 3 + Me._normalFontWidth * 1 / 4, Me._currentY + Me._normalFontMarginTop)
                                         End If
                                     End If
 
                                     ' Errors are marked with an asterisk at the left edge of the
                                     ' system's column.
                                     If costItem.IsError Then
-                                        If costItem.ItemType = TubingLengthCheckItemKeys.SumHRBoxBetweenLength AndAlso costItem.MaxValue = 0 Then
+                                        If costItem.ItemType = TubingLengthCheckItemKeys.室内最低床面積 AndAlso costItem.MaxValue = 0 Then
                                         Else
                                             s = "*"
                                             Me._textSize = g.MeasureString(s, Me._normalFont)
-                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.Value1 + y).Left + Me._normalFontWidth / 5, Me._currentY + Me._normalFontMarginTop)
+                                            g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1 + y).Left + Me._normalFontWidth / 5, Me._currentY + Me._normalFontMarginTop)
                                         End If
                                     End If
                                     ' Only the first item of the matching type is printed for each
@@ -994,11 +994,11 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
 
             If getBlockSize = False Then
                 'テーブルの縦線を描画
-                g.DrawLine(Me._linePen, col(TubingLengthColumns.Value1).Left, Me._currentTableTopLine, col(TubingLengthColumns.Value1).Left, Me._currentTableUnderLine)
+                g.DrawLine(Me._linePen, col(TubingLengthColumns._1).Left, Me._currentTableTopLine, col(TubingLengthColumns._1).Left, Me._currentTableUnderLine)
                 ' The Value2 to Value4 dividers start below the merged title row. The Value1
                 ' divider runs the full height.
                 For z As Integer = 0 To 3 - 1
-                    g.DrawLine(Me._linePen, col(TubingLengthColumns.Value2 + z).Left, Me._currentTableTopLine + Me._normalFontHeight, col(TubingLengthColumns.Value2 + z).Left, Me._currentTableUnderLine)
+                    g.DrawLine(Me._linePen, col(TubingLengthColumns._2 + z).Left, Me._currentTableTopLine + Me._normalFontHeight, col(TubingLengthColumns._2 + z).Left, Me._currentTableUnderLine)
                 Next
                 g.DrawRectangle(Me._linePen, Me._infoArea.Left, Me._currentTableTopLine, Me._infoArea.Width, Me._currentTableUnderLine - Me._currentTableTopLine)
             End If

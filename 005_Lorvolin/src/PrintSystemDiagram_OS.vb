@@ -17,7 +17,7 @@ Public Class PrintSystemDiagram_OS
         _currentTableTopLine = _currentTableUnderLine + _normalFontHeight / 2
         _currentY = _currentTableTopLine
 
-        text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 5)
+        text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 5)
         _textSize = g.MeasureString(text, _normalFont)
         g.DrawString(text, _normalFont, Brushes.Black, _infoArea.Left + _infoArea.Width / 2 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
         _currentY += _normalFontHeight
@@ -30,9 +30,9 @@ Public Class PrintSystemDiagram_OS
         ' The column widths are 47% and 53% of the info area. Each column starts where the
         ' previous one ends.
         colInfo = New ColumnInfo(_infoArea.Left, _infoArea.Width * 0.47)
-        columns.Add(LimitDensityColumns.BlockNumber, colInfo)
+        columns.Add(LimitDensityColumns.記号, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.53)
-        columns.Add(LimitDensityColumns.Limit_Refrigerant, colInfo)
+        columns.Add(LimitDensityColumns.冷媒量_室容量, colInfo)
 
         'システム毎の表示
         For systemIndex As Integer = 0 To _usedTubingSystems.Count - 1
@@ -40,9 +40,9 @@ Public Class PrintSystemDiagram_OS
             ' The loop walks the enum range, so BlockNumber to Limit_Refrigerant must be
             ' consecutive values that all have a ColumnInfo entry. The columns indexer throws on a
             ' missing key.
-            For colIndex As LimitDensityColumns = LimitDensityColumns.BlockNumber To LimitDensityColumns.Limit_Refrigerant
+            For colIndex As LimitDensityColumns = LimitDensityColumns.記号 To LimitDensityColumns.冷媒量_室容量
                 Select Case colIndex
-                    Case LimitDensityColumns.BlockNumber
+                    Case LimitDensityColumns.記号
                         ' Systems are labelled by their 1-based position in OwnerCollection,
                         ' padded to two digits. For example, index 4 prints "[05]", and positions
                         ' past 99 take three digits.
@@ -51,13 +51,13 @@ Public Class PrintSystemDiagram_OS
                         ' the density is compared with Limit_Value. A density equal to the limit
                         ' counts as within it.
                         If tubingSystem.RoomCapacity = 0 Then
-                            text &= Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 8)
+                            text &= Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 8)
                         ElseIf tubingSystem.LimitDensity <= Utilitys.ConvertValue.ToDouble(FixedDataObjects.FixedDatas.LimitValues(LimitValueKeys.Limit_Value)) Then
-                            text &= Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 6)
+                            text &= Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 6)
                         Else
-                            text &= Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 7)
+                            text &= Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 7)
                         End If
-                    Case LimitDensityColumns.Limit_Refrigerant
+                    Case LimitDensityColumns.冷媒量_室容量
                         If Not tubingSystem.OutdoorUnitDivision Is Nothing Then
                             ' The refrigerant amount prints with three decimals and RoomCapacity
                             ' with one.
@@ -84,7 +84,7 @@ Public Class PrintSystemDiagram_OS
         If _root.RenewalSupported Then
             Dim systemNoItemCount As Integer = 0
             For Each keyvalue As KeyValuePair(Of Integer, DocumentObjects.TubingSystem) In _usedTubingSystems
-                If keyvalue.Value.OperationMode = OperationModeKeys.RenewalMode Then
+                If keyvalue.Value.OperationMode = OperationModeKeys.リニューアル Then
                     systemNoItemCount += 1
                 End If
             Next
@@ -109,17 +109,17 @@ Public Class PrintSystemDiagram_OS
         ' The widths 10% + 26% + 4 × 16% fill the info area exactly. The four Block columns must
         ' stay equal, because headers and dividers use Block01's width for all of them.
         colInfo = New ColumnInfo(_infoArea.Left, _infoArea.Width * 0.1)
-        columns.Add(TubingSizeColumnsHeader.Tubing, colInfo)
+        columns.Add(TubingSizeColumnsHeader.配管サイズ, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.26)
-        columns.Add(TubingSizeColumnsHeader.Title, colInfo)
+        columns.Add(TubingSizeColumnsHeader.記号, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingSizeColumnsHeader.Block01, colInfo)
+        columns.Add(TubingSizeColumnsHeader._1, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingSizeColumnsHeader.Block02, colInfo)
+        columns.Add(TubingSizeColumnsHeader._2, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingSizeColumnsHeader.Block03, colInfo)
+        columns.Add(TubingSizeColumnsHeader._3, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingSizeColumnsHeader.Block04, colInfo)
+        columns.Add(TubingSizeColumnsHeader._4, colInfo)
         Dim systemNoStart As Integer = 0
         ' There is a half-row gap before the first table only. Later tables start directly at the
         ' previous underline.
@@ -138,7 +138,7 @@ Public Class PrintSystemDiagram_OS
                     Dim tubingSystem As DocumentObjects.TubingSystem = _usedTubingSystems.Values(systemNoStart)
                     ' Only non-renewal systems that are not IsUXEquipment1600 and have an outdoor
                     ' unit set contribute a BT size.
-                    If tubingSystem.OperationMode <> OperationModeKeys.RenewalMode AndAlso Not tubingSystem.IsUXEquipment1600 AndAlso Not tubingSystem.SetOutdoorUnit Is Nothing Then
+                    If tubingSystem.OperationMode <> OperationModeKeys.リニューアル AndAlso Not tubingSystem.IsUXEquipment1600 AndAlso Not tubingSystem.SetOutdoorUnit Is Nothing Then
                         ' One BT row is printed for each distinct BalancePipeSize string collected
                         ' here.
                         If Not sizeDatas.Contains(tubingSystem.OutdoorUnitDivision.BalancePipeSize) Then
@@ -157,7 +157,7 @@ Public Class PrintSystemDiagram_OS
                     Exit For
                 End If
                 Dim tubingSystem As DocumentObjects.TubingSystem = _usedTubingSystems.Values(systemNoStart)
-                If tubingSystem.OperationMode <> OperationModeKeys.RenewalMode Then
+                If tubingSystem.OperationMode <> OperationModeKeys.リニューアル Then
                     For Each hrbox As DocumentObjects.HRBox In tubingSystem.HRBoxes
                         ' fixedTubes is keyed by FixedTube.Key, so the between-tubing rows print
                         ' in key order. ContainsValue keeps the same master from being added
@@ -181,41 +181,41 @@ Public Class PrintSystemDiagram_OS
             _currentTableTopLine = _currentTableUnderLine
 
             If Not getBlockSize Then
-                text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 19)
+                text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 19)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight / 2 + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight / 2 + _normalFontMarginTop)
 
-                text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 13)
+                text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 13)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Title).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontMarginTop)
 
-                text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 14)
+                text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 14)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Title).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
 
-                text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 15)
+                text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 15)
                 _textSize = g.MeasureString(text, _normalFont)
                 ' This heading is centred across all four block columns, which assumes they are
                 ' equal in width.
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01).Left + (columns(TubingSizeColumnsHeader.Block01).Width * 4 - _textSize.Width) / 2, _currentTableTopLine + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1).Left + (columns(TubingSizeColumnsHeader._1).Width * 4 - _textSize.Width) / 2, _currentTableTopLine + _normalFontMarginTop)
 
                 For bodyNoIndex As Integer = 0 To 3
                     If systemNoStart > _usedTubingSystems.Count - 1 Then
                         Exit For
                     End If
                     Dim tubingSystem As DocumentObjects.TubingSystem = _usedTubingSystems.Values(systemNoStart)
-                    If tubingSystem.OperationMode <> OperationModeKeys.RenewalMode Then
+                    If tubingSystem.OperationMode <> OperationModeKeys.リニューアル Then
                         text = "[" & (tubingSystem.OwnerCollection.IndexOf(tubingSystem) + 1).ToString("00") & "]"
                         _textSize = g.MeasureString(text, _normalFont)
                         ' Block01 + bodyNoIndex relies on Block01 to Block04 being consecutive
                         ' enum values. A renewal system keeps its column but gets no label.
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
                     End If
                     systemNoStart += 1
                 Next
                 systemNoStart = sysIndex
 
-                g.DrawLine(_linePen, columns(TubingSizeColumnsHeader.Block01).Left, _currentTableTopLine + _normalFontHeight, _infoArea.Right, _currentTableTopLine + _normalFontHeight)
+                g.DrawLine(_linePen, columns(TubingSizeColumnsHeader._1).Left, _currentTableTopLine + _normalFontHeight, _infoArea.Right, _currentTableTopLine + _normalFontHeight)
                 g.DrawLine(_linePen, _infoArea.Left, _currentTableTopLine + _normalFontHeight * 2, _infoArea.Right, _currentTableTopLine + _normalFontHeight * 2)
             End If
 
@@ -249,11 +249,11 @@ Public Class PrintSystemDiagram_OS
                     If Not getBlockSize Then
                         text = "BT"
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         text = sizeData
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Title).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         For bodyNoIndex As Integer = 0 To 3
                             If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -282,15 +282,15 @@ Public Class PrintSystemDiagram_OS
                                     ' Lengths are right-aligned just left of the column centre.
                                     ' Per-metre charges are right-aligned at the column's right
                                     ' edge. The half-width line drawn later separates the two.
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
                                 Else
                                     text = "-"
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader.Block01).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader._1).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
                                 End If
                                 text = "-"
                                 _textSize = g.MeasureString(text, _normalFont)
-                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader.Block01).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader._1).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
                                 ' On a BT row, only the first system in the table that has an
                                 ' outdoor division gets cells filled.
                                 Exit For
@@ -332,7 +332,7 @@ Public Class PrintSystemDiagram_OS
 
                             text = fixedTube.Text
                             _textSize = g.MeasureString(text, _normalFont)
-                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                             If isBTSingleRecord Then
                                 If sizeIndex = 0 Then
@@ -346,7 +346,7 @@ Public Class PrintSystemDiagram_OS
                                 text = fixedTube.GetTubingSizeMergedText(" x ", False, False)
                             End If
                             _textSize = g.MeasureString(text, _normalFont)
-                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Title).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                             For bodyNoIndex As Integer = 0 To 3
                                 If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -360,7 +360,7 @@ Public Class PrintSystemDiagram_OS
                                     Exit For 'Not exists Outdoor Unit, but exists Indoor Unit.
                                 End If
 
-                                If tubingSystem.OperationMode <> OperationModeKeys.RenewalMode Then
+                                If tubingSystem.OperationMode <> OperationModeKeys.リニューアル Then
                                     Dim onlyOne As Boolean = False
                                     ' onlyOne selects the outdoor unit's flat AdditionalCharge
                                     ' instead of the tube's own AddCharge. For a
@@ -406,13 +406,13 @@ Public Class PrintSystemDiagram_OS
                                         If Not isBTSingleRecord OrElse sizeIndex <> 1 Then
                                             text = tubeLength.ToString("0.0")
                                             _textSize = g.MeasureString(text, _normalFont)
-                                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
 
                                         End If
                                     Else
                                         text = "-"
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader.Block01).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader._1).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
                                     End If
 
                                     ' The second row adds tubeLength × DischargePipeAddValue to
@@ -426,7 +426,7 @@ Public Class PrintSystemDiagram_OS
                                             text = "-"
                                         End If
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
 
                                         sizeCharges(bodyNoIndex) += tubeLength * Convert.ToDouble(fixedTube.DischargePipeAddValue)
                                     Else
@@ -439,7 +439,7 @@ Public Class PrintSystemDiagram_OS
                                             Dim addChargeValue As Decimal = New Decimal(tubingSystem.OutdoorUnits.Typical.Master.AdditionalCharge) / New Decimal(1000)
                                             text = addChargeValue.ToString(ConvertFormat("0.000"))
                                             _textSize = g.MeasureString(text, _normalFont)
-                                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
 
                                             sizeCharges(bodyNoIndex) += tubeLength * Convert.ToDouble(addChargeValue)
                                         Else
@@ -449,13 +449,13 @@ Public Class PrintSystemDiagram_OS
                                             If fixedTube.AddCharge(tubingSystem.OutdoorUnitDivision.AddChargeIndex) > 0 Then
                                                 text = fixedTube.AddCharge(tubingSystem.OutdoorUnitDivision.AddChargeIndex).ToString(ConvertFormat("0.000"))
                                                 _textSize = g.MeasureString(text, _normalFont)
-                                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
 
                                                 sizeCharges(bodyNoIndex) += tubeLength * fixedTube.AddCharge(tubingSystem.OutdoorUnitDivision.AddChargeIndex)
                                             Else
                                                 text = "-"
                                                 _textSize = g.MeasureString(text, _normalFont)
-                                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader.Block01).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader._1).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                                             End If
                                         End If
@@ -476,11 +476,11 @@ Public Class PrintSystemDiagram_OS
                     If Not getBlockSize Then
                         text = "BT"
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         text = sizeData
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Title).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         For bodyNoIndex As Integer = 0 To 3
                             If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -501,15 +501,15 @@ Public Class PrintSystemDiagram_OS
 
                                     text = totalLength.ToString("0.0")
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
                                 Else
                                     text = "-"
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader.Block01).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader._1).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
                                 End If
                                 text = "-"
                                 _textSize = g.MeasureString(text, _normalFont)
-                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader.Block01).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader._1).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
                                 Exit For
                             End If
                             systemNoStart += 1
@@ -527,11 +527,11 @@ Public Class PrintSystemDiagram_OS
 
                         text = fixedTube.Text
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         text = fixedTube.GetTubingSizeMergedText(" x ", False, False)
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Title).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         For bodyNoIndex As Integer = 0 To 3
                             If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -543,7 +543,7 @@ Public Class PrintSystemDiagram_OS
                                 Exit For 'Not exists Outdoor Unit, but exists Indoor Unit.
                             End If
 
-                            If tubingSystem.OperationMode <> OperationModeKeys.RenewalMode Then
+                            If tubingSystem.OperationMode <> OperationModeKeys.リニューアル Then
                                 ' Here a system with a single tube starts with onlyOne True. A
                                 ' chargeless-refrigerant unit then decides the result: with more
                                 ' than one indoor unit it follows the same master/indoor rule as
@@ -598,31 +598,31 @@ Public Class PrintSystemDiagram_OS
                                 If tubeLength > 0 Then
                                     text = tubeLength.ToString("0.0")
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
                                 Else
                                     text = "-"
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader.Block01).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - columns(TubingSizeColumnsHeader._1).Width / 4 - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
                                 End If
 
                                 If onlyOne Then
                                     Dim addChargeValue As Decimal = New Decimal(tubingSystem.OutdoorUnits.Typical.Master.AdditionalCharge) / New Decimal(1000)
                                     text = addChargeValue.ToString(ConvertFormat("0.000"))
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
 
                                     sizeCharges(bodyNoIndex) += tubeLength * Convert.ToDouble(addChargeValue)
                                 Else
                                     If fixedTube.AddCharge(tubingSystem.OutdoorUnitDivision.AddChargeIndex) > 0 Then
                                         text = fixedTube.AddCharge(tubingSystem.OutdoorUnitDivision.AddChargeIndex).ToString(ConvertFormat("0.000"))
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3, _currentY + _normalFontMarginTop)
 
                                         sizeCharges(bodyNoIndex) += tubeLength * fixedTube.AddCharge(tubingSystem.OutdoorUnitDivision.AddChargeIndex)
                                     Else
                                         text = "-"
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader.Block01).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center + columns(TubingSizeColumnsHeader._1).Width / 4 - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                                     End If
                                 End If
@@ -643,12 +643,12 @@ Public Class PrintSystemDiagram_OS
             Dim hasSystemAddChargeList As Boolean = False
             For Each tubingSystem In _usedTubingSystems.Values
                 If Not tubingSystem.OutdoorUnitDivision Is Nothing Then
-                    If tubingSystem.OperationMode <> OperationModeKeys.RenewalMode AndAlso Not tubingSystem.OutdoorUnitDivision.SystemAddChargeList Is Nothing Then
+                    If tubingSystem.OperationMode <> OperationModeKeys.リニューアル AndAlso Not tubingSystem.OutdoorUnitDivision.SystemAddChargeList Is Nothing Then
                         hasSystemAddChargeList = True
                         _currentTableUnderLine = _currentY + _normalFontHeight * 4
                         Exit For
                     Else
-                        If tubingSystem.OperationMode <> OperationModeKeys.RenewalMode AndAlso Not hasSystemAddChargeList AndAlso tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.Heatpump_Renewal Then
+                        If tubingSystem.OperationMode <> OperationModeKeys.リニューアル AndAlso Not hasSystemAddChargeList AndAlso tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.Heatpump_Renewal Then
                             hasSystemAddChargeList = True
                             _currentTableUnderLine = _currentY + _normalFontHeight * 4
                             Exit For
@@ -661,16 +661,16 @@ Public Class PrintSystemDiagram_OS
                 ' Despite its name, columnWidth is an x position 57% of the way across the Tubing
                 ' and Title columns. The footer's right-hand row labels and short row lines start
                 ' there.
-                Dim columnWidth As Single = columns(TubingSizeColumnsHeader.Tubing).Left + (columns(TubingSizeColumnsHeader.Tubing).Width + columns(TubingSizeColumnsHeader.Title).Width) * 0.57
+                Dim columnWidth As Single = columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width) * 0.57
 
-                g.DrawLine(_linePen, columns(TubingSizeColumnsHeader.Title).Left, _currentTableTopLine, columns(TubingSizeColumnsHeader.Title).Left, _currentY)
+                g.DrawLine(_linePen, columns(TubingSizeColumnsHeader.記号).Left, _currentTableTopLine, columns(TubingSizeColumnsHeader.記号).Left, _currentY)
                 For bodyNoIndex As Integer = 0 To 3
                     ' The first block column's left line starts at the table top. The others start
                     ' one row down, under the heading that spans all four block columns.
-                    g.DrawLine(_linePen, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Left, _currentTableTopLine + _normalFontHeight * (If(bodyNoIndex <> 0, 1, 0)), columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Left, _currentTableUnderLine)
+                    g.DrawLine(_linePen, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Left, _currentTableTopLine + _normalFontHeight * (If(bodyNoIndex <> 0, 1, 0)), columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Left, _currentTableUnderLine)
                     ' The half-width divider stops at _currentY, so the footer cells are not
                     ' split.
-                    g.DrawLine(_linePen, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Left + columns(TubingSizeColumnsHeader.Block01).Width / 2, _currentTableTopLine + _normalFontHeight * 2, columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Left + columns(TubingSizeColumnsHeader.Block01).Width / 2, _currentY)
+                    g.DrawLine(_linePen, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Left + columns(TubingSizeColumnsHeader._1).Width / 2, _currentTableTopLine + _normalFontHeight * 2, columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Left + columns(TubingSizeColumnsHeader._1).Width / 2, _currentY)
                 Next
 
                 g.DrawLine(_linePen, _infoArea.Left, _currentY, _infoArea.Right, _currentY)
@@ -685,42 +685,42 @@ Public Class PrintSystemDiagram_OS
                 End If
 
                 If hasSystemAddChargeList Then
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 48)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 48)
                     _textSize = g.MeasureString(text, _normalFont)
                     g.DrawString(text, _normalFont, Brushes.Black, _infoArea.Left + _normalFontWidth / 2, _currentY + _normalFontHeight / 2 + _normalFontMarginTop)
 
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 49)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 49)
                     _textSize = g.MeasureString(text, _normalFont)
                     g.DrawString(text, _normalFont, Brushes.Black, _infoArea.Left + _normalFontWidth / 2, _currentY + _normalFontHeight + _normalFontHeight / 2 + _normalFontMarginTop)
 
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 45)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 45)
                     _textSize = g.MeasureString(text, _normalFont)
                     g.DrawString(text, _normalFont, Brushes.Black, columnWidth + _normalFontWidth / 2, _currentY + _normalFontMarginTop)
 
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 46)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 46)
                     _textSize = g.MeasureString(text, _normalFont)
                     g.DrawString(text, _normalFont, Brushes.Black, columnWidth + _normalFontWidth / 2, _currentY + _normalFontHeight + _normalFontMarginTop)
 
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 47)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 47)
                     _textSize = g.MeasureString(text, _normalFont)
                     g.DrawString(text, _normalFont, Brushes.Black, columnWidth + _normalFontWidth / 2, _currentY + _normalFontHeight * 2 + _normalFontMarginTop)
 
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 44)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 44)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Left + (columns(TubingSizeColumnsHeader.Tubing).Width + columns(TubingSizeColumnsHeader.Title).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 3 + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 3 + _normalFontMarginTop)
 
                 Else
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 41)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 41)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Left + (columns(TubingSizeColumnsHeader.Tubing).Width + columns(TubingSizeColumnsHeader.Title).Width - _textSize.Width) / 2, _currentY + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontMarginTop)
 
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 42)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 42)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Left + (columns(TubingSizeColumnsHeader.Tubing).Width + columns(TubingSizeColumnsHeader.Title).Width - _textSize.Width) / 2, _currentY + _normalFontHeight + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontHeight + _normalFontMarginTop)
 
-                    text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 44)
+                    text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 44)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.Tubing).Left + (columns(TubingSizeColumnsHeader.Tubing).Width + columns(TubingSizeColumnsHeader.Title).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 2 + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 2 + _normalFontMarginTop)
                 End If
 
                 Dim additionalTotalAmount As Double
@@ -734,10 +734,10 @@ Public Class PrintSystemDiagram_OS
                     ' valueRight sits a third of the column width in from the right edge, plus
                     ' half a font width. Footer numbers therefore end left of where the per-metre
                     ' charges end.
-                    Dim valueRight As Single = columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Right - columns(TubingSizeColumnsHeader.Block01).Width / 3 + _normalFontWidth / 2
+                    Dim valueRight As Single = columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Right - columns(TubingSizeColumnsHeader._1).Width / 3 + _normalFontWidth / 2
                     ' A system without an outdoor division, or in RenewalMode, leaves every footer
                     ' cell of its column empty.
-                    If Not tubingSystem.OutdoorUnitDivision Is Nothing AndAlso tubingSystem.OperationMode <> OperationModeKeys.RenewalMode Then
+                    If Not tubingSystem.OutdoorUnitDivision Is Nothing AndAlso tubingSystem.OperationMode <> OperationModeKeys.リニューアル Then
                         Dim additionalTopY As Single = _currentY
                         Dim additionalLeft As Single = valueRight
 
@@ -795,7 +795,7 @@ Public Class PrintSystemDiagram_OS
                         ' Every footer value follows the same rule: "-" is centred in the block
                         ' column, and numbers are right-aligned at valueRight.
                         If text = "-" Then
-                            additionalLeft = columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width / 2
+                            additionalLeft = columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width / 2
                         Else
                             additionalLeft = valueRight - _textSize.Width
                         End If
@@ -810,7 +810,7 @@ Public Class PrintSystemDiagram_OS
                         _textSize = g.MeasureString(addInitialText, _normalFont)
                         additionalTopY = _currentY + _normalFontHeight + _normalFontMarginTop
                         If addInitialText = "-" Then
-                            additionalLeft = columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width / 2
+                            additionalLeft = columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width / 2
                         Else
                             additionalLeft = valueRight - _textSize.Width
                         End If
@@ -830,7 +830,7 @@ Public Class PrintSystemDiagram_OS
                             _textSize = g.MeasureString(strAdditionalTotal, _normalFont)
                             additionalTopY = _currentY + _normalFontHeight * 2 + _normalFontMarginTop
                             If strAdditionalTotal = "-" Then
-                                additionalLeft = columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width / 2
+                                additionalLeft = columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width / 2
                             Else
                                 additionalLeft = valueRight - _textSize.Width
                             End If
@@ -858,7 +858,7 @@ Public Class PrintSystemDiagram_OS
                             additionalTopY = _currentY + _normalFontHeight * 2 + _normalFontMarginTop
                         End If
                         If text = "-" Then
-                            additionalLeft = columns(TubingSizeColumnsHeader.Block01 + bodyNoIndex).Center - _textSize.Width / 2
+                            additionalLeft = columns(TubingSizeColumnsHeader._1 + bodyNoIndex).Center - _textSize.Width / 2
                         Else
                             additionalLeft = valueRight - _textSize.Width
                         End If
@@ -911,15 +911,15 @@ Public Class PrintSystemDiagram_OS
         Dim colInfo As ColumnInfo = Nothing
         _currentTableUnderLine += _normalFontHeight / 2
         colInfo = New ColumnInfo(_infoArea.Left, _infoArea.Width * 0.36)
-        columns.Add(TubingLengthColumns.Items, colInfo)
+        columns.Add(TubingLengthColumns.許容範囲, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingLengthColumns.Body01, colInfo)
+        columns.Add(TubingLengthColumns._1, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingLengthColumns.Body02, colInfo)
+        columns.Add(TubingLengthColumns._2, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingLengthColumns.Body03, colInfo)
+        columns.Add(TubingLengthColumns._3, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
-        columns.Add(TubingLengthColumns.Body04, colInfo)
+        columns.Add(TubingLengthColumns._4, colInfo)
         ' As in SetTubingSize, sysIndex keeps the block's first system so every inner loop can
         ' rewind systemNoStart.
         For index As Integer = 1 To _rowCount
@@ -927,13 +927,13 @@ Public Class PrintSystemDiagram_OS
             _currentTableTopLine = _currentTableUnderLine
 
             If Not getBlockSize Then
-                text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 27)
+                text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 27)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Items).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight / 2 + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.許容範囲).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight / 2 + _normalFontMarginTop)
 
-                text = Me._root.TextManager.GetText(TextResourceKeys.PrintCommon, TestResourceOffsetKeys.Text, 29)
+                text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 29)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01).Left + (columns(TubingLengthColumns.Body01).Width * 4 - _textSize.Width) / 2, _currentTableTopLine + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1).Left + (columns(TubingLengthColumns._1).Width * 4 - _textSize.Width) / 2, _currentTableTopLine + _normalFontMarginTop)
 
                 For bodyNoIndex As Integer = 0 To 3
                     If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -944,12 +944,12 @@ Public Class PrintSystemDiagram_OS
                     text = "[" & (tubingSystem.OwnerCollection.IndexOf(tubingSystem) + 1).ToString("00") & "]"
 
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
                     systemNoStart += 1
                 Next
                 systemNoStart = sysIndex
 
-                g.DrawLine(_linePen, columns(TubingLengthColumns.Body01).Left, _currentTableTopLine + _normalFontHeight, _infoArea.Right, _currentTableTopLine + _normalFontHeight)
+                g.DrawLine(_linePen, columns(TubingLengthColumns._1).Left, _currentTableTopLine + _normalFontHeight, _infoArea.Right, _currentTableTopLine + _normalFontHeight)
                 g.DrawLine(_linePen, _infoArea.Left, _currentTableTopLine + _normalFontHeight * 2, _infoArea.Right, _currentTableTopLine + _normalFontHeight * 2)
             End If
 
@@ -977,7 +977,7 @@ Public Class PrintSystemDiagram_OS
                 If Not getBlockSize Then
                     Dim lengthCheckItem As New PpgGlobalModule.TubingLengthCheckItem(itemType)
 
-                    If itemType = DocumentObjects.TubingLengthCheckItemKeys.BalanceTube Then
+                    If itemType = DocumentObjects.TubingLengthCheckItemKeys.出荷時充填分 Then
                         text = Me._root.TextManager.GetText(lengthCheckItem.TextKey)
                     Else
                         ' Labels other than BalanceTube append, in brackets, the text at TextKey +
@@ -989,14 +989,14 @@ Public Class PrintSystemDiagram_OS
 
                     ' The discharge label takes two rows, and the first of them is a fixed English
                     ' line.
-                    If itemType = DocumentObjects.TubingLengthCheckItemKeys.DischargeTube Then
+                    If itemType = DocumentObjects.TubingLengthCheckItemKeys.吐出管追加冷媒量 Then
                         text = "Max. Additional refrigerant amount of"
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Items).Left + _normalFontWidth / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.許容範囲).Left + _normalFontWidth / 2, _currentY + _normalFontMarginTop)
                         _currentY += _normalFontHeight
                         text = "discharge tubing (" & Me._root.TextManager.GetText(CInt(lengthCheckItem.TextKey) + 2) & ")"
                     End If
 
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Items).Left + _normalFontWidth / 2, _currentY + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.許容範囲).Left + _normalFontWidth / 2, _currentY + _normalFontMarginTop)
 
                     For bodyNoIndex As Integer = 0 To 3
                         If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -1012,7 +1012,7 @@ Public Class PrintSystemDiagram_OS
                                 ' Pressure-side, equivalent-length, discharge and renewal items
                                 ' print two decimals; all other types print one.
                                 Select Case itemType
-                                    Case DocumentObjects.TubingLengthCheckItemKeys.HighPTube, DocumentObjects.TubingLengthCheckItemKeys.LowPTube, DocumentObjects.TubingLengthCheckItemKeys.EquivalentLength, DocumentObjects.TubingLengthCheckItemKeys.DischargeTube, DocumentObjects.TubingLengthCheckItemKeys.Heatpump_Renewal
+                                    Case DocumentObjects.TubingLengthCheckItemKeys.限界濃度, DocumentObjects.TubingLengthCheckItemKeys.限界濃度_最下階, DocumentObjects.TubingLengthCheckItemKeys.最大配管相当長, DocumentObjects.TubingLengthCheckItemKeys.吐出管追加冷媒量, DocumentObjects.TubingLengthCheckItemKeys.最大冷媒量
                                         strFormat = "0.00"
                                         strAllowFormat = "0.00"
                                     Case Else
@@ -1023,50 +1023,50 @@ Public Class PrintSystemDiagram_OS
                                 ' For Height, MaxValue goes in the left slot and Value in the
                                 ' right slot, the reverse of the other items. MaxValue 0 prints
                                 ' "No input" and Value 0 prints "- - -".
-                                If item.ItemType = DocumentObjects.TubingLengthCheckItemKeys.Height Then
+                                If item.ItemType = DocumentObjects.TubingLengthCheckItemKeys.室内最低床面積 Then
                                     If item.MaxValue = 0 Then
                                         text = "No input"
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Left + columns(TubingLengthColumns.Body01).Width / 3 - _textSize.Width + _normalFontWidth * 0.75 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Left + columns(TubingLengthColumns._1).Width / 3 - _textSize.Width + _normalFontWidth * 0.75 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
                                     Else
                                         text = item.MaxValue.ToString(strFormat)
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Left + columns(TubingLengthColumns.Body01).Width / 3 - _textSize.Width + _normalFontWidth * 0.75 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Left + columns(TubingLengthColumns._1).Width / 3 - _textSize.Width + _normalFontWidth * 0.75 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
                                     End If
                                     text = Me._root.TextManager.GetText(CInt(item.TextKey) + 1)
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Center - _textSize.Width / 2 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Center - _textSize.Width / 2 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
                                     text = item.Value.ToString(strAllowFormat)
                                     If item.Value = 0 Then
                                         text = "- - -"
                                     End If
                                     _textSize = g.MeasureString(text, _normalFont)
-                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3 + (_normalFontWidth * 1 / 4), _currentY + _normalFontMarginTop) 'Right
+                                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3 + (_normalFontWidth * 1 / 4), _currentY + _normalFontMarginTop) 'Right
                                 Else
-                                    If item.ItemType = DocumentObjects.TubingLengthCheckItemKeys.BalanceTube Then
+                                    If item.ItemType = DocumentObjects.TubingLengthCheckItemKeys.出荷時充填分 Then
                                         ' BalanceTube shows the Heatpump_Renewal item's Value
                                         ' minus TotalAddCharge from CalcAddChargeResults, for
                                         ' example 5.00 − 3.25 = 1.75. That item is read by key, so
                                         ' the system must also hold a Heatpump_Renewal item.
                                         Dim result As DocumentObjects.TubingSystem.AddChargeResult = tubingSystem.CalcAddChargeResults
-                                        Dim tubingValue As Double = tubingSystem.LengthCheckItems(DocumentObjects.TubingLengthCheckItemKeys.Heatpump_Renewal).Value - result.TotalAddCharge
+                                        Dim tubingValue As Double = tubingSystem.LengthCheckItems(DocumentObjects.TubingLengthCheckItemKeys.最大冷媒量).Value - result.TotalAddCharge
                                         text = tubingValue.ToString(strFormat)
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3 + (_normalFontWidth * 1 / 4), _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3 + (_normalFontWidth * 1 / 4), _currentY + _normalFontMarginTop)
                                     Else
                                         text = item.Value.ToString(strFormat)
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Left + columns(TubingLengthColumns.Body01).Width / 3 - _textSize.Width + _normalFontWidth * 0.75 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Left + columns(TubingLengthColumns._1).Width / 3 - _textSize.Width + _normalFontWidth * 0.75 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
 
                                         text = Me._root.TextManager.GetText(CInt(item.TextKey) + 1)
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Center - _textSize.Width / 2 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Center - _textSize.Width / 2 + (_normalFontWidth * 0.4), _currentY + _normalFontMarginTop)
 
                                         ' EquivalentLength has no limit printed.
-                                        If item.ItemType <> DocumentObjects.TubingLengthCheckItemKeys.EquivalentLength Then
+                                        If item.ItemType <> DocumentObjects.TubingLengthCheckItemKeys.最大配管相当長 Then
                                             text = item.MaxValue.ToString(strAllowFormat)
                                             _textSize = g.MeasureString(text, _normalFont)
-                                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3 + (_normalFontWidth * 1 / 4), _currentY + _normalFontMarginTop) 'Right
+                                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Right - _textSize.Width - _normalFontWidth / 3 + (_normalFontWidth * 1 / 4), _currentY + _normalFontMarginTop) 'Right
                                         End If
                                     End If
                                 End If
@@ -1074,12 +1074,12 @@ Public Class PrintSystemDiagram_OS
                                 ' A failed check gets "*" at the cell's left edge. The exception
                                 ' is Height with MaxValue 0, which already reads "No input".
                                 If item.IsError Then
-                                    If item.ItemType = DocumentObjects.TubingLengthCheckItemKeys.Height AndAlso item.MaxValue = 0 Then
+                                    If item.ItemType = DocumentObjects.TubingLengthCheckItemKeys.室内最低床面積 AndAlso item.MaxValue = 0 Then
                                         'Nothing...
                                     Else
                                         text = "*"
                                         _textSize = g.MeasureString(text, _normalFont)
-                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.Body01 + bodyNoIndex).Left + _normalFontWidth / 5, _currentY + _normalFontMarginTop)
+                                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns._1 + bodyNoIndex).Left + _normalFontWidth / 5, _currentY + _normalFontMarginTop)
                                     End If
                                 End If
                                 ' Only the first item of the matching type in a system is printed.
@@ -1097,9 +1097,9 @@ Public Class PrintSystemDiagram_OS
             If Not getBlockSize Then
                 ' Body01's left line runs the full height. Body02 to Body04 start one row down,
                 ' below the heading that spans the four body columns.
-                g.DrawLine(_linePen, columns(TubingLengthColumns.Body01).Left, _currentTableTopLine, columns(TubingLengthColumns.Body01).Left, _currentTableUnderLine)
+                g.DrawLine(_linePen, columns(TubingLengthColumns._1).Left, _currentTableTopLine, columns(TubingLengthColumns._1).Left, _currentTableUnderLine)
                 For bodyNoIndex As Integer = 0 To 2
-                    g.DrawLine(_linePen, columns(TubingLengthColumns.Body02 + bodyNoIndex).Left, _currentTableTopLine + _normalFontHeight, columns(TubingLengthColumns.Body02 + bodyNoIndex).Left, _currentTableUnderLine)
+                    g.DrawLine(_linePen, columns(TubingLengthColumns._2 + bodyNoIndex).Left, _currentTableTopLine + _normalFontHeight, columns(TubingLengthColumns._2 + bodyNoIndex).Left, _currentTableUnderLine)
                 Next
                 g.DrawRectangle(_linePen, _infoArea.Left, _currentTableTopLine, _infoArea.Width, _currentTableUnderLine - _currentTableTopLine)
             End If

@@ -45,13 +45,13 @@ Public Class PrintTotalTable_OS
             ' 300, 100 and 100, starting at Left + 600. If one width changes, another must
             ' give the difference back.
             cwInfo = New ColumnInfo(Me._drawArea.Left + Me._drawArea.Width * 5 / 10, Me._drawArea.Width / 2 / 6)
-            cw.Add(TubingSizeColumns.unitModel_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.記号, cwInfo)
             cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 2)
-            cw.Add(TubingSizeColumns.pipeSize_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.配管サイズ, cwInfo)
             cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 6)
-            cw.Add(TubingSizeColumns.pipeLength_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.数量, cwInfo)
             cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 6)
-            cw.Add(TubingSizeColumns.charge_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.チャージ量, cwInfo)
 
             ' _currentX walks across the header adding each column width, so each vertical
             ' line falls on a column's right edge. In the 1200 example these are Left + 700,
@@ -63,14 +63,14 @@ Public Class PrintTotalTable_OS
             ' throws KeyNotFoundException.
             For titleIndex As Integer = 0 To 3
                 Select Case CType(titleIndex, TubingSizeColumns)
-                    Case TubingSizeColumns.unitModel_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.unitModel)
-                    Case TubingSizeColumns.pipeSize_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.pipeSize)
-                    Case TubingSizeColumns.charge_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.charge)
-                    Case TubingSizeColumns.pipeLength_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.pipeLength)
+                    Case TubingSizeColumns.記号
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.unitModel)
+                    Case TubingSizeColumns.配管サイズ
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.pipeSize)
+                    Case TubingSizeColumns.チャージ量
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.charge)
+                    Case TubingSizeColumns.数量
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.pipeLength)
                 End Select
 
                 ' This measurement serves the pipe size branch and the length and charge
@@ -81,18 +81,18 @@ Public Class PrintTotalTable_OS
                 ' size title and one caption spanning the length and charge columns. The
                 ' bottom row holds the model title, the gas and liquid subtitle and the length
                 ' and charge titles.
-                If titleIndex = TubingSizeColumns.unitModel_R410A Then
+                If titleIndex = TubingSizeColumns.記号 Then
                     str = "R410A"
                     Me._textSize = gr.MeasureString(str, Me._normalFont)
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
-                    str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.unitModel)
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.unitModel)
                     Me._textSize = gr.MeasureString(str, Me._normalFont)
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2)
-                ElseIf titleIndex = TubingSizeColumns.pipeSize_R410A Then
+                ElseIf titleIndex = TubingSizeColumns.配管サイズ Then
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
-                    str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.gasAndLiquid)
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.gasAndLiquid)
                     Me._textSize = gr.MeasureString(str, Me._normalFont)
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2)
                 ElseIf titleIndex >= 2 Then
@@ -105,13 +105,13 @@ Public Class PrintTotalTable_OS
                             ' Without renewal pipes the caption is a formatted resource text
                             ' given "01" and the tubing system count padded to two digits, so
                             ' 3 systems give "03".
-                            str = Me._root.TextManager.GetFormattedText(TextResourceKeys.TotalTable + 17, (1).ToString("00"), Me._document.TubingSystems.Count.ToString("00"))
+                            str = Me._root.TextManager.GetFormattedText(TextResourceKeys.印刷_冷媒配管系統図集計表 + 17, (1).ToString("00"), Me._document.TubingSystems.Count.ToString("00"))
                         End If
 
                         Me._textSize = gr.MeasureString(str, Me._normalFont)
                         ' Centred across the length and charge columns together, because in
                         ' the top row they form one cell.
-                        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Right + (cw(TubingSizeColumns.pipeLength_R410A).Width + cw(TubingSizeColumns.charge_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+                        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Right + (cw(TubingSizeColumns.数量).Width + cw(TubingSizeColumns.チャージ量).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
                     End If
                 End If
 
@@ -122,7 +122,7 @@ Public Class PrintTotalTable_OS
                         ' across the full table width. The divider between length and charge
                         ' is drawn only in the lower row, so the spanning caption stays in one
                         ' cell.
-                        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Left, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+                        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Left, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
                         gr.DrawLine(Me._linePen, Me._currentX, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._currentX, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontTopSpace * 2)
                     Else
                         ' The model and pipe size dividers run the whole header height from
@@ -153,7 +153,7 @@ Public Class PrintTotalTable_OS
                 For Each cpOu As DocumentObjects.OutdoorUnit In cpTs.OutdoorUnits
                     If cpOu.MasterDivision.GroupKey = ProductCategorys.Package Then
                         For Each cpTb As DocumentObjects.Tube In cpTs.Tubes
-                            If cpTb.Type = TubeTypes.DischargePipe Then
+                            If cpTb.Type = TubeTypes.Discharge Then
                                 If Not otList.Contains(cpTb.Master) Then
                                     otList.Add(cpTb.Master)
                                 End If
@@ -179,7 +179,7 @@ Public Class PrintTotalTable_OS
             Dim oKey As Boolean
             Dim additem As Integer
 
-            Dim maxUnitWidths As Single = cw(TubingSizeColumns.pipeSize_R410A).Width
+            Dim maxUnitWidths As Single = cw(TubingSizeColumns.配管サイズ).Width
             Dim maxSizeWidths As Single = gr.MeasureString(siz, Me._normalFont).Width
 
 
@@ -193,7 +193,7 @@ Public Class PrintTotalTable_OS
 
                 For i As Integer = 0 To (additem)
                     Me._textSize = gr.MeasureString(ft.Text, Me._normalFont)
-                    gr.DrawString(ft.Text, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Center - Me._textSize.Width / 2, Me._currentY + _normalFontTopSpace)
+                    gr.DrawString(ft.Text, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Center - Me._textSize.Width / 2, Me._currentY + _normalFontTopSpace)
 
 
                     If (oKey) Then
@@ -211,7 +211,7 @@ Public Class PrintTotalTable_OS
 
 
                     Me._textSize = gr.MeasureString(str3, Me._normalFont)
-                    gr.DrawString(str3, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Center - Me._textSize.Width / 2, Me._currentY + _normalFontTopSpace)
+                    gr.DrawString(str3, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Center - Me._textSize.Width / 2, Me._currentY + _normalFontTopSpace)
 
                     If i = 0 Then
                         ' The first row shows the item's own length total with one decimal, so
@@ -221,7 +221,7 @@ Public Class PrintTotalTable_OS
                         Me._textSize = gr.MeasureString(str2, Me._normalFont)
                         ' Numbers are right-aligned, with one character width of padding from
                         ' the column edge.
-                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeLength_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.数量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
                     Else
                         ' The second row's length comes from the add-discharge-pipe list,
                         ' matched by tube text. It stays "0.0" when no item matches, and when
@@ -235,34 +235,34 @@ Public Class PrintTotalTable_OS
                             End If
                         Next kvPair
                         Me._textSize = gr.MeasureString(str2, Me._normalFont)
-                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeLength_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.数量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
                     End If
                     If i = 0 Then
                         str2 = keyValue.Value.AddChargeTotalText
                         Me._textSize = gr.MeasureString(str2, Me._normalFont)
-                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.charge_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.チャージ量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
                     Else
                         ' The second row's charge is the tube's DischargePipeAddValue in
                         ' default formatting, not with the fixed decimals used for the length.
                         str2 = ft.DischargePipeAddValue.ToString()
                         Me._textSize = gr.MeasureString(str2, Me._normalFont)
-                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.charge_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+                        gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.チャージ量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
                     End If
 
 
                     ' Each row is one font height plus one top space, closed by a line across
                     ' the four columns.
                     Me._currentY += Me._normalFontHeight + _normalFontTopSpace
-                    gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Left, Me._currentY, cw(TubingSizeColumns.charge_R410A).Right, Me._currentY)
+                    gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Left, Me._currentY, cw(TubingSizeColumns.チャージ量).Right, Me._currentY)
                 Next i
 
             Next keyValue
 
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Right, Me._currentTableTopLine, cw(TubingSizeColumns.unitModel_R410A).Right, Me._currentY)
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentTableTopLine, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentY)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Right, Me._currentTableTopLine, cw(TubingSizeColumns.記号).Right, Me._currentY)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.配管サイズ).Right, Me._currentTableTopLine, cw(TubingSizeColumns.配管サイズ).Right, Me._currentY)
             ' The length/charge divider starts one header row down, below the spanning
             ' caption.
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeLength_R410A).Right, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontTopSpace, cw(TubingSizeColumns.pipeLength_R410A).Right, Me._currentY)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.数量).Right, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontTopSpace, cw(TubingSizeColumns.数量).Right, Me._currentY)
             ' cY keeps the bottom of the item rows. The pipe size divider is extended from
             ' here through the totals block further down.
             Dim cY As Single = Me._currentY
@@ -270,10 +270,10 @@ Public Class PrintTotalTable_OS
             Me._currentY += Me._normalFontTopSpace
 
             ' Two-line caption, centred across the model and pipe size columns.
-            str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.totalPiping) _
-                  & vbNewLine & Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.total)
+            str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.totalPiping) _
+                  & vbNewLine & Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.total)
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Left + (cw(TubingSizeColumns.unitModel_R410A).Width + cw(TubingSizeColumns.pipeSize_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + _normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Left + (cw(TubingSizeColumns.記号).Width + cw(TubingSizeColumns.配管サイズ).Width) / 2 - Me._textSize.Width / 2, Me._currentY + _normalFontTopSpace)
 
             Dim sAdd As Double = _ulmR410A.TotalAddCharge
 
@@ -281,19 +281,19 @@ Public Class PrintTotalTable_OS
             ' the length and charge columns and set one font height lower than the caption.
             str2 = sAdd.ToString("0.000")
             Me._textSize = gr.MeasureString(str2, Me._normalFont)
-            gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Right + (cw(TubingSizeColumns.pipeLength_R410A).Width + cw(TubingSizeColumns.charge_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+            gr.DrawString(str2, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Right + (cw(TubingSizeColumns.数量).Width + cw(TubingSizeColumns.チャージ量).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
             Me._currentY += Me._normalFontHeight * 1.5F + Me._normalFontTopSpace * 2
 
-            str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.refrigerant)
+            str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.refrigerant)
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Left + (cw(TubingSizeColumns.unitModel_R410A).Width + cw(TubingSizeColumns.pipeSize_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Left + (cw(TubingSizeColumns.記号).Width + cw(TubingSizeColumns.配管サイズ).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
             ' _currentTableUnderLine marks the bottom of this table. Both the outer rectangle
             ' and the next table's position use it.
             Me._currentTableUnderLine = Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2
 
             ' Separates the totals captions from the totals values, starting below the item
             ' rows.
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeSize_R410A).Right, cY, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentTableUnderLine)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.配管サイズ).Right, cY, cw(TubingSizeColumns.配管サイズ).Right, Me._currentTableUnderLine)
             gr.DrawRectangle(Me._linePen, Me._drawArea.Right - (Me._drawArea.Width / 2), Me._currentTableTopLine, Me._drawArea.Width / 2, Me._currentTableUnderLine - Me._currentTableTopLine)
             ' The Graphics belongs to the print event; this only clears the local reference.
             gr = Nothing
@@ -314,43 +314,43 @@ Public Class PrintTotalTable_OS
             Dim cw As New SortedList(Of TubingSizeColumns, ColumnInfo)
             Dim cwInfo As ColumnInfo = Nothing
             cwInfo = New ColumnInfo(Me._drawArea.Left + Me._drawArea.Width * 5 / 10, Me._drawArea.Width / 2 / 6)
-            cw.Add(TubingSizeColumns.unitModel_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.記号, cwInfo)
             cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 2)
-            cw.Add(TubingSizeColumns.pipeSize_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.配管サイズ, cwInfo)
             cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 6)
-            cw.Add(TubingSizeColumns.pipeLength_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.数量, cwInfo)
             cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 6)
-            cw.Add(TubingSizeColumns.charge_R410A, cwInfo)
+            cw.Add(TubingSizeColumns.チャージ量, cwInfo)
 
             Me._currentX = Me._drawArea.Left + Me._drawArea.Width * 5 / 10
 
             For titleIndex As Integer = 0 To 3
                 Select Case CType(titleIndex, TubingSizeColumns)
-                    Case TubingSizeColumns.unitModel_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.unitModel)
-                    Case TubingSizeColumns.pipeSize_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.pipeSize)
-                    Case TubingSizeColumns.charge_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.charge)
-                    Case TubingSizeColumns.pipeLength_R410A
-                        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.pipeLength)
+                    Case TubingSizeColumns.記号
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.unitModel)
+                    Case TubingSizeColumns.配管サイズ
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.pipeSize)
+                    Case TubingSizeColumns.チャージ量
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.charge)
+                    Case TubingSizeColumns.数量
+                        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.pipeLength)
                 End Select
 
                 Me._textSize = gr.MeasureString(str, Me._normalFont)
 
                 ' Header drawn as in the R410A table, with "R32" as the refrigerant name.
-                If titleIndex = TubingSizeColumns.unitModel_R410A Then
+                If titleIndex = TubingSizeColumns.記号 Then
                     str = "R32"
                     Me._textSize = gr.MeasureString(str, Me._normalFont)
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
-                    str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.unitModel)
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.unitModel)
                     Me._textSize = gr.MeasureString(str, Me._normalFont)
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2)
-                ElseIf titleIndex = TubingSizeColumns.pipeSize_R410A Then
+                ElseIf titleIndex = TubingSizeColumns.配管サイズ Then
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
-                    str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.gasAndLiquid)
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.gasAndLiquid)
                     Me._textSize = gr.MeasureString(str, Me._normalFont)
                     gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2)
                 ElseIf titleIndex >= 2 Then
@@ -360,18 +360,18 @@ Public Class PrintTotalTable_OS
                         If Me._renewalIncluded Then
                             str = "リニューアル以外の合計"
                         Else
-                            str = Me._root.TextManager.GetFormattedText(TextResourceKeys.TotalTable + 17, (1).ToString("00"), Me._document.TubingSystems.Count.ToString("00"))
+                            str = Me._root.TextManager.GetFormattedText(TextResourceKeys.印刷_冷媒配管系統図集計表 + 17, (1).ToString("00"), Me._document.TubingSystems.Count.ToString("00"))
                         End If
 
                         Me._textSize = gr.MeasureString(str, Me._normalFont)
-                        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Right + (cw(TubingSizeColumns.pipeLength_R410A).Width + cw(TubingSizeColumns.charge_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+                        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Right + (cw(TubingSizeColumns.数量).Width + cw(TubingSizeColumns.チャージ量).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
                     End If
                 End If
 
                 If titleIndex < 3 Then
                     Me._currentX += cw(titleIndex).Width
                     If titleIndex = 2 Then
-                        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Left, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+                        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Left, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
                         gr.DrawLine(Me._linePen, Me._currentX, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._currentX, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontTopSpace * 2)
                     Else
                         gr.DrawLine(Me._linePen, Me._currentX, Me._currentTableTopLine, Me._currentX, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontTopSpace * 2)
@@ -400,60 +400,60 @@ Public Class PrintTotalTable_OS
                 additem = CInt(If(False, 1, 0))
                 For i As Integer = 0 To (additem)
                     Me._textSize = gr.MeasureString(ft.Text, Me._normalFont)
-                    gr.DrawString(ft.Text, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+                    gr.DrawString(ft.Text, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
                     ' The size text is built here rather than merged: gas and liquid sizes
                     ' with two decimals, plus the discharge size for discharge pipes, e.g.
                     ' "15.88 x 9.52 x 12.70".
                     str3 = ft.GasPipeSize.ToString("0.00") & separator
                     str3 = str3 & ft.LiquidPipeSize.ToString("0.00")
-                    If ft.TubeType = TubeTypes.DischargePipe Then
+                    If ft.TubeType = TubeTypes.Discharge Then
                         str3 = str3 & separator & ft.DischargePipeSize.ToString("0.00")
                     End If
                     Me._textSize = gr.MeasureString(str3, Me._normalFont)
-                    gr.DrawString(str3, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+                    gr.DrawString(str3, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
                     Dim printLen = keyValue.Value.LengthTotal
                     siz = printLen.ToString("0.0")
                     Me._textSize = gr.MeasureString(siz, Me._normalFont)
-                    gr.DrawString(siz, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeLength_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+                    gr.DrawString(siz, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.数量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
 
                     siz = keyValue.Value.AddChargeTotalText
                     Me._textSize = gr.MeasureString(siz, Me._normalFont)
-                    gr.DrawString(siz, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.charge_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+                    gr.DrawString(siz, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.チャージ量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
 
                     Me._currentY += Me._normalFontHeight + _normalFontTopSpace
-                    gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Left, Me._currentY, cw(TubingSizeColumns.charge_R410A).Right, Me._currentY)
+                    gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Left, Me._currentY, cw(TubingSizeColumns.チャージ量).Right, Me._currentY)
                 Next i
 
             Next keyValue
 
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Right, Me._currentTableTopLine, cw(TubingSizeColumns.unitModel_R410A).Right, Me._currentY)
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentTableTopLine, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentY)
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeLength_R410A).Right, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontTopSpace, cw(TubingSizeColumns.pipeLength_R410A).Right, Me._currentY)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Right, Me._currentTableTopLine, cw(TubingSizeColumns.記号).Right, Me._currentY)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.配管サイズ).Right, Me._currentTableTopLine, cw(TubingSizeColumns.配管サイズ).Right, Me._currentY)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.数量).Right, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontTopSpace, cw(TubingSizeColumns.数量).Right, Me._currentY)
             Dim cY As Single = Me._currentY
 
             Me._currentY += Me._normalFontTopSpace
 
-            str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.totalPiping) _
-                  & vbNewLine & Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.total)
+            str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.totalPiping) _
+                  & vbNewLine & Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.total)
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Left + (cw(TubingSizeColumns.unitModel_R410A).Width + cw(TubingSizeColumns.pipeSize_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Left + (cw(TubingSizeColumns.記号).Width + cw(TubingSizeColumns.配管サイズ).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
             ' The R32 table shows only the R32 manager's total charge.
             Dim sAdd As Double = _ulmR32.TotalAddCharge
 
             siz = sAdd.ToString("0.000")
             Me._textSize = gr.MeasureString(siz, Me._normalFont)
-            gr.DrawString(siz, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Right + (cw(TubingSizeColumns.pipeLength_R410A).Width + cw(TubingSizeColumns.charge_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+            gr.DrawString(siz, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Right + (cw(TubingSizeColumns.数量).Width + cw(TubingSizeColumns.チャージ量).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
             Me._currentY += Me._normalFontHeight * 1.5F + Me._normalFontTopSpace * 2
 
-            str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.refrigerant)
+            str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.refrigerant)
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Left + (cw(TubingSizeColumns.unitModel_R410A).Width + cw(TubingSizeColumns.pipeSize_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Left + (cw(TubingSizeColumns.記号).Width + cw(TubingSizeColumns.配管サイズ).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
             Me._currentTableUnderLine = Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2
 
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeSize_R410A).Right, cY, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentTableUnderLine)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.配管サイズ).Right, cY, cw(TubingSizeColumns.配管サイズ).Right, Me._currentTableUnderLine)
             gr.DrawRectangle(Me._linePen, Me._drawArea.Right - (Me._drawArea.Width / 2), Me._currentTableTopLine, Me._drawArea.Width / 2, Me._currentTableUnderLine - Me._currentTableTopLine)
             gr = Nothing
         End If
@@ -477,38 +477,38 @@ Public Class PrintTotalTable_OS
         Dim cwInfo As ColumnInfo = Nothing
 
         cwInfo = New ColumnInfo(Me._drawArea.Left + Me._drawArea.Width * 5 / 10, Me._drawArea.Width / 2 / 6)
-        cw.Add(TubingSizeColumns.unitModel_R410A, cwInfo)
+        cw.Add(TubingSizeColumns.記号, cwInfo)
         cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 2)
-        cw.Add(TubingSizeColumns.pipeSize_R410A, cwInfo)
+        cw.Add(TubingSizeColumns.配管サイズ, cwInfo)
         cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 6)
-        cw.Add(TubingSizeColumns.pipeLength_R410A, cwInfo)
+        cw.Add(TubingSizeColumns.数量, cwInfo)
         cwInfo = New ColumnInfo(cwInfo.Left + cwInfo.Width, Me._drawArea.Width / 2 / 6)
-        cw.Add(TubingSizeColumns.charge_R410A, cwInfo)
+        cw.Add(TubingSizeColumns.チャージ量, cwInfo)
 
         Me._currentX = Me._drawArea.Left + Me._drawArea.Width * 5 / 10
 
         For titleIndex As Integer = 0 To 3
             Select Case CType(titleIndex, TubingSizeColumns)
-                Case TubingSizeColumns.unitModel_R410A
+                Case TubingSizeColumns.記号
                     str = "リニューアル"
-                Case TubingSizeColumns.pipeSize_R410A
+                Case TubingSizeColumns.配管サイズ
                     str = "液管サイズ"
-                Case TubingSizeColumns.charge_R410A
-                    str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.charge)
-                Case TubingSizeColumns.pipeLength_R410A
-                    str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.pipeLength)
+                Case TubingSizeColumns.チャージ量
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.charge)
+                Case TubingSizeColumns.数量
+                    str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.pipeLength)
             End Select
 
             Me._textSize = gr.MeasureString(str, Me._normalFont)
 
             ' The renewal label is a single cell spanning both header rows, so it is centred
             ' half a font height down.
-            If titleIndex = TubingSizeColumns.unitModel_R410A Then
+            If titleIndex = TubingSizeColumns.記号 Then
                 gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight / 2 + Me._normalFontTopSpace)
-            ElseIf titleIndex = TubingSizeColumns.pipeSize_R410A Then
+            ElseIf titleIndex = TubingSizeColumns.配管サイズ Then
                 gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
-                str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.gasAndLiquid)
+                str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.gasAndLiquid)
                 Me._textSize = gr.MeasureString(str, Me._normalFont)
                 gr.DrawString(str, Me._normalFont, Brushes.Black, cw(titleIndex).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2)
             ElseIf titleIndex >= 2 Then
@@ -518,11 +518,11 @@ Public Class PrintTotalTable_OS
                     If Me._renewalIncluded Then
                         str = "リニューアルの合計"
                     Else
-                        str = Me._root.TextManager.GetFormattedText(TextResourceKeys.TotalTable + 17, (1).ToString("00"), Me._document.TubingSystems.Count.ToString("00"))
+                        str = Me._root.TextManager.GetFormattedText(TextResourceKeys.印刷_冷媒配管系統図集計表 + 17, (1).ToString("00"), Me._document.TubingSystems.Count.ToString("00"))
                     End If
 
                     Me._textSize = gr.MeasureString(str, Me._normalFont)
-                    gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Right + (cw(TubingSizeColumns.pipeLength_R410A).Width + cw(TubingSizeColumns.charge_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+                    gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Right + (cw(TubingSizeColumns.数量).Width + cw(TubingSizeColumns.チャージ量).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
                 End If
             End If
 
@@ -531,7 +531,7 @@ Public Class PrintTotalTable_OS
                 If titleIndex = 2 Then
                     ' The mid-header line starts at the pipe size column rather than the model
                     ' column, so it does not cut through the spanning renewal label.
-                    gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeSize_R410A).Left, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+                    gr.DrawLine(Me._linePen, cw(TubingSizeColumns.配管サイズ).Left, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
                     gr.DrawLine(Me._linePen, Me._currentX, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._currentX, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontTopSpace * 2)
                 Else
                     gr.DrawLine(Me._linePen, Me._currentX, Me._currentTableTopLine, Me._currentX, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontTopSpace * 2)
@@ -551,37 +551,37 @@ Public Class PrintTotalTable_OS
             ' pipe size column.
             str = "-"
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
             str = keyValue.Value.ModelName
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Center - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
             Dim printLen = keyValue.Value.LengthTotal
             str = printLen.ToString("0.0")
 
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeLength_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.数量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
 
             str = keyValue.Value.AddChargeTotalText
             Me._textSize = gr.MeasureString(str, Me._normalFont)
-            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.charge_R410A).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
+            gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.チャージ量).Right - Me._textSize.Width - _normalFontWidth, Me._currentY + _normalFontTopSpace)
 
             Me._currentY += Me._normalFontHeight + _normalFontTopSpace
-            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Left, Me._currentY, cw(TubingSizeColumns.charge_R410A).Right, Me._currentY)
+            gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Left, Me._currentY, cw(TubingSizeColumns.チャージ量).Right, Me._currentY)
         Next keyValue
 
-        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.unitModel_R410A).Right, Me._currentTableTopLine, cw(TubingSizeColumns.unitModel_R410A).Right, Me._currentY)
-        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentTableTopLine, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentY)
-        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeLength_R410A).Right, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontTopSpace, cw(TubingSizeColumns.pipeLength_R410A).Right, Me._currentY)
+        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.記号).Right, Me._currentTableTopLine, cw(TubingSizeColumns.記号).Right, Me._currentY)
+        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.配管サイズ).Right, Me._currentTableTopLine, cw(TubingSizeColumns.配管サイズ).Right, Me._currentY)
+        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.数量).Right, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontTopSpace, cw(TubingSizeColumns.数量).Right, Me._currentY)
         Dim cY As Single = Me._currentY
 
         Me._currentY += Me._normalFontTopSpace
 
-        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.totalPiping) _
-              & vbNewLine & Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.total)
+        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.totalPiping) _
+              & vbNewLine & Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.total)
         Me._textSize = gr.MeasureString(str, Me._normalFont)
-        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Left + (cw(TubingSizeColumns.unitModel_R410A).Width + cw(TubingSizeColumns.pipeSize_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Left + (cw(TubingSizeColumns.記号).Width + cw(TubingSizeColumns.配管サイズ).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
 
         ' The renewal charge total comes from TotalAddChargeRenewal of _ulm, not from a
         ' refrigerant-specific manager.
@@ -589,17 +589,17 @@ Public Class PrintTotalTable_OS
 
         Dim sNum = sAdd.ToString("0.000")
         Me._textSize = gr.MeasureString(sNum, Me._normalFont)
-        gr.DrawString(sNum, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.pipeSize_R410A).Right + (cw(TubingSizeColumns.pipeLength_R410A).Width + cw(TubingSizeColumns.charge_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+        gr.DrawString(sNum, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.配管サイズ).Right + (cw(TubingSizeColumns.数量).Width + cw(TubingSizeColumns.チャージ量).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
 
         Me._currentY += Me._normalFontHeight * 1.5F + Me._normalFontTopSpace * 2
 
-        str = Me._root.TextManager.GetText(TextResourceKeys.TotalTable, TestResourceOffsetKeys.titleRowText, TotalTableTitleOffsets.refrigerant)
+        str = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図集計表, TestResourceOffsetKeys.Base, TotalTableTitleOffsets.refrigerant)
         Me._textSize = gr.MeasureString(str, Me._normalFont)
 
-        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.unitModel_R410A).Left + (cw(TubingSizeColumns.unitModel_R410A).Width + cw(TubingSizeColumns.pipeSize_R410A).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
+        gr.DrawString(str, Me._normalFont, Brushes.Black, cw(TubingSizeColumns.記号).Left + (cw(TubingSizeColumns.記号).Width + cw(TubingSizeColumns.配管サイズ).Width) / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontTopSpace)
         Me._currentTableUnderLine = Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace * 2
 
-        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.pipeSize_R410A).Right, cY, cw(TubingSizeColumns.pipeSize_R410A).Right, Me._currentTableUnderLine)
+        gr.DrawLine(Me._linePen, cw(TubingSizeColumns.配管サイズ).Right, cY, cw(TubingSizeColumns.配管サイズ).Right, Me._currentTableUnderLine)
         gr.DrawRectangle(Me._linePen, Me._drawArea.Right - (Me._drawArea.Width / 2), Me._currentTableTopLine, Me._drawArea.Width / 2, Me._currentTableUnderLine - Me._currentTableTopLine)
         gr = Nothing
 

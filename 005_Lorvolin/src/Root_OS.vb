@@ -12,7 +12,7 @@ Public Class Root_OS
     Public Sub New(args() As String)
         ' The mode key is fixed here rather than taken from the arguments, so every start through
         ' this class runs as OpenSystem.
-        MyBase.New(args, ApplicationModeKeys.OpenSystem)
+        MyBase.New(args, ApplicationModeKeys.海外版)
     End Sub
 
     '/*******************************************************************************

@@ -33,7 +33,7 @@ Public Class TubingSystemDrawing_Drawing_OS
         For Each outdoor As OutdoorUnit In _tubingSystem.OutdoorUnits
             ' The total cooling capacity of all outdoor units. Bottom-side branch capacities
             ' are capped to it further below.
-            capacity += Convert.ToDouble(outdoor.GetCapacity(PpgGlobalModule.CoolHeatKeys.Cool))
+            capacity += Convert.ToDouble(outdoor.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房))
         Next
 
         ' Only the first entry per gas pipe size is kept, so later duplicates in the table
@@ -113,7 +113,7 @@ Public Class TubingSystemDrawing_Drawing_OS
                 ' Tubes connected to an outdoor unit are never capped. The cap also needs
                 ' masters on both this tube and the main tube.
                 If tubeItem.IsConnectOutdoorUnit = False AndAlso (Nothing IsNot tubeItem.Master And Nothing IsNot _tubingSystem.MainTube) AndAlso Nothing IsNot _tubingSystem.MainTube.Master Then
-                    If tubeItem.Type = PpgGlobalModule.TubeTypes.LiquidTube Then
+                    If tubeItem.Type = PpgGlobalModule.TubeTypes.Liquid Then
                         ' A liquid tube takes the whole main-tube BaseMaster when either its
                         ' gas or liquid size is larger. A single oversized dimension is
                         ' enough.
@@ -168,7 +168,7 @@ Public Class TubingSystemDrawing_Drawing_OS
                 Dim IceMaster As FixedTube = Nothing
                 For Each iceUnit As IceThermalStorageUnit In _tubingSystem.IceThermalStorageUnits
                     If iceUnit.OutItems.Count > 0 Then
-                        If (PpgGlobalModule.GetObjectType(iceUnit.OutItems(0))) = PpgGlobalModule.ObjectTypeKeys.Tube Then
+                        If (PpgGlobalModule.GetObjectType(iceUnit.OutItems(0))) = PpgGlobalModule.ObjectTypeKeys.配管 Then
                             IceMaster = CType(iceUnit.OutItems(0), Tube).Master
                             Exit For
                         End If
@@ -179,9 +179,9 @@ Public Class TubingSystemDrawing_Drawing_OS
                     ' this size.
                     For Each tubeItem As Tube In _tubingSystem.Tubes
                         If tubeItem.InItems.Count > 0 Then
-                            If (PpgGlobalModule.GetObjectType(tubeItem.InItems(0))) = PpgGlobalModule.ObjectTypeKeys.IceThermalStorageUnit Then
+                            If (PpgGlobalModule.GetObjectType(tubeItem.InItems(0))) = PpgGlobalModule.ObjectTypeKeys.氷蓄熱ユニット Then
                                 If tubeItem.OutItems.Count > 0 Then
-                                    If (PpgGlobalModule.GetObjectType(tubeItem.OutItems(0))) = PpgGlobalModule.ObjectTypeKeys.IceThermalStorageUnit Then
+                                    If (PpgGlobalModule.GetObjectType(tubeItem.OutItems(0))) = PpgGlobalModule.ObjectTypeKeys.氷蓄熱ユニット Then
                                         tubeItem.BaseMaster = FixedDatas.Tubes.Find(Convert.ToDouble(IceMaster.GasPipeSize), Convert.ToDouble(IceMaster.LiquidPipeSize), 0)
                                     End If
                                 End If
@@ -306,7 +306,7 @@ Public Class TubingSystemDrawing_Drawing_OS
                  branchItem.OutItems.Count > 0 AndAlso TypeOf (branchItem.OutItems(0)) Is Tube AndAlso branchItem.OutItems(0) Is _tubingSystem.MainTube Then
                     ' A branch feeding the main tube takes the set outdoor unit's 50 Hz or 60
                     ' Hz cooling value, chosen by the document cycle.
-                    capa = Convert.ToDouble(If(DirectCast(_tubingSystem.OwnerCollection, TubingSystems).Document.Properties.Cycle = CycleKeys.Cycle50Hz,
+                    capa = Convert.ToDouble(If(DirectCast(_tubingSystem.OwnerCollection, TubingSystems).Document.Properties.Cycle = CycleKeys.Hz50,
                      _tubingSystem.SetOutdoorUnit.Cool50Hz,
                      _tubingSystem.SetOutdoorUnit.Cool60Hz))
                 End If
@@ -461,18 +461,18 @@ Public Class TubingSystemDrawing_Drawing_OS
                             ElseIf midSymbolPosition0.X = nextSymbolPosition.X Then
                                 direction = PpgGlobalModule.LineDirectionKeys.Vertical
                             Else
-                                direction = PpgGlobalModule.LineDirectionKeys.Angled
+                                direction = PpgGlobalModule.LineDirectionKeys.Slant
                             End If
 
                             Dim pipingKitSymbol As SdoImageShape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(
                                 tubeItem.Floor.Page.Shapes,
                                 midSymbolPosition0,
                                 If(direction = PpgGlobalModule.LineDirectionKeys.Vertical, "cleanless_pipingkit", "cleanless_pipingkit_left"),
-                                ObjectTypeKeys.CleanlessPipingKit,
+                                ObjectTypeKeys.洗浄レス配管キット,
                                 ReservedLayerKeys.AccessoriesAndFunctions
                             )
 
-                            Dim tagItem As New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.CleanlessPipingKit, Nothing)
+                            Dim tagItem As New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.洗浄レス配管キット, Nothing)
                             tagItem.SubItem = tubeItem
                             pipingKitSymbol.Tag = tagItem
                             ' The next symbol's offset uses direc from the half-point lookup,
@@ -499,10 +499,10 @@ Public Class TubingSystemDrawing_Drawing_OS
                         tubeItem.Floor.Page.Shapes,
                         midSymbolPosition0,
                         "ballvalve_h",
-                        ObjectTypeKeys.BallValve,
+                        ObjectTypeKeys.ボールバルブ,
                         ReservedLayerKeys.AccessoriesAndFunctions
                     )
-                    ballValveSymbol.Tag = New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.BallValve, Nothing)
+                    ballValveSymbol.Tag = New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.ボールバルブ, Nothing)
                     CType(ballValveSymbol.Tag, PpgGlobalModule.ShapeTagItem).SubItem = tubeItem
                     If direc = PpgGlobalModule.LineDirectionKeys.Vertical Then
                         midSymbolPosition0.Y -= 150
@@ -519,10 +519,10 @@ Public Class TubingSystemDrawing_Drawing_OS
                         tubeItem.Floor.Page.Shapes,
                         midSymbolPosition0,
                         "rap_valve",
-                        ObjectTypeKeys.RAPValve,
+                        ObjectTypeKeys.ガス管弁キット,
                         ReservedLayerKeys.AccessoriesAndFunctions
                     )
-                    Dim tagItem As New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.RAPValve, Nothing)
+                    Dim tagItem As New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.ガス管弁キット, Nothing)
                     tagItem.SubItem = tubeItem
                     rapValveSymbol.Tag = tagItem
                     If direc = PpgGlobalModule.LineDirectionKeys.Vertical Then
@@ -543,10 +543,10 @@ Public Class TubingSystemDrawing_Drawing_OS
                         tubeItem.Floor.Page.Shapes,
                         midSymbolPosition0,
                         If(direc = PpgGlobalModule.LineDirectionKeys.Vertical, "eeevalve_v", "eeevalve_h"),
-                        ObjectTypeKeys.EEEValve,
+                        ObjectTypeKeys.EEEバルブ,
                         ReservedLayerKeys.AccessoriesAndFunctions
                     )
-                    eeeVsymbol.Tag = New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.EEEValve, Nothing)
+                    eeeVsymbol.Tag = New PpgGlobalModule.ShapeTagItem(ObjectTypeKeys.EEEバルブ, Nothing)
                     CType(eeeVsymbol.Tag, PpgGlobalModule.ShapeTagItem).SubItem = tubeItem
                     If direc = PpgGlobalModule.LineDirectionKeys.Vertical Then
                         midSymbolPosition0.Y -= 150
@@ -584,8 +584,8 @@ Public Class TubingSystemDrawing_Drawing_OS
                         unitShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, unitShape.Pin.X + 10, unitShape.Pin.Y, 0, False, False, "")
 
                     Else
-                        If (_tubingSystem.GroupKey = DraviriaConst.GroupKey.High_Temp_Water OrElse
-                        _tubingSystem.GroupKey = DraviriaConst.GroupKey.Simple_High_Temp_Water) AndAlso
+                        If (_tubingSystem.GroupKey = OutdoorUnitGroupKeys.High_Temp_Water OrElse
+                        _tubingSystem.GroupKey = OutdoorUnitGroupKeys.Simple_High_Temp_Water) AndAlso
                         _tubingSystem.SetOutdoorUnit IsNot Nothing Then
                             Select Case _tubingSystem.SetOutdoorUnit.UnitSize
 

@@ -39,7 +39,7 @@ Public Class TubingSystemDrawing_OS
             For Each outdoorUnit As DocumentObjects.OutdoorUnit In _tubingSystem.OutdoorUnits
                 ' Only cooling capacity is summed. The total later caps the indoor capacity
                 ' used to size non-outdoor branches.
-                totalCapacity += outdoorUnit.GetCapacity(CoolHeatKeys.Cool)
+                totalCapacity += outdoorUnit.GetCapacity(CoolHeatKeys.冷房)
             Next
             '室外機分岐配置可能サイズリスト作成
             Dim revIDtableKey As Integer = 0
@@ -140,7 +140,7 @@ Public Class TubingSystemDrawing_OS
                     For Each unit As DocumentObjects.IceThermalStorageUnit In _tubingSystem.IceThermalStorageUnits
                         If unit.OutItems.Count > 0 Then
                             Select Case GetObjectType(unit.OutItems(0))
-                                Case ObjectTypeKeys.Tube
+                                Case ObjectTypeKeys.配管
                                     iceTankIndoorUnit = CType(unit.OutItems(0), DocumentObjects.Tube).Master
                                     ' Exit For inside Select Case leaves the storage unit
                                     ' loop, so only the first storage unit whose first output
@@ -152,9 +152,9 @@ Public Class TubingSystemDrawing_OS
                     If iceTankIndoorUnit IsNot Nothing Then
                         For Each tube As DocumentObjects.Tube In _tubingSystem.Tubes
                             If tube.InItems.Count > 0 Then
-                                If GetObjectType(tube.InItems(0)) = ObjectTypeKeys.IceThermalStorageUnit Then
+                                If GetObjectType(tube.InItems(0)) = ObjectTypeKeys.氷蓄熱ユニット Then
                                     If tube.OutItems.Count > 0 Then
-                                        If GetObjectType(tube.OutItems(0)) = ObjectTypeKeys.IceThermalStorageUnit Then
+                                        If GetObjectType(tube.OutItems(0)) = ObjectTypeKeys.氷蓄熱ユニット Then
                                             tube.BaseMaster = FixedDatas.Tubes.Find(iceTankIndoorUnit.GasPipeSize, iceTankIndoorUnit.LiquidPipeSize, 0)
                                         End If
                                     End If
@@ -282,7 +282,7 @@ Public Class TubingSystemDrawing_OS
                     If branch.OutItems.Count > 0 Then
                         If TypeOf branch.OutItems(0) Is Tube Then
                             If branch.OutItems(0) Is _tubingSystem.MainTube Then
-                                If _tubingSystem.OwnerCollection.Document.Properties.Cycle = CycleKeys.Cool50hz Then
+                                If _tubingSystem.OwnerCollection.Document.Properties.Cycle = CycleKeys.Hz50 Then
                                     '接続室外機の50Hz数値
                                     totalIndoorCapacity = _tubingSystem.SetOutdoorUnit.Cool50Hz
                                 Else
@@ -444,7 +444,7 @@ Public Class TubingSystemDrawing_OS
 
                     Next
                     'テキスト座標
-                    Dim mtext As String = _root.TextManager.GetText(TextResourceKeys.Message300, 23) & " " _
+                    Dim mtext As String = _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 23) & " " _
                                         & _root.TextManager.GetFormattedText(50324, _tubingSystem.OutdoorUnits.Typical.MasterDivision.BalancePipeSize)
                     ' The balance pipe label is centred between the X of the two leftmost
                     ' units. isOULower guarantees at least two units.
@@ -486,8 +486,8 @@ Public Class TubingSystemDrawing_OS
                 End If
                 If tube.BallValveConnected Then
                     Dim shape As Belnedex.DrawingObjects.SdoShape
-                    shape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, middlePoint, If(direction = LineDirectionKeys.Vertical, "ballvalve_v", "ballvalve_h"), ObjectTypeKeys.BallValve, ReservedLayerKeys.TubingAccessories)
-                    shape.Tag = New ShapeTagItem(ObjectTypeKeys.BallValve, Nothing) With {.SubItem = tube}
+                    shape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, middlePoint, If(direction = LineDirectionKeys.Vertical, "ballvalve_v", "ballvalve_h"), ObjectTypeKeys.ボールバルブ, ReservedLayerKeys.TubingAccessories)
+                    shape.Tag = New ShapeTagItem(ObjectTypeKeys.ボールバルブ, Nothing) With {.SubItem = tube}
                     If direction = LineDirectionKeys.Vertical Then
                         middlePoint.Y -= 15
                     Else
@@ -498,8 +498,8 @@ Public Class TubingSystemDrawing_OS
                 If tube.RAPValveConnected Then
                     Dim shape As Belnedex.DrawingObjects.SdoShape
                     Dim tagItem As ShapeTagItem
-                    shape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, middlePoint, "rap_valve", ObjectTypeKeys.RAPValve, ReservedLayerKeys.TubingAccessories)
-                    tagItem = New ShapeTagItem(ObjectTypeKeys.RAPValve, Nothing)
+                    shape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, middlePoint, "rap_valve", ObjectTypeKeys.ガス管弁キット, ReservedLayerKeys.TubingAccessories)
+                    tagItem = New ShapeTagItem(ObjectTypeKeys.ガス管弁キット, Nothing)
                     tagItem.SubItem = tube
                     shape.Tag = tagItem
 
@@ -518,8 +518,8 @@ Public Class TubingSystemDrawing_OS
 
                 If tube.EEEValveConnected Then
                     Dim shape As Belnedex.DrawingObjects.SdoShape
-                    shape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, middlePoint, If(direction = LineDirectionKeys.Vertical, "eeevalve_v", "eeevalve_h"), ObjectTypeKeys.EEEValve, ReservedLayerKeys.TubingAccessories)
-                    shape.Tag = New ShapeTagItem(ObjectTypeKeys.EEEValve, Nothing) With {.SubItem = tube}
+                    shape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, middlePoint, If(direction = LineDirectionKeys.Vertical, "eeevalve_v", "eeevalve_h"), ObjectTypeKeys.EEEバルブ, ReservedLayerKeys.TubingAccessories)
+                    shape.Tag = New ShapeTagItem(ObjectTypeKeys.EEEバルブ, Nothing) With {.SubItem = tube}
                     If direction = LineDirectionKeys.Vertical Then
                         middlePoint.Y -= 15
                     Else
@@ -604,8 +604,8 @@ Public Class TubingSystemDrawing_OS
             deliminator = If(_tubingSystem.OutdoorUnitDivision.Type = EnergyTypes.Heat_Source, _root.RootRunArgs.StockNumberDefaultPrefix_PAC, "SGP-")
         End If
 
-        Dim unitTextOffset As SdoPoint = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.UnitTitleComment)
-        Dim unitModeTextOffset As SdoPoint = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.UnitRoomName)
+        Dim unitTextOffset As SdoPoint = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_ModelName)
+        Dim unitModeTextOffset As SdoPoint = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber)
 
         If _tubingSystem.OutdoorUnitDivision IsNot Nothing Then
             'システム名テキスト
@@ -638,7 +638,7 @@ Public Class TubingSystemDrawing_OS
                 'NameCommentとTagの設定
                 _tubingSystem.NameComment = _tubingSystem.Comments.Add
                 _tubingSystem.NameComment.Shape = nameExpandTextShape
-                _tubingSystem.NameComment.Status = CommentStatusKeys.SystemHoldName
+                _tubingSystem.NameComment.Status = CommentStatusKeys.TS_Name
                 nameExpandTextShape.Tag = _tubingSystem.NameComment
 
             Else '以前にテキストが生成されていれば再利用
@@ -664,11 +664,11 @@ Public Class TubingSystemDrawing_OS
                 ' stops once both comments are found.
                 For Each cmt As Comment In _tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.OutdoorUnitTitle
+                        Case CommentStatusKeys.OU_DrawingNo
                             If cmt.OwnerObject Is OutdoorUnit Then
                                 commentTitle = cmt
                             End If
-                        Case CommentStatusKeys.DrawingText
+                        Case CommentStatusKeys.OU_ModelNumber
                             If cmt.OwnerObject Is OutdoorUnit Then
                                 commentText = cmt
                             End If
@@ -711,7 +711,7 @@ Public Class TubingSystemDrawing_OS
 
                     commentText = _tubingSystem.Comments.Add
                     commentText.Shape = addShape
-                    commentText.Status = CommentStatusKeys.DrawingText
+                    commentText.Status = CommentStatusKeys.OU_ModelNumber
                     commentText.OwnerObject = OutdoorUnit
 
                     addShape.Tag = commentText
@@ -726,13 +726,13 @@ Public Class TubingSystemDrawing_OS
                 If OutdoorUnit.DrawingNumber.Length > 0 Then
                     If commentTitle Is Nothing Then
                         pinPoint = OutdoorUnit.Shape.Pin
-                        pinPoint.X += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.UnitRoomName).X
-                        pinPoint.Y += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.UnitRoomName).Y
+                        pinPoint.X += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber).X
+                        pinPoint.Y += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.OutdoorUnit_DrawingNumber).Y
 
                         addShape = _tubingSystem.SdoPage.Shapes.AddText(pinPoint.X, pinPoint.Y, OutdoorUnit.DrawingNumber, ReservedLayerKeys.GeneralIndoorTextUniet)
                         commentTitle = _tubingSystem.Comments.Add
                         commentTitle.Shape = addShape
-                        commentTitle.Status = CommentStatusKeys.OutdoorUnitTitle
+                        commentTitle.Status = CommentStatusKeys.OU_DrawingNo
                         commentTitle.OwnerObject = OutdoorUnit
                         addShape.Tag = commentTitle
                         addShape.TextFontName = _root.RootRunArgs.InformationFontName
@@ -772,7 +772,7 @@ Public Class TubingSystemDrawing_OS
 
                 For Each cmt As Comment In _tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.IceThermalStorageUnitModelCapacity
+                        Case CommentStatusKeys.SU_ModelNumber
                             If cmt.OwnerObject Is iceThermalStorageUnit Then
                                 roomNameComment = cmt
                             End If
@@ -799,7 +799,7 @@ Public Class TubingSystemDrawing_OS
 
                     roomNameComment = _tubingSystem.Comments.Add
                     roomNameComment.Shape = addShape
-                    roomNameComment.Status = CommentStatusKeys.IceThermalStorageUnitModelCapacity
+                    roomNameComment.Status = CommentStatusKeys.SU_ModelNumber
                     roomNameComment.OwnerObject = iceThermalStorageUnit
 
                     addShape.Tag = roomNameComment
@@ -824,8 +824,8 @@ Public Class TubingSystemDrawing_OS
             End If
         Next
 
-        unitTextOffset = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.RoomNameUnderbar)
-        unitModeTextOffset = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Unitindex)
+        unitTextOffset = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_ModelName)
+        unitModeTextOffset = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber)
         Dim modelNameUnderErrorChars = New Char() {"-"c, "0"c, "1"c, "2"c, "3"c, "4"c, "5"c, "6"c, "7"c, "8"c, "9"c}
         For Each indoorUnit As IndoorUnit In _tubingSystem.IndoorUnits
             If indoorUnit.Shape IsNot Nothing And indoorUnit.Master IsNot Nothing Then
@@ -841,15 +841,15 @@ Public Class TubingSystemDrawing_OS
                 For Each cmt As Comment In _tubingSystem.Comments
                     'commentが再利用可能なら再利用
                     Select Case cmt.Status
-                        Case CommentStatusKeys.RoomName
+                        Case CommentStatusKeys.IU_RoomName
                             If cmt.OwnerObject Is indoorUnit Then
                                 roomNameComment = cmt
                             End If
-                        Case CommentStatusKeys.IndoorDrawingNumber
+                        Case CommentStatusKeys.IU_DrawingNo
                             If cmt.OwnerObject Is indoorUnit Then
                                 drawingNumberComment = cmt
                             End If
-                        Case CommentStatusKeys.RoomNameIndoorUnit
+                        Case CommentStatusKeys.IU_ModelNumber
                             If cmt.OwnerObject Is indoorUnit Then
                                 modelNameComment = cmt
                             End If
@@ -881,7 +881,7 @@ Public Class TubingSystemDrawing_OS
                     addShape.TextFontHeight = CShort(_root.RootRunArgs.NormalTextBaseHeight)
                     modelNameComment = _tubingSystem.Comments.Add
                     modelNameComment.Shape = addShape
-                    modelNameComment.Status = CommentStatusKeys.RoomNameIndoorUnit
+                    modelNameComment.Status = CommentStatusKeys.IU_ModelNumber
                     modelNameComment.OwnerObject = indoorUnit
                     addShape.Tag = modelNameComment
                 Else
@@ -905,14 +905,14 @@ Public Class TubingSystemDrawing_OS
                 If indoorUnit.RoomName.Length > 0 Then
                     If roomNameComment Is Nothing Then
                         pinPoint = indoorUnit.Shape.Pin
-                        pinPoint.X += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.RoomName).X
-                        pinPoint.Y += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.RoomName).Y
+                        pinPoint.X += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_RoomName).X
+                        pinPoint.Y += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_RoomName).Y
 
 
                         addShape = _tubingSystem.SdoPage.Shapes.AddText(pinPoint.X, pinPoint.Y, indoorUnit.RoomName, ReservedLayerKeys.GeneralIndoorTextUniet)
                         roomNameComment = _tubingSystem.Comments.Add
                         roomNameComment.Shape = addShape
-                        roomNameComment.Status = CommentStatusKeys.RoomName
+                        roomNameComment.Status = CommentStatusKeys.IU_RoomName
                         roomNameComment.OwnerObject = indoorUnit
                         addShape.Tag = roomNameComment
                         addShape.TextFontName = _root.RootRunArgs.InformationFontName
@@ -932,13 +932,13 @@ Public Class TubingSystemDrawing_OS
                 If indoorUnit.DrawingNumber.Length > 0 Then
                     If drawingNumberComment Is Nothing Then
                         pinPoint = indoorUnit.Shape.Pin
-                        pinPoint.X += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Unitindex).X
-                        pinPoint.Y += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.Unitindex).Y
+                        pinPoint.X += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber).X
+                        pinPoint.Y += _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_DrawingNumber).Y
 
                         addShape = _tubingSystem.SdoPage.Shapes.AddText(pinPoint.X, pinPoint.Y, indoorUnit.DrawingNumber, ReservedLayerKeys.GeneralIndoorTextUniet)
                         drawingNumberComment = _tubingSystem.Comments.Add
                         drawingNumberComment.Shape = addShape
-                        drawingNumberComment.Status = CommentStatusKeys.IndoorDrawingNumber
+                        drawingNumberComment.Status = CommentStatusKeys.IU_DrawingNo
                         drawingNumberComment.OwnerObject = indoorUnit
                         addShape.Tag = drawingNumberComment
                         addShape.TextFontName = _root.RootRunArgs.InformationFontName
@@ -997,7 +997,7 @@ Public Class TubingSystemDrawing_OS
 
                 For Each cmt As Comment In _tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.BranchModel
+                        Case CommentStatusKeys.Br_Information
                             If cmt.OwnerObject Is branch Then
                                 commentBranch = cmt
                                 Exit For
@@ -1008,12 +1008,12 @@ Public Class TubingSystemDrawing_OS
                 Dim text As String = ""
                 Dim outputModels As TextDisplayModes = _tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
                 Select Case outputModels
-                    Case TextDisplayModes.Number
+                    Case TextDisplayModes.Code
                         text = "[" & (branch.Master.IndexOf + 1).ToString & "]"
-                    Case TextDisplayModes.ModelName
+                    Case TextDisplayModes.Model
                         text = "[" & branch.Master.ModelName.ToString() & "]"
 
-                    Case TextDisplayModes.NoDisplay
+                    Case TextDisplayModes.Hide
 
                 End Select
 
@@ -1024,7 +1024,7 @@ Public Class TubingSystemDrawing_OS
                     Dim addShape As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pinPoint.X, pinPoint.Y, text, ReservedLayerKeys.TubingSystemBranchMicroSwitch)
                     commentBranch = _tubingSystem.Comments.Add
                     commentBranch.Shape = addShape
-                    commentBranch.Status = CommentStatusKeys.BranchModel
+                    commentBranch.Status = CommentStatusKeys.Br_Information
                     commentBranch.OwnerObject = branch
                     addShape.Tag = commentBranch
                     ' A label whose pin is within 30 of the page's left edge goes to the right
@@ -1149,16 +1149,16 @@ Public Class TubingSystemDrawing_OS
                     Dim orgSolenoidValve As FixedDataObjects.FixedSolenoidValve = FixedDatas.SolenoidValves(solenoidValve.Master.ReferKey1)
                     Dim outputModels As TextDisplayModes = _tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
                     Select Case outputModels
-                        Case TextDisplayModes.NoDisplay
-                        Case TextDisplayModes.Number : text = "<" & (orgSolenoidValve.IndexOf + 1).ToString & ">x2"
-                        Case TextDisplayModes.ModelName : text = "<" & orgSolenoidValve.ModelName.ToString & ">x2"
+                        Case TextDisplayModes.Hide
+                        Case TextDisplayModes.Code : text = "<" & (orgSolenoidValve.IndexOf + 1).ToString & ">x2"
+                        Case TextDisplayModes.Model : text = "<" & orgSolenoidValve.ModelName.ToString & ">x2"
                     End Select
                 Else
                     Dim outputModel As TextDisplayModes = _tubingSystem.OwnerCollection.Document.Properties.AccessoriesDisplayMode
                     Select Case outputModel
-                        Case TextDisplayModes.Number : text = "<" & (solenoidValve.Master.IndexOf + 1).ToString & ">"
-                        Case TextDisplayModes.ModelName : text = "<" & solenoidValve.Master.ModelName.ToString & ">"
-                        Case TextDisplayModes.NoDisplay
+                        Case TextDisplayModes.Code : text = "<" & (solenoidValve.Master.IndexOf + 1).ToString & ">"
+                        Case TextDisplayModes.Model : text = "<" & solenoidValve.Master.ModelName.ToString & ">"
+                        Case TextDisplayModes.Hide
 
                     End Select
                 End If
@@ -1242,7 +1242,7 @@ Public Class TubingSystemDrawing_OS
                 '管実長テキスト
                 Dim lengthText As String = ""
                 '管実長表示判定
-                If _tubingSystem.OwnerCollection.Document.Properties.PipeLengthDisplayMode <> TextDisplayModes.NoDisplay Then
+                If _tubingSystem.OwnerCollection.Document.Properties.PipeLengthDisplayMode <> TextDisplayModes.Hide Then
                     If tube.Length > 0 Then
                         lengthText = "[" & tube.Length.ToString("0.0") & "]"
                     End If
@@ -1254,9 +1254,9 @@ Public Class TubingSystemDrawing_OS
                 ' length with no separator. Modes without a case leave the text empty, and "?"
                 ' marks a tube with no master.
                 Select Case _tubingSystem.OwnerCollection.Document.Properties.PipeDisplayMode
-                    Case TextDisplayModes.NoDisplay
+                    Case TextDisplayModes.Hide
                         sizeText = lengthText
-                    Case TextDisplayModes.Number
+                    Case TextDisplayModes.Code
                         If _tubingSystem.OperationMode = OperationModeKeys.HR_Switching Then
                             '冷暖切替の場合
                             sizeText = lengthText
@@ -1267,24 +1267,24 @@ Public Class TubingSystemDrawing_OS
                             End If
                             sizeText &= lengthText
                         End If
-                    Case TextDisplayModes.Kumiawase
+                    Case TextDisplayModes.Size
                         If _tubingSystem.OperationMode = OperationModeKeys.HR_Switching Then
                             '冷暖切替の場合
                             sizeText = lengthText
                         Else
                             If tube.Type = TubeTypes.GasAndLiquid Then
                                 If tube.Master IsNot Nothing Then
-                                    Dim gastext As String = _root.TextManager.GetText(TextResourceKeys.FreeText, TestResourceOffsetKeys.Message460, 25) & CStr(tube.Master.GasPipeSize)
-                                    Dim disptext As String = _root.TextManager.GetText(TextResourceKeys.FreeText, TestResourceOffsetKeys.Message460, 26) & CStr(tube.Master.DischargePipeSize)
-                                    Dim liqtext As String = _root.TextManager.GetText(TextResourceKeys.FreeText, TestResourceOffsetKeys.Message460, 27) & CStr(tube.Master.LiquidPipeSize)
+                                    Dim gastext As String = _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25) & CStr(tube.Master.GasPipeSize)
+                                    Dim disptext As String = _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 26) & CStr(tube.Master.DischargePipeSize)
+                                    Dim liqtext As String = _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27) & CStr(tube.Master.LiquidPipeSize)
                                     sizeText = gastext & "/" & disptext & "/" & liqtext
                                 Else
                                     sizeText = "?"
                                 End If
                             Else
                                 If tube.Master IsNot Nothing Then
-                                    Dim gastext As String = _root.TextManager.GetText(TextResourceKeys.FreeText, TestResourceOffsetKeys.Message460, 25) & CStr(tube.Master.GasPipeSize)
-                                    Dim liqtext As String = _root.TextManager.GetText(TextResourceKeys.FreeText, TestResourceOffsetKeys.Message460, 27) & CStr(tube.Master.LiquidPipeSize)
+                                    Dim gastext As String = _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25) & CStr(tube.Master.GasPipeSize)
+                                    Dim liqtext As String = _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27) & CStr(tube.Master.LiquidPipeSize)
                                     sizeText = gastext & "/" & liqtext
                                 Else
                                     sizeText = "?"
@@ -1348,7 +1348,7 @@ Public Class TubingSystemDrawing_OS
                         pin = _tubingSystem.Comments.Add
                         pin.Shape = commentShape
                         pin.OwnerObject = tube
-                        pin.Status = CommentStatusKeys.TubeSize
+                        pin.Status = CommentStatusKeys.Tube_LengthText
                         commentShape.Tag = pin
                         tube.SizeText = pin
 
@@ -1372,7 +1372,7 @@ Public Class TubingSystemDrawing_OS
                         pinG = _tubingSystem.Comments.Add
                         pinG.Shape = gasCommentShape
                         pinG.OwnerObject = tube
-                        pinG.Status = CommentStatusKeys.TubeGasSize
+                        pinG.Status = CommentStatusKeys.Tube_RenewalGaz
                         gasCommentShape.Tag = pinG
                         tube.GazSizeText = pinG
 
@@ -1394,7 +1394,7 @@ Public Class TubingSystemDrawing_OS
                             pinD = _tubingSystem.Comments.Add
                             pinD.Shape = dischargeCommentShape
                             pinD.OwnerObject = tube
-                            pinD.Status = CommentStatusKeys.TubeDischargeSize
+                            pinD.Status = CommentStatusKeys.Tube_RenewalDischarge
                             dischargeCommentShape.Tag = pinD
                             tube.DischargeText = pinD
                         End If
@@ -1420,14 +1420,14 @@ Public Class TubingSystemDrawing_OS
                         pinL = _tubingSystem.Comments.Add
                         pinL.Shape = liquidCommentShape
                         pinL.OwnerObject = tube
-                        pinL.Status = CommentStatusKeys.TubeLiquidSize
+                        pinL.Status = CommentStatusKeys.Tube_RenewalLiquid
                         liquidCommentShape.Tag = pinL
                         tube.LiquidSizeText = pinL
                     Else
                         ' On reuse the main text keeps its pin, switches to the renewal font
                         ' and is unlocked. Missing sub-texts are recreated, and existing ones
                         ' follow the main text's current pin.
-                        tube.SizeText.Status = CommentStatusKeys.TubeSize
+                        tube.SizeText.Status = CommentStatusKeys.Tube_LengthText
                         commentShape = tube.SizeText.Shape
                         commentShape.TextFontName = renewalFontName
                         commentShape.TextFontHeight = renewalFontHeight
@@ -1443,7 +1443,7 @@ Public Class TubingSystemDrawing_OS
                             pinG = _tubingSystem.Comments.Add
                             pinG.Shape = gasCommentShape
                             pinG.OwnerObject = tube
-                            pinG.Status = CommentStatusKeys.TubeGasSize
+                            pinG.Status = CommentStatusKeys.Tube_RenewalGaz
                             gasCommentShape.Tag = pinG
                             tube.GazSizeText = pinG
                         Else
@@ -1470,7 +1470,7 @@ Public Class TubingSystemDrawing_OS
                                 pinD = _tubingSystem.Comments.Add
                                 pinD.Shape = dischargeCommentShape
                                 pinD.OwnerObject = tube
-                                pinD.Status = CommentStatusKeys.TubeDischargeSize
+                                pinD.Status = CommentStatusKeys.Tube_RenewalDischarge
                                 dischargeCommentShape.Tag = pinD
                                 tube.DischargeText = pinD
                             Else
@@ -1501,7 +1501,7 @@ Public Class TubingSystemDrawing_OS
                             pinL = _tubingSystem.Comments.Add
                             pinL.Shape = liquidCommentShape
                             pinL.OwnerObject = tube
-                            pinL.Status = CommentStatusKeys.TubeLiquidSize
+                            pinL.Status = CommentStatusKeys.Tube_RenewalLiquid
                             liquidCommentShape.Tag = pinL
                             tube.LiquidSizeText = pinL
                         Else
@@ -1616,7 +1616,7 @@ Public Class TubingSystemDrawing_OS
                         pin = _tubingSystem.Comments.Add
                         pin.Shape = commentShape
                         pin.OwnerObject = tube
-                        pin.Status = CommentStatusKeys.TubeSize
+                        pin.Status = CommentStatusKeys.Tube_LengthText
                         commentShape.Tag = pin
                         tube.SizeText = pin
 
@@ -1660,7 +1660,7 @@ Public Class TubingSystemDrawing_OS
                             pinG = _tubingSystem.Comments.Add
                             pinG.Shape = gasCommentShape
                             pinG.OwnerObject = tube
-                            pinG.Status = CommentStatusKeys.TubeGasSize
+                            pinG.Status = CommentStatusKeys.Tube_RenewalGaz
                             gasCommentShape.Tag = pinG
                             tube.GazSizeText = pinG
 
@@ -1689,13 +1689,13 @@ Public Class TubingSystemDrawing_OS
                             pinL = _tubingSystem.Comments.Add
                             pinL.Shape = liquidCommentShape
                             pinL.OwnerObject = tube
-                            pinL.Status = CommentStatusKeys.TubeLiquidSize
+                            pinL.Status = CommentStatusKeys.Tube_RenewalLiquid
                             liquidCommentShape.Tag = pinL
                             tube.LiquidSizeText = pinL
                         End If
 
                     Else
-                        tube.SizeText.Status = CommentStatusKeys.TubeSize
+                        tube.SizeText.Status = CommentStatusKeys.Tube_LengthText
                         commentShape = tube.SizeText.Shape
                         commentShape.TextFontName = If(_tubingSystem.OperationMode = OperationModeKeys.HR_Switching, renewalFontName, freezeFoneName)
                         commentShape.TextFontHeight = If(_tubingSystem.OperationMode = OperationModeKeys.HR_Switching, renewalFontHeight, freezeFontSize)
@@ -1747,7 +1747,7 @@ Public Class TubingSystemDrawing_OS
                                 pinG = _tubingSystem.Comments.Add
                                 pinG.Shape = gasCommentShape
                                 pinG.OwnerObject = tube
-                                pinG.Status = CommentStatusKeys.TubeGasSize
+                                pinG.Status = CommentStatusKeys.Tube_RenewalGaz
                                 gasCommentShape.Tag = pinG
                                 tube.GazSizeText = pinG
                             Else
@@ -1786,7 +1786,7 @@ Public Class TubingSystemDrawing_OS
                                 pinL = _tubingSystem.Comments.Add
                                 pinL.Shape = liquidCommentShape
                                 pinL.OwnerObject = tube
-                                pinL.Status = CommentStatusKeys.TubeLiquidSize
+                                pinL.Status = CommentStatusKeys.Tube_RenewalLiquid
                                 liquidCommentShape.Tag = pinL
                                 tube.LiquidSizeText = pinL
                             Else
@@ -1884,7 +1884,7 @@ Public Class TubingSystemDrawing_OS
             End If
         End If
 
-        Dim unitNameOffset As SdoPoint = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.RoomNameUnderbar)
+        Dim unitNameOffset As SdoPoint = _root.AppConfig.TextOffset(AppConfig.TextOffsetKeys.IndoorUnit_ModelName)
 
         For Each controllerAdaptor As DocumentObjects.ControllerAdaptor In _tubingSystem.ControllerAdaptors
             If controllerAdaptor.Shape IsNot Nothing AndAlso controllerAdaptor.Master IsNot Nothing Then
@@ -1892,7 +1892,7 @@ Public Class TubingSystemDrawing_OS
                 Dim unitTitleComment As Comment = Nothing
                 For Each cmt As Comment In _tubingSystem.Comments
                     Select Case cmt.Status
-                        Case CommentStatusKeys.ControllerAdaptor
+                        Case CommentStatusKeys.Adaptor_ModelNumber
                             If cmt.OwnerObject Is controllerAdaptor Then
                                 unitTitleComment = cmt
                             End If
@@ -1924,7 +1924,7 @@ Public Class TubingSystemDrawing_OS
 
                     unitTitleComment = _tubingSystem.Comments.Add
                     unitTitleComment.Shape = addShape
-                    unitTitleComment.Status = CommentStatusKeys.ControllerAdaptor
+                    unitTitleComment.Status = CommentStatusKeys.Adaptor_ModelNumber
                     unitTitleComment.OwnerObject = controllerAdaptor
 
                     addShape.Tag = unitTitleComment
@@ -1948,7 +1948,7 @@ Public Class TubingSystemDrawing_OS
             Dim cmt As Comment = _tubingSystem.Comments.ItemAt(unitTitleTextShapeInt)
             If cmt.OwnerObject IsNot Nothing Then
                 Select Case cmt.Status
-                    Case CommentStatusKeys.OutdoorUnitTitle, CommentStatusKeys.OutdoorUnitDrawingNumber, CommentStatusKeys.DrawingText
+                    Case CommentStatusKeys.OU_DrawingNo, CommentStatusKeys.OU_Comment, CommentStatusKeys.OU_ModelNumber
                         ' DirectCast assumes every comment with these statuses is owned by an
                         ' OutdoorUnit, and any other owner type throws InvalidCastException. A
                         ' comment whose owner is no longer in the collection, matched by Key,
@@ -1959,25 +1959,25 @@ Public Class TubingSystemDrawing_OS
                             _tubingSystem.Comments.Remove(cmt)
                             unitTitleTextShapeRemove = True
                         End If
-                    Case CommentStatusKeys.IndoorDrawingNumber, CommentStatusKeys.IndoorIndexDrawingNumber, CommentStatusKeys.RoomName, CommentStatusKeys.RoomNameIndoorUnit
+                    Case CommentStatusKeys.IU_DrawingNo, CommentStatusKeys.IU_Comment, CommentStatusKeys.IU_RoomName, CommentStatusKeys.IU_ModelNumber
                         If _tubingSystem.IndoorUnits.Contains(DirectCast(cmt.OwnerObject, DocumentObjects.IndoorUnit).Key) = False Then
                             _tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
                             _tubingSystem.Comments.Remove(cmt)
                             unitTitleTextShapeRemove = True
                         End If
-                    Case CommentStatusKeys.IceThermalStorageUnitModelCapacity
+                    Case CommentStatusKeys.SU_ModelNumber
                         If _tubingSystem.IceThermalStorageUnits.Contains(DirectCast(cmt.OwnerObject, DocumentObjects.IceThermalStorageUnit).Key) = False Then
                             _tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
                             _tubingSystem.Comments.Remove(cmt)
                             unitTitleTextShapeRemove = True
                         End If
-                    Case CommentStatusKeys.ControllerAdaptor
+                    Case CommentStatusKeys.Adaptor_ModelNumber
                         If _tubingSystem.ControllerAdaptors.Contains(DirectCast(cmt.OwnerObject, DocumentObjects.ControllerAdaptor).Key) = False Then
                             _tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
                             _tubingSystem.Comments.Remove(cmt)
                             unitTitleTextShapeRemove = True
                         End If
-                    Case CommentStatusKeys.BranchModel
+                    Case CommentStatusKeys.Br_Information
                         If _tubingSystem.Branches.Contains(DirectCast(cmt.OwnerObject, DocumentObjects.Branch).Key) = False Then
                             _tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
                             _tubingSystem.Comments.Remove(cmt)

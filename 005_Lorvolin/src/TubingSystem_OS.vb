@@ -38,7 +38,7 @@ Public Class TubingSystem_OS
 
         ' Risers and up/downs add length only in riser drawing mode; up/down heights count by
         ' absolute value.
-        If Me.DrawingMode = DrawingModeKeys.Riser Then
+        If Me.DrawingMode = DrawingModeKeys.平面図 Then
             For Each riser As Riser In _risers
                 If riser.IsInsideRiser Then
                     totalTubeLength += riser.GetBetweenRiserHeight
@@ -66,58 +66,58 @@ Public Class TubingSystem_OS
                      OutdoorUnitGroupKeys.PAirHi, _
                      OutdoorUnitGroupKeys.M
                 Case Else
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.PipingLength, New TubingLengthCheckItem(TubingLengthCheckItemKeys.PipingLength))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.メイン配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.メイン配管長))
             End Select
         End If
 
-        _lengthCheckItems.Add(TubingLengthCheckItemKeys.DischargePipeLength, New TubingLengthCheckItem(TubingLengthCheckItemKeys.DischargePipeLength))
+        _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管長))
 
         Select Case Me.OutdoorUnitDivision.GroupKey
             Case OutdoorUnitGroupKeys.PACi_Heating, _
                  OutdoorUnitGroupKeys.PACi, _
                  OutdoorUnitGroupKeys.PACi_Model2014
             Case Else
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.EquivalentLength, New TubingLengthCheckItem(TubingLengthCheckItemKeys.EquivalentLength))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大配管相当長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大配管相当長))
         End Select
 
-        _lengthCheckItems.Add(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu, New TubingLengthCheckItem(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu))
+        _lengthCheckItems.Add(TubingLengthCheckItemKeys.第一分岐から最長最短, New TubingLengthCheckItem(TubingLengthCheckItemKeys.第一分岐から最長最短))
 
-        _lengthCheckItems.Add(TubingLengthCheckItemKeys.IduGroupElevation, New TubingLengthCheckItem(TubingLengthCheckItemKeys.IduGroupElevation))
+        _lengthCheckItems.Add(TubingLengthCheckItemKeys.分岐から室内機, New TubingLengthCheckItem(TubingLengthCheckItemKeys.分岐から室内機))
 
         If Me.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAirHi Then
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.Elevation_OutdoorUnitAndIIURSystem, New TubingLengthCheckItem(TubingLengthCheckItemKeys.Elevation_OutdoorUnitAndIIURSystem))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.電磁弁_室内, New TubingLengthCheckItem(TubingLengthCheckItemKeys.電磁弁_室内))
         End If
 
 
         If Me.OutdoorUnitDivision.MaxOutdoorPipingLongestShortest > 0 Then
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.OutdoorPipingLongestShortest, New TubingLengthCheckItem(TubingLengthCheckItemKeys.OutdoorPipingLongestShortest))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外接続配管最長最短, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外接続配管最長最短))
         ElseIf Not Me.SetOutdoorUnit Is Nothing Then
             If Me.SetOutdoorUnit.Division.MaxOutdoorPipingLongestShortest > 0 Then
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.OutdoorPipingLongestShortest, New TubingLengthCheckItem(TubingLengthCheckItemKeys.OutdoorPipingLongestShortest))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外接続配管最長最短, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外接続配管最長最短))
             End If
         End If
 
 
-        _lengthCheckItems.Add(TubingLengthCheckItemKeys.Elevation, New TubingLengthCheckItem(TubingLengthCheckItemKeys.Elevation))
+        _lengthCheckItems.Add(TubingLengthCheckItemKeys.室外室内高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室外室内高低差))
 
         If Me.MaxIndoorUnits > 1 Then
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.Elevation_IndoorUnits, New TubingLengthCheckItem(TubingLengthCheckItemKeys.Elevation_IndoorUnits))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.室内間高低差, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室内間高低差))
         End If
 
-        If Me.OutdoorUnitDivision.GlobalCategory = GlobalCategoryKeys.M AndAlso (Me.OutdoorUnitDivision.AllowTriple And Me._indoorUnits.Count = 4) Then
+        If Me.OutdoorUnitDivision.GlobalCategory = GlobalCategoryKeys.PAC_Multi AndAlso (Me.OutdoorUnitDivision.AllowTriple And Me._indoorUnits.Count = 4) Then
             Select Case Me.OutdoorUnitDivision.GroupKey
                 Case OutdoorUnitGroupKeys.PAC_Small, OutdoorUnitGroupKeys.PQRY_P
                     '3分岐非対応(2馬力、3馬力)
                 Case Else
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.TotalIndoorUnitsEquivalentLengths, New TubingLengthCheckItem(TubingLengthCheckItemKeys.TotalIndoorUnitsEquivalentLengths))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.第二分岐から室内機, New TubingLengthCheckItem(TubingLengthCheckItemKeys.第二分岐から室内機))
             End Select
         End If
 
         If Me.OutdoorUnitDivision.Type <> EnergyTypes.Ecoi Then
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.TotalTubeLength, New TubingLengthCheckItem(TubingLengthCheckItemKeys.TotalTubeLength))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.総和長, New TubingLengthCheckItem(TubingLengthCheckItemKeys.総和長))
         End If
 
-        _lengthCheckItems.Add(TubingLengthCheckItemKeys.Density, New TubingLengthCheckItem(TubingLengthCheckItemKeys.Density))
+        _lengthCheckItems.Add(TubingLengthCheckItemKeys.限界濃度, New TubingLengthCheckItem(TubingLengthCheckItemKeys.限界濃度))
 
         '追加充てん量
         Select Case Me.OutdoorUnitDivision.GroupKey
@@ -139,16 +139,16 @@ Public Class TubingSystem_OS
                  OutdoorUnitGroupKeys.Chiller_Module_BrineOrWater
 
                 If Not Me.OutdoorUnitDivision.Type = EnergyTypes.Ecoi Then
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.AdditionalCharge, New TubingLengthCheckItem(TubingLengthCheckItemKeys.AdditionalCharge))
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.MaxRefrigerantAmount, New TubingLengthCheckItem(TubingLengthCheckItemKeys.MaxRefrigerantAmount))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.出荷時充填分, New TubingLengthCheckItem(TubingLengthCheckItemKeys.出荷時充填分))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大冷媒量))
                 End If
 
             Case OutdoorUnitGroupKeys.PQAY
-                _lengthCheckItems.Add(TubingLengthCheckItemKeys.MaxRefrigerantAmount, New TubingLengthCheckItem(TubingLengthCheckItemKeys.MaxRefrigerantAmount))
+                _lengthCheckItems.Add(TubingLengthCheckItemKeys.最大冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.最大冷媒量))
         End Select
 
         If Me.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAirHi Then
-            _lengthCheckItems.Add(TubingLengthCheckItemKeys.NumberOfDischargeBypass, New TubingLengthCheckItem(TubingLengthCheckItemKeys.NumberOfDischargeBypass))
+            _lengthCheckItems.Add(TubingLengthCheckItemKeys.吐出管追加冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.吐出管追加冷媒量))
         End If
 
         Select Case Me.OutdoorUnitDivision.GroupKey
@@ -158,8 +158,8 @@ Public Class TubingSystem_OS
 
                 If Me.OutdoorUnitDivision.RefrigerantType = RefrigerantTypeKeys.WX Then
                     '水冷ユニットの場合
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.IIURAdditionCharge, New TubingLengthCheckItem(TubingLengthCheckItemKeys.IIURAdditionCharge))
-                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.MaxRoomDimension, New TubingLengthCheckItem(TubingLengthCheckItemKeys.MaxRoomDimension))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.総冷媒量, New TubingLengthCheckItem(TubingLengthCheckItemKeys.総冷媒量))
+                    _lengthCheckItems.Add(TubingLengthCheckItemKeys.室内最低床面積, New TubingLengthCheckItem(TubingLengthCheckItemKeys.室内最低床面積))
                 End If
         End Select
 
@@ -167,7 +167,7 @@ Public Class TubingSystem_OS
             Dim itemValue As TubingLengthCheckItem = Me._lengthCheckItems(item.Key)
 
             Select Case itemValue.ItemType
-                Case TubingLengthCheckItemKeys.PipingLength
+                Case TubingLengthCheckItemKeys.メイン配管長
                     '主管の配管長
 
                     If Me.GroupKey = OutdoorUnitGroupKeys.AHUreturnduct Then
@@ -206,7 +206,7 @@ Public Class TubingSystem_OS
                             ' tube beyond it.
                             If 0 < Me._mainTube.OutItems.Count Then
                                 Dim enumType As ObjectTypeKeys = GetObjectType(Me._mainTube.OutItems(0))
-                                If enumType = ObjectTypeKeys.IndoorUnit OrElse enumType = ObjectTypeKeys.SolenoidValve Then
+                                If enumType = ObjectTypeKeys.室内機 OrElse enumType = ObjectTypeKeys.電磁弁 Then
                                     isTarget = False
                                 End If
                             End If
@@ -247,8 +247,8 @@ Public Class TubingSystem_OS
                     Else
                         itemValue.MaxValue2 = 50
                     End If
-                Case TubingLengthCheckItemKeys.DischargePipeLength, _
-                     TubingLengthCheckItemKeys.EquivalentLength
+                Case TubingLengthCheckItemKeys.最大配管長, _
+                     TubingLengthCheckItemKeys.最大配管相当長
 
                     Dim length As Double = 0
 
@@ -258,7 +258,7 @@ Public Class TubingSystem_OS
                     Next
 
                     itemValue.Value = length
-                    If itemValue.ItemType = TubingLengthCheckItemKeys.EquivalentLength Then
+                    If itemValue.ItemType = TubingLengthCheckItemKeys.最大配管相当長 Then
                         Dim measureCoefficient As Double = Me._measureCoefficient
                         ' A zero coefficient is treated as 1 so an unset coefficient cannot
                         ' zero the equivalent length.
@@ -280,7 +280,7 @@ Public Class TubingSystem_OS
                         Next
                     End If
 
-                    If itemValue.ItemType = TubingLengthCheckItemKeys.EquivalentLength Then
+                    If itemValue.ItemType = TubingLengthCheckItemKeys.最大配管相当長 Then
                         Select Case Me.OutdoorUnitDivision.GroupKey
                             Case OutdoorUnitGroupKeys.PAC_COMP_INV, _
                                  OutdoorUnitGroupKeys.Simultaneous_ECOi, _
@@ -303,7 +303,7 @@ Public Class TubingSystem_OS
                         End Select
                     End If
 
-                Case TubingLengthCheckItemKeys.Longest1stTubeToLastIdu
+                Case TubingLengthCheckItemKeys.第一分岐から最長最短
                     If Not Me._mainTube Is Nothing AndAlso Me._mainTube.OutItems.Count > 0 Then
                         Dim min As Double = 0.0R
                         ' min ends up holding the longest path and firstValue the shortest, so
@@ -325,8 +325,8 @@ Public Class TubingSystem_OS
                     ' the Add calls would leave it at 0.
                     longestFromFirstBranchToLastIndoorUnit = itemValue.Value
 
-                Case TubingLengthCheckItemKeys.IduGroupElevation, _
-                     TubingLengthCheckItemKeys.TotalIndoorUnitsEquivalentLengths
+                Case TubingLengthCheckItemKeys.分岐から室内機, _
+                     TubingLengthCheckItemKeys.第二分岐から室内機
 
                     Dim length As Double = 0.0R
 
@@ -338,7 +338,7 @@ Public Class TubingSystem_OS
                             Dim objType As ObjectTypeKeys = Me.Connection.GetTubeInsideConnectedObjectType(tube)
                             Dim valid As Boolean = False
                             Select Case objType
-                                Case ObjectTypeKeys.Branch, ObjectTypeKeys.HeaderJoint, ObjectTypeKeys.CompoundSolenoidValve
+                                Case ObjectTypeKeys.分岐菅, ObjectTypeKeys.ヘッダー, ObjectTypeKeys.集合電磁弁
                                     valid = True
                                 Case ObjectTypeKeys.HrBox
                                     If Me._root.HRBoxSupported Then valid = True
@@ -351,7 +351,7 @@ Public Class TubingSystem_OS
                                     ' PAirHi adds the upstream tubes up to a solenoid valve or
                                     ' HR box. Reaching the main tube resets the addition to 0,
                                     ' so such paths add nothing.
-                                    If GetObjectType(tube.InItems(0)) = ObjectTypeKeys.Branch OrElse GetObjectType(tube.InItems(0)) = ObjectTypeKeys.HrBox Then
+                                    If GetObjectType(tube.InItems(0)) = ObjectTypeKeys.分岐菅 OrElse GetObjectType(tube.InItems(0)) = ObjectTypeKeys.HrBox Then
                                         For Each connectedTube As Tube In connectedTubeList
                                             If 0 < connectedTube.InItems.Count AndAlso GetObjectType(connectedTube.InItems(0)) = ObjectTypeKeys.HrBox Then
                                                 Dim hrBoxItem As HRBox = DirectCast(connectedTube.InItems(0), HRBox)
@@ -368,15 +368,15 @@ Public Class TubingSystem_OS
                                                     tempLength += Me.GetRiserTubeLength(connectedTube)
                                                 End If
 
-                                                If GetObjectType(connectedTube.OutItems(0)) = ObjectTypeKeys.SolenoidValve Then
+                                                If GetObjectType(connectedTube.OutItems(0)) = ObjectTypeKeys.電磁弁 Then
                                                     Exit For
                                                 End If
                                                 If GetObjectType(connectedTube.OutItems(0)) = ObjectTypeKeys.HrBox Then
                                                     If Not Me._mainTube Is Nothing AndAlso connectedTube Is Me._mainTube Then
                                                         Exit For
                                                     End If
-                                                    If GetObjectType(connectedTube.InItems(0)) = ObjectTypeKeys.Reducer Then
-                                                        tempLength += Me.GetTopConnectedTubeLength(connectedTube.InItems(0), ObjectTypeKeys.Branch)
+                                                    If GetObjectType(connectedTube.InItems(0)) = ObjectTypeKeys.レデューサー Then
+                                                        tempLength += Me.GetTopConnectedTubeLength(connectedTube.InItems(0), ObjectTypeKeys.分岐菅)
                                                     End If
                                                     Exit For
                                                 End If
@@ -401,7 +401,7 @@ Public Class TubingSystem_OS
 
                     itemValue.Value = length
 
-                    If itemValue.ItemType = TubingLengthCheckItemKeys.IduGroupElevation Then
+                    If itemValue.ItemType = TubingLengthCheckItemKeys.分岐から室内機 Then
                         If Me.OutdoorUnits.Typical.Master.MaxBranchToIndoor > 0 Then
                             itemValue.MaxValue = Me.OutdoorUnits.Typical.Master.MaxBranchToIndoor
                         Else
@@ -411,14 +411,14 @@ Public Class TubingSystem_OS
                         itemValue.MaxValue = Me.OutdoorUnits.Typical.Master.MaxUpper2ndBranchToIndoorUnit
                     End If
 
-                Case TubingLengthCheckItemKeys.Elevation_OutdoorUnitAndIIURSystem
+                Case TubingLengthCheckItemKeys.電磁弁_室内
                     Dim length As Double = 0.0R
                     For Each indoorUnit In Me.IndoorUnits
                         Dim ins As Boolean = False
-                        Dim targetType As ObjectTypeKeys = ObjectTypeKeys.SolenoidValve
+                        Dim targetType As ObjectTypeKeys = ObjectTypeKeys.電磁弁
                         ' A solenoid valve takes precedence over an HR box as the end of the
                         ' measurement.
-                        If Me.Connection.GetTopConnectedObjectType(indoorUnit, ObjectTypeKeys.SolenoidValve, Nothing) Then
+                        If Me.Connection.GetTopConnectedObjectType(indoorUnit, ObjectTypeKeys.電磁弁, Nothing) Then
                             ins = True
                         Else
                             If Me.Connection.GetTopConnectedObjectType(indoorUnit, ObjectTypeKeys.HrBox, Nothing) Then
@@ -434,7 +434,7 @@ Public Class TubingSystem_OS
                     itemValue.Value = length
                     itemValue.MaxValue = 30
 
-                Case TubingLengthCheckItemKeys.Elevation
+                Case TubingLengthCheckItemKeys.室外室内高低差
                     'ε_2.『室内機‐室外機間高低差』の最大値を求めるにあたり、正しい高低差により判定するよう、
                     '　値の取得ロジックを修正した。
                     Dim maxHeightOfIdu As Double = 0
@@ -477,10 +477,10 @@ Public Class TubingSystem_OS
                         End If
                     Else
                         itemValue.MaxValue = Me._outdoorUnits.Typical.Master.MinElevation
-                        itemValue.Mark = Me._root.TextManager.GetText(TextResourceKeys.Limit_MarkName, LimitMarkTextKeys.UpPutHeightDifference)
+                        itemValue.Mark = Me._root.TextManager.GetText(TextResourceKeys.配管長チェック_室外室内最大高低差, LimitMarkTextKeys.UpPutHeightDifference)
                     End If
 
-                Case TubingLengthCheckItemKeys.Elevation_IndoorUnits
+                Case TubingLengthCheckItemKeys.室内間高低差
                     Dim isECO2 As Boolean = False
                     itemValue.MaxValue = 0
                     If Me.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PACi_Model2 _
@@ -507,9 +507,9 @@ Public Class TubingSystem_OS
                     End If
                     If Not isECO2 Then
                         Select Case Me._outdoorUnits.Typical.Master.MaxElevationMode
-                            Case MaxElevationModeKeys.Standard
+                            Case MaxElevationModeKeys.直接
                                 itemValue.MaxValue = Me._outdoorUnits.Typical.Master.MaxIndoorUnitsElevation
-                            Case MaxElevationModeKeys.HighLimit
+                            Case MaxElevationModeKeys.計算
                                 ' Example: a first-branch spread of 10 gives 30, capped to 15;
                                 ' a spread of 50 gives 10; a spread of 70 or more gives 0.
                                 itemValue.MaxValue = 35.0R - longestFromFirstBranchToLastIndoorUnit / 2.0R
@@ -549,8 +549,8 @@ Public Class TubingSystem_OS
                     ' unless ECO2 already applied. L3 is the longest-minus-shortest
                     ' first-branch spread.
                     If Not Me.OutdoorUnitDivision Is Nothing AndAlso Me.OutdoorUnitDivision.PasswordManegement Then
-                        If isECO2 = False AndAlso Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu) Then
-                            Dim outdoorPhipingLongestShortest As Double = Me._lengthCheckItems(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu).Value 'L3
+                        If isECO2 = False AndAlso Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.第一分岐から最長最短) Then
+                            Dim outdoorPhipingLongestShortest As Double = Me._lengthCheckItems(TubingLengthCheckItemKeys.第一分岐から最長最短).Value 'L3
 
                             Dim overAllelevation2 As Double = 0
                             ' Example: an indoor spread of 20 with L3 = 40 gives 52.5 - 30 =
@@ -573,7 +573,7 @@ Public Class TubingSystem_OS
                         End If
                     End If
 
-                Case TubingLengthCheckItemKeys.TotalTubeLength
+                Case TubingLengthCheckItemKeys.総和長
                     itemValue.Value = totalTubeLength
 
                     If Not Me.SetOutdoorUnit Is Nothing AndAlso Me.SetOutdoorUnit.MaxTotalTubeLength > 0.0R Then
@@ -582,14 +582,14 @@ Public Class TubingSystem_OS
                         itemValue.MaxValue = Me.OutdoorUnits.Typical.Master.MaxTotalTubeLength
                     End If
 
-                Case TubingLengthCheckItemKeys.Density
+                Case TubingLengthCheckItemKeys.限界濃度
                     itemValue.Value = Me.CalcLimitDensity
                     itemValue.MaxValue = Utilitys.ConvertValue.ToDouble(FixedDatas.LimitValues(LimitValueKeys.LimitDensity))
                     If Me.OutdoorUnitDivision.MaxLimitDensity > 0.0R Then
                         itemValue.MaxValue = Me.OutdoorUnitDivision.MaxLimitDensity
                     End If
 
-                Case TubingLengthCheckItemKeys.MaxRefrigerantAmount
+                Case TubingLengthCheckItemKeys.最大冷媒量
                     ' Count is at least 1 here because of the early exit. The clamp makes the
                     ' index 0 to 2, and systems with more than three units use the three-unit
                     ' limit.
@@ -625,7 +625,7 @@ Public Class TubingSystem_OS
                     calcVal /= 100
                     itemValue.Value = Convert.ToDouble(calcVal)
 
-                Case TubingLengthCheckItemKeys.OutdoorPipingLongestShortest
+                Case TubingLengthCheckItemKeys.室外接続配管最長最短
                     Dim maxLength As Double = Double.MinValue
                     Dim minLength As Double = Double.MaxValue
                     For Each olu As OutdoorUnit In Me._outdoorUnits
@@ -637,7 +637,7 @@ Public Class TubingSystem_OS
                     itemValue.Value = maxLength
                     itemValue.MaxValue = 10.0#
 
-                Case TubingLengthCheckItemKeys.IIURAdditionCharge
+                Case TubingLengthCheckItemKeys.総冷媒量
                     ' The maximum limit means this item never exceeds its limit.
                     itemValue.MaxValue = Double.MaxValue
                     itemValue.Value = Me.AdditionalChargeAmount + Me.InitialChargeAmount + Convert.ToDouble(Me.GetSystemRefrigerantAddCharge)
@@ -647,7 +647,7 @@ Public Class TubingSystem_OS
                         End If
                     Next
 
-                Case TubingLengthCheckItemKeys.NumberOfDischargeBypass
+                Case TubingLengthCheckItemKeys.吐出管追加冷媒量
                     itemValue.MaxValue = 9
                     For Each tube As Tube In _tubes
                         If Not tube.Master Is Nothing AndAlso tube.Master.TubeType = TubeTypes.PipeWithJobsiteWork Then
@@ -656,16 +656,16 @@ Public Class TubingSystem_OS
                     Next
                     itemValue.Value = (Math.Truncate(itemValue.Value * 100)) / 100
 
-                Case TubingLengthCheckItemKeys.MaxRoomDimension
+                Case TubingLengthCheckItemKeys.室内最低床面積
                     itemValue.MaxValue = Convert.ToDouble(CDec(Me.MinRoomDimensionLength * Me.MinRoomDimensionWidth))
                     itemValue.MaxValue = Convert.ToDouble(Utilitys.ConvertValue.ToRoundUp(CDec(itemValue.MaxValue), 1))
                     itemValue.Value = 0.0
                     ' Reads IIURAdditionCharge, which is added just before this item. Example:
                     ' addCharge 2 gives 0.61896 * 4 + 0.2392 - 0.15684 = 2.5582 for each
                     ' listed unit.
-                    If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.IIURAdditionCharge) Then
-                        If Me._lengthCheckItems(TubingLengthCheckItemKeys.IIURAdditionCharge).Value <> 0.0 Then
-                            Dim addCharge As Decimal = CDec(Me._lengthCheckItems(TubingLengthCheckItemKeys.IIURAdditionCharge).Value)
+                    If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.総冷媒量) Then
+                        If Me._lengthCheckItems(TubingLengthCheckItemKeys.総冷媒量).Value <> 0.0 Then
+                            Dim addCharge As Decimal = CDec(Me._lengthCheckItems(TubingLengthCheckItemKeys.総冷媒量).Value)
 
                             Dim additionFactor As Decimal = 0.0
                             For Each indoorUnit As IndoorUnit In Me._indoorUnits
@@ -687,10 +687,10 @@ Public Class TubingSystem_OS
 
         '機能追加「パスワード管理対応」
         '2系統だった場合にマークの処理を行うよう修正
-        If Not Me.OutdoorUnitDivision Is Nothing AndAlso Me.OutdoorUnitDivision.PasswordManegement AndAlso Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu) Then
-            Dim item As TubingLengthCheckItem = Me._lengthCheckItems(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu)
-            If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.Elevation_IndoorUnits) Then
-                Dim olElevation As Double = Me._lengthCheckItems(TubingLengthCheckItemKeys.Elevation_IndoorUnits).Value
+        If Not Me.OutdoorUnitDivision Is Nothing AndAlso Me.OutdoorUnitDivision.PasswordManegement AndAlso Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.第一分岐から最長最短) Then
+            Dim item As TubingLengthCheckItem = Me._lengthCheckItems(TubingLengthCheckItemKeys.第一分岐から最長最短)
+            If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.室内間高低差) Then
+                Dim olElevation As Double = Me._lengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).Value
                 Dim overAllelevation2 As Double = 0
 
                 Select Case olElevation
@@ -709,18 +709,18 @@ Public Class TubingSystem_OS
 
         '70m構成時の警告
         If Me.IsOver70mTarget(CType(Me.OutdoorUnitDivisionID, OutdoorUnitDivisionKeys)) Then
-            If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.Elevation) Then
-                Dim item As TubingLengthCheckItem = Me._lengthCheckItems(TubingLengthCheckItemKeys.Elevation)
+            If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.室外室内高低差) Then
+                Dim item As TubingLengthCheckItem = Me._lengthCheckItems(TubingLengthCheckItemKeys.室外室内高低差)
                 If item.IsError Then
                     '上限を70mに変更
-                    Me._lengthCheckItems(TubingLengthCheckItemKeys.Elevation).MaxValue = 70
-                    Me._lengthCheckItems(TubingLengthCheckItemKeys.Elevation).MaxValue2 = 50
-                    If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu) Then
-                        Me._lengthCheckItems(TubingLengthCheckItemKeys.Longest1stTubeToLastIdu).MaxValue = 30
+                    Me._lengthCheckItems(TubingLengthCheckItemKeys.室外室内高低差).MaxValue = 70
+                    Me._lengthCheckItems(TubingLengthCheckItemKeys.室外室内高低差).MaxValue2 = 50
+                    If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.第一分岐から最長最短) Then
+                        Me._lengthCheckItems(TubingLengthCheckItemKeys.第一分岐から最長最短).MaxValue = 30
                     End If
 
-                    If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.Elevation_IndoorUnits) Then
-                        Me._lengthCheckItems(TubingLengthCheckItemKeys.Elevation_IndoorUnits).MaxValue = 8
+                    If Me._lengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.室内間高低差) Then
+                        Me._lengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).MaxValue = 8
                     End If
                 End If
             End If
@@ -732,7 +732,7 @@ Public Class TubingSystem_OS
         ' limit; the other exempt keys are kept whatever their limits.
         Dim minusItems As New List(Of TubingLengthCheckItemKeys)
         For Each key As TubingLengthCheckItemKeys In Me.LengthCheckItems.Keys
-            If Me.LengthCheckItems(key).MaxValue = 0 AndAlso Me.LengthCheckItems(key).MaxValue2 = 0 AndAlso key <> TubingLengthCheckItemKeys.Elevation_IndoorUnits AndAlso key <> TubingLengthCheckItemKeys.IIURAdditionCharge AndAlso key <> TubingLengthCheckItemKeys.MaxRoomDimension AndAlso key <> TubingLengthCheckItemKeys.AdditionalCharge Then
+            If Me.LengthCheckItems(key).MaxValue = 0 AndAlso Me.LengthCheckItems(key).MaxValue2 = 0 AndAlso key <> TubingLengthCheckItemKeys.室内間高低差 AndAlso key <> TubingLengthCheckItemKeys.総冷媒量 AndAlso key <> TubingLengthCheckItemKeys.室内最低床面積 AndAlso key <> TubingLengthCheckItemKeys.出荷時充填分 Then
                 minusItems.Add(key)
             End If
         Next
@@ -756,7 +756,7 @@ Public Class TubingSystem_OS
         If startObj Is endObj Then Return length
 
         Select Case GetObjectType(startObj)
-            Case ObjectTypeKeys.Tube
+            Case ObjectTypeKeys.配管
                 Dim tube As Tube = DirectCast(startObj, Tube)
                 Dim tubeLength As Double = tube.Length
                 Dim isValidSizeUnppedTube As Boolean = False
@@ -803,7 +803,7 @@ Public Class TubingSystem_OS
 
                     length += GetTopConnectedTubeLength(tube.InItems(0), endObj, validSizeUp)
                 End If
-            Case ObjectTypeKeys.Branch
+            Case ObjectTypeKeys.分岐菅
                 Dim br As Branch = DirectCast(startObj, Branch)
                 ' A branch normally has one inlet. When it has several, the longest upstream
                 ' path is taken, not their sum.
@@ -821,26 +821,26 @@ Public Class TubingSystem_OS
                     End If
                 End If
 
-            Case ObjectTypeKeys.HeaderJoint
+            Case ObjectTypeKeys.ヘッダー
                 Dim hj As HeaderJoint = DirectCast(startObj, HeaderJoint)
                 If hj.InItems.Count > 0 Then
                     length += GetTopConnectedTubeLength(hj.InItems(0), endObj, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.SolenoidValve
+            Case ObjectTypeKeys.電磁弁
                 Dim solenoid As SolenoidValve = DirectCast(startObj, SolenoidValve)
                 If solenoid.InItems.Count > 0 Then
                     length += GetTopConnectedTubeLength(solenoid.InItems(0), endObj, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.Reducer
+            Case ObjectTypeKeys.レデューサー
                 Dim reducer As Reducer = DirectCast(startObj, Reducer)
 
                 If reducer.InItems.Count > 0 Then
                     length += GetTopConnectedTubeLength(reducer.InItems(0), endObj, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.CompoundSolenoidValve
+            Case ObjectTypeKeys.集合電磁弁
                 Dim solenoid As CompoundSolenoidValve = DirectCast(startObj, CompoundSolenoidValve)
                 If solenoid.InItems.Count > 0 Then
                     length += GetTopConnectedTubeLength(solenoid.InItems(0), endObj, validSizeUp)
@@ -852,27 +852,27 @@ Public Class TubingSystem_OS
                         length += GetTopConnectedTubeLength(hrbox.InItems(0), endObj, validSizeUp)
                     End If
                 End If
-            Case ObjectTypeKeys.IceThermalStorage
+            Case ObjectTypeKeys.氷蓄熱ユニット
                 Dim it As IceThermalStorageUnit = DirectCast(startObj, IceThermalStorageUnit)
                 If it.InItems.Count > 0 Then
                     length += GetTopConnectedTubeLength(it.InItems(0), endObj, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.IndoorUnit
+            Case ObjectTypeKeys.室内機
                 '室内機
                 Dim idu As IndoorUnit = DirectCast(startObj, IndoorUnit)
                 If idu.InItems.Count > 0 Then
                     length += GetTopConnectedTubeLength(idu.InItems(0), endObj, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.TripleBranch
+            Case ObjectTypeKeys.トリプル
                 '3分岐
                 Dim tribr As TripleBranch = DirectCast(startObj, TripleBranch)
                 If tribr.InItems.Count > 0 Then
                     length += GetTopConnectedTubeLength(tribr.InItems(0), endObj, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.RISER_DOWN
+            Case ObjectTypeKeys.ライザー
                 Dim risr As Riser = DirectCast(startObj, Riser)
                 ' The riser height is rounded to 0.1 before any size-up coefficient is
                 ' applied.
@@ -898,7 +898,7 @@ Public Class TubingSystem_OS
                     End If
                 End If
 
-            Case ObjectTypeKeys.UPDOWN
+            Case ObjectTypeKeys.立上り立下がり
                 Dim length1 As Double = Convert.ToDouble(Math.Round(Math.Abs(DirectCast(startObj, UpDown).UpDownHeight), 1, MidpointRounding.AwayFromZero))
                 Dim connectTube As Tube = Nothing
                 If DirectCast(startObj, UpDown).OutItems.Count > 0 AndAlso TypeOf DirectCast(startObj, UpDown).OutItems(0) Is Tube Then
@@ -912,7 +912,7 @@ Public Class TubingSystem_OS
                     length += GetTopConnectedTubeLength(DirectCast(startObj, UpDown).InItems(0), endObj, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.OutdoorUnit
+            Case ObjectTypeKeys.室外機
 
             Case ObjectTypeKeys.IndoorUnit_WaterTempControle
 
@@ -940,11 +940,11 @@ Public Class TubingSystem_OS
         If GetObjectType(startObj) = endObjType Then Return length
 
         Select Case GetObjectType(startObj)
-            Case ObjectTypeKeys.OutdoorUnit
-                If endObjType <> ObjectTypeKeys.OutdoorUnit Then
+            Case ObjectTypeKeys.室外機
+                If endObjType <> ObjectTypeKeys.室外機 Then
                     Return 0.0R
                 End If
-            Case ObjectTypeKeys.Tube
+            Case ObjectTypeKeys.配管
                 Dim tube As Tube = DirectCast(startObj, Tube)
                 Dim tubeLength As Double = tube.Length
                 If validSizeUp And tube.SizeUpped Then
@@ -965,7 +965,7 @@ Public Class TubingSystem_OS
 
                     length += Me.GetTopConnectedTubeLength(tube.InItems(0), endObjType, validSizeUp)
                 End If
-            Case ObjectTypeKeys.Branch
+            Case ObjectTypeKeys.分岐菅
                 Dim br As Branch = DirectCast(startObj, Branch)
                 If br.InItems.Count > 1 Then
                     Dim maxLength As Double = 0.0R
@@ -981,24 +981,24 @@ Public Class TubingSystem_OS
                     End If
                 End If
 
-            Case ObjectTypeKeys.HeaderJoint
+            Case ObjectTypeKeys.ヘッダー
                 Dim hj As HeaderJoint = DirectCast(startObj, HeaderJoint)
                 If hj.InItems.Count > 0 Then
                     length += Me.GetTopConnectedTubeLength(hj.InItems(0), endObjType, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.SolenoidValve
+            Case ObjectTypeKeys.電磁弁
                 Dim solenoid As SolenoidValve = DirectCast(startObj, SolenoidValve)
                 If solenoid.InItems.Count > 0 Then
                     length += Me.GetTopConnectedTubeLength(solenoid.InItems(0), endObjType, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.Reducer
+            Case ObjectTypeKeys.レデューサー
                 Dim reducer As Reducer = DirectCast(startObj, Reducer)
                 If reducer.InItems.Count > 0 Then
                     length += Me.GetTopConnectedTubeLength(reducer.InItems(0), endObjType, validSizeUp)
                 End If
-            Case ObjectTypeKeys.CompoundSolenoidValve
+            Case ObjectTypeKeys.集合電磁弁
                 Dim solenoid As CompoundSolenoidValve = DirectCast(startObj, CompoundSolenoidValve)
                 If solenoid.InItems.Count > 0 Then
                     length += Me.GetTopConnectedTubeLength(solenoid.InItems(0), endObjType, validSizeUp)
@@ -1010,24 +1010,24 @@ Public Class TubingSystem_OS
                         length += Me.GetTopConnectedTubeLength(hrbox.InItems(0), endObjType, validSizeUp)
                     End If
                 End If
-            Case ObjectTypeKeys.IceThermalStorage
+            Case ObjectTypeKeys.氷蓄熱ユニット
                 Dim it As IceThermalStorageUnit = DirectCast(startObj, IceThermalStorageUnit)
                 If it.InItems.Count > 0 Then
                     length += Me.GetTopConnectedTubeLength(it.InItems(0), endObjType, validSizeUp)
                 End If
-            Case ObjectTypeKeys.IndoorUnit
+            Case ObjectTypeKeys.室内機
                 Dim idu As IndoorUnit = DirectCast(startObj, IndoorUnit)
                 If idu.InItems.Count > 0 Then
                     length += Me.GetTopConnectedTubeLength(idu.InItems(0), endObjType, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.TripleBranch
+            Case ObjectTypeKeys.トリプル
                 Dim tribr As TripleBranch = DirectCast(startObj, TripleBranch)
                 If tribr.InItems.Count > 0 Then
                     length += Me.GetTopConnectedTubeLength(tribr.InItems(0), endObjType, validSizeUp)
                 End If
 
-            Case ObjectTypeKeys.RISER_DOWN
+            Case ObjectTypeKeys.ライザー
                 Dim risr As Riser = DirectCast(startObj, Riser)
                 Dim riserLength As Double = Math.Round(risr.GetBetweenRiserHeight, 1, MidpointRounding.AwayFromZero)
                 Dim connectTube As Tube = Nothing
@@ -1046,7 +1046,7 @@ Public Class TubingSystem_OS
                     End If
                 End If
 
-            Case ObjectTypeKeys.UPDOWN
+            Case ObjectTypeKeys.立上り立下がり
                 Dim ud As UpDown = DirectCast(startObj, UpDown)
                 Dim udLength As Double = Convert.ToDouble(Math.Round(Math.Abs(ud.UpDownHeight), 1, MidpointRounding.AwayFromZero))
                 Dim connectTube As Tube = Nothing
@@ -1106,7 +1106,7 @@ Public Class TubingSystem_OS
         Dim additionalCharge As Double = 0.0R
         Dim totalLength As Double = 0.0R
 
-        If Me.OperationMode = OperationModeKeys.Renew Then
+        If Me.OperationMode = OperationModeKeys.リニューアル Then
             For Each tube As Tube In Me._tubes
                 If IsNumeric(tube.RenewalLiquidPipe) Then
                     additionalCharge += Convert.ToDouble(GetAddChargeValue(CDec(tube.RenewalLiquidPipe))) * tube.Length
@@ -1217,7 +1217,7 @@ Public Class TubingSystem_OS
         If 0 < br.InItems.Count Then
             If TypeOf br.InItems(0) Is Tube Then
                 Dim validTube As Tube = DirectCast(br.InItems(0), Tube)
-                If Me.OperationMode = OperationModeKeys.Normal Then
+                If Me.OperationMode = OperationModeKeys.通常 Then
                     If Not validTube.Master Is Nothing AndAlso validTube.Master.GasPipeSize > maxGasPipeSize Then
                         maxGasPipeSize = validTube.Master.GasPipeSize
                     End If
@@ -1235,7 +1235,7 @@ Public Class TubingSystem_OS
             For i As Integer = 0 To br.OutItems.Count - 1
                 If TypeOf br.OutItems(i) Is Tube Then
                     Dim validTube As Tube = DirectCast(br.OutItems(i), Tube)
-                    If Me.OperationMode = OperationModeKeys.Normal Then
+                    If Me.OperationMode = OperationModeKeys.通常 Then
                         If Not validTube.Master Is Nothing AndAlso validTube.Master.GasPipeSize > maxGasPipeSize Then
                             maxGasPipeSize = validTube.Master.GasPipeSize
                         End If
@@ -1286,7 +1286,7 @@ Public Class TubingSystem_OS
         Dim result2 As New TubingSystem.AddChargeResult
 
         ' Renewal systems and systems without a division get an empty result.
-        If Me.OutdoorUnitDivision Is Nothing OrElse Me.OperationMode = OperationModeKeys.Renew Then Return result2
+        If Me.OutdoorUnitDivision Is Nothing OrElse Me.OperationMode = OperationModeKeys.リニューアル Then Return result2
         result2.TubeAddCharge = Convert.ToDecimal(Me.AdditionalChargeAmount)
         If result2.TubeAddCharge = 0 Then
             result2.TubeAddChargeStr = "-"
@@ -1322,7 +1322,7 @@ Public Class TubingSystem_OS
                     '室内機容量x0.100×ReCharge+0.300
                     Dim idusCapacity As Decimal = 0
                     For Each idu As IndoorUnit In Me.IndoorUnits
-                        idusCapacity += idu.GetCapacity(CoolHeatKeys.None)
+                        idusCapacity += idu.GetCapacity(CoolHeatKeys.冷房)
                     Next
                     ' Example: an indoor capacity of 28 gives 0.1 * 28 + 0.3 = 3.1. Math.Round
                     ' with no mode rounds midpoints to even, unlike the away-from-zero

@@ -305,11 +305,11 @@ Public Class UnitListManager_OS
                 If outdoorUnit.Master IsNot Nothing Then
                     ' There is one row per model master, and its per-system count grows with
                     ' each unit of that model.
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.OutdoorUnit, outdoorUnit.Master.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.室外機, outdoorUnit.Master.Key)
                     If _unitList.ContainsKey(key) = False Then
                         ' Outdoor and ice storage rows take their label from text resources.
                         ' Indoor rows take theirs from the master's division text.
-                        _unitList.Add(key, New UnitListItem(_root.TextManager.GetText(TextResourceKeys.OutdoorUnit), outdoorUnit.Master.ModelName, _root))
+                        _unitList.Add(key, New UnitListItem(_root.TextManager.GetText(TextResourceKeys.オブジェクト_室外機), outdoorUnit.Master.ModelName, _root))
                         _unitList(key).LinkObject = outdoorUnit.Master
                     End If
                     _unitList(key).Increment(tubingSystem.Key)
@@ -320,7 +320,7 @@ Public Class UnitListManager_OS
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
             For Each indoorUnit As IndoorUnit In tubingSystem.IndoorUnits
                 If indoorUnit.Master IsNot Nothing Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.IndoorUnit, indoorUnit.Master.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.室内機, indoorUnit.Master.Key)
                     If _unitList.ContainsKey(key) = False Then
                         _unitList.Add(key, New UnitListItem(indoorUnit.Master.Division.Text, indoorUnit.Master.ModelName, _root))
                         _unitList(key).LinkObject = indoorUnit.Master
@@ -334,9 +334,9 @@ Public Class UnitListManager_OS
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
             For Each iceStorageUnit As IceThermalStorageUnit In tubingSystem.IceThermalStorageUnits
                 If iceStorageUnit.Master IsNot Nothing Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.IceThermalStorageUnit, iceStorageUnit.Master.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.氷蓄熱ユニット, iceStorageUnit.Master.Key)
                     If _unitList.ContainsKey(key) = False Then
-                        _unitList.Add(key, New UnitListItem(_root.TextManager.GetText(TextResourceKeys.IceThermalStorageUnit), iceStorageUnit.Master.ModelName, _root))
+                        _unitList.Add(key, New UnitListItem(_root.TextManager.GetText(TextResourceKeys.オブジェクト_蓄熱槽), iceStorageUnit.Master.ModelName, _root))
                         _unitList(key).LinkObject = iceStorageUnit.Master
                     End If
                     _unitList(key).Increment(tubingSystem.Key)
@@ -348,7 +348,7 @@ Public Class UnitListManager_OS
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
             For Each branch As Branch In tubingSystem.Branches
                 If branch.Master IsNot Nothing Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.Branch, branch.Master.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.分岐菅, branch.Master.Key)
                     If _jointList.ContainsKey(key) = False Then
                         _jointList.Add(key, New UnitListItem(branch.Master.DivisionName, branch.Master.ModelName, _root))
                         _jointList(key).LinkObject = branch.Master
@@ -361,7 +361,7 @@ Public Class UnitListManager_OS
                 If tripleBranch.Master IsNot Nothing Then
                     ' Triple branches use the Branch object type. A triple branch master whose
                     ' Key equals a branch master's Key therefore lands on that branch's row.
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.Branch, tripleBranch.Master.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.分岐菅, tripleBranch.Master.Key)
                     If _jointList.ContainsKey(key) = False Then
                         _jointList.Add(key, New UnitListItem(tripleBranch.Master.DivisionName, tripleBranch.Master.ModelName, _root))
                         _jointList(key).LinkObject = tripleBranch.Master
@@ -378,9 +378,9 @@ Public Class UnitListManager_OS
                 ' Every reducer maps to the fixed key 1, so all systems share one reducer row.
                 ' These loops only make sure the row exists and never add to its count.
                 ' addReducer turns True only when this system is the one that creates the row.
-                key = GetKey(PpgGlobalModule.ObjectTypeKeys.Reducer, 1)
+                key = GetKey(PpgGlobalModule.ObjectTypeKeys.レデューサー, 1)
                 If _jointList.ContainsKey(key) = False Then
-                    _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.BlandOffReducer), tubingSystem.Root.TextManager.GetText(TextResourceKeys.Reducer), _root))
+                    _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.オブジェクト_レデューサー), tubingSystem.Root.TextManager.GetText(TextResourceKeys.現地手配), _root))
                     _jointList(key).LinkObject = Nothing
                     addReducer = True
                 End If
@@ -389,9 +389,9 @@ Public Class UnitListManager_OS
             For Each riser As Riser In tubingSystem.Risers
                 If riser.IsInsideRiser Then
                     If riser.HasReducer Then
-                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.Reducer, 1)
+                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.レデューサー, 1)
                         If _jointList.ContainsKey(key) = False Then
-                            _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.BlandOffReducer), tubingSystem.Root.TextManager.GetText(TextResourceKeys.Reducer), _root))
+                            _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.オブジェクト_レデューサー), tubingSystem.Root.TextManager.GetText(TextResourceKeys.現地手配), _root))
                             _jointList(key).LinkObject = Nothing
                             addReducer = True
                         End If
@@ -401,9 +401,9 @@ Public Class UnitListManager_OS
 
             For Each upDown As UpDown In tubingSystem.UpDowns
                 If upDown.HasReducer Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.Reducer, 1)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.レデューサー, 1)
                     If _jointList.ContainsKey(key) = False Then
-                        _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.BlandOffReducer), tubingSystem.Root.TextManager.GetText(TextResourceKeys.Reducer), _root))
+                        _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.オブジェクト_レデューサー), tubingSystem.Root.TextManager.GetText(TextResourceKeys.現地手配), _root))
                         _jointList(key).LinkObject = Nothing
                         addReducer = True
                     End If
@@ -417,9 +417,9 @@ Public Class UnitListManager_OS
             If sizedTS.ContainsKey(tubingSystem.Key) Then
                 If sizedTS(tubingSystem.Key) = True Then
                     If Not addReducer Then
-                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.Reducer, 1)
+                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.レデューサー, 1)
                         If _jointList.ContainsKey(key) = False Then
-                            _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.BlandOffReducer), tubingSystem.Root.TextManager.GetText(TextResourceKeys.Reducer), _root))
+                            _jointList.Add(key, New UnitListItem(tubingSystem.Root.TextManager.GetText(TextResourceKeys.オブジェクト_レデューサー), tubingSystem.Root.TextManager.GetText(TextResourceKeys.現地手配), _root))
                             _jointList(key).LinkObject = Nothing
                             ' Sets an explicit zero for this system on the newly created row.
                             _jointList(key).Count(tubingSystem.Key) = 0
@@ -442,7 +442,7 @@ Public Class UnitListManager_OS
                         If FixedDatas.SolenoidValves.Contains(solenoidValve.Master.ReferKey1) Then
                             fSolenoidValve = FixedDatas.SolenoidValves(solenoidValve.Master.ReferKey1)
 
-                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.SolenoidValve, fSolenoidValve.Key)
+                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.電磁弁, fSolenoidValve.Key)
                             If _jointList.ContainsKey(key) = False Then
                                 _jointList.Add(key, New UnitListItem(fSolenoidValve.DivisionName, fSolenoidValve.ModelName, _root))
                                 _jointList(key).LinkObject = fSolenoidValve
@@ -455,7 +455,7 @@ Public Class UnitListManager_OS
                                 If FixedDatas.GeneralKits.Contains(fSolenoidValve.GeneralKitKey) Then
                                     Dim fKit As FixedGeneralKit = FixedDatas.GeneralKits(fSolenoidValve.GeneralKitKey)
 
-                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.GeneralKit, fKit.Key)
+                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.汎用品番, fKit.Key)
                                     If _jointList.ContainsKey(key) = False Then
                                         _jointList.Add(key, New UnitListItem(fKit.DivisionName, fKit.ModelName, _root))
                                         _jointList(key).LinkObject = fKit
@@ -469,7 +469,7 @@ Public Class UnitListManager_OS
                         If FixedDatas.SolenoidValves.Contains(solenoidValve.Master.ReferKey2) Then
                             fSolenoidValve = FixedDatas.SolenoidValves(solenoidValve.Master.ReferKey2)
 
-                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.SolenoidValve, fSolenoidValve.Key)
+                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.電磁弁, fSolenoidValve.Key)
                             If _jointList.ContainsKey(key) = False Then
                                 _jointList.Add(key, New UnitListItem(fSolenoidValve.DivisionName, fSolenoidValve.ModelName, _root))
                                 _jointList(key).LinkObject = fSolenoidValve
@@ -480,7 +480,7 @@ Public Class UnitListManager_OS
                                 If FixedDatas.GeneralKits.Contains(fSolenoidValve.GeneralKitKey) Then
                                     Dim fKit As FixedGeneralKit = FixedDatas.GeneralKits(fSolenoidValve.GeneralKitKey)
 
-                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.GeneralKit, fKit.Key)
+                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.汎用品番, fKit.Key)
                                     If _jointList.ContainsKey(key) = False Then
                                         _jointList.Add(key, New UnitListItem(fKit.DivisionName, fKit.ModelName, _root))
                                         _jointList(key).LinkObject = fKit
@@ -518,7 +518,7 @@ Public Class UnitListManager_OS
                             End If
 
                             If branchValveMaster1 IsNot Nothing Then
-                                key = GetKey(PpgGlobalModule.ObjectTypeKeys.Branch, branchValveMaster1.Key)
+                                key = GetKey(PpgGlobalModule.ObjectTypeKeys.分岐菅, branchValveMaster1.Key)
                                 If _jointList.ContainsKey(key) = False Then
                                     _jointList.Add(key, New UnitListItem(branchValveMaster1.DivisionName, branchValveMaster1.ModelName, _root))
                                     _jointList(key).LinkObject = branchValveMaster1
@@ -526,7 +526,7 @@ Public Class UnitListManager_OS
                                 _jointList(key).Increment(tubingSystem.Key)
                             End If
                             If branchValveMaster2 IsNot Nothing Then
-                                key = GetKey(PpgGlobalModule.ObjectTypeKeys.Branch, branchValveMaster2.Key)
+                                key = GetKey(PpgGlobalModule.ObjectTypeKeys.分岐菅, branchValveMaster2.Key)
                                 If _jointList.ContainsKey(key) = False Then
                                     _jointList.Add(key, New UnitListItem(branchValveMaster2.DivisionName, branchValveMaster2.ModelName, _root))
                                     _jointList(key).LinkObject = branchValveMaster2
@@ -537,7 +537,7 @@ Public Class UnitListManager_OS
                     Else
                         ' A single-valve master is listed as itself, under its own Key,
                         ' together with its general kit.
-                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.SolenoidValve, solenoidValve.Master.Key)
+                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.電磁弁, solenoidValve.Master.Key)
                         If _jointList.ContainsKey(key) = False Then
                             _jointList.Add(key, New UnitListItem(solenoidValve.Master.DivisionName, solenoidValve.Master.ModelName, _root))
                             _jointList(key).LinkObject = solenoidValve.Master
@@ -548,7 +548,7 @@ Public Class UnitListManager_OS
                             If FixedDatas.GeneralKits.Contains(solenoidValve.Master.GeneralKitKey) Then
                                 Dim fKit As FixedGeneralKit = FixedDatas.GeneralKits(solenoidValve.Master.GeneralKitKey)
 
-                                key = GetKey(PpgGlobalModule.ObjectTypeKeys.GeneralKit, fKit.Key)
+                                key = GetKey(PpgGlobalModule.ObjectTypeKeys.汎用品番, fKit.Key)
                                 If _jointList.ContainsKey(key) = False Then
                                     _jointList.Add(key, New UnitListItem(fKit.DivisionName, fKit.ModelName, _root))
                                     _jointList(key).LinkObject = fKit
@@ -568,7 +568,7 @@ Public Class UnitListManager_OS
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
             For Each tube As Tube In tubingSystem.Tubes
                 If tube.BallValveConnected AndAlso tube.BallValveMaster IsNot Nothing Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.BallValve, tube.BallValveMaster.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.ボールバルブ, tube.BallValveMaster.Key)
                     If _jointList.ContainsKey(key) = False Then
                         _jointList.Add(key, New UnitListItem(tube.BallValveMaster.DivisionName, tube.BallValveMaster.ModelName, _root))
                         _jointList(key).LinkObject = tube.BallValveMaster
@@ -582,7 +582,7 @@ Public Class UnitListManager_OS
                     ' row is first created.
                     If tube.RAPValveMaster.ReferKey1 > 0 Or tube.RAPValveMaster.ReferKey2 > 0 Then
                         If tube.RAPValveMaster.ReferKey1 > 0 Then
-                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.RapValve, tube.RAPValveMaster.ReferKey1)
+                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.ガス管弁キット, tube.RAPValveMaster.ReferKey1)
                             If _jointList.ContainsKey(key) = False Then
                                 Dim fRapValve As FixedRAPValve = FixedDatas.RAPValves(tube.RAPValveMaster.ReferKey1)
                                 _jointList.Add(key, New UnitListItem(fRapValve.DivisionName, fRapValve.ModelName, _root))
@@ -591,7 +591,7 @@ Public Class UnitListManager_OS
                             _jointList(key).Increment(tubingSystem.Key)
                         End If
                         If tube.RAPValveMaster.ReferKey2 > 0 Then
-                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.RapValve, tube.RAPValveMaster.ReferKey2)
+                            key = GetKey(PpgGlobalModule.ObjectTypeKeys.ガス管弁キット, tube.RAPValveMaster.ReferKey2)
                             If _jointList.ContainsKey(key) = False Then
                                 Dim fRapValve As FixedRAPValve = FixedDatas.RAPValves(tube.RAPValveMaster.ReferKey2)
                                 _jointList.Add(key, New UnitListItem(fRapValve.DivisionName, fRapValve.ModelName, _root))
@@ -600,7 +600,7 @@ Public Class UnitListManager_OS
                             _jointList(key).Increment(tubingSystem.Key)
                         End If
                     Else
-                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.RapValve, tube.RAPValveMaster.Key)
+                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.ガス管弁キット, tube.RAPValveMaster.Key)
                         If _jointList.ContainsKey(key) = False Then
                             _jointList.Add(key, New UnitListItem(tube.RAPValveMaster.DivisionName, tube.RAPValveMaster.ModelName, _root))
                             _jointList(key).LinkObject = tube.RAPValveMaster
@@ -625,7 +625,7 @@ Public Class UnitListManager_OS
                                     ismaster2 = indoorUnit.Master.AddBranchKey12
                                 End If
                                 If FixedDatas.Branches.Contains(ismaster1) Then
-                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.Branch, ismaster1)
+                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.分岐菅, ismaster1)
                                     If _jointList.ContainsKey(key) = False Then
                                         _jointList.Add(key, New UnitListItem(FixedDatas.Branches(ismaster1).DivisionName, FixedDatas.Branches(ismaster1).ModelName, _root))
                                         _jointList(key).LinkObject = FixedDatas.Branches(ismaster1)
@@ -633,7 +633,7 @@ Public Class UnitListManager_OS
                                     _jointList(key).Increment(tubingSystem.Key)
                                 End If
                                 If FixedDatas.Branches.Contains(ismaster2) Then
-                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.Branch, ismaster2)
+                                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.分岐菅, ismaster2)
                                     If _jointList.ContainsKey(key) = False Then
                                         _jointList.Add(key, New UnitListItem(FixedDatas.Branches(ismaster2).DivisionName, FixedDatas.Branches(ismaster2).ModelName, _root))
                                         _jointList(key).LinkObject = FixedDatas.Branches(ismaster2)
@@ -646,7 +646,7 @@ Public Class UnitListManager_OS
 
                 End If
                 If tube.EEEValveConnected AndAlso tube.EEEValveMaster IsNot Nothing Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.EeeValve, tube.EEEValveMaster.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.EEEバルブ, tube.EEEValveMaster.Key)
                     If _jointList.ContainsKey(key) = False Then
                         _jointList.Add(key, New UnitListItem(tube.EEEValveMaster.DivisionName, tube.EEEValveMaster.ModelName, _root))
                         _jointList(key).LinkObject = tube.EEEValveMaster
@@ -661,7 +661,7 @@ Public Class UnitListManager_OS
             For Each headerJoint As HeaderJoint In tubingSystem.HeaderJoints
 
                 If headerJoint.Master IsNot Nothing Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.HeaderJoint, headerJoint.Master.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.ヘッダー, headerJoint.Master.Key)
                     If _jointList.ContainsKey(key) = False Then
                         _jointList.Add(key, New UnitListItem(headerJoint.Master.DivisionName, headerJoint.Master.ModelName, _root))
                         _jointList(key).LinkObject = headerJoint.Master
@@ -681,7 +681,7 @@ Public Class UnitListManager_OS
             '++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++++
             For Each solenoidValve As CompoundSolenoidValve In tubingSystem.CompoundSolenoidValves
                 If solenoidValve.Master IsNot Nothing Then
-                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.CompoundSolenoidValve, solenoidValve.Master.Key)
+                    key = GetKey(PpgGlobalModule.ObjectTypeKeys.集合電磁弁, solenoidValve.Master.Key)
                     If _jointList.ContainsKey(key) = False Then
                         _jointList.Add(key, New UnitListItem(solenoidValve.Master.DivisionName, solenoidValve.Master.ModelName, _root))
                         _jointList(key).LinkObject = solenoidValve.Master
@@ -721,9 +721,9 @@ Public Class UnitListManager_OS
                     If basicController.TubingSystem Is tubingSystem Then
                         ' The fixed key 19 puts every basic controller into one row with an
                         ' empty model name, counted per system.
-                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.SystemController, 19)
+                        key = GetKey(PpgGlobalModule.ObjectTypeKeys.システムコントローラ, 19)
                         If _controllerList.ContainsKey(key) = False Then
-                            _controllerList.Add(key, New UnitListItem(_root.TextManager.GetText(TextResourceKeys.BasicController), "", _root))
+                            _controllerList.Add(key, New UnitListItem(_root.TextManager.GetText(TextResourceKeys.オブジェクト_システムコントローラ), "", _root))
                         End If
                         _controllerList(key).Increment(tubingSystem.Key)
                     End If

@@ -649,7 +649,7 @@ Partial Public Class BackgroundImportDialogEx
     Private Sub StartBackgroundAdjust(ByVal adjustValue As BackgroundAdjustValue, ByVal undoBuffer As SdoUndoBuffer)
 
         ' グリッドのスタイル（編集可否）
-        Dim range As CellRange = _backgroundAdjustGrid.GetCellRange(BackImportAdjustGridRowIndex.WidthReal, 2, BackImportAdjustGridRowIndex.WidthReal, 2)
+        Dim range As CellRange = _backgroundAdjustGrid.GetCellRange(BackgroundAdjustSheetRows.実寸値_横, 2, BackgroundAdjustSheetRows.実寸値_横, 2)
         ' Only the real-size cell of each direction being adjusted is editable. The other cell is
         ' shown read-only.
         If _adjustHorizontalRadioButton.Checked OrElse _adjustBothRadioButton.Checked Then
@@ -658,7 +658,7 @@ Partial Public Class BackgroundImportDialogEx
             range.Style = _notEditableCs
         End If
 
-        range = _backgroundAdjustGrid.GetCellRange(BackImportAdjustGridRowIndex.HeightReal, 2, BackImportAdjustGridRowIndex.HeightReal, 2)
+        range = _backgroundAdjustGrid.GetCellRange(BackgroundAdjustSheetRows.実寸値_縦, 2, BackgroundAdjustSheetRows.実寸値_縦, 2)
         If _adjustVerticalRadioButton.Checked OrElse _adjustBothRadioButton.Checked Then
             range.Style = _editableCs
         Else
@@ -708,9 +708,9 @@ Partial Public Class BackgroundImportDialogEx
             If _xMeasureShapeKey <> -1 Then
                 ' Focus goes to the real width row when the X bar exists, and to the real height
                 ' row otherwise.
-                _backgroundAdjustGrid.Select(BackImportAdjustGridRowIndex.WidthReal, _backgroundAdjustGrid.Rows.Fixed)
+                _backgroundAdjustGrid.Select(BackgroundAdjustSheetRows.実寸値_横, _backgroundAdjustGrid.Rows.Fixed)
             Else
-                _backgroundAdjustGrid.Select(BackImportAdjustGridRowIndex.HeightReal, _backgroundAdjustGrid.Rows.Fixed)
+                _backgroundAdjustGrid.Select(BackgroundAdjustSheetRows.実寸値_縦, _backgroundAdjustGrid.Rows.Fixed)
             End If
         Else
             MessageBox.Show(_root.TextManager.GetText(TextResourceKeys.画面_背景図のインポート, 30), _
@@ -794,12 +794,12 @@ Partial Public Class BackgroundImportDialogEx
             ' Measures show four decimals, real sizes show whole numbers with separators (12345.6
             ' shows as "12,346"), and scales are rounded away from zero to five decimals. A
             ' negative measure, an empty real size or a scale of 0 or less shows an empty cell.
-            .Item(BackImportAdjustGridRowIndex.WidthMeasure, 2) = If(adjustValue.WidthMeasure >= 0, SdoPoint.GetRoundPointValue(adjustValue.WidthMeasure).ToString("#,##0.0000"), "")
-            .Item(BackImportAdjustGridRowIndex.HeightMeasure, 2) = If(adjustValue.HeightMeasure >= 0, SdoPoint.GetRoundPointValue(adjustValue.HeightMeasure).ToString("#,##0.0000"), "")
-            .Item(BackImportAdjustGridRowIndex.WidthReal, 2) = If(adjustValue.WidthReal IsNot Nothing AndAlso adjustValue.WidthReal <> "", Belnedex.Utilities.ConvertValue.ToDecimal(adjustValue.WidthReal).ToString("#,##0"), "")
-            .Item(BackImportAdjustGridRowIndex.HeightReal, 2) = If(adjustValue.HeightReal IsNot Nothing AndAlso adjustValue.HeightReal <> "", Belnedex.Utilities.ConvertValue.ToDecimal(adjustValue.HeightReal).ToString("#,##0"), "")
-            .Item(BackImportAdjustGridRowIndex.WidthScale, 2) = If(adjustValue.WidthScale > 0, Math.Round(adjustValue.WidthScale, 5, MidpointRounding.AwayFromZero).ToString("#,##0.00000"), "")
-            .Item(BackImportAdjustGridRowIndex.HeightScale, 2) = If(adjustValue.HeightScale > 0, Math.Round(adjustValue.HeightScale, 5, MidpointRounding.AwayFromZero).ToString("#,##0.00000"), "")
+            .Item(BackgroundAdjustSheetRows.計測値_横, 2) = If(adjustValue.WidthMeasure >= 0, SdoPoint.GetRoundPointValue(adjustValue.WidthMeasure).ToString("#,##0.0000"), "")
+            .Item(BackgroundAdjustSheetRows.計測値_縦, 2) = If(adjustValue.HeightMeasure >= 0, SdoPoint.GetRoundPointValue(adjustValue.HeightMeasure).ToString("#,##0.0000"), "")
+            .Item(BackgroundAdjustSheetRows.実寸値_横, 2) = If(adjustValue.WidthReal IsNot Nothing AndAlso adjustValue.WidthReal <> "", Belnedex.Utilities.ConvertValue.ToDecimal(adjustValue.WidthReal).ToString("#,##0"), "")
+            .Item(BackgroundAdjustSheetRows.実寸値_縦, 2) = If(adjustValue.HeightReal IsNot Nothing AndAlso adjustValue.HeightReal <> "", Belnedex.Utilities.ConvertValue.ToDecimal(adjustValue.HeightReal).ToString("#,##0"), "")
+            .Item(BackgroundAdjustSheetRows.拡大率_横, 2) = If(adjustValue.WidthScale > 0, Math.Round(adjustValue.WidthScale, 5, MidpointRounding.AwayFromZero).ToString("#,##0.00000"), "")
+            .Item(BackgroundAdjustSheetRows.拡大率_縦, 2) = If(adjustValue.HeightScale > 0, Math.Round(adjustValue.HeightScale, 5, MidpointRounding.AwayFromZero).ToString("#,##0.00000"), "")
             AddHandler .CellChanged, AddressOf _backgroundAdjustGrid_CellChanged
         End With
     End Sub

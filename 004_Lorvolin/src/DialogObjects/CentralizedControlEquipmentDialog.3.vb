@@ -133,7 +133,7 @@ Partial Public Class CentralizedControlEquipmentDialog
 
         For Each ts As TubingSystem In _document.TubingSystems
             ' Only systems in basic drawing mode that have at least one outdoor unit are offered.
-            If ts.DrawingMode <> DrawingModes.Basic Then
+            If ts.DrawingMode <> DrawingModeKeys.系統図 Then
                 Continue For
             End If
             If ts.OutdoorUnits.Count = 0 Then

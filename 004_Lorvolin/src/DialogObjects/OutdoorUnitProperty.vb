@@ -502,7 +502,7 @@ Friend Class OutdoorUnitProperty
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub InitializeAngleUpDown()
-        If Me._activeSystem.DrawingMode = DocumentObjects.DrawingModeKeys.立体図 Then
+        If Me._activeSystem.DrawingMode = DocumentObjects.DrawingModeKeys.系統図 Then
             Me.angleGroupBox.Visible = False
         Else
             Me.angleGroupBox.Visible = True
@@ -514,7 +514,7 @@ Friend Class OutdoorUnitProperty
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub InitializeElevention()
-        If Me._activeSystem.DrawingMode = DocumentObjects.DrawingModeKeys.立体図 Then
+        If Me._activeSystem.DrawingMode = DocumentObjects.DrawingModeKeys.系統図 Then
             Me.elevationGroupBox.Visible = False
         Else
             Me.elevationGroupBox.Visible = True

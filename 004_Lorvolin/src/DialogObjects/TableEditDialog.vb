@@ -149,7 +149,7 @@ Partial Class tableEditDialog
         ' drawing-mode systems are copied, and each copy keeps its key so Reflection can pair it
         ' with the original.
         For Each ts As DocumentObjects.TubingSystem In root.ActiveDocument.TubingSystems
-            If ts.DrawingMode = DrawingModeKeys.DrawingModeKey Then
+            If ts.DrawingMode = DrawingModeKeys.系統図 Then
                 Dim nts As DocumentObjects.TubingSystem = _tubingSystems.Add(ts.Key, ts.Text)
                 nts.SdoPage = ts.SdoPage
                 nts.Import(ts, False, False, False, False)
@@ -977,7 +977,7 @@ Partial Class tableEditDialog
     Private Sub Reflection()
 
         For Each ts As DocumentObjects.TubingSystem In _root.ActiveDocument.TubingSystems
-            If ts.DrawingMode = DrawingModeKeys.DrawingModeKey Then
+            If ts.DrawingMode = DrawingModeKeys.系統図 Then
                 ts.Import(_tubingSystems.Item(ts.Key), True, False, True, False)
                 ts.Connection.RefreshConnections()
             End If

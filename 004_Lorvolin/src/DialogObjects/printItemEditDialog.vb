@@ -18,6 +18,30 @@ Partial Friend Class printItemEditDialog
         PrintItem
     End Enum
 
+	''' <summary>
+	''' Entry of the zoom list: a zoom in percent shown as "150%", or, with a value of 0, the
+	''' fit-all entry shown with its own text.
+	''' </summary>
+	Private Class ZoomItem
+		Public ReadOnly ZoomValue As Double
+		Private ReadOnly _text As String
+
+		Public Sub New(ByVal zoomValue As Double, ByVal text As String)
+			Me.ZoomValue = zoomValue
+			_text = text
+		End Sub
+
+		Public ReadOnly Property ZoomAll As Boolean
+			Get
+				Return ZoomValue = 0.0
+			End Get
+		End Property
+
+		Public Overrides Function ToString() As String
+			Return If(ZoomAll, _text, ZoomValue.ToString("0") & "%")
+		End Function
+	End Class
+
 	' Member Variable
 	Protected _root As Root = Nothing				'ファームウェアのルートオブジェクト
 	Protected _document As Document = Nothing		'ドキュメントオブジェクト

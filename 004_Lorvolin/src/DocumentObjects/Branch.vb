@@ -222,7 +222,7 @@ Namespace DocumentObjects
             If parent("Shape") IsNot Nothing Then
 
                 ' リニューアル対象はそのまま読み込み
-                If Me._ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.Renewal Then
+                If Me._ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
 
                     Me._shape = CType(Me._ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
                     Me._shape.Tag = Me

@@ -32,7 +32,7 @@ Namespace DocumentObjects
                 If _shape Is Nothing Then
                     ' In 回路図 mode the shape goes on the tubing system page, otherwise on a floor
                     ' page.
-                    If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.回路図 Then
+                    If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
                         _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.AddText(item.Shape.Pin.X, item.Shape.Pin.Y, "", -1)
                     Else
                         ' Floor is still this item's own floor here, because _floor is copied from
@@ -156,7 +156,7 @@ Namespace DocumentObjects
 
             If (Not IsNothing(parent("Shape"))) Then
 
-                If (Me._ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.回路図) Then
+                If (Me._ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図) Then
 
                     _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing)
                     CType(_shape, Belnedex.DrawingObjects.SdoShape).Tag = Me

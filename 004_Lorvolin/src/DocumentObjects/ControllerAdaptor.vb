@@ -100,7 +100,7 @@ Namespace DocumentObjects
 
 			If parent.Item("Shape") IsNot Nothing Then
 				'形状
-				If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.Visual Then
+				If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
 					_shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), DirectCast(Nothing, SdoReadXmlIOArgs)), SdoImageShape)
 					Dim img As System.Drawing.Image
 					If _master IsNot Nothing Then

@@ -592,7 +592,7 @@ Partial Public Class IndoorUnit
 			' In single-line drawing mode the shape goes on the system page, with the
 			' "exclamation" image when there is no master. Otherwise it goes on the floor page
 			' with a DXF image. That path needs both a floor and a master.
-			If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.単線図 Then
+			If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
 				_shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
 				If _master IsNot Nothing Then
 					_shape.Image = _ownerCollection.Root.ImageManager.GetImage(_master.ImageKey)

@@ -315,7 +315,7 @@ Namespace DocumentObjects
             ' tubing-system page. Other modes use the floor page only when a floor is set; with
             ' neither, the stored shape is not loaded.
             If parent("Shape") IsNot Nothing Then
-                If _ownerCollection.TubingSystem.DrawingMode = TubingSystem.DrawingModeKeys.PPG Then
+                If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
                     '計算書作成用はこちら
                     _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
                     ' The tag is set before the image is replaced and the shape is resized.

@@ -691,7 +691,7 @@ Namespace DocumentObjects
                     If Me.IsCompulsionSizeUp = False Then
                         ' Layout drawings use widths 150 and 100, other modes 5 and 3, with the
                         ' thicker line marking a size-up.
-                        If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.Layout Then
+                        If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
                             _shape.LineWidth = If(_sizeUpIndex > 0, 150, 100)
                         Else
                             _shape.LineWidth = If(_sizeUpIndex > 0, 5, 3)
@@ -699,7 +699,7 @@ Namespace DocumentObjects
                     Else
                         ' A forced size-up is drawn at normal width whatever the index, so only
                         ' automatic size-ups appear thick.
-                        If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.Layout Then
+                        If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
                             _shape.LineWidth = 100
                         Else
                             _shape.LineWidth = 3
@@ -1153,7 +1153,7 @@ Namespace DocumentObjects
             If Not parent.Item("Shape") Is Nothing Then
                 ' Outside layout mode the shape goes on the tubing system page with no floor; in
                 ' layout mode it is placed on the floor saved under FloorKey.
-                If Me._ownerCollection.TubingSystem.DrawingMode <> DrawingModeKeys.Layout Then
+                If Me._ownerCollection.TubingSystem.DrawingMode <> DrawingModeKeys.平面図 Then
                     _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing)
                     _floor = Nothing    'まだフロアに配置していないのでNothingのまま
                 Else
@@ -1315,7 +1315,7 @@ Namespace DocumentObjects
                                     Me._sizeUpIndex = 0
 
                                     Select Case _ownerCollection.TubingSystem.DrawingMode
-                                        Case DrawingModeKeys.Layout
+                                        Case DrawingModeKeys.平面図
                                             _shape.LineWidth = 100
                                         Case Else
                                             _shape.LineWidth = 3
@@ -1327,7 +1327,7 @@ Namespace DocumentObjects
                                 Me._sizeUpIndex = 0
 
                                 Select Case _ownerCollection.TubingSystem.DrawingMode
-                                    Case DrawingModeKeys.Layout
+                                    Case DrawingModeKeys.平面図
                                         _shape.LineWidth = 100
                                     Case Else
                                         _shape.LineWidth = 3

@@ -85,7 +85,7 @@ Namespace DocumentObjects
 
             Dim iiList As New List(Of Lorvolin.DocumentObjects.IndoorUnit)
             For Each oShape As Belnedex.DrawingObjects.SdoShape In _sdoPage.Selection
-                If oShape.ShapeType = ShapeTypes.IndoorUnitControllerHG AndAlso TypeOf oShape.Tag Is IndoorUnit Then
+                If oShape.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf oShape.Tag Is IndoorUnit Then
                     Dim iu As IndoorUnit = CType(oShape.Tag, IndoorUnit)
                     iiList.Add(iu)
                 End If
@@ -124,7 +124,7 @@ Namespace DocumentObjects
 
             Dim iiList As New List(Of Lorvolin.DocumentObjects.IndoorUnit)
             For Each oShape As Belnedex.DrawingObjects.SdoShape In _sdoPage.Selection
-                If oShape.ShapeType = ShapeTypes.IndoorUnitControllerHG AndAlso TypeOf oShape.Tag Is IndoorUnit Then
+                If oShape.ShapeType = SdoShapeTypes.イメージ AndAlso TypeOf oShape.Tag Is IndoorUnit Then
                     Dim iu As IndoorUnit = CType(oShape.Tag, IndoorUnit)
                     iu.ControlWiringGroupKey = 0
                 End If
@@ -195,7 +195,7 @@ Namespace DocumentObjects
                 End If
 
                 Dim sh As Belnedex.DrawingObjects.SdoShape =
-                    _root.MainWindow.SdoWrapper.SearchSdoShapeEx(Me.SdoPage, pt, ReservedLayerKeys.None, ShapeTypes.IndoorUnitControllerHG, Nothing)
+                    _root.MainWindow.SdoWrapper.SearchSdoShapeEx(Me.SdoPage, pt, ReservedLayerKeys.None, SdoShapeTypes.イメージ, Nothing)
                 If Not sh Is Nothing AndAlso Not sh.Tag Is Nothing Then
                     Dim ot As Lorvolin.PpgGlobalModule.ObjectTypeKeys = PpgGlobalModule.GetObjectType(sh.Tag)
                     If (ot >= 17 AndAlso ot <= 22) OrElse _
@@ -228,7 +228,7 @@ Namespace DocumentObjects
                 End If
 
                 Dim sh As Belnedex.DrawingObjects.SdoShape =
-                    _root.MainWindow.SdoWrapper.SearchSdoShapeEx(Me.SdoPage, pt, ReservedLayerKeys.None, ShapeTypes.IndoorUnitControllerHG, Nothing)
+                    _root.MainWindow.SdoWrapper.SearchSdoShapeEx(Me.SdoPage, pt, ReservedLayerKeys.None, SdoShapeTypes.イメージ, Nothing)
                 If Not sh Is Nothing AndAlso Not sh.Tag Is Nothing Then
                     Dim ot As Lorvolin.PpgGlobalModule.ObjectTypeKeys = PpgGlobalModule.GetObjectType(sh.Tag)
                     If ot = PpgGlobalModule.ObjectTypeKeys.室内機 Then

@@ -567,7 +567,7 @@ Namespace DocumentObjects
                 _mainTube = value
                 ' In elevation view only the latest main tube is kept; other modes collect each
                 ' distinct value.
-                If Me.DrawingMode = DrawingModeKeys.立面図 Then
+                If Me.DrawingMode = DrawingModeKeys.系統図 Then
                     _mainTubes.Clear()
                 End If
                 ' A Nothing value is stored too, which makes the list non-empty.

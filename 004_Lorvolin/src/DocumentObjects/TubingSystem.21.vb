@@ -276,7 +276,7 @@ Namespace DocumentObjects
 
             ' Single floor mode uses only the page in _sdoPage. Otherwise each floor's page has
             ' its own buffer.
-            If _drawingMode = DrawingModeKeys.SingleFloor Then
+            If _drawingMode = DrawingModeKeys.系統図 Then
                 _sdoPage.UndoBuffers.Clear()
             Else
                 Dim f As Floor

@@ -340,7 +340,7 @@ Namespace DocumentObjects
             CreateCustomShapes()
 
             'シェイプの追加とロード後に実行
-            If Me.DrawingMode = DrawingModeKeys.単線図 Then
+            If Me.DrawingMode = DrawingModeKeys.系統図 Then
                 _sdoPage.Shapes.RefreshAll()
             Else
                 For Each fl As Floor In FloorList.Values

@@ -47,7 +47,7 @@ Namespace DocumentObjects
         Public Function GetActivePage() As SdoPage
             Dim ret As SdoPage = Nothing
 
-            If DrawingMode = DrawingModeKeys.結線図 Then
+            If DrawingMode = DrawingModeKeys.系統図 Then
                 ret = SdoPage
             ElseIf ActiveFloor IsNot Nothing Then
                 ret = ActiveFloor.Page
@@ -152,7 +152,7 @@ Namespace DocumentObjects
                 ' In wiring diagram mode this returns the stored page. Otherwise it returns the
                 ' active floor's page, or Nothing when no floor is active. The setter always
                 ' writes the stored page, whatever the mode.
-                Return If(DrawingMode = DrawingModeKeys.結線図,
+                Return If(DrawingMode = DrawingModeKeys.系統図,
                           _sdoPage,
                           If(ActiveFloor IsNot Nothing,
                              ActiveFloor.Page,

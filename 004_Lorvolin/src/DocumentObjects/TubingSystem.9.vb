@@ -13,7 +13,7 @@ Imports ModulesCalcSys70.DiameterSizeModule
 Imports Microsoft.VisualBasic.ApplicationServices
 
 Imports PpgGlobalModule
-Imports PPGDSSdoWrapper
+Imports Lorvolin.PPGDSSdoWrapper
 
 Namespace DocumentObjects
 
@@ -352,7 +352,7 @@ Namespace DocumentObjects
             TubeJudgement()
             Drawing.GenerateTubingAccessories()
 
-            If DrawingMode = DrawingModeKeys.Normal Then
+            If DrawingMode = DrawingModeKeys.系統図 Then
                 Drawing.RefreshControlWire()
                 Drawing.RefreshGroupControlWires()
                 Drawing.RefreshControlWiringDecoration()

@@ -125,7 +125,7 @@ Namespace DocumentObjects
                             If Me._tubingSystem.Root.HRBoxSupported AndAlso TypeOf (currTube.InItems(0)) Is HRBox Then
                                 Dim inHrBox As HRBox = CType(currTube.InItems(0), HRBox)
                                 'HRBOX間渡り補正を加算（冷媒流入も）
-                                If inHrBox.Master.SetFlag AndAlso inHrBox(currTube) > SetTypes.転換バルブ閉止 Then
+                                If inHrBox.Master.SetFlag AndAlso inHrBox(currTube) > HRBoxFunctionPointKeys.電磁弁なし Then
                                     returnValue += Me._tubingSystem.HRBoxBetweenLength
                                 End If
                             End If
@@ -344,7 +344,7 @@ Namespace DocumentObjects
                                 ' The offset is added once for each qualifying output tube, before
                                 ' that tube is walked. Outputs that are not tubes never get the
                                 ' offset.
-                                If curHrBox.Master.SetFlag AndAlso TypeOf (out) Is Tube AndAlso curHrBox(CType(out, Tube)) > SetTypes.転換バルブ閉止 Then
+                                If curHrBox.Master.SetFlag AndAlso TypeOf (out) Is Tube AndAlso curHrBox(CType(out, Tube)) > HRBoxFunctionPointKeys.電磁弁なし Then
                                     returnValue += Me._tubingSystem.HRBoxBetweenLength
                                 End If
                                 returnValue += GetBottomConnectedTubeLength(out, validSizeUp, endObj)

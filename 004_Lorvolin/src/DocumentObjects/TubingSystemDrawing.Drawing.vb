@@ -174,12 +174,12 @@ Partial Public Class TubingSystemDrawing_Drawing
         End If
 
         Dim checkShape As SdoShape = Nothing
-        checkShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, リデューサ, Nothing)
+        checkShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(0), ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
         If checkShape IsNot Nothing AndAlso TypeOf checkShape.Tag Is Reducer Then
             Return False
         End If
 
-        checkShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(tb.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, リデューサ, Nothing)
+        checkShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(tb.Floor.Page, tb.Shape.Vertexes.Item(tb.Shape.Vertexes.Count - 1), ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
         If checkShape IsNot Nothing AndAlso TypeOf checkShape.Tag Is Reducer Then
             Return False
         End If
@@ -276,9 +276,9 @@ Partial Public Class TubingSystemDrawing_Drawing
                                     Else
                                         otherShapePoint = verticalTopSdo.Vertexes.Item(0)
                                     End If
-                                    Dim keySdo As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Unit, リデューサ, Nothing)
+                                    Dim keySdo As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                     If keySdo Is Nothing Then
-                                        keySdo = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Controllers, リデューサ, Nothing)
+                                        keySdo = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Controllers, SdoShapeTypes.イメージ, Nothing)
                                     End If
                                     If keySdo IsNot Nothing Then
                                         ' Merge only when the junction lies within 100 drawing
@@ -320,9 +320,9 @@ Partial Public Class TubingSystemDrawing_Drawing
                                     Else
                                         otherShapePoint = verticalBottomSdo.Vertexes.Item(0)
                                     End If
-                                    Dim keySdo As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Unit, リデューサ, Nothing)
+                                    Dim keySdo As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                     If keySdo Is Nothing Then
-                                        keySdo = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Controllers, リデューサ, Nothing)
+                                        keySdo = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Controllers, SdoShapeTypes.イメージ, Nothing)
                                     End If
                                     If keySdo IsNot Nothing Then
                                         If SdoTools.GetPointDistance(connect_point, keySdo.Pin) <= 100 Then
@@ -353,9 +353,9 @@ Partial Public Class TubingSystemDrawing_Drawing
                                     Else
                                         otherShapePoint = verticalTopSdo.Vertexes.Item(0)
                                     End If
-                                    Dim keySdo As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Unit, リデューサ, Nothing)
+                                    Dim keySdo As SdoShape = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Unit, SdoShapeTypes.イメージ, Nothing)
                                     If keySdo Is Nothing Then
-                                        keySdo = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Controllers, リデューサ, Nothing)
+                                        keySdo = _root.MainWindow.SdoWrapper.SearchSdoShapeEx(_tubingSystem.SdoPage, otherShapePoint, ReservedLayerKeys.Controllers, SdoShapeTypes.イメージ, Nothing)
                                     End If
                                     If keySdo IsNot Nothing Then
                                         If SdoTools.GetPointDistance(connect_point, keySdo.Pin) <= 100 Then

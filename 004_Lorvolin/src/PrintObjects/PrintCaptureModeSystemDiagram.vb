@@ -98,7 +98,7 @@ Namespace PrintObjects
       _sdoWrapper.ActivePage = _sdoPage
       '-----------------------------------
       '印刷中は冷媒管レイアウトレイヤを非表示にする
-      _sdoPage.Layers(PpgSdoLayerKeys.冷媒管レイアウトレイヤ).Visible = False
+      _sdoPage.Layers(ReservedLayerKeys.PrintRange).Visible = False
       For Each l As SdoLayer In _sdoPage.Layers
         l.FunctionPointsVisible = False
         l.Visible = True
@@ -295,17 +295,17 @@ Namespace PrintObjects
 
             ' The loop in the constructor makes every layer visible, so this layer is hidden again
             ' before each floor is drawn.
-            _sdoPage.Layers(PpgSdoLayerKeys.冷媒管レイアウトレイヤ).Visible = False
+            _sdoPage.Layers(ReservedLayerKeys.PrintRange).Visible = False
 
             If _root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
-              _sdoPage.Layers(PpgSdoLayerKeys.ブランチ配管レイヤ).Visible = False
-              _sdoPage.Layers(PpgSdoLayerKeys.ブランチ配管追加レイヤ).Visible = False
+              _sdoPage.Layers(ReservedLayerKeys.DrawingCaptureBalanceTube).Visible = False
+              _sdoPage.Layers(ReservedLayerKeys.BranchInfomation).Visible = False
             End If
             If _root.ActiveDocument.Properties.TerminalConnection = TextDisplayModes.Hide Then
-              _sdoPage.Layers(PpgSdoLayerKeys.端子接続配管追加レイヤ).Visible = False
+              _sdoPage.Layers(ReservedLayerKeys.TerminalConnection).Visible = False
             End If
             If _root.ActiveDocument.Properties.PowerInformation = TextDisplayModes.Hide Then
-              _sdoPage.Layers(PpgSdoLayerKeys.電源入力レイヤ).Visible = False
+              _sdoPage.Layers(ReservedLayerKeys.PowerInformation).Visible = False
             End If
 
 

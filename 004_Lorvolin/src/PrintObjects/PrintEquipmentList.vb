@@ -121,21 +121,21 @@ Namespace PrintObjects
         Private Function GetColumnTitle(ByVal column As TableColumns) As String
             Select Case column
                 Case TableColumns.tsText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 26)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 26)
                 Case TableColumns.ModelText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 28)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 28)
                 Case TableColumns.ModelNameText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 29)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 29)
                 Case TableColumns.IndoorNumberText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 39)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 39)
                 Case TableColumns.DrawingNumberText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 40)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 40)
                 Case TableColumns.RoomText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 41)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 41)
                 Case TableColumns.DivisionText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 42)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 42)
                 Case TableColumns.MasterModelNameText
-                    Return _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 43)
+                    Return _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 43)
             End Select
             Return String.Empty
         End Function

@@ -145,7 +145,7 @@ Namespace PrintObjects
             _sdoPage.PaperOriginalSize = New System.Drawing.Size(_sdoPage.PaperOriginalSize.Width + _printMargin, _sdoPage.PaperOriginalSize.Height)
             _sdoPage.Activate()
             _sdoWrapper.ActivePage = _sdoPage
-            _sdoPage.Layers(SpgLayerKeys.ReferenceLayer).Visible = False
+            _sdoPage.Layers(ReservedLayerKeys.Grid).Visible = False
 
             For Each layer As SdoLayer In _sdoPage.Layers
                 layer.FunctionPointsVisible = False
@@ -289,7 +289,7 @@ Namespace PrintObjects
                         End If
                     End If
 
-                    If detail.TubingSystem.DrawingMode = SpgSystemDrawingModes.冷媒配管 Then
+                    If detail.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
                         'the rectangle head
                         Dim rect As Belnedex.DrawingObjects.SdoRectRegion = detail.TubingSystem.BorderRect
                         ' The label prefix is the 1-based position of the system, padded to two
@@ -313,28 +313,28 @@ Namespace PrintObjects
                         drawingText.TextColor = originText.TextColor
                         drawingText.TextFontStyle = originText.TextFontStyle
                         drawingText.FillColor = SpgDrawingConfig.PaperColor
-                        drawingText.LayerKey = SpgLayerKeys.Layer_100
+                        drawingText.LayerKey = ReservedLayerKeys.Information
                         drawingText.Refresh()
                     End If
                 Next detail
 
                 ' The reference layer is hidden again after InitShapes, which rebuilt the page
                 ' shapes.
-                page.Layers(SpgLayerKeys.ReferenceLayer).Visible = False
+                page.Layers(ReservedLayerKeys.Grid).Visible = False
 
                 '電通管・バランス管
                 If _root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
-                    page.Layers(SpgLayerKeys.BalancePipeLayer).Visible = False
+                    page.Layers(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = False
                 End If
 
                 '端子台
                 If _root.ActiveDocument.Properties.TerminalConnection = TextDisplayModes.Hide Then
-                    page.Layers(SpgLayerKeys.TerminalLayer).Visible = False
+                    page.Layers(ReservedLayerKeys.TerminalConnection).Visible = False
                 End If
 
                 '電源情報
                 If _root.ActiveDocument.Properties.PowerInformation = TextDisplayModes.Hide Then
-                    page.Layers(SpgLayerKeys.PowerInfoLayer).Visible = False
+                    page.Layers(ReservedLayerKeys.PowerInformation).Visible = False
                 End If
 
 

@@ -13,9 +13,9 @@ Namespace TextExportObjects
         Public Overrides Function Export() As Boolean
             Try
                 _row = 1
-                SetData(_row, 1, _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 26))
+                SetData(_row, 1, _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 26))
                 For col As Integer = 2 To 6
-                    SetData(_row, col, _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 37 + col))
+                    SetData(_row, col, _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 37 + col))
                 Next
                 For Each ts As TubingSystem In _root.ActiveDocument.TubingSystems
                     For Each iu As IndoorUnit In ts.IndoorUnits

@@ -13,9 +13,9 @@ Namespace TextExportObjects
         Public Overrides Function Export() As Boolean
             Try
                 _row = 1
-                SetData(_row, 1, _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 26))
-                SetData(_row, 2, _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 28))
-                SetData(_row, 3, _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 29))
+                SetData(_row, 1, _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 26))
+                SetData(_row, 2, _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 28))
+                SetData(_row, 3, _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 29))
                 For Each ts As TubingSystem In _root.ActiveDocument.TubingSystems
                     For Each ou As OutdoorUnit In ts.OutdoorUnits
                         _row += 1

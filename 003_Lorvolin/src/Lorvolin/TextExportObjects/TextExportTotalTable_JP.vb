@@ -8,21 +8,21 @@ Friend Class TextExportTotalTable_JP
 
     Protected Overrides Sub ExportTubingList()
         'スペース文字列作成
-        Dim value As String = Me._root.TextManager.GetText(TextResourceKeys.TextExportObjects_Step1_WorkSheetName, 26)
+        Dim value As String = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 26)
         Dim cellDataBuff As String = ""
         '開始行番号設定
         Me._row = 4
         '配管情報出力変数用キーセット
-        Dim key As TextResourceKeys = TextResourceKeys.PowerExportObjects_TotalTable_MultipleTubingSystemFlag1
-        Dim offsetkey As TestResourceOffsetKeys = TestResourceOffsetKeys.None
+        Dim key As TextResourceKeys = TextResourceKeys.印刷_冷媒配管系統図集計表
+        Dim offsetkey As TestResourceOffsetKeys = TestResourceOffsetKeys.Base
         'テーブルヘッダデータ設定
-        Me.SetData(Me._row, TubingListColumnKeys.tubingQty, Me._root.TextManager.GetText(key, offsetkey, 18))
-        Me.SetData(Me._row, TubingListColumnKeys.tubingSize, Me._root.TextManager.GetText(key, offsetkey, 19))
-        Me.SetData(Me._row + 1, TubingListColumnKeys.tubingSize, Me._root.TextManager.GetText(key, offsetkey, 20))
+        Me.SetData(Me._row, TubingListColumnKeys.記号, Me._root.TextManager.GetText(key, offsetkey, 18))
+        Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, Me._root.TextManager.GetText(key, offsetkey, 19))
+        Me.SetData(Me._row + 1, TubingListColumnKeys.配管サイズ, Me._root.TextManager.GetText(key, offsetkey, 20))
         ' The system count is padded to two digits, so 3 systems give "01" and "03".
-        Me.SetData(Me._row, TubingListColumnKeys.tubingLength, Me._root.TextManager.GetFormattedText(CInt(key) + 17, (New String() {"01", Me._root.ActiveDocument.TubingSystems.Count.ToString("00")})))
-        Me.SetData(Me._row + 1, TubingListColumnKeys.tubingLength, Me._root.TextManager.GetText(key, offsetkey, 9))
-        Me.SetData(Me._row + 1, TubingListColumnKeys.addCharge, Me._root.TextManager.GetText(key, offsetkey, 10))
+        Me.SetData(Me._row, TubingListColumnKeys.数量, Me._root.TextManager.GetFormattedText(CInt(key) + 17, (New String() {"01", Me._root.ActiveDocument.TubingSystems.Count.ToString("00")})))
+        Me.SetData(Me._row + 1, TubingListColumnKeys.数量, Me._root.TextManager.GetText(key, offsetkey, 9))
+        Me.SetData(Me._row + 1, TubingListColumnKeys.チャージ量, Me._root.TextManager.GetText(key, offsetkey, 10))
         ' Two header rows occupy rows 4 and 5, so data starts at row 6. With an empty TubeList the
         ' totals follow directly.
         Me._row += 2
@@ -31,7 +31,7 @@ Friend Class TextExportTotalTable_JP
         For Each pue As KeyValuePair(Of Integer, Global.Lorvolin.DocumentObjects.UnitListItem) In Me._ulm.TubeList
             ' CType throws if LinkObject is not a FixedTube.
             Dim tube As Global.Lorvolin.FixedDataObjects.FixedTube = CType(pue.Value.LinkObject, Global.Lorvolin.FixedDataObjects.FixedTube)
-            Me.SetData(Me._row, TubingListColumnKeys.tubingQty, tube.Text)
+            Me.SetData(Me._row, TubingListColumnKeys.記号, tube.Text)
             '配管サイズ設定
             cellDataBuff = (tube.GasPipeSize.ToString("0.00") & value)
             cellDataBuff &= tube.LiquidPipeSize.ToString("0.00")
@@ -39,9 +39,9 @@ Friend Class TextExportTotalTable_JP
                 '暖房管の場合、第3管を追加する。
                 cellDataBuff = (cellDataBuff & value & tube.DischargePipeSize.ToString("0.00"))
             End If
-            Me.SetData(Me._row, TubingListColumnKeys.tubingSize, cellDataBuff)
-            Me.SetData(Me._row, TubingListColumnKeys.tubingLength, pue.Value.LengthTotal.ToString("0.0"))
-            Me.SetData(Me._row, TubingListColumnKeys.addCharge, pue.Value.AddChargeTotalText)
+            Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, cellDataBuff)
+            Me.SetData(Me._row, TubingListColumnKeys.数量, pue.Value.LengthTotal.ToString("0.0"))
+            Me.SetData(Me._row, TubingListColumnKeys.チャージ量, pue.Value.AddChargeTotalText)
             Me._row += 1
         Next
 
@@ -80,22 +80,22 @@ Friend Class TextExportTotalTable_JP
             totalAddCharge += currentACSystemAddCharge.TotalAddCharge
         Next
 
-        Me.SetData(Me._row, TubingListColumnKeys.tubingSize, Me._root.TextManager.GetText(TextResourceKeys.TextExportObjects_Step1_WorkSheetName, 41))
+        Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 41))
         ' "#0.000" always prints three decimals, e.g. 0.5 becomes "0.500".
-        Me.SetData(Me._row, TubingListColumnKeys.addCharge, totalTubeAddCharge.ToString("#0.000"))
+        Me.SetData(Me._row, TubingListColumnKeys.チャージ量, totalTubeAddCharge.ToString("#0.000"))
         Me._row += 1
-        Me.SetData(Me._row, TubingListColumnKeys.tubingSize, Me._root.TextManager.GetText(TextResourceKeys.TextExportObjects_Step1_WorkSheetName, 50))
-        Me.SetData(Me._row, TubingListColumnKeys.addCharge, totalOutdoorAddCharge.ToString("#0.000"))
+        Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 50))
+        Me.SetData(Me._row, TubingListColumnKeys.チャージ量, totalOutdoorAddCharge.ToString("#0.000"))
         Me._row += 1
-        Me.SetData(Me._row, TubingListColumnKeys.tubingSize, Me._root.TextManager.GetText(TextResourceKeys.TextExportObjects_Step1_WorkSheetName, 51))
-        Me.SetData(Me._row, TubingListColumnKeys.addCharge, totalIndoorAddCharge.ToString("#0.000"))
+        Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 51))
+        Me.SetData(Me._row, TubingListColumnKeys.チャージ量, totalIndoorAddCharge.ToString("#0.000"))
         Me._row += 1
-        Me.SetData(Me._row, TubingListColumnKeys.tubingSize, Me._root.TextManager.GetText(TextResourceKeys.TextExportObjects_Step1_WorkSheetName, 52))
-        Me.SetData(Me._row, TubingListColumnKeys.addCharge, totalStorageAddCharge.ToString("#0.000"))
+        Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 52))
+        Me.SetData(Me._row, TubingListColumnKeys.チャージ量, totalStorageAddCharge.ToString("#0.000"))
         Me._row += 1
-        Me.SetData(Me._row, TubingListColumnKeys.tubingSize, Me._root.TextManager.GetText(TextResourceKeys.TextExportObjects_Step1_WorkSheetName, 44))
-        Me.SetData(Me._row, TubingListColumnKeys.addCharge, totalAddCharge.ToString("#0.000"))
-        Me.SetData(Me._row + 1, TubingListColumnKeys.tubingSize, "（工場出荷時封入量は含まず）")
+        Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 44))
+        Me.SetData(Me._row, TubingListColumnKeys.チャージ量, totalAddCharge.ToString("#0.000"))
+        Me.SetData(Me._row + 1, TubingListColumnKeys.配管サイズ, "（工場出荷時封入量は含まず）")
 
         ' Moves past the total row and the note row, leaving one blank row.
         Me._row += 3
