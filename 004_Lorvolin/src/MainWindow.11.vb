@@ -200,7 +200,7 @@ Partial Public Class MainWindow
         Cursor = Cursors.WaitCursor
 
         ' One handler serves both help items. The sender decides which address key is read.
-        Dim myTxtResKey As TextResourceKeys = If(sender Is helpOpinionHomePageMenuItem, TextResourceKeys.URL_OpinionPage, TextResourceKeys.URL_Download)
+        Dim myTxtResKey As TextResourceKeys = If(sender Is helpOpinionHomePageMenuItem, TextResourceKeys.URL, TextResourceKeys.URL2)
 
         Dim siteUrl As String = _root.TextManager.GetText(myTxtResKey)
 

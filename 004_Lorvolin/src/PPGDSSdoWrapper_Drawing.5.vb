@@ -211,7 +211,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     Exit Sub
                                 End If
                                 '配管サイズコメント作成状態によって配管サイズコメント再作成フラグ設定
-                            Case DocumentObjects.CommentStatusKeys.SmallerTubeRemarks1 To DocumentObjects.CommentStatusKeys.LimitNonExist_2
+                            Case DocumentObjects.CommentStatusKeys.Tube_RenewalGaz To DocumentObjects.CommentStatusKeys.Tube_RenewalDischarge
                                 If _shape.LayerKey = 102 AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube Then
                                     CType(_comment.OwnerObject, DocumentObjects.Tube).SizeTextResetFlg = True
                                 End If

@@ -1215,7 +1215,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         If (e.ActionType = ShapeEventActionTypes.Group AndAlso TypeOf child_shape.Tag Is Comment) Then
                             Dim tempComment As Comment = CType(child_shape.Tag, Comment)
 
-                            If tempComment.Status = CommentStatusKeys.IndicateConnection Then
+                            If tempComment.Status = CommentStatusKeys.Tube_LengthText Then
                                 '接続表示だったら
                                 If TypeOf tempComment.OwnerObject Is Tube Then
                                     '線にくっ付いている接続表示なので、コメントとして追加しない

@@ -58,7 +58,7 @@ Public Class PPGDSSdoWrapper_OS
 
                 '基準点
                 sdotext.Pin = pt
-                sdotext.PinType = SdoShapePinTypes.LeftBottom
+                sdotext.PinType = Belnedex.DrawingObjects.SdoShapePinTypes.LeftBottom
                 sdotext.Refresh()
             End If
 

@@ -92,40 +92,40 @@ Public Class PrintEquipmentList_OS
 			Select Case eachColumn
 				Case TableColumns.tsText
 					'ss対系統
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 26)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 26)
 				Case TableColumns.ModelText
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 28)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 28)
 				Case TableColumns.ModelNameText
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 29)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 29)
 				Case TableColumns.S1SW
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 47)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 47)
 				Case TableColumns.S3SW
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 36)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 36)
 				Case TableColumns.S2SW
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 32)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 32)
 				Case TableColumns.S5SW
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 33)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 33)
 				Case TableColumns.S4SW
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 34)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 34)
 				Case TableColumns.S6SW
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 35)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 35)
 				Case TableColumns.S10SW
 					' S10SW has no title of its own; the group title over S1SW covers it.
 					columnTitle = String.Empty
 				Case TableColumns.IndoorNumberText
 					'接続番号
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 39)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 39)
 				Case TableColumns.DrawingNumberText
 					'図面記号
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 40)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 40)
 				Case TableColumns.RoomText
 					'室名称
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 41)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 41)
 				Case TableColumns.DivisionText
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 42)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 42)
 				Case TableColumns.MasterModelNameText
 					'機種名
-					columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 43)
+					columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 43)
 			End Select
 
 			_textSize = g.MeasureString(columnTitle, _normalFont)
@@ -140,19 +140,19 @@ Public Class PrintEquipmentList_OS
 				If eachColumn = TableColumns.ModelText Or eachColumn = TableColumns.S1SW Or eachColumn = TableColumns.IndoorNumberText Then
 					g.DrawLine(_linePen, _currentX, _currentY, _currentX, _currentY + _normalFontHeight + _normalFontTopSpace)
 					If eachColumn = TableColumns.ModelText Then
-						columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 27)
+						columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 27)
 						_textSize = g.MeasureString(columnTitle, _normalFont)
 						g.DrawString(columnTitle, _normalFont, Brushes.Black, columns(eachColumn).Left + (columns(eachColumn).Width + columns(TableColumns.ModelNameText).Width) / 2.0! - _textSize.Width / 2.0!, _currentY + _normalFontTopSpace)
 						' The line dividing the two header rows starts at the first group and
 						' runs to the right edge, so the system-name column stays undivided.
 						g.DrawLine(_linePen, _currentX, _currentY + _normalFontHeight + _normalFontTopSpace, _drawArea.Right - _rectangleOffset, _currentY + _normalFontHeight + _normalFontTopSpace)
 					ElseIf eachColumn = TableColumns.S1SW Then
-						columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 30)
+						columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 30)
 						_textSize = g.MeasureString(columnTitle, _normalFont)
 						' Centred over the span from S1SW's left edge to S10SW's right edge.
 						g.DrawString(columnTitle, _normalFont, Brushes.Black, columns(eachColumn).Left + (columns(TableColumns.S10SW).Right - columns(eachColumn).Left) / 2.0! - _textSize.Width / 2.0!, _currentY + _normalFontTopSpace)
 					ElseIf eachColumn = TableColumns.IndoorNumberText Then
-						columnTitle = _root.TextManager.GetText(TextResourceKeys.Units, TestResourceOffsetKeys.None, 38)
+						columnTitle = _root.TextManager.GetText(TextResourceKeys.印刷_機器一覧表, TestResourceOffsetKeys.Base, 38)
 						_textSize = g.MeasureString(columnTitle, _normalFont)
 						' Centred over the span from IndoorNumberText's left edge to
 						' MasterModelNameText's right edge.

@@ -109,9 +109,9 @@ Public Class PrintSystemDiagram_OS
         ' The widths 10% + 26% + 4 × 16% fill the info area exactly. The four Block columns must
         ' stay equal, because headers and dividers use Block01's width for all of them.
         colInfo = New ColumnInfo(_infoArea.Left, _infoArea.Width * 0.1)
-        columns.Add(TubingSizeColumnsHeader.配管サイズ, colInfo)
-        colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.26)
         columns.Add(TubingSizeColumnsHeader.記号, colInfo)
+        colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.26)
+        columns.Add(TubingSizeColumnsHeader.配管サイズ, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
         columns.Add(TubingSizeColumnsHeader._1, colInfo)
         colInfo = New ColumnInfo(colInfo.Left + colInfo.Width, _infoArea.Width * 0.16)
@@ -183,15 +183,15 @@ Public Class PrintSystemDiagram_OS
             If Not getBlockSize Then
                 text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 19)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight / 2 + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight / 2 + _normalFontMarginTop)
 
                 text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 13)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontMarginTop)
 
                 text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 14)
                 _textSize = g.MeasureString(text, _normalFont)
-                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
+                g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentTableTopLine + _normalFontHeight + _normalFontMarginTop)
 
                 text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 15)
                 _textSize = g.MeasureString(text, _normalFont)
@@ -249,11 +249,11 @@ Public Class PrintSystemDiagram_OS
                     If Not getBlockSize Then
                         text = "BT"
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         text = sizeData
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         For bodyNoIndex As Integer = 0 To 3
                             If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -332,7 +332,7 @@ Public Class PrintSystemDiagram_OS
 
                             text = fixedTube.Text
                             _textSize = g.MeasureString(text, _normalFont)
-                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                             If isBTSingleRecord Then
                                 If sizeIndex = 0 Then
@@ -346,7 +346,7 @@ Public Class PrintSystemDiagram_OS
                                 text = fixedTube.GetTubingSizeMergedText(" x ", False, False)
                             End If
                             _textSize = g.MeasureString(text, _normalFont)
-                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                            g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                             For bodyNoIndex As Integer = 0 To 3
                                 If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -476,11 +476,11 @@ Public Class PrintSystemDiagram_OS
                     If Not getBlockSize Then
                         text = "BT"
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         text = sizeData
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         For bodyNoIndex As Integer = 0 To 3
                             If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -527,11 +527,11 @@ Public Class PrintSystemDiagram_OS
 
                         text = fixedTube.Text
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         text = fixedTube.GetTubingSizeMergedText(" x ", False, False)
                         _textSize = g.MeasureString(text, _normalFont)
-                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
+                        g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
 
                         For bodyNoIndex As Integer = 0 To 3
                             If systemNoStart > _usedTubingSystems.Count - 1 Then
@@ -661,9 +661,9 @@ Public Class PrintSystemDiagram_OS
                 ' Despite its name, columnWidth is an x position 57% of the way across the Tubing
                 ' and Title columns. The footer's right-hand row labels and short row lines start
                 ' there.
-                Dim columnWidth As Single = columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width) * 0.57
+                Dim columnWidth As Single = columns(TubingSizeColumnsHeader.記号).Left + (columns(TubingSizeColumnsHeader.記号).Width + columns(TubingSizeColumnsHeader.配管サイズ).Width) * 0.57
 
-                g.DrawLine(_linePen, columns(TubingSizeColumnsHeader.記号).Left, _currentTableTopLine, columns(TubingSizeColumnsHeader.記号).Left, _currentY)
+                g.DrawLine(_linePen, columns(TubingSizeColumnsHeader.配管サイズ).Left, _currentTableTopLine, columns(TubingSizeColumnsHeader.配管サイズ).Left, _currentY)
                 For bodyNoIndex As Integer = 0 To 3
                     ' The first block column's left line starts at the table top. The others start
                     ' one row down, under the heading that spans all four block columns.
@@ -707,20 +707,20 @@ Public Class PrintSystemDiagram_OS
 
                     text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 44)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 3 + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Left + (columns(TubingSizeColumnsHeader.記号).Width + columns(TubingSizeColumnsHeader.配管サイズ).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 3 + _normalFontMarginTop)
 
                 Else
                     text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 41)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Left + (columns(TubingSizeColumnsHeader.記号).Width + columns(TubingSizeColumnsHeader.配管サイズ).Width - _textSize.Width) / 2, _currentY + _normalFontMarginTop)
 
                     text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 42)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontHeight + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Left + (columns(TubingSizeColumnsHeader.記号).Width + columns(TubingSizeColumnsHeader.配管サイズ).Width - _textSize.Width) / 2, _currentY + _normalFontHeight + _normalFontMarginTop)
 
                     text = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 44)
                     _textSize = g.MeasureString(text, _normalFont)
-                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.配管サイズ).Left + (columns(TubingSizeColumnsHeader.配管サイズ).Width + columns(TubingSizeColumnsHeader.記号).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 2 + _normalFontMarginTop)
+                    g.DrawString(text, _normalFont, Brushes.Black, columns(TubingSizeColumnsHeader.記号).Left + (columns(TubingSizeColumnsHeader.記号).Width + columns(TubingSizeColumnsHeader.配管サイズ).Width - _textSize.Width) / 2, _currentY + _normalFontHeight * 2 + _normalFontMarginTop)
                 End If
 
                 Dim additionalTotalAmount As Double

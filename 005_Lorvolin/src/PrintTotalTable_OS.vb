@@ -23,6 +23,21 @@ Public Class PrintTotalTable_OS
 
 #End Region
 
+    ''' <summary>
+    ''' Offsets of the column and caption texts under TextResourceKeys.印刷_冷媒配管系統図集計表, the
+    ''' same texts the base table takes for its model, size, length, charge and gas/liquid titles.
+    ''' </summary>
+    Private Enum TotalTableTitleOffsets
+        pipeLength = 9
+        charge = 10
+        unitModel = 18
+        pipeSize = 19
+        gasAndLiquid = 20
+        totalPiping = 21
+        total = 22
+        refrigerant = 23
+    End Enum
+
     ''' <summary>配管一覧を出力する</summary>
     Public Overrides Sub SetTubingList(ByVal e As System.Drawing.Printing.PrintPageEventArgs)
         ' Each refrigerant table is drawn only when its list manager holds tubing systems, so
@@ -151,7 +166,7 @@ Public Class PrintTotalTable_OS
             ' once.
             For Each cpTs As DocumentObjects.TubingSystem In _ulm.TubingSystems.Values
                 For Each cpOu As DocumentObjects.OutdoorUnit In cpTs.OutdoorUnits
-                    If cpOu.MasterDivision.GroupKey = ProductCategorys.Package Then
+                    If cpOu.MasterDivision.GroupKey = OutdoorUnitGroupKeys.Package Then
                         For Each cpTb As DocumentObjects.Tube In cpTs.Tubes
                             If cpTb.Type = TubeTypes.Discharge Then
                                 If Not otList.Contains(cpTb.Master) Then

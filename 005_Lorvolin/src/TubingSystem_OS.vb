@@ -13,6 +13,13 @@ Imports PpgGlobalModule
 Public Class TubingSystem_OS
     Inherits TubingSystem
 
+    ''' <summary>
+    ''' Offsets from an item's text key to its alternative limit marks. The item's title, mark and
+    ''' unit take the key and the next two, so the marks start at 3.
+    ''' </summary>
+    Private Enum LimitMarkTextKeys
+        UpPutHeightDifference = 3
+    End Enum
 
     Public Sub New(ByVal ownerCollection As TubingSystems, ByVal key As Integer, ByVal drawingMode As DrawingModeKeys, Optional ByVal name As String = "")
         MyBase.New(ownerCollection, key, drawingMode, name)

@@ -304,7 +304,7 @@ Namespace DialogObjects
                 For Each aj As Integer In AvailableList
                     ' Keys missing from the master data, or whose category is not a controller
                     ' panel, are skipped.
-                    If FixedDataObjects.FixedDatas.RemoteControllers.Contains(aj) AndAlso FixedDataObjects.FixedDatas.RemoteControllers(aj).CategoryKey = FixedDataObjects.RemoteControllerCategoryKeySet.コントローラパネル Then
+                    If FixedDataObjects.FixedDatas.RemoteControllers.Contains(aj) AndAlso FixedDataObjects.FixedDatas.RemoteControllers(aj).CategoryKey = RemoteControllerKeys.コントローラパネル Then
                         Dim panel As FixedDataObjects.FixedRemoteController = FixedDataObjects.FixedDatas.RemoteControllers(aj)
                         _panelList.Add(panel.Key, panel)
                         Dim s As String = panel.ModelNumber + ";" + panel.CategoryName + ";" & panel.Key
@@ -358,7 +358,7 @@ Namespace DialogObjects
                 Dim isAvailable As Boolean = True
 
                 'パネルの場合
-                If remote.CategoryKey = FixedDataObjects.RemoteControllerCategoryKeySet.コントローラパネル Then isAvailable = False
+                If remote.CategoryKey = RemoteControllerKeys.コントローラパネル Then isAvailable = False
 
                 '子機の場合(No.614)
                 If remote.IsWirelessSender = True Then isAvailable = False
@@ -532,7 +532,7 @@ Namespace DialogObjects
                 Dim isAvailable As Boolean = True
 
                 'パネルの場合
-                If remote.CategoryKey = FixedDataObjects.RemoteControllerCategoryKeySet.コントローラパネル Then isAvailable = False
+                If remote.CategoryKey = RemoteControllerKeys.コントローラパネル Then isAvailable = False
 
                 ' 2019/06/10 修正No.647
                 ''In mantis #381

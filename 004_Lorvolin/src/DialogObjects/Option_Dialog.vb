@@ -325,7 +325,7 @@ Partial Friend Class Option_Dialog
             Next
         End With
 
-        _root.AppConfig.SystemDiagramPrintMode = If(Me.systemDiagramRadioButton1.Checked, SystemDiagramPrintModeKeys.系統図, SystemDiagramPrintModeKeys.機器リスト)
+        _root.AppConfig.SystemDiagramPrintMode = If(Me.systemDiagramRadioButton1.Checked, SystemDiagramPrintModeKeys.系統図, SystemDiagramPrintModeKeys.コメント)
 
         ' 選択周波数等の適用
         If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then

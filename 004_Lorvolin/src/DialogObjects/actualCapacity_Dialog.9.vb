@@ -441,7 +441,7 @@ Partial Friend Class actualCapacity_Dialog
 								If i0.MasterDivision.AHUkitFlg = False Then
 									' Only the cooling connection length is shown, because this
 									' cell covers both rows.
-									_item.Data = calc.IndoorUnitCalcResult(i0.Key).ConnectionLength(PpgGlobalModule.CoolHeatKeys.冷房).ToString(PpgGlobalModule.ConvertFormat("0.0"))
+									_item.Data = calc.IndoorUnitCalcResult(i0.Key).EquivLength(PpgGlobalModule.CoolHeatKeys.冷房).ToString(PpgGlobalModule.ConvertFormat("0.0"))
 								Else
 									_item.StyleNew.TextAlign = TextAlignEnum.CenterCenter
 									_item.Data = "-"

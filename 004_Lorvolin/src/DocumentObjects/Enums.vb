@@ -106,6 +106,19 @@ Namespace DocumentObjects
         'ver.1.0.1.21
         PAC_UXE3_電磁弁接続室内機容量超過
         安全しゃ断弁キットエラー
+        ' Checked by size-up, the error list and the schematic conversion; appended so that
+        ' the values above stay as they are.
+        _2分岐管_1分岐管
+        _2分岐管_2分岐管以上
+        _2分岐管_設定器
+        トリプル
+        メイン枝別室内機容量オーバー
+        単線結線未入力
+        単線結線間違い
+        分離設定漏れ
+        限界流速
+        動力配線
+        各機器電源配線
     End Enum
 
 
@@ -271,6 +284,9 @@ Namespace DocumentObjects
         室内最低床面積 = 26
         '吐出管追加判定
         吐出管追加冷媒量 = 27
+        '室内外容量比判定
+        内外容量比_上限 = 28
+        内外容量比_下限 = 29
     End Enum
 
     ''' <summary>

@@ -1277,7 +1277,7 @@ Namespace DocumentObjects
             Me.bkHRBoxMaster.GasPipeSize = master.GasPipeSize
             Me.bkHRBoxMaster.LiquidPipeSize = master.LiquidPipeSize
             Me.bkHRBoxMaster.Order = master.Order
-            Me.bkHRBoxMaster.TubeCode = master.TubeCode
+            Me.bkHRBoxMaster.Text = master.Text
             Me.bkHRBoxMaster.TubeType = master.TubeType
             ' Slots 0 to 7 are copied. The HRBox slot is then overwritten with the main pipe's
             ' key, so sizing up at that slot gives the main pipe's size.

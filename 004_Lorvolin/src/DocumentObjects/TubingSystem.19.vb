@@ -89,8 +89,8 @@ Namespace DocumentObjects
               ' index is lower than the primary's, it rises downward, otherwise upward.
               secondaryRiser.State = IIf(_ownerCollection.Document.Floors.GetFloorIndex(secondaryRiser.Floor) _
                                        < _ownerCollection.Document.Floors.GetFloorIndex(primaryRiser.Floor), _
-                                         RiserStateKeys.下に立ち上がる, _
-                                         RiserStateKeys.上に立ち上がる)
+                                         RiserStateKeys.上階, _
+                                         RiserStateKeys.下階)
               secondaryRiser.Shape = _root.MainWindow.SdoWrapper.CreateSimbolShapes( _
                                        secondaryRiser.Floor.Page, _
                                        ObjectTypeKeys.ライザー, _
@@ -115,9 +115,9 @@ Namespace DocumentObjects
 
               ' The primary gets the opposite direction, so the pair points at each other. This
               ' must follow the secondary's state, which it reads.
-              primaryRiser.State = If(secondaryRiser.State = RiserStateKeys.下に立ち上がる, _
-                                      RiserStateKeys.上に立ち上がる, _
-                                      RiserStateKeys.下に立ち上がる)
+              primaryRiser.State = If(secondaryRiser.State = RiserStateKeys.上階, _
+                                      RiserStateKeys.下階, _
+                                      RiserStateKeys.上階)
 
               '中間階ライザーの生成
               Dim primaryFloorIndex As Integer = GetFloorIndexFromAsignedFloors(primaryRiser.Floor)

@@ -3,6 +3,16 @@ Namespace FixedDataObjects
     Public Class FixedBallValve
         Inherits Lorvolin.BaseCollections.DataFixedKeyObjectItemBase(Of FixedBallValves, Integer, FixedBallValve)
 
+        ''' <summary>
+        ''' Ball valve groups (GroupKey here, BallValveGroupKey of the outdoor unit division): PAC3方VRV
+        ''' picks by capacity, 冷蒸 by pipe sizes, and PAC3方 always takes the field-supply valve.
+        ''' </summary>
+        Public Enum GroupKeys
+            PAC3方VRV = 1
+            冷蒸 = 2
+            PAC3方 = 3
+        End Enum
+
         Public GroupKey As Integer = 0
         Public [Order] As Integer = 0
         Public DivisionName As String = ""

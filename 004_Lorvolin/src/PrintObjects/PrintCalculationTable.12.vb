@@ -99,7 +99,7 @@ Namespace PrintObjects
                                     End If
 
                                 Case DColKeys.冷暖房
-                                    _text = _root.TextManager.GetText(If(_coolheatkey = CoolHeatKeys.冷房, TextResourceKeys.冷房略式, TextResourceKeys.暖房略式))
+                                    _text = _root.TextManager.GetText(If(_coolheatkey = CoolHeatKeys.冷房, TextResourceKeys.冷房, TextResourceKeys.暖房))
                                 Case DColKeys.定格能力
                                     If OU_Calc_flg = True Then
                                         ' Source order for the rated capacity: the unit's own

@@ -303,7 +303,7 @@ Partial Class PrintCalculationTable
                                     Case EColKeys.配管相当長_相当長
                                         If Not iIU.MasterDivision.AHUkitFlg Then
                                             If iCoolHeat = CoolHeatKeys.冷房 Then
-                                                text = calc.IndoorUnitCalcResult(iIU.Key).PipingLength(CoolHeatKeys.冷房).ToString(PpgGlobalModule.ConvertFormat("0.0"))
+                                                text = calc.IndoorUnitCalcResult(iIU.Key).EquivLength(CoolHeatKeys.冷房).ToString(PpgGlobalModule.ConvertFormat("0.0"))
                                             End If
                                         Else
                                             text = "-"

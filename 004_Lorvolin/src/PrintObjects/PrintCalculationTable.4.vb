@@ -139,7 +139,7 @@ Namespace PrintObjects
                                         End If
                                         formatter = PrintDocumentBase.TextAlignKeys.Left
                                     Case AColKeys.冷暖房
-                                        s = _root.TextManager.GetText(If(chk = CoolHeatKeys.冷房, TextResourceKeys.オブジェクト_冷房, TextResourceKeys.オブジェクト_暖房))
+                                        s = _root.TextManager.GetText(If(chk = CoolHeatKeys.冷房, TextResourceKeys.冷房, TextResourceKeys.暖房))
                                     Case AColKeys.定格能力
                                         ' The rated value fills both this column and the 顕熱表示用_潜熱
                                         ' column below; only one of them is shown, depending on SH

@@ -32,7 +32,7 @@ Namespace PrintObjects
             g.DrawString(text, _titleFont, Brushes.Black, _drawArea.Left + _drawArea.Width * 0.5! - _textSize.Width * 0.5!, _drawArea.Top)
 
             '型式、ページ情報 2行目の右
-            text = _root.TextManager.GetFormattedText(TextResourceKeys.印刷_型式, {_root.ActiveDocument.Properties.SubjectName, _pageHeader + _pageNumber.ToString()})
+            text = _root.TextManager.GetFormattedText(TextResourceKeys.用紙右上_案件名とページ番号, {_root.ActiveDocument.Properties.SubjectName, _pageHeader + _pageNumber.ToString()})
             _textSize = g.MeasureString(text, _normalFont)
             ' Right-aligned, and moved up by one normal line so its bottom lines up with the
             ' bottom of the title row.

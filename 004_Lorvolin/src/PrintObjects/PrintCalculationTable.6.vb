@@ -421,7 +421,7 @@ Namespace PrintObjects
                               Case BColKeys.配管相当長_相当長
                                  If indoor.MasterDivision.AHUkitFlg = False Then
                                     If aa = CoolHeatKeys.冷房 Then
-                                       TitleText = cac.IndoorUnitCalcResult(indoor.Key).EquivalentLength(CoolHeatKeys.冷房).ToString(ConvertFormat("0.0"))
+                                       TitleText = cac.IndoorUnitCalcResult(indoor.Key).EquivLength(CoolHeatKeys.冷房).ToString(ConvertFormat("0.0"))
                                     End If
                                  Else
                                     TitleText = "-"

@@ -240,7 +240,7 @@ Namespace PrintObjects
                                                 End If
                                                 ta = TextAlignKeys.Left
                                             Case CColKeys.冷暖房
-                                                strPrint = _root.TextManager.GetText(If(colorow = 0, TextResourceKeys.CoolingAbbreviation, TextResourceKeys.HeatingAbbreviation))
+                                                strPrint = _root.TextManager.GetText(If(colorow = 0, TextResourceKeys.冷房, TextResourceKeys.暖房))
                                             Case CColKeys.定格能力
                                                 strPrint = cs.IndoorUnitCalcResult(myIndoor.Key).RatedCapacity(colorow).ToString(ConvertFormat("0.0"))
                                                 ta = TextAlignKeys.Right
@@ -444,7 +444,7 @@ Namespace PrintObjects
 
                 For colorow = CoolHeatKeys.冷房 To CoolHeatKeys.暖房
 
-                    strPrint = _root.TextManager.GetText(If(colorow = 0, TextResourceKeys.CoolingAbbreviation, TextResourceKeys.HeatingAbbreviation))
+                    strPrint = _root.TextManager.GetText(If(colorow = 0, TextResourceKeys.冷房, TextResourceKeys.暖房))
 
                     _textSize = p.MeasureString(strPrint, _normalFont)
 

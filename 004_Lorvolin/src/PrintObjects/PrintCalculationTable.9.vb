@@ -61,7 +61,7 @@ Namespace PrintObjects
                                     textAlign = TextAlignKeys.Left
                                 End If
                             Case CColKeys.冷暖房
-                                tmpText = _root.TextManager.GetText(If(ch = CoolHeatKeys.冷房, TextResourceKeys.UnitNotes_Cooling, TextResourceKeys.UnitNotes_Heating))
+                                tmpText = _root.TextManager.GetText(If(ch = CoolHeatKeys.冷房, TextResourceKeys.冷房, TextResourceKeys.暖房))
                             Case CColKeys.定格能力
                                 ' With no per-unit result for ou.Key, the total outdoor-unit
                                 ' result is printed instead.

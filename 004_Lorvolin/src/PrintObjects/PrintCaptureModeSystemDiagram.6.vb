@@ -231,7 +231,7 @@ Namespace PrintObjects
                                     ' These three items print two decimals and the rest print one,
                                     ' e.g. 12.34 prints as "12.34" here and "12.3" otherwise.
                                     If (aKey = TubingLengthCheckItemKeys.各室外機から第一分岐最大) OrElse
-                                        (aKey = TubingLengthCheckItemKeys.各室外機から第一分岐最大差) OrElse
+                                        (aKey = TubingLengthCheckItemKeys.室外接続配管最長最短) OrElse
                                         (aKey = TubingLengthCheckItemKeys.最大冷媒量) Then
                                         mainFormat = "0.00"
                                         maxFormat = "0.00"

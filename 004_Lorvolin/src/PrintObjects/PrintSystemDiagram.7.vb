@@ -194,7 +194,7 @@ Namespace PrintObjects
                                     Dim maxFormat As String = ""
                                     ' These three items print two decimals and the rest print one,
                                     ' so 7.24 prints as "7.24" or "7.2".
-                                    If keyItem = TubingLengthCheckItemKeys.総配管長 OrElse keyItem = TubingLengthCheckItemKeys.Hi漏れ_据付面積 OrElse keyItem = TubingLengthCheckItemKeys.最大冷媒量 Then
+                                    If keyItem = TubingLengthCheckItemKeys.総和長 OrElse keyItem = TubingLengthCheckItemKeys.室内最低床面積 OrElse keyItem = TubingLengthCheckItemKeys.最大冷媒量 Then
                                         minFormat = "0.00"
                                         maxFormat = "0.00"
                                     Else
