@@ -379,7 +379,7 @@ Namespace DialogObjects
             ' scaled or recorded for undo until every shape passes. Example: X1=100, Width=200,
             ' WidthScale=1.5 gives x = 100 + 300 = 400.
             For Each backgroundParentShapeKey In backgroundParentShapeKeys
-                Dim backgroundParentShape = Me._sdoRoot.Pages(0).Shapes.Item(backgroundParentShapeKey)
+                Dim backgroundParentShape = Me._sdoActivePage.Shapes.Item(backgroundParentShapeKey)
                 'ちょっとシェイプは変わるがキー指定で扱う
                 Try
                     Dim r = backgroundParentShape.RectRegion

@@ -356,7 +356,7 @@ Namespace DocumentObjects
                                 ' The HR box reports which of its ports this tube leaves from.
                                 ' Ports after No1 add HRBoxBetweenLength once, and only when the
                                 ' box master has SetFlag set.
-                                If hrBox(tube) > HRBoxes.FivePointTypeKeys.No1 Then
+                                If hrBox(tube) > HRBoxFunctionPointKeys.電磁弁なし Then
                                     ret += Convert.ToDouble(_tubingSystem.HRBoxBetweenLength)
                                 End If
                             End If

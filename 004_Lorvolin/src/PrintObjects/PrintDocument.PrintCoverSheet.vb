@@ -111,7 +111,7 @@ Namespace PrintObjects
 			Next
 
 		' The date is printed only when DateClassKey is not 最終更新日.
-		If Not (_document.PrintSetting.DateClassKey = DocumentObjects.PrintDateClassKeys.最終更新日) Then
+		If Not (_document.PrintSetting.DateClassKey = DocumentObjects.DateClassKeys.None) Then
 			Me._currentY = Me._drawArea.Bottom - (titleFontHeight * 10.0F)
 			target = Me._root.TextManager.GetFormattedText(50106, Me._document.PrintSetting.DateValue.Year.ToString, Me._document.PrintSetting.DateValue.Month.ToString, Me._document.PrintSetting.DateValue.Day.ToString)
 			Me._textSize = g.MeasureString(target, Me._normalFont)
