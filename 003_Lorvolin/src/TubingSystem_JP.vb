@@ -558,7 +558,7 @@ Public Class TubingSystem_JP
                             End If
                         Else
                             item.MaxValue = _outdoorUnits.Typical.Master.MinElevation
-                            item.Mark = _root.TextManager.GetText(TextResourceKeys.Gensoku_ConnectiveSacrificing_Climbs, 3)
+                            item.Mark = _root.TextManager.GetText(TextResourceKeys.配管長チェック_室外室内最大高低差, 3)
                         End If
 
                     Case TubingLengthCheckItemKeys.室内間高低差
@@ -930,7 +930,7 @@ Public Class TubingSystem_JP
                                 End If
                             Else
                                 item.MaxValue = _outdoorUnits.Typical.Master.MinElevation
-                                item.Mark = _root.TextManager.GetText(TextResourceKeys.Gensoku_ConnectiveSacrificing_Climbs, 3)
+                                item.Mark = _root.TextManager.GetText(TextResourceKeys.配管長チェック_室外室内最大高低差, 3)
                             End If
 
                         Case TubingLengthCheckItemKeys.限界濃度

@@ -63,7 +63,7 @@ Public Class DeleteCommand : Inherits CommandBase
 						ret = True
 					ElseIf Belnedex.DrawingObjects.SdoShapeTypes.CADページ = _page.Selection.Item(0).ShapeType Then
 						ret = True
-					ElseIf Belnedex.DrawingObjects.SdoShapeTypes.Gizo = _page.Selection.Item(0).ShapeType Then
+					ElseIf Belnedex.DrawingObjects.SdoShapeTypes.イメージ = _page.Selection.Item(0).ShapeType Then
 						ret = True
 					End If
 				End If

@@ -764,7 +764,7 @@ Partial Public Class MainWindow
         If _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
             Select Case _root.ApplicationMode
                 Case Root.ApplicationModeKeys.国内
-                ' Only 海外版 refreshes the information layer and the tube info, and only in Normal
+                ' Only 海外版 refreshes the information layer and the tube info, and only in 系統図
                 ' drawing mode. 国内 does nothing here.
                 Case Root.ApplicationModeKeys.海外版
                     ' 冷媒配管情報の更新

@@ -132,7 +132,7 @@ Partial Public Class MainWindow
                             t.RefreshLength()
                         Else
                             t.IsDirectInput = True
-                            ' Outside ByLength mode, lengths are entered directly with two
+                            ' Outside 系統図 mode, lengths are entered directly with two
                             ' decimals, and IsDirectInput stops RefreshLength from recalculating
                             ' them.
                             t.Length = CDec(Math.Round(Rnd() * CSng(maxLength), 2, System.MidpointRounding.AwayFromZero))

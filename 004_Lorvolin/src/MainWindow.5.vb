@@ -66,7 +66,7 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
-        ' Tubing tools appear only once a division is chosen. In 構成図 mode the child tags are
+        ' Tubing tools appear only once a division is chosen. In 系統図 mode the child tags are
         ' InputModeTypes values. Otherwise free pipe is an input mode while the up/down and riser
         ' items are ShapeTagItems, so tag readers must handle both kinds.
         If _activeSystem.OutdoorUnitDivisionID > 0 Then

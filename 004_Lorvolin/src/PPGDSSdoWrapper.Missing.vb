@@ -146,4 +146,35 @@ Partial Public Class PPGDSSdoWrapper
     End Function
 #End Region
 
+#Region "能力エラー, 室内機の接続点"
+    ''' <summary>The indoor unit whose capacity error was last reported, so it is shown once per visit.</summary>
+    Private _capacityErrorIndoorUnit As IndoorUnit = Nothing
+
+    ''' <summary>
+    ''' When the mouse comes onto an indoor unit with a capacity error, asks the main window to show
+    ''' what the error is (ShowCapacityErrorContextMenu). Moving off the unit rearms it.
+    ''' </summary>
+    Protected Sub SetIsCapacityError(ByVal sender As Object, ByVal e As SdoMouseEventArgs)
+        If _activeSystem Is Nothing OrElse _sdoActivePage Is Nothing Then Exit Sub
+        Dim shape As SdoShape = _sdoActivePage.Shapes.Search(_sdoActivePage.ScreenDevice.GetWorldPoint(e.Location), Nothing)
+        Dim iu As IndoorUnit = If(shape Is Nothing, Nothing, TryCast(shape.Tag, IndoorUnit))
+        If iu Is Nothing OrElse Not iu.IsCapacityError Then
+            _capacityErrorIndoorUnit = Nothing
+        ElseIf iu IsNot _capacityErrorIndoorUnit Then
+            _capacityErrorIndoorUnit = iu
+            OnShowCapacityErrorContextMenu(sender, New MouseEventArgs(MouseButtons.None, 0, e.Location.X, e.Location.Y, 0), iu)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Gives the indoor unit's shape one connect point at its pin, so tubes drawn to the unit snap
+    ''' to the point where the connection search finds it.
+    ''' </summary>
+    Public Sub RefreshIndoorUnitFunctionPoints(ByVal iu As IndoorUnit)
+        If iu Is Nothing OrElse iu.Shape Is Nothing Then Exit Sub
+        iu.Shape.FunctionPoints.Clear()
+        iu.Shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, iu.Shape.Pin.X, iu.Shape.Pin.Y, 0, False, False, "")
+    End Sub
+#End Region
+
 End Class

@@ -57,7 +57,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         ' replaced by that TopMost shape. The tooltip then describes the riser or up/down object
         ' rather than the drawn symbol.
         If Not targetShape Is Nothing Then
-            If targetShape.ShapeType = SdoShapeTypes.イメージ OrElse (targetShape.ShapeType = SdoShapeTypes.Tear AndAlso targetShape.FillDraw) Then
+            If targetShape.ShapeType = SdoShapeTypes.イメージ OrElse (targetShape.ShapeType = SdoShapeTypes.長方形 AndAlso targetShape.FillDraw) Then
                 If Not targetShape.TopMost Is Nothing Then
                     If TypeOf targetShape.TopMost.Tag Is DocumentObjects.Riser OrElse TypeOf targetShape.TopMost.Tag Is DocumentObjects.UpDown Then
                         targetShape = targetShape.TopMost

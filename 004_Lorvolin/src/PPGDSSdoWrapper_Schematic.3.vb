@@ -226,7 +226,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     ' Plain figures are added to the page as they are, without a model object.
                     Case SdoShapeTypes.長方形, _
                             SdoShapeTypes.楕円, _
-                            SdoShapeTypes.Diamond
+                            SdoShapeTypes.長方形
                         '図形を置くモード
                         'そのまま
 

@@ -691,7 +691,7 @@ Public MustInherit Class ShapeLinkObject
                     For i = targetList.Count - 1 To 0 Step -1
                         Dim item = targetList(i)
                         If item.ShapeType = SdoShapeTypes.グループ OrElse _
-                            item.ShapeType = SdoShapeTypes.BackShape Then
+                            item.ShapeType = SdoShapeTypes.長方形 Then
                             targetList.RemoveAt(i)
                         End If
                     Next
@@ -772,7 +772,7 @@ Public MustInherit Class ShapeLinkObject
             ' Returns the first child that is not a back shape. If every child is a back shape,
             ' the group itself is returned.
             For Each checkShape As SdoShape In bodyShape.GetAllChildShapeList
-                If checkShape.ShapeType <> SdoShapeTypes.BackShape Then
+                If checkShape.ShapeType <> SdoShapeTypes.長方形 Then
                     bodyShape = checkShape
                     Exit For
                 End If

@@ -86,6 +86,15 @@ Namespace C1.Win.C1Command
         Inherits TabControl
         Private _dragPage As TabPage
         Public Shadows ReadOnly Property TabPages As New C1DockingTabPageCollection(Me)
+        ''' <summary>The selected page, typed as a docking tab page.</summary>
+        Public Shadows Property SelectedTab As C1DockingTabPage
+            Get
+                Return TryCast(MyBase.SelectedTab, C1DockingTabPage)
+            End Get
+            Set(ByVal value As C1DockingTabPage)
+                MyBase.SelectedTab = value
+            End Set
+        End Property
         Private _moving As Boolean
         Public Property Animate As Boolean
         Public Property AutoHiding As Boolean

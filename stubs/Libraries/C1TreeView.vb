@@ -188,8 +188,8 @@ Namespace C1.Win.TreeView
         Public Sub Expand(Optional ByVal expandChildren As Boolean = False)
             If expandChildren Then TreeNode.ExpandAll() Else TreeNode.Expand()
         End Sub
-        Public Sub Collapse()
-            TreeNode.Collapse()
+        Public Sub Collapse(Optional ByVal collapseChildren As Boolean = True)
+            TreeNode.Collapse(Not collapseChildren)
         End Sub
         Public Function GetValue(ByVal column As Integer) As Object
             Dim v As Object = Nothing

@@ -32,7 +32,7 @@ Namespace CoreBaseClassesTests
             _textManager = New TextManager(Me, textMaster)
             _appConfig = New AppConfig(Folder, ApplicationModeKeys.国内)
             _documents = New Documents(Me)
-            FixedDatas.Root = Me
+            MasterDataTests.ShippedData.Load(Me, "003_Lorvolin")
             _documents.ActiveItem = New Document(_documents, 1, Nothing)
         End Sub
 

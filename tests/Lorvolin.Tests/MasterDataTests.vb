@@ -33,17 +33,7 @@ Namespace MasterDataTests
         <InlineData("005_Lorvolin", "OX-224M", 19.05, 9.52)>
         Public Sub LoadFillsLinkedUnitsTubesAndBranchesAndSizesAnOutdoorUnit(edition As String, model As String, gas As Double, liquid As Double)
             Dim root As Root = If(edition = "003_Lorvolin", CType(New JapaneseRoot(), Root), New OverseasRoot())
-            Dim dataFolder As String = Path.Combine(RepositoryFolder(), edition, "src", "Data")
-            ' LoadDatas reads SystemData.xml next to the running executable (under dotnet test, the
-            ' test host) and shows a message box when it is missing.
-            Dim systemData As String = Path.Combine(Application.StartupPath, "SystemData.xml")
-            Dim copied As Boolean = Not File.Exists(systemData)
-            If copied Then File.Copy(Path.Combine(dataFolder, "SystemData.xml"), systemData)
-            Try
-                FixedDatas.Load(root, Path.Combine(dataFolder, "MasterData", "master.mdb"))
-            Finally
-                If copied Then File.Delete(systemData)
-            End Try
+            ShippedData.Load(root, edition)
 
             Assert.True(FixedDatas.OutdoorUnits.Count > 0)
             Assert.True(FixedDatas.IndoorUnits.Count > 0)
@@ -66,14 +56,31 @@ Namespace MasterDataTests
             Assert.Contains(FixedDatas.TubeSizeTable_MainTube.Values, Function(row) row.TableKey = unit.Division.TubingTableKey)
         End Sub
 
-        Private Shared Function RepositoryFolder() As String
+    End Class
+
+    ''' <summary>Loads an edition's shipped MasterData folder into FixedDatas, as MainWindow_Load does.</summary>
+    Friend Module ShippedData
+        Public Sub Load(ByVal root As Root, ByVal edition As String)
+            Dim dataFolder As String = Path.Combine(RepositoryFolder(), edition, "src", "Data")
+            ' LoadDatas reads SystemData.xml next to the running executable (under dotnet test, the
+            ' test host) and shows a message box when it is missing.
+            Dim systemData As String = Path.Combine(Application.StartupPath, "SystemData.xml")
+            Dim copied As Boolean = Not File.Exists(systemData)
+            If copied Then File.Copy(Path.Combine(dataFolder, "SystemData.xml"), systemData)
+            Try
+                FixedDatas.Load(root, Path.Combine(dataFolder, "MasterData", "master.mdb"))
+            Finally
+                If copied Then File.Delete(systemData)
+            End Try
+        End Sub
+
+        Private Function RepositoryFolder() As String
             Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
             Do Until Directory.Exists(Path.Combine(folder, "004_Lorvolin"))
                 folder = Path.GetDirectoryName(folder.TrimEnd(Path.DirectorySeparatorChar))
             Loop
             Return folder
         End Function
-
-    End Class
+    End Module
 
 End Namespace

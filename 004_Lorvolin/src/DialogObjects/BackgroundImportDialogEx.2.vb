@@ -499,7 +499,7 @@ Partial Public Class BackgroundImportDialogEx
             While Not targetShape Is Nothing
                 ' Shapes on layers whose OwnerData is -1 and KeyIn shapes are not copied. CadPage
                 ' shapes are also not copied to the source page.
-                If targetShape.Layer.OwnerData <> -1 AndAlso targetShape.ShapeType <> SdoShapeTypes.KeyIn Then
+                If targetShape.Layer.OwnerData <> -1 AndAlso targetShape.ShapeType <> SdoShapeTypes.図面間表示位置同期点 Then
 
                     If targetShape.ShapeType = SdoShapeTypes.CADページ Then
                         Dim p As Belnedex.CadDrawing.CadPageShape = CType(targetShape, Belnedex.CadDrawing.CadPageShape)

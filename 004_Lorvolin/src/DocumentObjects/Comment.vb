@@ -30,7 +30,7 @@ Namespace DocumentObjects
             _status = item.Status
             If shapeImport Then
                 If _shape Is Nothing Then
-                    ' In 回路図 mode the shape goes on the tubing system page, otherwise on a floor
+                    ' In 系統図 mode the shape goes on the tubing system page, otherwise on a floor
                     ' page.
                     If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
                         _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.AddText(item.Shape.Pin.X, item.Shape.Pin.Y, "", -1)
@@ -163,7 +163,7 @@ Namespace DocumentObjects
 
                 Else
 
-                    ' Outside 回路図 mode, _floor and its Page must already be set here; otherwise
+                    ' Outside 系統図 mode, _floor and its Page must already be set here; otherwise
                     ' the Shape element is ignored and _shape is left unchanged.
                     If (Not Me._floor Is Nothing AndAlso (Not Me._floor.Page Is Nothing)) Then
                         _shape = Me._floor.Page.Shapes.Add(parent("Shape"), Nothing)

@@ -311,7 +311,7 @@ Namespace DocumentObjects
                 _masterDivision = _master.Division
             End If
 
-            ' Where the shape is added depends on the drawing mode. PPG mode uses the
+            ' Where the shape is added depends on the drawing mode. 系統図 mode uses the
             ' tubing-system page. Other modes use the floor page only when a floor is set; with
             ' neither, the stored shape is not loaded.
             If parent("Shape") IsNot Nothing Then

@@ -143,10 +143,10 @@ Namespace DocumentObjects
             If tmp.Length > 0 Then _direction = CType(CInt(tmp), BranchDirectionKeys)
             If parent.Item("Shape") IsNot Nothing Then
 
-                ' In 平面図 mode the shape goes on the tubing system's page, with an image that
+                ' In 系統図 mode the shape goes on the tubing system's page, with an image that
                 ' follows Direction. Otherwise it goes on the floor's page with the top image,
                 ' whatever the Direction.
-                If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
+                If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
                     _shape = DirectCast(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoImageShape)
 
                     Dim key As String = ""

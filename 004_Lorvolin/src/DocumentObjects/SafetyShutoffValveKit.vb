@@ -77,9 +77,9 @@ Namespace DocumentObjects
             End If
 
             If Not parent.Item("Shape") Is Nothing Then
-                ' In Floor mode the shape goes on the tubing system page, otherwise on the floor
+                ' In 系統図 mode the shape goes on the tubing system page, otherwise on the floor
                 ' page. With neither, no shape is created.
-                If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
+                If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
                     _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoImageShape)
                 ElseIf Not _floor Is Nothing Then
                     _shape = CType(_floor.Page.Shapes.Add(parent.Item("Shape"), Nothing), SdoImageShape)

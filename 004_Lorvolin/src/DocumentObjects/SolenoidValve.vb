@@ -86,9 +86,9 @@ Namespace DocumentObjects
                 If masterKey > 0 AndAlso FixedDataObjects.FixedDatas.SolenoidValves.Contains(masterKey) = True Then _master = FixedDataObjects.FixedDatas.SolenoidValves(masterKey)
             End If
             If parent.Item("Shape") IsNot Nothing Then
-                ' 平面図 mode uses the tubing system's page. Other modes use the floor's page, and
+                ' 系統図 mode uses the tubing system's page. Other modes use the floor's page, and
                 ' only when a floor is set.
-                If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
+                If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図 Then
                     _shape = DirectCast(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoImageShape)
                 Else
                     If _floor IsNot Nothing Then

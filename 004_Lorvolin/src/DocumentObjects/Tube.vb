@@ -689,7 +689,7 @@ Namespace DocumentObjects
                 If Not _shape Is Nothing AndAlso Not _ownerCollection Is Nothing Then
                     '2011/12/13 強制SizeUp入力がされていない場合に太さを変更するように変更
                     If Me.IsCompulsionSizeUp = False Then
-                        ' Layout drawings use widths 150 and 100, other modes 5 and 3, with the
+                        ' 平面図 drawings use widths 150 and 100, other modes 5 and 3, with the
                         ' thicker line marking a size-up.
                         If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
                             _shape.LineWidth = If(_sizeUpIndex > 0, 150, 100)

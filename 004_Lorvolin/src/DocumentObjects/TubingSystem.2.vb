@@ -565,7 +565,7 @@ Namespace DocumentObjects
             End Get
             Set(value As Tube)
                 _mainTube = value
-                ' In elevation view only the latest main tube is kept; other modes collect each
+                ' In 系統図 mode only the latest main tube is kept; other modes collect each
                 ' distinct value.
                 If Me.DrawingMode = DrawingModeKeys.系統図 Then
                     _mainTubes.Clear()

@@ -274,14 +274,14 @@ Namespace DocumentObjects
         ' ************************************************************
         Public Sub ResetUndoBuffer()
 
-            ' Single floor mode uses only the page in _sdoPage. Otherwise each floor's page has
+            ' 系統図 mode uses only the page in _sdoPage. Otherwise each floor's page has
             ' its own buffer.
             If _drawingMode = DrawingModeKeys.系統図 Then
                 _sdoPage.UndoBuffers.Clear()
             Else
                 Dim f As Floor
                 For Each f In _floorList.Values
-                    ' Recording is switched on only in this branch. In single floor mode the
+                    ' Recording is switched on only in this branch. In 系統図 mode the
                     ' Enabled setting is left as it is.
                     f.Page.UndoBuffers.Enabled = True
                     f.Page.UndoBuffers.Clear()

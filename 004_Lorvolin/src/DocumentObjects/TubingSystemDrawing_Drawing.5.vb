@@ -419,34 +419,6 @@ NextNoOutdoor:
                                     If sizeTable Is Nothing Then
                                         sizeTable = Lorvolin.FixedDataObjects.FixedDatas.TubeSizeTable_BranchToBranch
 
-                                        '' 20230420 ADD -START-
-                                        If (_root.Customer = "PTS(P)" OrElse _root.Customer = "BRAVIBEX") AndAlso Not tb.IsMainTube AndAlso Not _tubingSystem.Connection.IsUpConnectedHeader2(tb) Then
-                                            Dim tableKey_ As Integer = 0
-                                            Dim remBu As Tube = Nothing
-                                            ' RemoveBuckle is called only when the tube has no
-                                            ' tagged object.
-                                            If tb.TaggedObject Is Nothing Then
-                                                remBu = Me.RemoveBuckle(tb)
-                                            End If
-                                            ' The key comes from the first connection entry whose
-                                            ' tube is this one or the tube returned by
-                                            ' RemoveBuckle. With no match the key stays 0 and no
-                                            ' fixed size is set.
-                                            For Each conItem In _tubingSystem.Connection
-                                                If conItem.SLD_Tube Is tb OrElse conItem.SLD_Tube Is remBu Then
-                                                    tableKey_ = conItem.TableKey
-                                                    Exit For
-                                                End If
-                                            Next
-                                            ' For the two listed customers, a connection entry
-                                            ' with table key 4 or 5 fixes the size to the 25.4 /
-                                            ' 9.52 pair. The branch-to-branch table stays
-                                            ' selected.
-                                            If tableKey_ = 4 OrElse tableKey_ = 5 Then
-                                                tb.BaseMaster = Lorvolin.FixedDataObjects.FixedDatas.Tubes.Find(25.4, 9.52)
-                                            End If
-                                        End If
-                                        '' 20230420 ADD -END-
                                     End If
 
                                 Case ObjectTypeKeys.室内機

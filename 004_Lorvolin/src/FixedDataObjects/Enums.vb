@@ -53,6 +53,7 @@ Namespace FixedDataObjects
         None = -1
         R410 = 1
         R32 = 2
+        WX = 3
     End Enum
 
     Public Enum OutdoorUnitSpecialActionKeys

@@ -568,7 +568,7 @@ Partial Class PrintCalculationTable
                     ' For these columns the left border starts below the two header lines, so the
                     ' header cell above stays one merged cell with the column to its left.
                     Case EColKeys.定格能力_顕熱表示用_顕熱, EColKeys.空気条件_補正係数, EColKeys.配管相当長_相当長, EColKeys.配管相当長_補正係数, EColKeys.実能力_kW_顕熱表示用_顕熱
-                        g.DrawLine(_linePen, _colsE(iEColKeys).Left, _currentTableTopLine + _normalFontHeight * 2 + _normalFontTopSpace * 1.5, _colsE(iEColKeys).Left, _currentTableUnderLine)
+                        g.DrawLine(_linePen, _colsE(iEColKeys).Left, _currentTableTopLine + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F, _colsE(iEColKeys).Left, _currentTableUnderLine)
                     Case Else
                         g.DrawLine(_linePen, _colsE(iEColKeys).Left, _currentTableTopLine, _colsE(iEColKeys).Left, _currentTableUnderLine)
                 End Select

@@ -458,14 +458,14 @@ Partial Friend Class PrintCalculationTable
             Next
 
             '罫線
-            .DrawLine(_linePen, _colsC(CColKeys.空気条件_温湿度).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5, _colsC(CColKeys.空気条件_補正係数).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5)
-            .DrawLine(_linePen, _colsC(CColKeys.配管相当長_高低差).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5, _colsC(CColKeys.配管相当長_補正係数).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5)
+            .DrawLine(_linePen, _colsC(CColKeys.空気条件_温湿度).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F, _colsC(CColKeys.空気条件_補正係数).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F)
+            .DrawLine(_linePen, _colsC(CColKeys.配管相当長_高低差).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F, _colsC(CColKeys.配管相当長_補正係数).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F)
             '顕熱表示ラインほか
             If _root.ActiveDocument.Properties.SHDisplayMode = True Then
                 ' The split sensible/latent heading groups only get a divider under their shared
                 ' heading in sensible-heat display mode.
-                .DrawLine(_linePen, _colsC(CColKeys.定格能力_顕熱表示用_潜熱).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5, _colsC(CColKeys.定格能力_顕熱表示用_顕熱).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5)
-                .DrawLine(_linePen, _colsC(CColKeys.実能力_kW_顕熱表示用_潜熱).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5, _colsC(CColKeys.実能力_kW_顕熱表示用_顕熱).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5)
+                .DrawLine(_linePen, _colsC(CColKeys.定格能力_顕熱表示用_潜熱).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F, _colsC(CColKeys.定格能力_顕熱表示用_顕熱).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F)
+                .DrawLine(_linePen, _colsC(CColKeys.実能力_kW_顕熱表示用_潜熱).Left, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F, _colsC(CColKeys.実能力_kW_顕熱表示用_顕熱).Right, _currentY + _normalFontHeight * 2 + _normalFontTopSpace * 1.5F)
             End If
 
             ' Moves below the header block by three lines plus three topSpace. For example, with
