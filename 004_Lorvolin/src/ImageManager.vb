@@ -39,7 +39,7 @@ Public Class ImageManager
                 If Path.GetExtension(FileName).ToLower = ".png" Then
                     Try
                         ' Image.FromFile keeps the file open for as long as the image lives.
-                        loadedImage = Image.FromFile(FileName)
+                        loadedImage = Image.FromFile(FileName.Replace("\"c, Path.DirectorySeparatorChar))
                         loadedImage.Tag = Path.GetFileNameWithoutExtension(FileName).ToLower
                         ' Hashtable.Add throws on a duplicate key, such as the same file name
                         ' in two subfolders. The message below reports it and the first image

@@ -35,7 +35,7 @@ Public Class SplashScreen
         End Select
 
         If System.IO.File.Exists(imagePath) Then
-            Me.creditPictureBox.Image = Image.FromFile(imagePath)
+            Me.creditPictureBox.Image = Image.FromFile(imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
         End If
         Me.versionLavel.Text = "Version " + My.Application.Info.Version.Major.ToString + "." + My.Application.Info.Version.Minor.ToString + My.Application.Info.Version.Build.ToString + " Release" + My.Application.Info.Version.Revision.ToString
         '@Reason テスト返却リスト No.694 2016.06.23

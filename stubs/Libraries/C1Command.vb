@@ -24,6 +24,11 @@ Namespace C1.Win.C1Command
 
     Public Class C1CommandDock
         Inherits Panel
+        Implements System.ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Public Property AllowFloat As Boolean
         Public Property AutoDockBottom As Boolean
         Public Property AutoDockLeft As Boolean
@@ -84,6 +89,11 @@ Namespace C1.Win.C1Command
 
     Public Class C1DockingTab
         Inherits TabControl
+        Implements System.ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Private _dragPage As TabPage
         Public Shadows ReadOnly Property TabPages As New C1DockingTabPageCollection(Me)
         ''' <summary>The selected page, typed as a docking tab page.</summary>
@@ -93,6 +103,15 @@ Namespace C1.Win.C1Command
             End Get
             Set(ByVal value As C1DockingTabPage)
                 MyBase.SelectedTab = value
+            End Set
+        End Property
+        ''' <summary>An index past the last page (as a designer may set) selects the last page.</summary>
+        Public Shadows Property SelectedIndex As Integer
+            Get
+                Return MyBase.SelectedIndex
+            End Get
+            Set(ByVal value As Integer)
+                MyBase.SelectedIndex = Math.Min(value, TabCount - 1)
             End Set
         End Property
         Private _moving As Boolean

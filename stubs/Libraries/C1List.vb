@@ -63,6 +63,11 @@ Namespace C1.Win.C1List
 
     Public Class C1Combo
         Inherits ComboBox
+        Implements System.ComponentModel.ISupportInitialize
+        Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit
+        End Sub
         Private ReadOnly _splits As New List(Of Split) From {New Split}
         Public Property AllowColMove As Boolean
         Public Property AllowColSelect As Boolean
