@@ -90,6 +90,8 @@ Public Class printDialog
         ' A3, A4, B4 and B5 are offered. A4 is preselected when present; if several A4 entries
         ' exist, the last one wins.
         For Each paperSise In tempPrintDocument.PrinterSettings.PaperSizes
+            ' Mono reports a CUPS printer's A3 and A4 as Custom sizes: their names give the kind.
+            If paperSise.Kind = PaperKind.Custom AndAlso [Enum].IsDefined(GetType(PaperKind), paperSise.PaperName) Then paperSise.RawKind = CInt([Enum].Parse(GetType(PaperKind), paperSise.PaperName))
             Select Case paperSise.Kind
                 Case PaperKind.A3, PaperKind.A4, PaperKind.B4, PaperKind.B5
                     Me.paperSizeComboBox.Items.Add(paperSise)
