@@ -88,6 +88,18 @@ Namespace PrintObjects
             ' Margins are millimetres, as in PrintSetting; 10 mm each until the dialog sets them.
             _margins = New Margins(10, 10, 10, 10)
             AddHandler _pd.PrintPage, AddressOf Me.PrintPageEventHandler
+            AddHandler _pd.QueryPageSettings, AddressOf Me.QueryPageSettingsEventHandler
+        End Sub
+
+        ''' <summary>
+        ''' Mono draws, previews and prints every page upright whatever Landscape says: there a
+        ''' landscape page is handed on as an upright page of the turned paper.
+        ''' </summary>
+        Private Sub QueryPageSettingsEventHandler(ByVal sender As Object, ByVal e As QueryPageSettingsEventArgs)
+            If Type.GetType("Mono.Runtime") Is Nothing OrElse Not e.PageSettings.Landscape Then Return
+            Dim paper As PaperSize = e.PageSettings.PaperSize
+            e.PageSettings.PaperSize = New PaperSize(paper.PaperName, paper.Height, paper.Width)
+            e.PageSettings.Landscape = False
         End Sub
 
         ''' <summary>Draws one page; e.HasMorePages asks for the next one.</summary>
