@@ -52,7 +52,12 @@ Partial Public Class CentralControlDiagramPreviewDiagram
         Next
         ' The default selection, which rebuilds the diagram, is posted so that it runs from the
         ' message loop after Load returns and the list is filled.
-        CentralControlDiagramPreviewDiagram.PostMessage(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, 0, 0)
+        Try
+            CentralControlDiagramPreviewDiagram.PostMessage(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, 0, 0)
+        Catch ex As TypeLoadException
+            ' Mono has no user32 PostMessage: the message is queued on the form's own loop instead.
+            Me.BeginInvoke(New MethodInvoker(Sub() Me.WndProc(Message.Create(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, IntPtr.Zero, IntPtr.Zero))))
+        End Try
         Me._centralControllerToolStripComboBox.EndUpdate()
     End Sub
 

@@ -360,7 +360,12 @@ Partial Public Class CentralizedControlEquipmentDialog
     Private Sub PostRefreshResult()
         ' The message is posted, not sent, so RefreshResult runs only after the current handler,
         ' such as LoadData, has returned and the tree is fully built and numbered.
-        PostMessage(Me.Handle, WM_REFRESH_RESULT, Nothing, Nothing)
+        Try
+            PostMessage(Me.Handle, WM_REFRESH_RESULT, Nothing, Nothing)
+        Catch ex As TypeLoadException
+            ' Mono has no user32 PostMessage: the message is queued on the form's own loop instead.
+            Me.BeginInvoke(New MethodInvoker(Sub() Me.WndProc(Message.Create(Me.Handle, WM_REFRESH_RESULT, IntPtr.Zero, IntPtr.Zero))))
+        End Try
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As Message)
