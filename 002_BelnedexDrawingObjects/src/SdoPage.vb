@@ -61,7 +61,7 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
 
     <NonSerialized> Private _windowCornerPanel As WindowCornerPanel 'Scrollbar所在的Window Panel
 
-    <NonSerialized> Private _windowScrollbarVisible As Boolean 'windowScrollBar的可视性       
+    <NonSerialized> Private _windowScrollbarVisible As Boolean = True 'windowScrollBar的可视性       
 
     <NonSerialized> Public InitializeMouseEventArgsOnContainerLostFocus As Boolean
 
