@@ -46,3 +46,6 @@ Imports System.Runtime.InteropServices
 <Assembly: AssemblyVersion("1.0.1.36")> 
 <Assembly: AssemblyFileVersion("1.0.1.36")> 
 <Assembly: CLSCompliant(True)>
+
+' The tests reach the program's Friend print and export classes.
+<Assembly: Runtime.CompilerServices.InternalsVisibleTo("Lorvolin.Tests")>
