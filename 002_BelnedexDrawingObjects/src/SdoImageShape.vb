@@ -661,6 +661,16 @@ Public Class SdoImageShape
             End If
         End If
 
+        ' Mono's GDI+ places an image on three points without the world transform (a printed
+        ' page's translation): the points are moved through it here instead.
+        Dim worldTransform As Drawing2D.Matrix = Nothing
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso Not g.Transform.IsIdentity Then
+            worldTransform = g.Transform
+            destPs = CType(destPs.Clone(), Point())
+            worldTransform.TransformPoints(destPs)
+            g.ResetTransform()
+        End If
+
         ' The whole image is the source rectangle, measured in pixels. This requires _image to
         ' be set.
         If imageAttr Is Nothing Then
@@ -670,6 +680,7 @@ Public Class SdoImageShape
             '画像描画
             g.DrawImage(Me._image, destPs, New Rectangle(0, 0, Me._image.Width, Me._image.Height), GraphicsUnit.Pixel, imageAttr)
         End If
+        If worldTransform IsNot Nothing Then g.Transform = worldTransform
 
         '描画状態を戻す
         If imageZoomQuality Is Nothing = False Then
