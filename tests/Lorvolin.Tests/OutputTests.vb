@@ -189,6 +189,42 @@ Namespace OutputTests
 
     End Class
 
+    Public Class PrintedDiagramTests
+
+        ''' <summary>
+        ''' A printed system diagram is drawn on a translated page: a unit picture must land where
+        ''' the translation puts its world point (Mono's GDI+ drew pictures without it).
+        ''' </summary>
+        <Fact>
+        Public Sub APictureIsDrawnThroughThePagesTranslation()
+            Dim page As New SdoPage(New SdoRoot())
+            Dim picture As New Bitmap(10, 10)
+            Using g As Graphics = Graphics.FromImage(picture)
+                g.Clear(Color.Red)
+            End Using
+            Dim shape As SdoImageShape = CType(page.Shapes.Add(SdoShapeTypes.イメージ, -1, -1), SdoImageShape)
+            shape.Image = picture
+            shape.Width = 10
+            shape.Height = 10
+            shape.Pin = New SdoPoint(5, 5)
+            shape.Refresh()
+
+            Using sheet As New Bitmap(200, 200), g As Graphics = Graphics.FromImage(sheet)
+                g.Clear(Color.White)
+                g.PageUnit = GraphicsUnit.Pixel
+                Dim device As New SdoDevice(New SdoDeviceSurface(g, New SizeF(100, 100)), False)
+                device.ViewWorldSize = New SdoSize(100, 100)
+                device.ViewWorldLeftTop = New SdoPoint(0, 100)
+                g.TranslateTransform(50, 50)
+                page.Shapes.Draw(New SdoShapeDrawArgs(device))
+
+                Assert.Equal(Color.Red.ToArgb(), sheet.GetPixel(57, 142).ToArgb())
+                Assert.Equal(Color.White.ToArgb(), sheet.GetPixel(7, 92).ToArgb())
+            End Using
+        End Sub
+
+    End Class
+
     Public Class DxfExportTests
 
         ''' <summary>
