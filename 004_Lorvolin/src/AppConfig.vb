@@ -1096,7 +1096,13 @@ Public Class AppConfig
         ' length must hold the structure size before the call, as the Win32 placement
         ' functions require.
         wndpl.length = CUInt(Marshal.SizeOf(wndpl))
-        GetWindowPlacement(form.Handle, wndpl)
+        Try
+            GetWindowPlacement(form.Handle, wndpl)
+        Catch ex As TypeLoadException
+            ' Mono's user32 has no GetWindowPlacement; RestoreBounds holds the same normal bounds.
+            Dim rb As Rectangle = form.RestoreBounds
+            wndpl.rcNormalPosition = New RECT With {.left = rb.Left, .top = rb.Top, .right = rb.Right, .bottom = rb.Bottom}
+        End Try
 
         ' Entries are grouped under form.Name, so two forms with the same Name read and
         ' overwrite each other's bounds.
