@@ -1,0 +1,133 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Lorvolin
+Imports Lorvolin.DialogObjects
+Imports Lorvolin.FixedDataObjects
+
+Namespace StartupTests
+
+    ''' <summary>
+    ''' Each edition starts through its root's Run, as its Program_*.Main does, on the edition's shipped
+    ''' data and with new settings (a first start), and leaves through File > Exit.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class EditionStartupTests
+
+        <Fact>
+        Public Sub TheJapaneseEditionOpensItsMainWindowOnTheStartPageAndExits()
+            Dim start As New EditionStart("003_Lorvolin")
+            Dim root As Root = start.Run(Function() New Root_JP({""}),
+                New RootRunArgs With {.ObjectCreator = New ObjectCreator_JP(Nothing), .MaxAddChargeCount = 6, .MaxSizeUpIndex = 6, .HRBoxSizeUpIndex = 6})
+
+            Assert.Equal({"ツールボックス", "ファイル", "新規作成", "開く"}, start.Seen)
+            Assert.Empty(start.OtherWindows)
+            Assert.True(start.Loaded)
+            Assert.Null(root.MainWindow)
+            ' FormClosed saved the window and splitter state before the settings were written.
+            Assert.Contains("<SplitterState", File.ReadAllText(Path.Combine(root.LocalApplicationDataFolderPath, "Program.config")))
+        End Sub
+
+        <Fact>
+        Public Sub TheOverseasEditionAsksForTheDefaultRegionOnFirstStartAndKeepsIt()
+            Dim start As New EditionStart("005_Lorvolin")
+            Dim root As Root = start.Run(Function() New Root_OS({""}),
+                New RootRunArgs With {.ObjectCreator = New ObjectCreator_OS(Nothing), .MaxAddChargeCount = 7, .MaxSizeUpIndex = 9, .HRBoxSizeUpIndex = 7})
+
+            Assert.Equal({"Toolbox", "File", "New File", "Open File"}, start.Seen)
+            Assert.Empty(start.OtherWindows)
+            Assert.True(start.Loaded)
+            Assert.True(start.RegionAsked)
+            Using config As New AppConfig(root.LocalApplicationDataFolderPath, Lorvolin.Root.ApplicationModeKeys.海外版)
+                Assert.Equal(DefaultRegionForNewProjectsKeys.Oceania, config.DefaultRegionForNewProjects)
+            End Using
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' Runs an edition's root until its main window is up with its master data and images loaded,
+    ''' notes the toolbox and start page texts, and exits from File > Exit. Root.Run reads its data
+    ''' next to the running executable (under dotnet test, the test host), so the edition's
+    ''' SystemData.xml, MasterData and Pictures are put there for the run. Under Xvfb no window
+    ''' manager activates the window, so the test raises Activated as one would; the region prompt is
+    ''' answered with Oceania, and any other window (a message box) is noted and closed.
+    ''' </summary>
+    Friend Class EditionStart
+        Public ReadOnly Seen As New List(Of String)
+        Public ReadOnly OtherWindows As New List(Of String)
+        Public RegionAsked As Boolean
+        Public Loaded As Boolean
+        Private ReadOnly _data As String
+        Private _ticks As Integer
+        Private _exited As Boolean
+
+        Public Sub New(ByVal edition As String)
+            _data = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), edition, "src", "Data")
+        End Sub
+
+        Public Function Run(ByVal createRoot As Func(Of Root), ByVal rra As RootRunArgs) As Root
+            Dim placed As New List(Of String)
+            For Each name As String In {"SystemData.xml", "MasterData", "Pictures"}
+                Dim target As String = Path.Combine(Application.StartupPath, name)
+                If File.Exists(target) OrElse Directory.Exists(target) Then Continue For
+                If name.EndsWith(".xml") Then File.Copy(Path.Combine(_data, name), target) Else FileIO.FileSystem.CopyDirectory(Path.Combine(_data, name), target)
+                placed.Add(target)
+            Next
+            rra.MasterDataBasePath = Application.StartupPath & "\MasterData\master.mdb"
+            rra.MasterDataExcelFilePath = rra.MasterDataBasePath
+            rra.PictureTopFolder = Application.StartupPath & "\Pictures"
+            Dim settings As String = Environment.GetEnvironmentVariable("XDG_DATA_HOME")
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N")))
+            Dim root As Root = createRoot()
+            Using timer As New Timer With {.Interval = 250}
+                AddHandler timer.Tick, Sub() Drive(root)
+                timer.Start()
+                Try
+                    root.Run(rra)
+                Finally
+                    Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
+                    For Each target As String In placed
+                        If File.Exists(target) Then File.Delete(target) Else Directory.Delete(target, True)
+                    Next
+                End Try
+            End Using
+            Return root
+        End Function
+
+        ' Runs on every tick until Run returns; a failure is noted, never thrown, so no error box waits.
+        Private Sub Drive(ByVal root As Root)
+            _ticks += 1
+            For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                If TypeOf form Is RegionSetting Then
+                    RegionAsked = True
+                    CType(form.Controls.Find("settingRegionRadioButton3", True)(0), RadioButton).Checked = True
+                    CType(form.Controls.Find("ok_Button", True)(0), Button).PerformClick()
+                    Return
+                ElseIf Not TypeOf form Is MainWindow AndAlso Not TypeOf form Is SplashScreen Then
+                    OtherWindows.Add(form.GetType().Name & ": " & form.Text)
+                    form.Close()
+                    Return
+                End If
+            Next
+            If _ticks = 240 Then OtherWindows.Add("no exit within a minute") : Application.Exit()
+            Dim window As MainWindow = root.MainWindow
+            If _exited OrElse window Is Nothing OrElse Not window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
+            _exited = True
+            Try
+                If root.ImageManager Is Nothing Then
+                    GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window, {EventArgs.Empty})
+                End If
+                Loaded = root.ImageManager IsNot Nothing AndAlso FixedDatas.OutdoorUnits.Count > 0
+                Seen.Add(window.Controls.Find("toolBoxLabel", True)(0).Text)
+                Dim startPage As ListView = CType(window.Controls.Find("nonActiveDocumentListView", True)(0), ListView)
+                Seen.Add(startPage.Groups(0).Header)
+                Seen.AddRange(startPage.Items.Cast(Of ListViewItem)().Select(Function(item) item.Text))
+            Catch ex As Exception
+                OtherWindows.Add(ex.ToString())
+            End Try
+            Dim fileMenu As ToolStripMenuItem = CType(CType(window.Controls.Find("mainMenuStrip", True)(0), MenuStrip).Items("fileMenuItem"), ToolStripMenuItem)
+            fileMenu.DropDownItems("fileExitMenuItem").PerformClick()
+        End Sub
+    End Class
+
+End Namespace
