@@ -386,7 +386,15 @@ Public Class AppConfig
     End Structure
 
     'ウインドウの状態を取得
-    Protected Declare Function GetWindowPlacement Lib "user32.dll" (ByVal hWnd As IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
+    Protected Shared Function GetWindowPlacement(ByVal hWnd As IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
+        ' Mono has no user32.dll: the form's restored bounds stand for the normal position.
+        Dim bounds As System.Drawing.Rectangle = DirectCast(Control.FromHandle(hWnd), Form).RestoreBounds
+        lpwndpl.rcNormalPosition.left = bounds.Left
+        lpwndpl.rcNormalPosition.top = bounds.Top
+        lpwndpl.rcNormalPosition.right = bounds.Right
+        lpwndpl.rcNormalPosition.bottom = bounds.Bottom
+        Return True
+    End Function
     'ウインドウの状態を設定
     Protected Declare Function SetWindowPlacement Lib "user32.dll" (ByVal hWnd As IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
 
@@ -1096,13 +1104,7 @@ Public Class AppConfig
         ' length must hold the structure size before the call, as the Win32 placement
         ' functions require.
         wndpl.length = CUInt(Marshal.SizeOf(wndpl))
-        Try
-            GetWindowPlacement(form.Handle, wndpl)
-        Catch ex As TypeLoadException
-            ' Mono's user32 has no GetWindowPlacement; RestoreBounds holds the same normal bounds.
-            Dim rb As Rectangle = form.RestoreBounds
-            wndpl.rcNormalPosition = New RECT With {.left = rb.Left, .top = rb.Top, .right = rb.Right, .bottom = rb.Bottom}
-        End Try
+        GetWindowPlacement(form.Handle, wndpl)
 
         ' Entries are grouped under form.Name, so two forms with the same Name read and
         ' overwrite each other's bounds.

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Lorvolin
 Imports Lorvolin.DialogObjects
@@ -48,8 +47,7 @@ Namespace StartupTests
     ''' Runs an edition's root until its main window is up with its master data and images loaded,
     ''' notes the toolbox and start page texts, and exits from File > Exit. Root.Run reads its data
     ''' next to the running executable (under dotnet test, the test host), so the edition's
-    ''' SystemData.xml, MasterData and Pictures are put there for the run. Under Xvfb no window
-    ''' manager activates the window, so the test raises Activated as one would; the region prompt is
+    ''' SystemData.xml, MasterData and Pictures are put there for the run. The region prompt is
     ''' answered with Oceania, and any other window (a message box) is noted and closed.
     ''' </summary>
     Friend Class EditionStart
@@ -114,9 +112,6 @@ Namespace StartupTests
             If _exited OrElse window Is Nothing OrElse Not window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
             _exited = True
             Try
-                If root.ImageManager Is Nothing Then
-                    GetType(Form).GetMethod("OnActivated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(window, {EventArgs.Empty})
-                End If
                 Loaded = root.ImageManager IsNot Nothing AndAlso FixedDatas.OutdoorUnits.Count > 0
                 Seen.Add(window.Controls.Find("toolBoxLabel", True)(0).Text)
                 Dim startPage As ListView = CType(window.Controls.Find("nonActiveDocumentListView", True)(0), ListView)
