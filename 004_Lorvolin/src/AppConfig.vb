@@ -386,7 +386,15 @@ Public Class AppConfig
     End Structure
 
     'ウインドウの状態を取得
-    Protected Declare Function GetWindowPlacement Lib "user32.dll" (ByVal hWnd As IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
+    Protected Shared Function GetWindowPlacement(ByVal hWnd As IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
+        ' Mono has no user32.dll: the form's restored bounds stand for the normal position.
+        Dim bounds As System.Drawing.Rectangle = DirectCast(Control.FromHandle(hWnd), Form).RestoreBounds
+        lpwndpl.rcNormalPosition.left = bounds.Left
+        lpwndpl.rcNormalPosition.top = bounds.Top
+        lpwndpl.rcNormalPosition.right = bounds.Right
+        lpwndpl.rcNormalPosition.bottom = bounds.Bottom
+        Return True
+    End Function
     'ウインドウの状態を設定
     Protected Declare Function SetWindowPlacement Lib "user32.dll" (ByVal hWnd As IntPtr, ByRef lpwndpl As WINDOWPLACEMENT) As Boolean
 

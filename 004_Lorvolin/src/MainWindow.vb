@@ -193,8 +193,11 @@ Partial Public Class MainWindow
     ''' right after such a call. Msg is UInteger to match the native UINT. wParam and lParam are
     ''' IntPtr so they are pointer-sized in both 32-bit and 64-bit processes.
     ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="PostMessage", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function PostMessage(ByVal hWnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
+        ' Mono has no user32.dll: the message is queued on the window's own message loop instead.
+        Dim target As MainWindow = DirectCast(Control.FromHandle(hWnd), MainWindow)
+        target.BeginInvoke(New MethodInvoker(Sub() target.WndProc(Message.Create(hWnd, CInt(Msg), wParam, lParam))))
+        Return True
     End Function
 
     ''' <summary>
