@@ -821,7 +821,7 @@ Namespace C1.Win.C1FlexGrid
             Dim data As Object = GetData(row, col)
             If data Is Nothing Then Return ""
             Dim map As IDictionary = DataMapOf(row, col)
-            If map IsNot Nothing AndAlso map.Contains(data) Then Return CStr(map(data))
+            If map IsNot Nothing AndAlso map.Contains(data) Then Return Convert.ToString(map(data))
             Return data.ToString()
         End Function
 
