@@ -74,7 +74,7 @@ Namespace MasterDataTests
             End Try
         End Sub
 
-        Private Function RepositoryFolder() As String
+        Public Function RepositoryFolder() As String
             Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
             Do Until Directory.Exists(Path.Combine(folder, "004_Lorvolin"))
                 folder = Path.GetDirectoryName(folder.TrimEnd(Path.DirectorySeparatorChar))
