@@ -52,12 +52,12 @@ Partial Public Class CentralControlDiagramPreviewDiagram
         Next
         ' The default selection, which rebuilds the diagram, is posted so that it runs from the
         ' message loop after Load returns and the list is filled.
-        Try
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
             CentralControlDiagramPreviewDiagram.PostMessage(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, 0, 0)
-        Catch ex As TypeLoadException
-            ' Mono has no user32 PostMessage: the message is queued on the form's own loop instead.
-            Me.BeginInvoke(New MethodInvoker(Sub() Me.WndProc(Message.Create(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, IntPtr.Zero, IntPtr.Zero))))
-        End Try
+        Else
+            ' Without user32 (Mono) the message is queued on the window's message loop instead.
+            BeginInvoke(New MethodInvoker(Sub() Me.WndProc(Message.Create(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, IntPtr.Zero, IntPtr.Zero))))
+        End If
         Me._centralControllerToolStripComboBox.EndUpdate()
     End Sub
 

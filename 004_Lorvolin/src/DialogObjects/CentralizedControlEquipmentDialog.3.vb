@@ -360,12 +360,14 @@ Partial Public Class CentralizedControlEquipmentDialog
     Private Sub PostRefreshResult()
         ' The message is posted, not sent, so RefreshResult runs only after the current handler,
         ' such as LoadData, has returned and the tree is fully built and numbered.
-        Try
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
             PostMessage(Me.Handle, WM_REFRESH_RESULT, Nothing, Nothing)
-        Catch ex As TypeLoadException
-            ' Mono has no user32 PostMessage: the message is queued on the form's own loop instead.
-            Me.BeginInvoke(New MethodInvoker(Sub() Me.WndProc(Message.Create(Me.Handle, WM_REFRESH_RESULT, IntPtr.Zero, IntPtr.Zero))))
-        End Try
+        Else
+            ' Without user32 (Mono) the call is queued on the window's message loop instead;
+            ' reading Handle creates the window first, as PostMessage's argument does.
+            Dim windowHandle As IntPtr = Me.Handle
+            BeginInvoke(New MethodInvoker(AddressOf RefreshResult))
+        End If
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As Message)
