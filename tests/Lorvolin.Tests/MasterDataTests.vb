@@ -74,6 +74,26 @@ Namespace MasterDataTests
             End Try
         End Sub
 
+        ''' <summary>Puts an edition's SystemData.xml, MasterData and Pictures next to the test host, where the
+        ''' program looks for them (Application.StartupPath), replacing what a killed run left there.</summary>
+        Public Function PlaceNextToTestHost(ByVal edition As String) As List(Of String)
+            Dim data As String = Path.Combine(RepositoryFolder(), edition, "src", "Data")
+            Dim placed As New List(Of String)
+            For Each name As String In {"SystemData.xml", "MasterData", "Pictures"}
+                Dim target As String = Path.Combine(Application.StartupPath, name)
+                Remove({target})
+                If name.EndsWith(".xml") Then File.Copy(Path.Combine(data, name), target) Else FileIO.FileSystem.CopyDirectory(Path.Combine(data, name), target)
+                placed.Add(target)
+            Next
+            Return placed
+        End Function
+
+        Public Sub Remove(ByVal placed As IEnumerable(Of String))
+            For Each target As String In placed
+                If File.Exists(target) Then File.Delete(target) Else If Directory.Exists(target) Then Directory.Delete(target, True)
+            Next
+        End Sub
+
         Friend Function RepositoryFolder() As String
             Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
             Do Until Directory.Exists(Path.Combine(folder, "004_Lorvolin"))

@@ -166,14 +166,7 @@ Namespace ProjectFileTests
 
         Public Sub Run(ByVal ParamArray steps As Action(Of Root)())
             _steps = New Queue(Of Action(Of Root))(steps)
-            Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), _edition, "src", "Data")
-            Dim placed As New List(Of String)
-            For Each name As String In {"SystemData.xml", "MasterData", "Pictures"}
-                Dim target As String = Path.Combine(Application.StartupPath, name)
-                If File.Exists(target) OrElse Directory.Exists(target) Then Continue For
-                If name.EndsWith(".xml") Then File.Copy(Path.Combine(data, name), target) Else FileIO.FileSystem.CopyDirectory(Path.Combine(data, name), target)
-                placed.Add(target)
-            Next
+            Dim placed As List(Of String) = MasterDataTests.ShippedData.PlaceNextToTestHost(_edition)
             Dim japanese As Boolean = _edition = "003_Lorvolin"
             Dim rra As New RootRunArgs With {.MaxAddChargeCount = 6, .MaxSizeUpIndex = 6, .HRBoxSizeUpIndex = 6,
                 .MasterDataBasePath = Application.StartupPath & "\MasterData\master.mdb", .PictureTopFolder = Application.StartupPath & "\Pictures",
@@ -202,9 +195,7 @@ Namespace ProjectFileTests
                 Finally
                     RemoveHandler Application.ThreadException, failed
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
-                    For Each target As String In placed
-                        If File.Exists(target) Then File.Delete(target) Else Directory.Delete(target, True)
-                    Next
+                    MasterDataTests.ShippedData.Remove(placed)
                 End Try
             End Using
         End Sub

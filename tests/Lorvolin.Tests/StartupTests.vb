@@ -55,22 +55,16 @@ Namespace StartupTests
         Public ReadOnly OtherWindows As New List(Of String)
         Public RegionAsked As Boolean
         Public Loaded As Boolean
-        Private ReadOnly _data As String
+        Private ReadOnly _edition As String
         Private _ticks As Integer
         Private _exited As Boolean
 
         Public Sub New(ByVal edition As String)
-            _data = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), edition, "src", "Data")
+            _edition = edition
         End Sub
 
         Public Function Run(ByVal createRoot As Func(Of Root), ByVal rra As RootRunArgs) As Root
-            Dim placed As New List(Of String)
-            For Each name As String In {"SystemData.xml", "MasterData", "Pictures"}
-                Dim target As String = Path.Combine(Application.StartupPath, name)
-                If File.Exists(target) OrElse Directory.Exists(target) Then Continue For
-                If name.EndsWith(".xml") Then File.Copy(Path.Combine(_data, name), target) Else FileIO.FileSystem.CopyDirectory(Path.Combine(_data, name), target)
-                placed.Add(target)
-            Next
+            Dim placed As List(Of String) = MasterDataTests.ShippedData.PlaceNextToTestHost(_edition)
             rra.MasterDataBasePath = Application.StartupPath & "\MasterData\master.mdb"
             rra.MasterDataExcelFilePath = rra.MasterDataBasePath
             rra.PictureTopFolder = Application.StartupPath & "\Pictures"
@@ -84,9 +78,7 @@ Namespace StartupTests
                     root.Run(rra)
                 Finally
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
-                    For Each target As String In placed
-                        If File.Exists(target) Then File.Delete(target) Else Directory.Delete(target, True)
-                    Next
+                    MasterDataTests.ShippedData.Remove(placed)
                 End Try
             End Using
             Return root
