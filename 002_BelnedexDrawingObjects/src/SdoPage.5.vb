@@ -809,7 +809,8 @@ Partial Public NotInheritable Class SdoPage
     ''' 200 percent shows 400x300 world units.
     ''' </summary>
     Private Sub RefreshViewScale(zoom As Double)
-        If Not _ownerContainer Is Nothing Then
+        ' A page resized before its first SetZoom (zoom 0, as under Mono) keeps its empty view until then.
+        If Not _ownerContainer Is Nothing AndAlso zoom > 0 Then
             Dim deviceWidth As Integer = _backDevice.ViewDeviceWidth
             Dim deviceHeight As Integer = _backDevice.ViewDeviceHeight
             If zoom = 100 Then

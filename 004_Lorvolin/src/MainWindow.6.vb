@@ -567,6 +567,8 @@ Partial Public Class MainWindow
 
 
     Private Sub MainWindow_Show(sender As Object, e As System.EventArgs) Handles Me.Shown
+        ' Under Mono with no window manager the form is never activated: run the first activation here.
+        If _initializeActivated Then MainWindow_Activated(Me, EventArgs.Empty)
         Call selectDefaultRegionForNewProjects()
         ' アップデートチェックの更新処理を実行する ※新しいパッチが存在した場合は、ここでダイアログを表示してしまうので背景処理としては不適切
         UpDateCheck(False) '  2021/09/02 追加 Windows用アップデートチェック関連
