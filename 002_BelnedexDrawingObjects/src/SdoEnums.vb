@@ -151,7 +151,8 @@ End Enum
 ''' <summary>操作モード。Disable と ReadOnly は利用側が自分で扱うモードで、ページは何もしない。</summary>
 Public Enum SdoOperationModes
     None = 0
-    Shape = 1
+    ' The page's normal shape editing: the core tests None where the page tests Shape.
+    Shape = 0
     CustomShape = 2
     Draw = 3
     HandScroll = 4

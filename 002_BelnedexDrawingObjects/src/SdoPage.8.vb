@@ -412,7 +412,8 @@ Partial Public NotInheritable Class SdoPage
     Private Sub _autoScrollTimer_Tick(eventSender As Object, eventArgs As EventArgs) Handles _autoScrollTimer.Tick
         ' Runs only while the picture box has focus. Moving past the right or bottom edge, or to 0
         ' or less on the left or top, steps by SmallChange.
-        If AutoScroll AndAlso WindowPictureBoxFocus Then
+        ' A page made without its own scroll bars (WindowScrollbarVisible False at creation) has none to step.
+        If AutoScroll AndAlso WindowPictureBoxFocus AndAlso _windowHScrollBar IsNot Nothing Then
             Dim mousePt As System.Drawing.Point = _windowPictureBox.PointToClient(Control.MousePosition)
 
             With _windowHScrollBar

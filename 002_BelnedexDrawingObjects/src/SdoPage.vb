@@ -204,7 +204,7 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
 
     ' create Shape，为一个shape在Mouse Move时，临时创建一个Shape
     ''' Shape在Mouse move,只一个Shape时的Line Tip Connection info, Page Mouse move时，available info才会创建
-    <NonSerialized> Private _actionMouseMoveLineTipConnectionInfoDic As Dictionary(Of SdoShape, SdoLineTipConnectionInfo())
+    <NonSerialized> Private _actionMouseMoveLineTipConnectionInfoDic As New Dictionary(Of SdoShape, SdoLineTipConnectionInfo())
 
     ''' Page Mouse Down时，找到的当前位置的functionPointFoundInfo
     <NonSerialized> Private _actionMouseMovedFunctionPointFoundInfo As SdoLineTipConnectionInfo

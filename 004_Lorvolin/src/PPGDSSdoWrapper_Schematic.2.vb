@@ -246,11 +246,11 @@ SkipCreateTube:
         shape.Tag = ls
     End Sub
 
-    Protected Overrides Sub _sdoActivePage_ActionModeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Overrides Sub _sdoActivePage_ActionModeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _sdoActivePage.ActionModeChanged
         OnActionModeChanged(sender, e)
     End Sub
 
-    Protected Overrides Sub _sdoActivePage_ShapeAdded(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapesEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeAdded(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapesEventArgs) Handles _sdoActivePage.ShapeAdded
         Dim refreshToolBox As Boolean = False
         Dim hasBranch As Boolean = False
         Dim objectType As ObjectTypeKeys = ObjectTypeKeys.None

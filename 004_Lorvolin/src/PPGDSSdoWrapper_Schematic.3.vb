@@ -38,7 +38,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     Protected Overrides Sub _sdoActivePage_ShapeAdding(ByVal sender As Object, _
-        ByVal e As SdoCancelShapesEventArgs)
+        ByVal e As SdoCancelShapesEventArgs) Handles _sdoActivePage.ShapeAdding
 
         '配置可能タイミングの場合
         If Me.UnitShapePositionCheck(e) = True Then

@@ -32,7 +32,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' <param name="e">イベント情報</param>
     ''' <remarks>
     ''' </remarks>
-    Protected Overrides Sub _sdoActivePage_ShapeDeleted(ByVal sender As Object, ByVal e As SdoShapesEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeDeleted(ByVal sender As Object, ByVal e As SdoShapesEventArgs) Handles _sdoActivePage.ShapeDeleted
         ' Set when any unit picture is deleted, so that the toolbox is refreshed after the
         ' edit has been processed.
         Dim fKCUtube As Boolean = False
@@ -132,7 +132,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' </summary>
     ''' <param name="sender">イベントを発生させたオブジェクトに関する情報</param>
     ''' <param name="e">イベント情報</param>
-    Protected Overrides Sub _sdoActivePage_ShapeDeleting(ByVal sender As Object, ByVal e As SdoCancelShapesEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeDeleting(ByVal sender As Object, ByVal e As SdoCancelShapesEventArgs) Handles _sdoActivePage.ShapeDeleting
         ' This runs before any shape leaves the page. Setting e.Cancel and leaving the method
         ' before the removal loop below leaves the system model unchanged for a refused
         ' delete.
@@ -491,7 +491,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' </summary>
     ''' <param name="sender">イベントを発生させたオブジェクトに関する情報</param>
     ''' <param name="e">イベント情報</param>
-    Protected Overrides Sub _sdoActivePage_ShapeEditHandleMoved(ByVal sender As Object, ByVal e As SdoShapeEditHandleEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeEditHandleMoved(ByVal sender As Object, ByVal e As SdoShapeEditHandleEventArgs) Handles _sdoActivePage.ShapeEditHandleMoved
         ' Only a change to a refrigerant tubing polyline triggers the branch refresh. Unit
         ' symbols are not checked here.
         Dim fBranchShapeMoved As Boolean = False
@@ -559,7 +559,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' </summary>
     ''' <param name="sender">イベントを発生させたオブジェクトに関する情報</param>
     ''' <param name="e">イベント情報</param>
-    Protected Overrides Sub _sdoActivePage_ShapeMoved(ByVal sender As Object, ByVal e As SdoShapesEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeMoved(ByVal sender As Object, ByVal e As SdoShapesEventArgs) Handles _sdoActivePage.ShapeMoved
         ' A controller adaptor on the decoration layer is treated like a moved unit, for both
         ' the size-up decision and the wiring decoration refresh.
         Dim fIndoorOutdoorUnitMoved As Boolean = False

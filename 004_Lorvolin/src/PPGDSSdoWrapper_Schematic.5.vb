@@ -22,7 +22,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
 #Region "Drawing"
 
-    Protected Overrides Sub _sdoActivePage_ShapeMoving(sender As Object, e As SdoOffsetCancelShapesEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeMoving(sender As Object, e As SdoOffsetCancelShapesEventArgs) Handles _sdoActivePage.ShapeMoving
         ' When the position check fails, the handler returns without setting e.Cancel, so no
         ' snapping or validation below runs.
         If Me.UnitShapePositionCheck(e) = False Then Exit Sub
@@ -265,7 +265,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
     End Sub
 
-    Protected Overrides Sub _sdoActivePage_ShapePointSearching(sender As Object, e As Belnedex.DrawingObjects.SdoPointSearchingEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapePointSearching(sender As Object, e As Belnedex.DrawingObjects.SdoPointSearchingEventArgs) Handles _sdoActivePage.ShapePointSearching
         ' Outside free line and free arc input, search hits are rounded to multiples of 10 so
         ' new points land on the same grid as moved shapes.
         If _sdoWrapperActionMode <> SdoWrapperActionModeKeys.フリーライン入力 And _sdoWrapperActionMode <> SdoWrapperActionModeKeys.フリー円弧入力 Then
@@ -274,7 +274,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         End If
     End Sub
 
-    Protected Overrides Sub _sdoActivePage_MouseMove(sender As Object, e As SdoMouseEventArgs)
+    Protected Overrides Sub _sdoActivePage_MouseMove(sender As Object, e As SdoMouseEventArgs) Handles _sdoActivePage.MouseMove
         If _sdoActivePage.OperationMode = SdoOperationModes.None Then
             ' With renewal support, tooltips are suppressed while editing diameters or
             ' choosing a branch. The capacity error check runs in every design-mode move.
@@ -289,7 +289,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         End If
     End Sub
 
-    Protected Overrides Sub _sdoActivePage_MouseDoubleClick(sender As Object, e As SdoMouseEventArgs)
+    Protected Overrides Sub _sdoActivePage_MouseDoubleClick(sender As Object, e As SdoMouseEventArgs) Handles _sdoActivePage.MouseDoubleClick
         ' A double-click acts only on a single selected shape.
         If Me._sdoActivePage.Selection.Count = 1 Then
             If Me._sdoActivePage.Selection.Item(0).ShapeType = SdoShapeTypes.直角ポリライン Then
@@ -305,7 +305,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         End If
     End Sub
 
-    Protected Overrides Sub _sdoActivePage_MouseDown(sender As Object, e As MouseEventArgs)
+    Protected Overrides Sub _sdoActivePage_MouseDown(sender As Object, e As MouseEventArgs) Handles _sdoActivePage.MouseDown
         Select Case _sdoWrapperActionMode
             Case SdoWrapperActionModeKeys.Normal
                 Select Case e.Button

@@ -7,7 +7,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
 #Region "イベントハンドラ"
 #Region "_sdoActivePage_MouseUp"
-    Protected Overrides Sub _sdoActivePage_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Protected Overrides Sub _sdoActivePage_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _sdoActivePage.MouseUp
         Select Case _sdoWrapperActionMode
             Case PPGDSSdoWrapper.SdoWrapperActionModeKeys.ボールバルブ入力, PPGDSSdoWrapper.SdoWrapperActionModeKeys.ガス管弁キット入力
                 If e.Button = System.Windows.Forms.MouseButtons.Left Then
@@ -295,7 +295,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     End Sub
 #End Region
 #Region "_sdoActivePage_ShapeSelected"
-    Protected Overrides Sub _sdoActivePage_ShapeSelected(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles _sdoActivePage.ShapeSelected
         OnShapeSelected(sender, e)
     End Sub
 #End Region
@@ -304,7 +304,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' Rebuilds model objects for shapes restored by undo or redo. For Removing, tubes are
     ''' re-created from their polylines and units are added anew to the active system.
     ''' </summary>
-    Protected Overrides Sub _sdoActivePage_ShapeRestoring(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapesEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeRestoring(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapesEventArgs) Handles _sdoActivePage.ShapeRestoring
         If e.ActionType = ShapeEventActionTypes.Delete Then
             For Each sh As SdoShape In e.ShapeList
                 Select Case sh.ShapeType
@@ -450,7 +450,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' While points are being entered, input stops once the last point lands on a polyline, so a
     ''' new line ends on the line it touches.
     ''' </summary>
-    Protected Overrides Sub _sdoActivePage_ShapeQueryContinueInput(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapeQueryContinueInputEventArgs)
+    Protected Overrides Sub _sdoActivePage_ShapeQueryContinueInput(ByVal sender As Object, ByVal e As Belnedex.DrawingObjects.SdoShapeQueryContinueInputEventArgs) Handles _sdoActivePage.ShapeQueryContinueInput
 
         If _sdoActivePage.ActionMode = SdoActionModes.直角ポリライン Then
             Dim sh As SdoShape = SearchSdoShapeEx(_sdoActivePage, e.LastLocation, ReservedLayerKeys.None, SdoShapeTypes.直角ポリライン, Nothing)
@@ -464,7 +464,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     ''' <summary>
     ''' Enter commits the shapes being drawn in point or free input mode.
     ''' </summary>
-    Protected Overrides Sub _sdoActivePage_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs)
+    Protected Overrides Sub _sdoActivePage_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles _sdoActivePage.PreviewKeyDown
         If e.KeyCode = System.Windows.Forms.Keys.Enter Then
             If _sdoActivePage.ActionMode = SdoActionModes.直角ポリライン OrElse _sdoActivePage.ActionMode = SdoActionModes.ポリライン Then
                 Dim at As SdoActionModes = _sdoActivePage.ActionMode
@@ -511,7 +511,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     End Sub
 #End Region
 #Region "_sdoActivePage_ZoomChanged"
-    Protected Overrides Sub _sdoActivePage_ZoomChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Overrides Sub _sdoActivePage_ZoomChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _sdoActivePage.ZoomChanged
         OnZoomChanged(sender, e)
     End Sub
 #End Region

@@ -78,7 +78,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
     End Sub
 
     'Sdo.ActivePage.MouseZoom
-    Protected Overrides Sub _sdoActivePage_MouseZoom(sender As Object, e As SdoCancelMouseEventArgs)
+    Protected Overrides Sub _sdoActivePage_MouseZoom(sender As Object, e As SdoCancelMouseEventArgs) Handles _sdoActivePage.MouseZoom
 
         '分岐管選択中ならば中止
         If Me._root.RenewalSupported = True Then

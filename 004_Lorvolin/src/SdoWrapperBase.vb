@@ -177,6 +177,7 @@ Public Class SdoWrapperBase
         layers.Add(ReservedLayerKeys.TubingSize, "TubingSize")
         layers.Add(ReservedLayerKeys.TubingLength, "TubingLength")
         layers.Add(ReservedLayerKeys.Elevation, "Elevation")
+        layers.Add(ReservedLayerKeys.HeightLayer, "HeightLayer")
         layers.Add(ReservedLayerKeys.Controllers, "Controllers")
         layers.Add(ReservedLayerKeys.GroupControlWire, "GroupControlWire")
         layers.Add(ReservedLayerKeys.Debug, "Debug")
