@@ -177,7 +177,6 @@ Public Class SdoWrapperBase
         layers.Add(ReservedLayerKeys.TubingSize, "TubingSize")
         layers.Add(ReservedLayerKeys.TubingLength, "TubingLength")
         layers.Add(ReservedLayerKeys.Elevation, "Elevation")
-        layers.Add(ReservedLayerKeys.HeightLayer, "HeightLayer")
         layers.Add(ReservedLayerKeys.Controllers, "Controllers")
         layers.Add(ReservedLayerKeys.GroupControlWire, "GroupControlWire")
         layers.Add(ReservedLayerKeys.Debug, "Debug")
@@ -199,6 +198,10 @@ Public Class SdoWrapperBase
         layers.Add(ReservedLayerKeys.TerminalConnection, "TerminalConnection")
         layers.Add(ReservedLayerKeys.BranchInfomation, "BranchInfomation")      'No.31: 2014/10/21 add 
         layers.Add(ReservedLayerKeys.PowerInformation, "PowerInformation")              '2.6.0.1 ADD
+        ' The editions' own annotation layers (keys from 300 on), e.g. the elevation input's HeightLayer.
+        For Each key As ReservedLayerKeys In [Enum].GetValues(GetType(ReservedLayerKeys))
+            If key >= ReservedLayerKeys.AccessoriesAndFunctions AndAlso Not layers.ContainsKey(key) Then layers.Add(key, key.ToString())
+        Next
 
         For Each layerPair As KeyValuePair(Of ReservedLayerKeys, String) In layers
             ' Layers that already exist keep their current settings; only missing reserved layers
