@@ -421,8 +421,11 @@ Partial Public Class MainWindow
             ' Height follows the bottom recorded by DrawTubingLengthCheck, so the box grows or
             ' shrinks with the number of check rows. That call must run first. The extra 6 pixels
             ' keep the last row from touching the edge.
-            tubingLengthCheckPictureBox.Height = CInt(_lastCurrentY) + 6
-            RefreshTubingSizeListViewPosition()
+            ' Only on a change: under Mono re-laying out the lists repaints this box again.
+            If tubingLengthCheckPictureBox.Height <> CInt(_lastCurrentY) + 6 Then
+                tubingLengthCheckPictureBox.Height = CInt(_lastCurrentY) + 6
+                RefreshTubingSizeListViewPosition()
+            End If
         End If
     End Sub
 

@@ -61,9 +61,9 @@ Partial Public Class MainWindow
 
         '室外機の機器が指定されている場合
         If _activeSystem.OutdoorUnitDivisionID > 0 Then
-            ' Outside plan view, the root offers free piping, rise/fall and riser tools. Plan view
-            ' offers piping, control wiring and, when supported, power wiring.
-            If _activeSystem.DrawingMode <> DrawingModeKeys.平面図 Then
+            ' Plan view offers free piping, rise/fall and riser tools (as in the overseas edition). The
+            ' schematic offers piping, control wiring and, when supported, power wiring.
+            If _activeSystem.DrawingMode = DrawingModeKeys.平面図 Then
                 groundStartNode = equipmentTreeView.Nodes.Add(_root.TextManager.GetText(TextResourceKeys.モード_冷媒配管, TestResourceOffsetKeys.Base, 2))
                 groundStartNode.ImageKey = "toolbox_drawline"
                 groundStartNode.SelectedImageKey = groundStartNode.ImageKey
