@@ -234,6 +234,11 @@ Public Class SdoWrapperBase
     Public Sub SetlayerStatus(ByVal layerKey As ReservedLayerKeys, ByVal layer As SdoLayer)
         'レイヤーの編集可否の設定
         Select Case layerKey
+            Case ReservedLayerKeys.Grid
+                ' The grid is drawn behind every shape, whatever the order the edits leave.
+                layer.Enabled = False
+                layer.PointSearch = False
+                layer.Background = True
             Case ReservedLayerKeys.ControlWiringDecoration, _
                 ReservedLayerKeys.PowerSupplyWiringDecoration, _
                 ReservedLayerKeys.RefrigerantInformation, _
