@@ -53,6 +53,8 @@ Partial Public NotInheritable Class SdoPage
         ' Created after AllocateDevice, so TextFontCacheDic is still Nothing while
         ' DrawArgsInitialized runs during construction.
         _textFontCacheDic = New Dictionary(Of String, Font)
+        ' The selection mode starts with the page's own mouse handlers.
+        ResetActionMouseSelection()
     End Sub
 
     Private Sub Dispose(ByVal disposing As Boolean)
