@@ -1,0 +1,266 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
+Imports Lorvolin
+Imports Lorvolin.DialogObjects
+Imports Lorvolin.DocumentObjects
+Imports Lorvolin.FixedDataObjects
+
+Namespace DrawingJobsTests
+
+    ''' <summary>
+    ''' The drawing jobs of the Japanese edition, from its start: a new schematic project, units
+    ''' placed from the toolbox's masters and tubes drawn on the page as the mouse does it, then
+    ''' the edit, size-up and error-check steps the program runs after every edit.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class SchematicDrawingJobsTests
+
+        ' Cell centres of the canvas (200 units a cell): the outdoor unit above, three indoor units below.
+        Private Shared ReadOnly OutdoorAt As New SdoPoint(300, 700)
+        Private Shared ReadOnly IndoorAt As SdoPoint() = {New SdoPoint(300, 300), New SdoPoint(700, 300), New SdoPoint(900, 300)}
+
+        <Fact>
+        Public Sub TubesDrawnBetweenAnOutdoorUnitTwoBranchesAndThreeIndoorUnitsGetTheMasterDataSizes()
+            Dim system As TubingSystem = Nothing
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(3)
+                                    s.DrawLine(OutdoorAt, New SdoPoint(300, 450))
+                                    s.DrawLine(New SdoPoint(300, 450), IndoorAt(0))
+                                    s.DrawLine(New SdoPoint(300, 450), New SdoPoint(700, 450))
+                                    s.DrawLine(New SdoPoint(700, 450), IndoorAt(1))
+                                    s.DrawLine(New SdoPoint(700, 450), New SdoPoint(900, 450), IndoorAt(2))
+                                    system = s.System
+                                End Sub)
+
+            Assert.Equal(2, system.Branches.Count)
+            Assert.Equal(5, system.Tubes.Count)
+            For Each tb As Tube In system.Tubes
+                Dim upstream As Object = tb.InItems(0)
+                Dim downstream As Object = tb.OutItems(0)
+                If TypeOf upstream Is OutdoorUnit Then
+                    ' The main tube takes the outdoor unit's own sizes (AX-224M: 19.05 / 9.52).
+                    Dim master As FixedOutdoorUnit = CType(upstream, OutdoorUnit).Master
+                    Assert.Equal(CDec(master.GasPipeSize), tb.Master.GasPipeSize)
+                    Assert.Equal(CDec(master.LiquidPipeSize), tb.Master.LiquidPipeSize)
+                ElseIf TypeOf downstream Is IndoorUnit Then
+                    ' A tube to an indoor unit takes that unit's sizes (AI-056C: 12.7 / 6.35).
+                    Dim master As FixedIndoorUnit = CType(downstream, IndoorUnit).Master
+                    Assert.Equal(CDec(master.GasPipeSize), tb.Master.GasPipeSize)
+                    Assert.Equal(CDec(master.LiquidPipeSize), tb.Master.LiquidPipeSize)
+                Else
+                    ' Between the branches: 2 x 5.6 kW downstream, the 7.1 kW row of Size Branch to Branch.
+                    Assert.Equal(15.88D, tb.Master.GasPipeSize)
+                    Assert.Equal(9.52D, tb.Master.LiquidPipeSize)
+                End If
+            Next
+        End Sub
+
+        <Fact>
+        Public Sub AnOverLongTubeRaisesItsErrorInTheListAndShorteningItClearsIt()
+            Dim listed As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    s.DrawLine(OutdoorAt, IndoorAt(0))
+                                    For Each length As Double In {200, 30}
+                                        ' AX-224M allows 150 m of piping.
+                                        s.System.Tubes.ItemAt(0).Length = length
+                                        s.Wrapper.SetRefreshFlg_All(True)
+                                        s.Wrapper.AfterEditProcedure(False, Nothing, Nothing)
+                                        listed.Add(s.System.ErrorLists.Cast(Of ErrorListItem)().Count(Function(item) item.ErrorTypeKey = ErrorListTypeKeys.最大配管長))
+                                        listed.Add(s.Find(Of ListView)("errorListView").Items.Count)
+                                    Next
+                                End Sub)
+
+            Assert.Equal({1, 1, 0, 0}, listed)
+        End Sub
+
+        <Fact>
+        Public Sub ACopiedIndoorUnitPastesAsANewUnitAndUndoAndRedoTakeItAwayAndBack()
+            Dim counts As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    s.Page.Selection.Add(s.System.IndoorUnits.ItemAt(0).Shape)
+                                    s.Menu("editCopyMenuItem")
+                                    s.Menu("editPasteMenuItem")
+                                    s.Click(IndoorAt(1))
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    s.Menu("editUndoMenuItem")
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    s.Menu("editRedoMenuItem")
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    counts.Add(s.Page.Shapes.Cast(Of SdoShape)().Count(Function(shape) TypeOf shape.Tag Is IndoorUnit))
+                                End Sub)
+
+            Assert.Equal({2, 1, 2, 2}, counts)
+        End Sub
+
+        <Fact>
+        Public Sub AutomaticTubingConnectsEveryPlacedUnit()
+            Dim system As TubingSystem = Nothing
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(3)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    system = s.System
+                                End Sub)
+
+            Assert.Equal(3, system.IndoorUnits.Count)
+            Assert.NotEmpty(system.OutdoorUnits.ItemAt(0).OutItems)
+            For Each iu As IndoorUnit In system.IndoorUnits
+                Assert.IsType(Of Tube)(iu.InItems(0))
+            Next
+            Assert.Equal(2, system.Branches.Count)
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' Runs Root_JP as Program_JP.Main does, on the edition's shipped data and new settings; once
+    ''' the main window is up it makes a new schematic project through File > New (its dialog
+    ''' answered with OK), runs the job, and leaves through File > Exit. Root.Run reads the text
+    ''' master and SystemData.xml next to the running executable, so they are put there for the
+    ''' run. A confirmation is answered Yes; any other window fails the test.
+    ''' </summary>
+    Friend Class JapaneseSession
+        Public Root As Root
+        Public Window As MainWindow
+        Private ReadOnly _failures As New List(Of String)
+        Private _step As Integer
+
+        Public Shared Sub Run(ByVal job As Action(Of JapaneseSession))
+            Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "003_Lorvolin", "src", "Data")
+            Dim placed As New List(Of String)
+            For Each name As String In {"MasterData", "SystemData.xml"}
+                Dim target As String = Path.Combine(Application.StartupPath, name)
+                If File.Exists(target) OrElse Directory.Exists(target) Then Continue For
+                If name.EndsWith(".xml") Then File.Copy(Path.Combine(data, name), target) Else FileIO.FileSystem.CopyDirectory(Path.Combine(data, name), target)
+                placed.Add(target)
+            Next
+            Dim rra As New RootRunArgs With {.ObjectCreator = New ObjectCreator_JP(Nothing), .MaxAddChargeCount = 6, .MaxSizeUpIndex = 6, .HRBoxSizeUpIndex = 6,
+                .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Path.Combine(data, "Pictures"),
+                .NewSystemBaseName = "系統", .DataSet = "Japanese_Lorvolin", .DefaultFileExtension = ".ppg40jp",
+                .NormalTextBaseHeight = 18, .InfomationTextBaseHeight = 18, .DebugTextBaseHeight = 15, .InformationFontName = "MS UI Gothic", .InformationFontSize = 9.0F}
+            rra.MasterDataExcelFilePath = rra.MasterDataBasePath
+            Dim settings As String = Environment.GetEnvironmentVariable("XDG_DATA_HOME")
+            Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N")))
+            Dim session As New JapaneseSession With {.Root = New Root_JP({""})}
+            Using timer As New Timer With {.Interval = 250}
+                AddHandler timer.Tick, Sub() session.Drive(job)
+                timer.Start()
+                Try
+                    session.Root.Run(rra)
+                Finally
+                    Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
+                    For Each target As String In placed
+                        If File.Exists(target) Then File.Delete(target) Else Directory.Delete(target, True)
+                    Next
+                End Try
+            End Using
+            Assert.Empty(session._failures)
+        End Sub
+
+        ' Runs on every tick, also inside the modal loops the job opens; a failure is noted, never thrown.
+        Private Sub Drive(ByVal job As Action(Of JapaneseSession))
+            For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                If TypeOf form Is MainWindow OrElse TypeOf form Is SplashScreen Then Continue For
+                Dim buttons As List(Of Button) = Controls(Of Button)(form)
+                If TypeOf form Is filePropertyDialog Then
+                    buttons.First(Function(b) b.Name = "okButton").PerformClick()
+                ElseIf buttons.Any(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")) Then
+                    buttons.First(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")).PerformClick()
+                Else
+                    _failures.Add(form.GetType().Name & ": " & form.Text & " " & String.Join(" ", Controls(Of Control)(form).Select(Function(c) c.Text)))
+                    form.Close()
+                End If
+                Return
+            Next
+            Window = Root.MainWindow
+            If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() OrElse _step >= 2 Then Return
+            _step += 1
+            Try
+                If _step = 1 Then
+                    Menu("fileNewMenuItem")
+                    _step = 2
+                    job(Me)
+                End If
+            Catch ex As Exception
+                _failures.Add(ex.ToString())
+            End Try
+            _step = 2
+            ' The new project is never saved, so the exit asks nothing.
+            GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Window, True)
+            Menu("fileExitMenuItem")
+        End Sub
+
+        Public ReadOnly Property Wrapper As PPGDSSdoWrapper
+            Get
+                Return Window.SdoWrapper
+            End Get
+        End Property
+
+        Public ReadOnly Property Page As SdoPage
+            Get
+                Return Wrapper.ActivePage
+            End Get
+        End Property
+
+        Public ReadOnly Property System As TubingSystem
+            Get
+                Return Root.ActiveDocument.TubingSystems.ItemAt(0)
+            End Get
+        End Property
+
+        Public Function Find(Of T As Control)(ByVal name As String) As T
+            Return CType(Window.Controls.Find(name, True)(0), T)
+        End Function
+
+        ''' <summary>Clicks a menu item of the main window, wherever it sits in the menus.</summary>
+        Public Sub Menu(ByVal name As String)
+            Dim items As New List(Of ToolStripItem)(Find(Of MenuStrip)("mainMenuStrip").Items.Cast(Of ToolStripItem)())
+            Do
+                Dim item As ToolStripItem = items.FirstOrDefault(Function(i) i.Name = name)
+                If item IsNot Nothing Then item.PerformClick() : Return
+                items = items.OfType(Of ToolStripMenuItem)().SelectMany(Function(i) i.DropDownItems.Cast(Of ToolStripItem)()).ToList()
+            Loop While items.Count > 0
+            Throw New ArgumentException(name)
+        End Sub
+
+        ''' <summary>A left click on the page at a world point, with the move before it that the mouse makes.</summary>
+        Public Sub Click(ByVal at As SdoPoint)
+            Dim p As Drawing.Point = Page.ScreenDevice.GetDevicePoint(at)
+            Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0))
+            Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+            Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+        End Sub
+
+        ''' <summary>One outdoor unit (AX-224M) and the given number of indoor units (AI-056C), placed from their masters.</summary>
+        Public Sub PlaceSystem(ByVal indoorUnits As Integer)
+            Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-224M"))
+            Click(New SdoPoint(300, 700))
+            Dim indoor As FixedIndoorUnit = FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C")
+            For Each x As Double In {300, 700, 900}.Take(indoorUnits)
+                Wrapper.StartUserShapeMode(indoor)
+                Click(New SdoPoint(x, 300))
+            Next
+        End Sub
+
+        ''' <summary>A tube drawn through the given points in the line input mode, ended with Enter.</summary>
+        Public Sub DrawLine(ParamArray ByVal points As SdoPoint())
+            Menu("editInputLineMenuItem")
+            For Each point As SdoPoint In points
+                Click(point)
+            Next
+            Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
+        End Sub
+
+        Private Shared Function Controls(Of T As Control)(ByVal parent As Control) As List(Of T)
+            Dim found As New List(Of T)
+            For Each child As Control In parent.Controls
+                If TypeOf child Is T Then found.Add(CType(child, T))
+                found.AddRange(Controls(Of T)(child))
+            Next
+            Return found
+        End Function
+    End Class
+
+End Namespace
