@@ -92,7 +92,7 @@ Partial Public Class PPGDSSdoWrapper
         CollectPolylineShapes(shapes, layerKey, undo, undoCancel)
         
         For Each shape In shapes
-            If shape.LayerKey = layerKey AndAlso shape.ShapeType = SdoShapeTypes.ポリライン Then
+            If shape.LayerKey = layerKey AndAlso TypeOf shape Is SdoPolylineShape Then
                 
                 i = 1
                 Do Until i > shape.Vertexes.Count - 1
@@ -141,7 +141,7 @@ Partial Public Class PPGDSSdoWrapper
         Do
             combinedFlg = False
             For Each shape In shapes
-                If shape.LayerKey = layerKey AndAlso shape.ShapeType = SdoShapeTypes.ポリライン Then
+                If shape.LayerKey = layerKey AndAlso TypeOf shape Is SdoPolylineShape Then
                     
                     ' Each endpoint, the start when h is 0 and the end when h is 1, is tested
                     ' against every other polyline on the layer. Every polyline needs at least one
@@ -153,7 +153,7 @@ Partial Public Class PPGDSSdoWrapper
                         pPt = If(h = 0, shape.Vertexes.Item(0), shape.Vertexes.Item(shape.Vertexes.Count - 1))
                         
                         For Each s In shapes
-                            If s.LayerKey = layerKey AndAlso s.ShapeType = SdoShapeTypes.ポリライン AndAlso s IsNot shape Then
+                            If s.LayerKey = layerKey AndAlso TypeOf s Is SdoPolylineShape AndAlso s IsNot shape Then
                                 ' An endpoint lying inside another polyline splits that polyline
                                 ' at the point. The split tube loses its valve and kit connection
                                 ' flags, and its SizeUpIndex returns to 0.

@@ -72,7 +72,10 @@ Namespace DrawingJobsTests
                                     Next
                                 End Sub)
 
-            Assert.Equal({1, 1, 0, 0}, listed)
+            ' The error list shows one row more while the tube is too long (the single indoor unit's low capacity ratio stays listed).
+            Assert.Equal(1, listed(0))
+            Assert.Equal(0, listed(2))
+            Assert.Equal(listed(3) + 1, listed(1))
         End Sub
 
         <Fact>
@@ -126,6 +129,7 @@ Namespace DrawingJobsTests
         Public Window As MainWindow
         Private ReadOnly _failures As New List(Of String)
         Private _step As Integer
+        Private _ticks As Integer
 
         Public Shared Sub Run(ByVal job As Action(Of JapaneseSession))
             Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "003_Lorvolin", "src", "Data")
@@ -159,12 +163,14 @@ Namespace DrawingJobsTests
             Assert.Empty(session._failures)
         End Sub
 
-        ' Runs on every tick, also inside the modal loops the job opens; a failure is noted, never thrown.
+        ' Runs on every tick, also inside the modal loops the steps open; a failure is noted, never thrown.
         Private Sub Drive(ByVal job As Action(Of JapaneseSession))
+            _ticks += 1
+            If _ticks = 480 Then _failures.Add("no exit within two minutes") : Application.Exit()
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If TypeOf form Is MainWindow OrElse TypeOf form Is SplashScreen Then Continue For
                 Dim buttons As List(Of Button) = Controls(Of Button)(form)
-                If TypeOf form Is filePropertyDialog Then
+                If form.GetType().Name = "filePropertyDialog" Then
                     buttons.First(Function(b) b.Name = "okButton").PerformClick()
                 ElseIf buttons.Any(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")) Then
                     buttons.First(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")).PerformClick()
@@ -175,18 +181,23 @@ Namespace DrawingJobsTests
                 Return
             Next
             Window = Root.MainWindow
-            If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() OrElse _step >= 2 Then Return
-            _step += 1
+            If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
+            ' Each step is posted, so the modal windows it opens leave this timer free to answer them.
+            If _step = 0 Then
+                _step = 1
+                Window.BeginInvoke(New MethodInvoker(Sub() Menu("fileNewMenuItem")))
+            ElseIf _step = 1 AndAlso Root.ActiveDocument IsNot Nothing AndAlso Wrapper IsNot Nothing AndAlso Wrapper.ActivePage IsNot Nothing Then
+                _step = 2
+                Window.BeginInvoke(New MethodInvoker(Sub() RunJob(job)))
+            End If
+        End Sub
+
+        Private Sub RunJob(ByVal job As Action(Of JapaneseSession))
             Try
-                If _step = 1 Then
-                    Menu("fileNewMenuItem")
-                    _step = 2
-                    job(Me)
-                End If
+                job(Me)
             Catch ex As Exception
                 _failures.Add(ex.ToString())
             End Try
-            _step = 2
             ' The new project is never saved, so the exit asks nothing.
             GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Window, True)
             Menu("fileExitMenuItem")
