@@ -147,6 +147,10 @@ Namespace DrawingJobsTests
             rra.MasterDataExcelFilePath = rra.MasterDataBasePath
             Dim settings As String = Environment.GetEnvironmentVariable("XDG_DATA_HOME")
             Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N")))
+            ' A window an earlier run left open would stand in this run's way.
+            For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                form.Dispose()
+            Next
             Dim session As New JapaneseSession With {.Root = New Root_JP({""})}
             Using timer As New Timer With {.Interval = 250}
                 AddHandler timer.Tick, Sub() session.Drive(job)
