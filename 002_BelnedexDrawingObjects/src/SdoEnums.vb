@@ -98,7 +98,8 @@ End Enum
 ''' </summary>
 Public Enum SdoActionModes
     None = 0
-    選択 = 1
+    ' Selecting is the page's resting mode: the core tests None where the page sets 選択.
+    選択 = 0
     単線 = 11
     折線 = 12
     長方形の線分 = 13
