@@ -98,7 +98,8 @@ End Enum
 ''' </summary>
 Public Enum SdoActionModes
     None = 0
-    選択 = 1
+    ' Selecting is the page's resting mode: the core tests None where the page sets 選択.
+    選択 = 0
     単線 = 11
     折線 = 12
     長方形の線分 = 13
@@ -151,7 +152,8 @@ End Enum
 ''' <summary>操作モード。Disable と ReadOnly は利用側が自分で扱うモードで、ページは何もしない。</summary>
 Public Enum SdoOperationModes
     None = 0
-    Shape = 1
+    ' The page's normal shape editing: the core tests None where the page tests Shape.
+    Shape = 0
     CustomShape = 2
     Draw = 3
     HandScroll = 4
