@@ -133,13 +133,7 @@ Namespace DrawingJobsTests
 
         Public Shared Sub Run(ByVal job As Action(Of JapaneseSession))
             Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "003_Lorvolin", "src", "Data")
-            Dim placed As New List(Of String)
-            For Each name As String In {"MasterData", "SystemData.xml"}
-                Dim target As String = Path.Combine(Application.StartupPath, name)
-                If File.Exists(target) OrElse Directory.Exists(target) Then Continue For
-                If name.EndsWith(".xml") Then File.Copy(Path.Combine(data, name), target) Else FileIO.FileSystem.CopyDirectory(Path.Combine(data, name), target)
-                placed.Add(target)
-            Next
+            Dim placed As List(Of String) = MasterDataTests.ShippedData.PlaceNextToTestHost("003_Lorvolin")
             Dim rra As New RootRunArgs With {.ObjectCreator = New ObjectCreator_JP(Nothing), .MaxAddChargeCount = 6, .MaxSizeUpIndex = 6, .HRBoxSizeUpIndex = 6,
                 .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Path.Combine(data, "Pictures"),
                 .NewSystemBaseName = "系統", .DataSet = "Japanese_Lorvolin", .DefaultFileExtension = ".ppg40jp",
@@ -159,9 +153,7 @@ Namespace DrawingJobsTests
                     session.Root.Run(rra)
                 Finally
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
-                    For Each target As String In placed
-                        If File.Exists(target) Then File.Delete(target) Else Directory.Delete(target, True)
-                    Next
+                    MasterDataTests.ShippedData.Remove(placed)
                 End Try
             End Using
             Assert.Empty(session._failures)
