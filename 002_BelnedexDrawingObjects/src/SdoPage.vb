@@ -120,7 +120,7 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
 #End Region
 
 #Region "@ZoomerVars"
-    <NonSerialized> Private _zoom As Double
+    <NonSerialized> Private _zoom As Double = 100
 #End Region
 
 #Region "@Operation Mode Vars"

@@ -567,6 +567,9 @@ Partial Public Class MainWindow
 
 
     Private Sub MainWindow_Show(sender As Object, e As System.EventArgs) Handles Me.Shown
+        ' Without a window manager (Mono on a bare X server) Activated is never raised; the
+        ' first-time block then runs here, and is skipped where Activated came first.
+        MainWindow_Activated(Me, e)
         Call selectDefaultRegionForNewProjects()
         ' アップデートチェックの更新処理を実行する ※新しいパッチが存在した場合は、ここでダイアログを表示してしまうので背景処理としては不適切
         UpDateCheck(False) '  2021/09/02 追加 Windows用アップデートチェック関連
