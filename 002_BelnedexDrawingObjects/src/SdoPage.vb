@@ -120,7 +120,9 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
 #End Region
 
 #Region "@ZoomerVars"
-    <NonSerialized> Private _zoom As Double = 100
+    ' A new page starts below 100 percent (a zero zoom would make its first rescale infinite),
+    ' so a caller's first SetZoom(100) takes effect and places the view on the paper.
+    <NonSerialized> Private _zoom As Double = 1
 #End Region
 
 #Region "@Operation Mode Vars"
