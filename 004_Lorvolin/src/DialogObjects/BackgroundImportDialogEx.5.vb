@@ -187,9 +187,9 @@ Namespace DialogObjects
 
         Private Sub _toolButton_Click(ByVal sender As Object, ByVal e As EventArgs)
             Dim item = TryCast(sender, ToolStripItem)
-            ' The command runs only while the item reports Selected and the command is enabled and
-            ' visible.
-            If item IsNot Nothing AndAlso item.Selected Then
+            ' The command runs only while the item reports Selected (Mono reports a clicked button
+            ' as Pressed instead) and the command is enabled and visible.
+            If item IsNot Nothing AndAlso (item.Selected OrElse item.Pressed) Then
                 Dim command = TryCast(item.Tag, CommandBase)
                 If command IsNot Nothing Then
                     If command.Enabled AndAlso command.Visible Then
