@@ -1096,7 +1096,13 @@ Public Class AppConfig
         ' length must hold the structure size before the call, as the Win32 placement
         ' functions require.
         wndpl.length = CUInt(Marshal.SizeOf(wndpl))
-        GetWindowPlacement(form.Handle, wndpl)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+            GetWindowPlacement(form.Handle, wndpl)
+        Else
+            ' Without user32 (Mono) the form's own restored bounds stand in for rcNormalPosition.
+            Dim bounds As Rectangle = If(form.WindowState = FormWindowState.Normal, form.Bounds, form.RestoreBounds)
+            wndpl.rcNormalPosition = New RECT With {.left = bounds.Left, .top = bounds.Top, .right = bounds.Right, .bottom = bounds.Bottom}
+        End If
 
         ' Entries are grouped under form.Name, so two forms with the same Name read and
         ' overwrite each other's bounds.
