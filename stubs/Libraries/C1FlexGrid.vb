@@ -743,6 +743,7 @@ Namespace C1.Win.C1FlexGrid
                             Case "Col.Width" : _cols(n).Width = CInt(v)
                             Case "Col.Name" : _cols(n).Name = v
                             Case "Col.Visible" : _cols(n).Visible = CBool(v)
+                            Case "Col.DataType" : _cols(n).DataType = Type.GetType(v)
                         End Select
                     Next
                 Next
@@ -825,12 +826,20 @@ Namespace C1.Win.C1FlexGrid
             Return data.ToString()
         End Function
 
+        ''' <summary>A Boolean cell is a check box whose state is its data.</summary>
         Public Sub SetCellCheck(ByVal row As Integer, ByVal col As Integer, ByVal check As CheckEnum)
+            If DataTypeOf(row, col) Is GetType(Boolean) Then SetData(row, col, check = CheckEnum.Checked) : Return
             CellAt(row, col).Check = check
             Invalidate()
         End Sub
         Public Function GetCellCheck(ByVal row As Integer, ByVal col As Integer) As CheckEnum
-            Return If(CellAt(row, col).Check, CheckEnum.Unchecked)
+            Return If(CheckOf(row, col), CheckEnum.Unchecked)
+        End Function
+        Private Function CheckOf(ByVal row As Integer, ByVal col As Integer) As CheckEnum?
+            If row >= _rows.Fixed AndAlso DataTypeOf(row, col) Is GetType(Boolean) Then
+                Return If(Object.Equals(GetData(row, col), True), CheckEnum.Checked, CheckEnum.Unchecked)
+            End If
+            Return CellAt(row, col).Check
         End Function
         Public Sub SetCellImage(ByVal row As Integer, ByVal col As Integer, ByVal image As Image)
             CellAt(row, col).Image = image
@@ -1065,8 +1074,9 @@ Namespace C1.Win.C1FlexGrid
             End Using
             Dim cl As Cell = CellAt(r, c)
             Dim textRect As Rectangle = Rectangle.Inflate(rect, -2, -1)
-            If cl.Check.HasValue Then
-                ControlPaint.DrawCheckBox(g, textRect.X, rect.Y + (rect.Height - 13) \ 2, 13, 13, If(cl.Check.Value = CheckEnum.Checked, ButtonState.Checked, ButtonState.Normal) Or ButtonState.Flat)
+            Dim check As CheckEnum? = CheckOf(r, c)
+            If check.HasValue Then
+                ControlPaint.DrawCheckBox(g, textRect.X, rect.Y + (rect.Height - 13) \ 2, 13, 13, If(check.Value = CheckEnum.Checked, ButtonState.Checked, ButtonState.Normal) Or ButtonState.Flat)
                 textRect.X += 15 : textRect.Width -= 15
             End If
             If cl.Image IsNot Nothing Then
@@ -1074,7 +1084,7 @@ Namespace C1.Win.C1FlexGrid
                 textRect.X += cl.Image.Width + 2 : textRect.Width -= cl.Image.Width + 2
             End If
             Using fore As New SolidBrush(If(selected, _styles.Highlight.ForeColor, s.ForeColor)), f As StringFormat = ToFormat(s)
-                g.DrawString(DisplayText(r, c), s.Font, fore, textRect, f)
+                If cl.Check.HasValue OrElse Not check.HasValue Then g.DrawString(DisplayText(r, c), s.Font, fore, textRect, f)
             End Using
             If s.Border.Style <> BorderStyleEnum.None Then
                 Using p As New Pen(s.Border.Color)
@@ -1141,13 +1151,13 @@ Namespace C1.Win.C1FlexGrid
                 Return
             End If
             [Select](r, c)
-            If e.Button = MouseButtons.Left AndAlso CellAt(r, c).Check.HasValue Then ToggleCheck(r, c)
+            If e.Button = MouseButtons.Left AndAlso CheckOf(r, c).HasValue Then ToggleCheck(r, c)
         End Sub
 
         Protected Overrides Sub OnMouseDoubleClick(ByVal e As MouseEventArgs)
             MyBase.OnMouseDoubleClick(e)
             Dim r As Integer, c As Integer
-            If HitTest(e.Location, r, c) AndAlso r = _row AndAlso c = _col AndAlso Not CellAt(r, c).Check.HasValue Then StartEditing(r, c, Nothing)
+            If HitTest(e.Location, r, c) AndAlso r = _row AndAlso c = _col AndAlso Not CheckOf(r, c).HasValue Then StartEditing(r, c, Nothing)
         End Sub
 
         Private Sub ToggleCheck(ByVal r As Integer, ByVal c As Integer)
@@ -1191,7 +1201,7 @@ Namespace C1.Win.C1FlexGrid
         Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
             MyBase.OnKeyPress(e)
             If e.Handled OrElse _row < _rows.Fixed OrElse _col < _cols.Fixed OrElse _row >= _rows.Count OrElse _col >= _cols.Count Then Return
-            If CellAt(_row, _col).Check.HasValue Then
+            If CheckOf(_row, _col).HasValue Then
                 If e.KeyChar = " "c Then ToggleCheck(_row, _col)
             ElseIf Not Char.IsControl(e.KeyChar) Then
                 StartEditing(_row, _col, e.KeyChar)

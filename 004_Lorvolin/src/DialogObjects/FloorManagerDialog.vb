@@ -407,10 +407,10 @@ Partial Public Class FloorManagerDialog
 
         SaveData()
         Me.Cursor = Cursors.Default
-        ' Setting DialogResult closes the modal form after this handler returns, so _okFlg, set
-        ' below, is already True when FormClosed fires.
-        DialogResult = System.Windows.Forms.DialogResult.OK
+        ' _okFlg is set first: Mono closes the modal form as soon as DialogResult is set, so
+        ' FormClosed must already see it.
         _okFlg = True
+        DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Hide()
 
     End Sub
