@@ -1,0 +1,120 @@
+Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
+Imports Lorvolin
+Imports Lorvolin.DialogObjects
+Imports Lorvolin.DocumentObjects
+Imports CoreBaseClassesTests
+
+Namespace ViewJobsTests
+
+    ''' <summary>The core test root with the program's main window, which pages and dialogs reach through the root.</summary>
+    Friend Class WindowTestRoot
+        Inherits CoreTestRoot
+
+        Public Sub New()
+            ' The main window reads its texts, some of them numbers, from the shipped text master.
+            Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+            Do Until Directory.Exists(Path.Combine(folder, "004_Lorvolin"))
+                folder = Path.GetDirectoryName(folder.TrimEnd(Path.DirectorySeparatorChar))
+            Loop
+            _textManager = New TextManager(Me, Path.Combine(folder, "003_Lorvolin", "src", "Data", "MasterData", "PPGDSTextMaster.txt"))
+            _commands = New Commands(Me)
+            _temporaryFiles = New Utilitys.TemporaryFiles
+            _dialogs = New Dialogs(Me)
+            _mainWindow = New MainWindow(Me, "")
+        End Sub
+    End Class
+
+    Public Class ZoomTests
+
+        <Fact>
+        Public Sub ZoomInEnlargesThePageAndZoomAllFitsThePaperInTheView()
+            Dim root As New CoreTestRoot()
+            Using panel As New Panel With {.Size = New Size(800, 600)}
+                Dim page As New SdoPage(BackgroundImportDialogEx.CreateSdoRoot(root.ActiveDocument))
+                page.OwnerContainer = panel
+                TubingSystem.InitializeSdoPage(page)
+                Dim before As Double = page.Zoom
+
+                Dim zoomIn As New ZoomInCommand(root, page, Nothing)
+                Assert.True(zoomIn.Enabled)
+                zoomIn.Click()
+                Assert.Equal(before * 1.6, page.Zoom, 6)
+
+                Call New ZoomAllCommand(root, page, Nothing).Click()
+                Dim view As SdoDevice = page.ScreenDevice
+                Dim paper As SdoSize = page.PaperWorldSize
+                ' The whole paper is in view, and it fills the view in at least one direction.
+                Assert.True(view.ViewWorldLeft <= 0 AndAlso view.ViewWorldLeft + view.ViewWorldWidth >= paper.Width)
+                Assert.True(view.ViewWorldTop >= paper.Height AndAlso view.ViewWorldTop - view.ViewWorldHeight <= 0)
+                Assert.True(paper.Width / view.ViewWorldWidth > 0.9 OrElse paper.Height / view.ViewWorldHeight > 0.9)
+                Assert.Equal(view.ViewDeviceWidth * 100 / view.ViewWorldWidth, page.Zoom, 6)
+            End Using
+        End Sub
+
+    End Class
+
+    Public Class FloorBackgroundTests
+
+        <Fact>
+        Public Sub AnImageImportedIntoAFloorIsSavedWithTheProjectAndOpenedAgain()
+            Dim root As New WindowTestRoot()
+            Dim imageFile As String = Path.Combine(root.Folder, "floor.png")
+            Using bmp As New Bitmap(120, 80)
+                bmp.SetResolution(96, 96)
+                bmp.Save(imageFile, Imaging.ImageFormat.Png)
+            End Using
+            Dim document As Document = root.ActiveDocument
+            Dim floor As Floor = document.Floors.Add(1)
+            floor.FloorName = "1F"
+
+            ' What the background dialog's image button and its save-and-close button run.
+            Using dialog As New BackgroundImportDialogEx("", floor.Page, root, document)
+                dialog.Show()
+                Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                Dim dialogType As Type = GetType(BackgroundImportDialogEx)
+                Assert.True(CBool(dialogType.GetMethod("UpdateBackgroundFile", flags).Invoke(dialog, {imageFile})))
+                CType(dialogType.GetProperty("_sdoActivePage", flags).GetValue(dialog), SdoPage).Saved = False
+                dialogType.GetMethod("UpdatePage", flags).Invoke(dialog, Nothing)
+            End Using
+            Dim saved As SdoImageShape = BackgroundOf(floor.Page)
+            Assert.NotNull(saved)
+
+            document.FilePath = Path.Combine(root.Folder, "plan" & root.RootRunArgs.DefaultFileExtension)
+            Assert.True(document.Save())
+            Dim reopened As Document = root.Documents.Open(document.FilePath)
+
+            Dim image As SdoImageShape = BackgroundOf(reopened.Floors.Item(1).Page)
+            Assert.NotNull(image)
+            Assert.Equal(saved.Width, image.Width, 3)
+            Assert.Equal(saved.Height, image.Height, 3)
+        End Sub
+
+        Private Shared Function BackgroundOf(ByVal page As SdoPage) As SdoImageShape
+            For Each shape As SdoShape In page.Shapes
+                If shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundPicture AndAlso TypeOf shape Is SdoImageShape Then Return CType(shape, SdoImageShape)
+            Next
+            Return Nothing
+        End Function
+
+    End Class
+
+    Public Class OptionTests
+
+        <Fact>
+        Public Sub AnOptionSetInTheDialogsSettingsIsWrittenToProgramConfigAndReadBack()
+            Dim root As New CoreTestRoot()
+            ' The options dialog's OK copies its fields into these AppConfig settings.
+            root.AppConfig.CompanyName = "View Jobs Co."
+            root.AppConfig.DefaultFrequency = FrequencyKeys.Hz60
+            root.AppConfig.Dispose()
+
+            Assert.Contains("View Jobs Co.", File.ReadAllText(Path.Combine(root.Folder, "Program.config")))
+            Dim reread As New AppConfig(root.Folder, Root.ApplicationModeKeys.国内)
+            Assert.Equal("View Jobs Co.", reread.CompanyName)
+            Assert.Equal(FrequencyKeys.Hz60, reread.DefaultFrequency)
+        End Sub
+
+    End Class
+
+End Namespace
