@@ -118,11 +118,11 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
                     For Each fl As Floor In ts.FloorList.Values
                         ' Floors without an image or PDF layer are skipped, so pages with no
                         ' background need no layer.
-                        If fl.Page.Layers.Contains(ppg.ReservedLayerKeys.ImageLayer) Then
-                            fl.Page.Layers(ppg.ReservedLayerKeys.ImageLayer).Visible = Me._showBackgroundImage
+                        If fl.Page.Layers.Contains(ppg.ReservedLayerKeys.DrawingCaptureBackgroundPicture) Then
+                            fl.Page.Layers(ppg.ReservedLayerKeys.DrawingCaptureBackgroundPicture).Visible = Me._showBackgroundImage
                         End If
-                        If fl.Page.Layers.Contains(ppg.ReservedLayerKeys.PdfLayer) Then
-                            fl.Page.Layers(ppg.ReservedLayerKeys.PdfLayer).Visible = Me._showBackgroundImage
+                        If fl.Page.Layers.Contains(ppg.ReservedLayerKeys.DrawingCaptureBackgroundCAD) Then
+                            fl.Page.Layers(ppg.ReservedLayerKeys.DrawingCaptureBackgroundCAD).Visible = Me._showBackgroundImage
                         End If
                         ' Every floor of every tubing system is redrawn, not only the active page.
                         fl.Page.Draw()
