@@ -22,12 +22,12 @@ Partial Public Class TubingSystemDrawing_JP
 
         ' 関連文字削除
         Dim layerkeys As New List(Of ReservedLayerKeys)
-        layerkeys.Add(ReservedLayerKeys.DrawingInformation)
         layerkeys.Add(ReservedLayerKeys.PipeNumber)
-        layerkeys.Add(ReservedLayerKeys.PipeSizeText)
         layerkeys.Add(ReservedLayerKeys.SizeErrorComment)
-        layerkeys.Add(ReservedLayerKeys.PipeNumberWarning)
         layerkeys.Add(ReservedLayerKeys.ExtensionBrakeet)
+        ' The comment-backed labels (model, size and branch texts) are kept and updated in place;
+        ' the elevation labels, made afresh below, go.
+        layerkeys.Add(ReservedLayerKeys.Elevation)
         ' Must stay ahead of all drawing below; any shape this method adds later on one of
         ' these layers would otherwise be wiped in the same call.
         Me._root.MainWindow.SdoWrapper.RemoveShapesByLayerKeys(Me._tubingSystem.SdoPage, layerkeys)
