@@ -560,6 +560,7 @@ Partial Public Class MainWindow
                             ' Storing the new index as the manual value keeps the check above
                             ' true, so the next click can step the same tube again.
                             tube.ManualSizeUpIndex = tube.SizeUpIndex
+                            tube.SizeTextResetFlg = True
 
                             ' 新しいサイズアップ情報で再描画
                             Me._activeSystem.Drawing.SetUpDownTubeBaseMaster(tube)

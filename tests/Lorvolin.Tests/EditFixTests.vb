@@ -1,0 +1,41 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
+Imports Lorvolin.DocumentObjects
+Imports DrawingJobsTests
+
+Namespace EditFixTests
+
+    ''' <summary>The canvas menu's tube size-up, as the Japanese edition runs it on a drawn system.</summary>
+    <Collection("FixedDatas")>
+    Public Class TubeSizeUpMenuTests
+
+        <Fact>
+        Public Sub TheCanvasMenusSizeUpGivesTheMainTubeTheNextRowAndItsLabelOnThePageShowsIt()
+            Dim sizes As New List(Of Decimal)
+            Dim label As String = Nothing
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.DrawLine(New SdoPoint(300, 700), New SdoPoint(300, 450))
+                                    s.DrawLine(New SdoPoint(300, 450), New SdoPoint(300, 300))
+                                    s.DrawLine(New SdoPoint(300, 450), New SdoPoint(700, 450), New SdoPoint(700, 300))
+                                    Dim main As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) TypeOf t.InItems(0) Is OutdoorUnit)
+                                    sizes.Add(main.Master.GasPipeSize)
+                                    ' A right click on the tube in the resting mode selects it and opens the canvas menu.
+                                    s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                    Dim p As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(New SdoPoint(300, 510))
+                                    s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Right, 1, p.X, p.Y, 0))
+                                    s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Right, 1, p.X, p.Y, 0))
+                                    s.Window.popupTubeSizeUpMenuItem.PerformClick()
+                                    sizes.Add(main.Master.GasPipeSize)
+                                    If main.SizeText IsNot Nothing AndAlso s.Page.Shapes.Cast(Of SdoShape)().Contains(main.SizeText.Shape) Then label = main.SizeText.Shape.Text
+                                    ' The size-up's own notice (text 7270) is answered by the session and is no failure here.
+                                    CType(GetType(JapaneseSession).GetField("_failures", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(s), List(Of String)).RemoveAll(Function(f) f.StartsWith("MessageBoxForm"))
+                                End Sub)
+            ' AX-224M's main tube is row D (19.05); its size-up key leads to row E (22.22).
+            Assert.Equal({19.05D, 22.22D}, sizes)
+            Assert.Equal("E", label)
+        End Sub
+    End Class
+
+End Namespace
