@@ -5,7 +5,12 @@ Namespace DialogObjects
 Partial Public Class CentralControlDiagramPreviewDiagram
 
 #Region "PInvoke Declaration"
-    Private Declare Auto Function PostMessage Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal Msg As UInt32, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
+    Private Shared Function PostMessage(ByVal hWnd As IntPtr, ByVal Msg As UInt32, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
+        ' Mono has no user32.dll: the message is queued on the window's own message loop instead.
+        Dim target As CentralControlDiagramPreviewDiagram = DirectCast(Control.FromHandle(hWnd), CentralControlDiagramPreviewDiagram)
+        target.BeginInvoke(New MethodInvoker(Sub() target.WndProc(Message.Create(hWnd, CInt(Msg), wParam, lParam))))
+        Return True
+    End Function
     Private Const WM_USER As Integer = &H400
     ''' <summary>
     ''' This must not clash with any other message id that this form handles.
@@ -52,12 +57,7 @@ Partial Public Class CentralControlDiagramPreviewDiagram
         Next
         ' The default selection, which rebuilds the diagram, is posted so that it runs from the
         ' message loop after Load returns and the list is filled.
-        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
-            CentralControlDiagramPreviewDiagram.PostMessage(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, 0, 0)
-        Else
-            ' Without user32 (Mono) the message is queued on the window's message loop instead.
-            BeginInvoke(New MethodInvoker(Sub() Me.WndProc(Message.Create(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, IntPtr.Zero, IntPtr.Zero))))
-        End If
+        CentralControlDiagramPreviewDiagram.PostMessage(Me.Handle, Me.WM_SET_DEFAULTCONTROLLER, 0, 0)
         Me._centralControllerToolStripComboBox.EndUpdate()
     End Sub
 

@@ -360,14 +360,7 @@ Partial Public Class CentralizedControlEquipmentDialog
     Private Sub PostRefreshResult()
         ' The message is posted, not sent, so RefreshResult runs only after the current handler,
         ' such as LoadData, has returned and the tree is fully built and numbered.
-        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
-            PostMessage(Me.Handle, WM_REFRESH_RESULT, Nothing, Nothing)
-        Else
-            ' Without user32 (Mono) the call is queued on the window's message loop instead;
-            ' reading Handle creates the window first, as PostMessage's argument does.
-            Dim windowHandle As IntPtr = Me.Handle
-            BeginInvoke(New MethodInvoker(AddressOf RefreshResult))
-        End If
+        PostMessage(Me.Handle, WM_REFRESH_RESULT, Nothing, Nothing)
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As Message)

@@ -70,8 +70,11 @@ Partial Public Class CentralizedControlEquipmentDialog
     ''' after the current event handler finishes. SetLastError lets Marshal.GetLastWin32Error give
     ''' the reason when it returns False.
     ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="PostMessage", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function PostMessage(ByVal hWnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
+        ' Mono has no user32.dll: the message is queued on the window's own message loop instead.
+        Dim target As CentralizedControlEquipmentDialog = DirectCast(Control.FromHandle(hWnd), CentralizedControlEquipmentDialog)
+        target.BeginInvoke(New MethodInvoker(Sub() target.WndProc(Message.Create(hWnd, CInt(Msg), wParam, lParam))))
+        Return True
     End Function
 
 End Class
