@@ -641,6 +641,8 @@ Public Class SdoImageShape
     ''' <param name="imageAttr">任意のImageAttributes</param>
     ''' <remarks></remarks>
     Private Overloads Sub DrawImage(ByVal g As Graphics, ByVal destPs As Point(), ByVal imageZoomQuality As ImageZoomQuality, ByVal imageAttr As ImageAttributes)
+        ' An image under a pixel (a low zoom) has no area to draw on: Mono's GDI+ aborts on it.
+        If (destPs(1).X - destPs(0).X) * (destPs(2).Y - destPs(0).Y) = (destPs(1).Y - destPs(0).Y) * (destPs(2).X - destPs(0).X) Then Return
         '画像の拡大縮小にバイリニア補間を適用しないため追加
         '拡大縮小時の基本的な画質設定を割り当て
         Dim prevInp As Drawing2D.InterpolationMode = g.InterpolationMode

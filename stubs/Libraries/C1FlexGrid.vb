@@ -945,6 +945,8 @@ Namespace C1.Win.C1FlexGrid
         Friend Sub LayoutChanged()
             _row = Math.Min(_row, _rows.Count - 1) : _rowSel = Math.Min(_rowSel, _rows.Count - 1)
             _col = Math.Min(_col, _cols.Count - 1) : _colSel = Math.Min(_colSel, _cols.Count - 1)
+            ' Once there is a scrollable cell, the cursor stands on one (the first), as the dialogs read it.
+            If _row < _rows.Fixed AndAlso _rows.Count > _rows.Fixed AndAlso _cols.Count > _cols.Fixed Then _row = _rows.Fixed : _rowSel = _row : _col = Math.Max(_col, _cols.Fixed) : _colSel = _col
             If Not _redraw Then Return
             Dim w As Integer = 0, h As Integer = 0
             For Each c As Column In _cols
