@@ -76,7 +76,7 @@ Public Class PPGDSSdoWrapper_JP
                     If ChangedLength = True Then
                         _activeSystem.RefreshResult()
 
-                        If _activeSystem.OperationMode = OperationModeKeys.Cooling_And_Heating Then
+                        If _activeSystem.OperationMode = OperationModeKeys.リニューアル Then
                             Dim custumFlag As Boolean = False
                             Select Case _activeSystem.OutdoorUnitDivision.GroupKey
                                 Case OutdoorUnitGroupKeys.CoolandHeatHideSuper140 _
@@ -496,7 +496,7 @@ Public Class PPGDSSdoWrapper_JP
                                         shop = New Point(e.Location.X + 15, e.Location.Y + 15)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59003)
                                         If tb.Master IsNot Nothing Then
-                                            If _activeSystem.OperationMode = OperationModeKeys.Cooling_And_Heating Then
+                                            If _activeSystem.OperationMode = OperationModeKeys.リニューアル Then
                                                 ' In cooling-and-heating mode the renewal sizes are
                                                 ' shown, with "---" for an empty size. A D_FGas tube
                                                 ' shows gas × discharge × liquid.

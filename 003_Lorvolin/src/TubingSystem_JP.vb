@@ -274,7 +274,7 @@ Public Class TubingSystem_JP
 
                                             Dim equalFlg As Boolean = False
 
-                                            If Me.OperationMode = OperationModeKeys.Pac Then
+                                            If Me.OperationMode = OperationModeKeys.リニューアル Then
                                                 Dim mainOilEq As Decimal
                                                 Dim mainLiquidEq As Decimal
                                                 Dim mainDischarge As Decimal
@@ -1056,7 +1056,7 @@ Public Class TubingSystem_JP
         Dim addLen As Double = 0.0
         Dim totalTubeLen As Double = 0.0
 
-        If Me.OperationMode = OperationModeKeys.Pac Then
+        If Me.OperationMode = OperationModeKeys.リニューアル Then
             For Each tube As Tube In _tubes
                 ' In Pac mode the charge rate comes from the liquid pipe size text. A tube
                 ' whose text is not numeric adds no charge but still counts toward the total
@@ -1178,7 +1178,7 @@ Public Class TubingSystem_JP
                 sysTubes = _eq1600Tubes2
             End If
 
-            If Me.OperationMode = OperationModeKeys.Pac Then
+            If Me.OperationMode = OperationModeKeys.リニューアル Then
                 For Each tube As Tube In sysTubes
                     If IsNumeric(tube.RenewalLiquidPipe) Then
                         addLen += CDbl(GetAddChargeValue(CDec(tube.RenewalLiquidPipe))) * tube.Length
@@ -1427,7 +1427,7 @@ Public Class TubingSystem_JP
 
         ' In Pac mode, or when no division is set, the default result is returned and nothing
         ' is filled in.
-        If OutdoorUnitDivision Is Nothing OrElse OperationMode = OperationModeKeys.Pac Then
+        If OutdoorUnitDivision Is Nothing OrElse OperationMode = OperationModeKeys.リニューアル Then
             Return ret
         End If
 

@@ -130,6 +130,8 @@ Namespace DrawingJobsTests
         Private ReadOnly _failures As New List(Of String)
         Private _step As Integer
         Private _ticks As Integer
+        ''' <summary>The button texts a confirmation is answered with.</summary>
+        Public Answers As String() = {"Yes", "はい"}
 
         Public Shared Sub Run(ByVal job As Action(Of JapaneseSession))
             Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "003_Lorvolin", "src", "Data")
@@ -168,8 +170,8 @@ Namespace DrawingJobsTests
                 Dim buttons As List(Of Button) = Controls(Of Button)(form)
                 If form.GetType().Name = "filePropertyDialog" Then
                     buttons.First(Function(b) b.Name = "okButton").PerformClick()
-                ElseIf buttons.Any(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")) Then
-                    buttons.First(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")).PerformClick()
+                ElseIf buttons.Any(Function(b) Answers.Any(Function(a) b.Text.Contains(a))) Then
+                    buttons.First(Function(b) Answers.Any(Function(a) b.Text.Contains(a))).PerformClick()
                 Else
                     _failures.Add(form.GetType().Name & ": " & form.Text & " " & String.Join(" ", Controls(Of Control)(form).Select(Function(c) c.Text)))
                     form.Close()

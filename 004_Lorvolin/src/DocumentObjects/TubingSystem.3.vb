@@ -80,9 +80,9 @@ Partial Public Class TubingSystem
         Get
             If _root.RenewalSupported Then
                 If Me.OutdoorUnits.Count > 0 Then
-                    ' The getter also refreshes the cached _operationMode. Renewal maps to 新設備,
-                    ' otherwise 入れ替え, and None when there are no outdoor units.
-                    _operationMode = If(Me.OutdoorUnitDivision.Renewal, OperationModeKeys.新設備, OperationModeKeys.入れ替え)
+                    ' The getter also refreshes the cached _operationMode. Renewal maps to リニューアル (新設備),
+                    ' otherwise 通常 (入れ替え), and None when there are no outdoor units.
+                    _operationMode = If(Me.OutdoorUnitDivision.Renewal, OperationModeKeys.リニューアル, OperationModeKeys.通常)
                 Else
                     _operationMode = OperationModeKeys.None
                 End If

@@ -1,0 +1,127 @@
+Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
+Imports Lorvolin
+Imports Lorvolin.DialogObjects
+Imports Lorvolin.DocumentObjects
+Imports Lorvolin.FixedDataObjects
+Imports DrawingJobsTests
+
+Namespace RenewalJobsTests
+
+    ''' <summary>
+    ''' The renewal jobs (reuse of existing piping) and the branch models of the Japanese edition,
+    ''' from its start: a system of the shipped renewal division, its existing pipe sizes entered
+    ''' through the canvas menu and judged, and the branch pipes a drawn system gets and switches.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class RenewalJobsTests
+
+        ''' <summary>The outdoor unit of the given model and three AI-056C placed from their masters, then tubed automatically.</summary>
+        Private Shared Sub PlaceTubedSystem(ByVal s As JapaneseSession, ByVal outdoorModel As String)
+            s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = outdoorModel))
+            s.Click(New SdoPoint(300, 700))
+            For Each info As RenewalInfoDialog In Application.OpenForms.OfType(Of RenewalInfoDialog)().ToList()
+                info.Close()
+            Next
+            Dim indoor As FixedIndoorUnit = FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C")
+            For Each x As Double In {300, 700, 900}
+                s.Wrapper.StartUserShapeMode(indoor)
+                s.Click(New SdoPoint(x, 300))
+            Next
+            s.Menu("toolAutoTubingMenuItem")
+        End Sub
+
+        Private Shared Function JointList(ByVal s As JapaneseSession) As String
+            Return String.Join(",", s.Window.jointListView.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text.Substring(i.Text.IndexOf(" ") + 1)))
+        End Function
+
+        <Fact>
+        Public Sub TheCanvasMenuEntersARenewalSystemsExistingPipeSizesWhichAreJudgedListedAndCharged()
+            Dim offered As Boolean = False
+            Dim judged As New List(Of String)
+            Dim counts As New List(Of Integer)
+            Dim charges As New List(Of Double)
+            Dim listed As String = Nothing
+            JapaneseSession.Run(Sub(s)
+                                    PlaceTubedSystem(s, "AX-224MR")
+                                    Dim main As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) TypeOf t.InItems(0) Is OutdoorUnit)
+                                    main.Length = 10
+                                    s.Wrapper.SetRefreshFlg_All(True)
+                                    s.Wrapper.AfterEditProcedure(False, Nothing, Nothing)
+                                    counts.Add(s.System.TubingSizeErrorCount)
+                                    charges.Add(s.System.GetRefrigerantAmount())
+                                    s.Page.Selection.Clear()
+                                    s.Page.Selection.Add(main.Shape)
+                                    s.Window.RefreshEditMenuEnabled()
+                                    offered = s.Window.popupInputDiameterMenuItem.Available
+                                    s.Window.popupInputDiameterMenuItem.PerformClick()
+                                    ' The editor floats over the tube: the gas combo left, the liquid combo right.
+                                    Dim combos As List(Of ComboBox) = s.Page.WindowClient.Controls.OfType(Of PictureBox)().SelectMany(Function(p) p.Controls.OfType(Of ComboBox)()).OrderBy(Function(c) c.Left).ToList()
+                                    combos(0).SelectedItem = "19.05"
+                                    combos(1).SelectedItem = "12.70"
+                                    judged.AddRange({main.textG, main.textL})
+                                    charges.Add(s.System.GetRefrigerantAmount())
+                                    listed = s.Window.RenewalListView.Items.Cast(Of ListViewItem)().First(Function(i) i.SubItems(1).Text = "12.70").SubItems(2).Text
+                                    combos(1).SelectedItem = "9.52"
+                                    judged.AddRange({main.textG, main.textL})
+                                    counts.Add(s.System.TubingSizeErrorCount)
+                                End Sub)
+
+            Assert.True(offered)
+            ' The main tube of AX-224MR (22.4 kW) may be 15.88 to 22.22 on the gas side and only 9.52 on the liquid side.
+            Assert.Equal({"o 19.05", "x 12.70", "o 19.05", "o  9.52"}, judged)
+            ' Five tubes have no existing size at first; the main tube then fits, four stay outside.
+            Assert.Equal({5, 4}, counts)
+            ' A renewal system is charged by the existing liquid pipe: 10 m of 12.70 at 0.128 kg/m.
+            Assert.Equal(1.28, charges(1) - charges(0), 6)
+            Assert.Equal("10.0", listed)
+        End Sub
+
+        <Fact>
+        Public Sub TheRenewalBasicsShowWhenARenewalOutdoorUnitIsPlacedAndModelessFromTheViewMenu()
+            Dim shownOnPlacing As Integer = 0
+            Dim modal As Boolean = True
+            Dim text As String = Nothing
+            JapaneseSession.Run(Sub(s)
+                                    s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-224MR"))
+                                    s.Click(New SdoPoint(300, 700))
+                                    shownOnPlacing = Application.OpenForms.OfType(Of RenewalInfoDialog)().Count()
+                                    Application.OpenForms.OfType(Of RenewalInfoDialog)().First().Close()
+                                    s.Menu("RenewalInfoMenuItem")
+                                    Dim info As RenewalInfoDialog = Application.OpenForms.OfType(Of RenewalInfoDialog)().Single()
+                                    modal = info.Modal
+                                    text = info.InfoLabel1.Text
+                                    info.Close()
+                                End Sub)
+
+            Assert.Equal(1, shownOnPlacing)
+            Assert.False(modal)
+            Assert.StartsWith("■既設ユニット", text)
+        End Sub
+
+        <Fact>
+        Public Sub ADrawnSystemsBranchesTakeTheMasterModelsAndBranchSwitchTogglesThemAndTheJointList()
+            Dim models As New List(Of String)
+            Dim joints As New List(Of String)
+            Dim renewalOffered As Boolean = True
+            JapaneseSession.Run(Sub(s)
+                                    PlaceTubedSystem(s, "AX-224M")
+                                    ' A system of a division without the renewal flag is an ordinary one.
+                                    renewalOffered = s.Window.RenewalInfoMenuItem.Available
+                                    s.Answers = {"OK"}
+                                    For i As Integer = 0 To 2
+                                        models.Add(String.Join(",", s.System.Branches.Cast(Of Branch)().Select(Function(b) b.Master.ModelName)))
+                                        joints.Add(JointList(s))
+                                        If i < 2 Then s.Menu("toolSwichBranch")
+                                    Next
+                                End Sub)
+
+            Assert.False(renewalOffered)
+            ' The division takes the new branch pipes (generation 2) first; the switch turns to the old ones (generation 1) and back.
+            Assert.Equal({"BJN-22,BJN-22", "BJ-22,BJ-22", "BJN-22,BJN-22"}, models)
+            Assert.Equal({"BJN-22", "BJ-22", "BJN-22"}, joints)
+        End Sub
+
+    End Class
+
+End Namespace
