@@ -143,6 +143,7 @@ Partial Public Class PPGDSSdoWrapper
             Me._pictBox.BackColor = Color.Transparent
             Me._pictBox.SizeMode = PictureBoxSizeMode.AutoSize
             Me._pictBox.Image = floatingWindowBG
+            Me._pictBox.Size = floatingWindowBG.Size ' Mono sizes an AutoSize picture box only in its parent's layout, after the combos are placed.
 
             'フォント定義
             floatingWindowFont = New Font("MS UI Gothic", 9, FontStyle.Regular)

@@ -107,6 +107,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 			' is the 2-way or 3-way background width.
 			_pictBox.SizeMode = PictureBoxSizeMode.AutoSize
 			_pictBox.Image = newBG
+			_pictBox.Size = newBG.Size ' Mono sizes an AutoSize picture box only in its parent's layout, after the combos are placed.
 
 			' ラベル：ガス管(mmφ)
 			Dim sizeFont As New Font("MS UI Gothic", 9, FontStyle.Regular)

@@ -42,6 +42,8 @@ Namespace RenewalJobsTests
             Dim counts As New List(Of Integer)
             Dim charges As New List(Of Double)
             Dim listed As String = Nothing
+            Dim oil As String = Nothing
+            Dim inside As Boolean = False
             JapaneseSession.Run(Sub(s)
                                     PlaceTubedSystem(s, "AX-224MR")
                                     Dim main As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) TypeOf t.InItems(0) Is OutdoorUnit)
@@ -57,10 +59,12 @@ Namespace RenewalJobsTests
                                     s.Window.popupInputDiameterMenuItem.PerformClick()
                                     ' The editor floats over the tube: the gas combo left, the liquid combo right.
                                     Dim combos As List(Of ComboBox) = s.Page.WindowClient.Controls.OfType(Of PictureBox)().SelectMany(Function(p) p.Controls.OfType(Of ComboBox)()).OrderBy(Function(c) c.Left).ToList()
-                                    combos(0).SelectedItem = "19.05"
+                                    inside = combos.All(Function(c) c.Left >= 0 AndAlso c.Right <= c.Parent.Width)
+                                    combos(0).SelectedItem = "22.22"
                                     combos(1).SelectedItem = "12.70"
                                     judged.AddRange({main.textG, main.textL})
                                     charges.Add(s.System.GetRefrigerantAmount())
+                                    oil = s.Window.AddOilCountLabel.Text
                                     listed = s.Window.RenewalListView.Items.Cast(Of ListViewItem)().First(Function(i) i.SubItems(1).Text = "12.70").SubItems(2).Text
                                     combos(1).SelectedItem = "9.52"
                                     judged.AddRange({main.textG, main.textL})
@@ -68,13 +72,16 @@ Namespace RenewalJobsTests
                                 End Sub)
 
             Assert.True(offered)
+            Assert.True(inside)
             ' The main tube of AX-224MR (22.4 kW) may be 15.88 to 22.22 on the gas side and only 9.52 on the liquid side.
-            Assert.Equal({"o 19.05", "x 12.70", "o 19.05", "o  9.52"}, judged)
+            Assert.Equal({"o 22.22", "x 12.70", "o 22.22", "o  9.52"}, judged)
             ' Five tubes have no existing size at first; the main tube then fits, four stay outside.
             Assert.Equal({5, 4}, counts)
             ' A renewal system is charged by the existing liquid pipe: 10 m of 12.70 at 0.128 kg/m.
             Assert.Equal(1.28, charges(1) - charges(0), 6)
             Assert.Equal("10.0", listed)
+            ' A reused gas pipe at the top of its range takes added oil: 30 cc a metre for this group.
+            Assert.Equal("300 cc", oil)
         End Sub
 
         <Fact>
