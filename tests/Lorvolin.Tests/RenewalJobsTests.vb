@@ -103,7 +103,7 @@ Namespace RenewalJobsTests
 
             Assert.Equal(1, shownOnPlacing)
             Assert.False(modal)
-            Assert.StartsWith("■既設ユニット", text)
+            Assert.StartsWith("■既設配管", text)
         End Sub
 
         <Fact>
