@@ -188,7 +188,7 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
     ''' <summary>获取Page的Action Mode, Command调用学会了,Install时操作即可</summary>
     <NonSerialized> Private _actionMode As SdoActionModes
     ''' <summary>是否可以更改Action mode, 画完一个图形后，不可以更改Action mode</summary>
-    <NonSerialized> Private _actionModeEnabled As Boolean
+    <NonSerialized> Private _actionModeEnabled As Boolean = True
     ''' <summary>进行Action Mode变更时的MouseDown时的Mode</summary>
     <NonSerialized> Private _actionModeOfMouseDownTime As SdoActionModes
 

@@ -1,4 +1,5 @@
 Imports System.Drawing.Printing
+Imports System.Windows.Forms
 Imports Belnedex.DrawingObjects
 Imports Lorvolin
 Imports Lorvolin.DocumentObjects
@@ -252,6 +253,172 @@ Namespace OutputTests
             Assert.Contains("DETAIL", names)
             Assert.NotEmpty(readBack.Items.GetItemListOfName("LINE"))
             readBack.Dispose()
+        End Sub
+
+    End Class
+
+End Namespace
+
+Namespace OutputTests
+
+    ''' <summary>
+    ''' Output jobs of the Japanese edition that run from its main window: the central-controller
+    ''' diagram, the print-item editor and the DXF export's scale.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class WindowOutputTests
+
+        Private Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+
+        <Fact>
+        Public Sub AControllerTreeFromTheManagerIsPrintedAndExportedAsItsDiagram()
+            Dim printed As Bitmap = Nothing
+            Dim texts As New List(Of String)
+            Run(Sub(s, folder)
+                    ' An intelligent controller dropped into the manager's tree, the system onto its first link, then OK.
+                    Using manager As New DialogObjects.CentralizedControlEquipmentDialog(s.Root, s.Root.ActiveDocument)
+                        manager.Show()
+                        Dim tree As Func(Of String, TreeView) = Function(name) CType(manager.Controls.Find(name, True)(0), TreeView)
+                        Drop(manager, tree("classC1TreeView").Nodes(0), tree("instanceC1TreeView"), Nothing)
+                        Drop(manager, tree("systemC1TreeView").Nodes(0), tree("instanceC1TreeView"), tree("instanceC1TreeView").Nodes(0).Nodes(0))
+                        CType(manager.Controls.Find("_okButton", True)(0), Button).PerformClick()
+                    End Using
+                    ' The print dialog lists the top controller; its diagram is previewed as the dialog does.
+                    Using dialog As New DialogObjects.printDialog(s.Root)
+                        dialog.Show()
+                        Dim items As TreeView = CType(dialog.Controls.Find("printItemTreeView", True)(0), TreeView)
+                        Dim node As TreeNode = items.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Single(Function(n) TypeOf n.Tag Is CentralizedControllerNode)
+                        printed = Preview(New PrintCentralizedControlEquipmentDialog(s.Root, CType(node.Tag, CentralizedControllerNode)))
+                    End Using
+                    texts = ExportTexts(Export(s, folder, "CentralyzedControlModeRadioButton", 1))
+                End Sub)
+
+            ' Below the title the diagram's boxes and lines are drawn.
+            Dim dark As Integer = 0
+            For y As Integer = 90 To printed.Height - 60 Step 2
+                For x As Integer = 0 To printed.Width - 1 Step 2
+                    If printed.GetPixel(x, y).GetBrightness() < 0.5F Then dark += 1
+                Next
+            Next
+            Assert.True(dark > 50, dark.ToString())
+            Assert.Contains("CC-IC10", texts)
+            Assert.Contains("Link1", texts)
+        End Sub
+
+        <Fact>
+        Public Sub ASystemMovedInThePrintItemEditorMovesOnItsPrintedPage()
+            Dim detail As PrintItemDetail = Nothing
+            Dim pages As New List(Of Bitmap)
+            Run(Sub(s, folder)
+                    ' The print dialog makes one print item a system and mode; its editor shows them on its page.
+                    Using dialog As New DialogObjects.printDialog(s.Root), editor As New DialogObjects.printItemEditDialog(s.Root)
+                        Dim item As SystemDiaglamPrintItem = s.Root.ActiveDocument.SystemDiagramPrintItems.ItemAt(0)
+                        pages.Add(Preview(s.Root.ObjectCreator.CreatePrintSystemDiagram(s.Root, item)))
+                        editor.Show()
+                        Dim page As SdoPage = CType(GetType(DialogObjects.printItemEditDialog).GetProperty("_sdoPage", Flags).GetValue(editor), SdoPage)
+                        Dim group As SdoShape = page.Shapes.Cast(Of SdoShape)().Single(Function(shape) TypeOf shape.Tag Is PrintItemDetail)
+                        detail = CType(group.Tag, PrintItemDetail)
+                        ' The outdoor unit is dragged four blocks right and down, as the mouse does it.
+                        Dim unit As SdoShape = group.ChildShapeKeys.Cast(Of Integer)().Select(Function(k) page.Shapes(k)).First(Function(shape) shape.ShapeType = SdoShapeTypes.イメージ)
+                        Dim from As Drawing.Point = page.ScreenDevice.GetDevicePoint(unit.Pin)
+                        Dim [to] As Drawing.Point = page.ScreenDevice.GetDevicePoint(New SdoPoint(unit.Pin.X + 800, unit.Pin.Y - 800))
+                        page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, from.X, from.Y, 0))
+                        page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, from.X, from.Y, 0))
+                        page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, [to].X, [to].Y, 0))
+                        page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, [to].X, [to].Y, 0))
+                        pages.Add(Preview(s.Root.ObjectCreator.CreatePrintSystemDiagram(s.Root, item)))
+                    End Using
+                End Sub)
+
+            ' The detail keeps the block it was dropped on (measured from the page's top), and the printed diagram moves with it.
+            Assert.Equal(800.0, detail.Point.X)
+            Assert.Equal(800.0, detail.Point.Y)
+            Assert.True(DarkCentre(pages(1)).X > DarkCentre(pages(0)).X)
+            Assert.True(DarkCentre(pages(1)).Y > DarkCentre(pages(0)).Y)
+        End Sub
+
+        <Fact>
+        Public Sub TheDxfScaleSettingScalesTheExportedCoordinates()
+            Dim extents As New List(Of Double)
+            Run(Sub(s, folder)
+                    For Each scale As Integer In {1, 3}
+                        Dim file As String = Export(s, Path.Combine(folder, scale.ToString()), "SchematicModeRadioButton", scale)
+                        Dim stream As New DirectDXFStream()
+                        stream.LoadFile(file)
+                        extents.Add(stream.Items.GetItemListOfName("VERTEX").Max(Function(item) CDbl(item.Values.GetData(10))))
+                        stream.Dispose()
+                    Next
+                End Sub)
+
+            Assert.Equal(extents(0) * 3, extents(1), 3)
+        End Sub
+
+        ''' <summary>
+        ''' Runs a job on a new Japanese project of one outdoor unit piped to two indoor units, with
+        ''' the DXF export's picture data next to the program, as the edition ships it.
+        ''' </summary>
+        Private Shared Sub Run(ByVal job As Action(Of DrawingJobsTests.JapaneseSession, String))
+            Dim folder As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N"))
+            Dim exportDatas As String = Path.Combine(Application.StartupPath, "ExportDatas")
+            FileIO.FileSystem.CopyDirectory(Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "003_Lorvolin", "src", "Data", "ExportDatas"), exportDatas, True)
+            Try
+                DrawingJobsTests.JapaneseSession.Run(Sub(s)
+                                                         s.PlaceSystem(2)
+                                                         s.Menu("toolAutoTubingMenuItem")
+                                                         job(s, folder)
+                                                     End Sub)
+            Finally
+                MasterDataTests.ShippedData.Remove({exportDatas, folder})
+            End Try
+        End Sub
+
+        ''' <summary>The DXF export dialog's first item of a mode, exported at a scale; returns the file written.</summary>
+        Private Shared Function Export(ByVal s As DrawingJobsTests.JapaneseSession, ByVal folder As String, ByVal mode As String, ByVal scale As Integer) As String
+            Directory.CreateDirectory(folder)
+            Using dialog As New DialogObjects.DXFExportDialog(s.Root)
+                CType(dialog.Controls.Find(mode, True)(0), RadioButton).Checked = True
+                Dim node As TreeNode = CType(dialog.Controls.Find("exportItemTreeView", True)(0), TreeView).Nodes(0)
+                If node.Nodes.Count > 0 Then node = node.Nodes(0)
+                node.Checked = True
+                dialog.Controls.Find("exportFolderTextBox", True)(0).Text = folder
+                CType(dialog.Controls.Find("scaleUpDown", True)(0), NumericUpDown).Value = scale
+                Assert.True(CBool(GetType(DialogObjects.DXFExportDialog).GetMethod("PerformDXFExport", Flags).Invoke(dialog, Nothing)))
+            End Using
+            Return Directory.GetFiles(folder, "*.dxf").Single()
+        End Function
+
+        Private Shared Function ExportTexts(ByVal file As String) As List(Of String)
+            Dim stream As New DirectDXFStream()
+            Assert.True(stream.LoadFile(file))
+            Dim texts As List(Of String) = stream.Items.GetItemListOfName("TEXT").Select(Function(item) CStr(item.Values.GetData(1))).ToList()
+            stream.Dispose()
+            Return texts
+        End Function
+
+        Private Shared Function Preview(ByVal document As PrintDocumentBase) As Bitmap
+            Dim controller As New PreviewPrintController()
+            document.PrintDocument.PrintController = controller
+            document.OutputMode = PrintDocumentBase.OutputModes.Preview
+            document.Print()
+            Return CType(controller.GetPreviewPageInfo()(0).Image, Bitmap)
+        End Function
+
+        ''' <summary>The centre of the dark pixels in the left half of a page, where a system diagram is drawn.</summary>
+        Private Shared Function DarkCentre(ByVal page As Bitmap) As PointF
+            Dim xs As New List(Of Integer), ys As New List(Of Integer)
+            For y As Integer = 0 To page.Height - 1 Step 2
+                For x As Integer = 0 To page.Width \ 2 Step 2
+                    If page.GetPixel(x, y).GetBrightness() < 0.5F Then xs.Add(x) : ys.Add(y)
+                Next
+            Next
+            Return New PointF(CSng(xs.Average()), CSng(ys.Average()))
+        End Function
+
+        ''' <summary>Drops a node of one of the manager's trees on its instance tree, on a node of it or below its nodes.</summary>
+        Private Shared Sub Drop(ByVal manager As Form, ByVal node As TreeNode, ByVal tree As TreeView, ByVal target As TreeNode)
+            Dim at As Drawing.Point = tree.PointToScreen(If(target Is Nothing, New Drawing.Point(5, tree.ClientSize.Height - 5), New Drawing.Point(target.Bounds.X + 2, target.Bounds.Y + 2)))
+            Dim args As New DragEventArgs(New DataObject(node.Tag), 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.All)
+            GetType(DialogObjects.CentralizedControlEquipmentDialog).GetMethod("instanceC1TreeView_DragDrop", Flags).Invoke(manager, {tree, args})
         End Sub
 
     End Class

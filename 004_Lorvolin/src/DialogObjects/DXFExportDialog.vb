@@ -628,9 +628,9 @@ Partial Friend Class DXFExportDialog
               Loop While removed
 
               For Each sh As SdoShape In page.Shapes
-                ' Only top-level shapes (ParentShapeKey = 0) are scaled, about the origin.
+                ' Only top-level shapes (ParentShapeKey = -1) are scaled, about the origin.
                 ' Example: with rate 10, a pin at (5,2) moves to (50,20).
-                If sh.ParentShapeKey = 0 Then
+                If sh.ParentShapeKey = -1 Then
                   sh.ChangeScale(New SdoPoint(0, 0), rate, rate)
                   sh.Refresh()
                 End If
@@ -948,7 +948,7 @@ Partial Friend Class DXFExportDialog
           Loop While removed
 
           For Each sh As SdoShape In page.Shapes
-            If sh.ParentShapeKey = 0 Then
+            If sh.ParentShapeKey = -1 Then
               sh.ChangeScale(New SdoPoint(0, 0), rate, rate)
               sh.Refresh()
             End If

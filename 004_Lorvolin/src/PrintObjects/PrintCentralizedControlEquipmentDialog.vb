@@ -41,13 +41,17 @@ Namespace PrintObjects
             Dim graphArea As New RectangleF(area.Left, area.Top + titleHeight, area.Width, area.Height - titleHeight)
             Dim side As Single = Math.Min(graphArea.Width, graphArea.Height)
 
-            ' The square paper is drawn in pixels, scaled to the shorter side of the area.
+            ' The square around the drawn diagram, at least the smallest print item (5 blocks), is
+            ' drawn in pixels, scaled to the shorter side of the area.
             Dim pageUnit As GraphicsUnit = g.PageUnit
             g.SetClip(graphArea)
             g.PageUnit = GraphicsUnit.Pixel
             Dim sdd As New SdoDevice(New SdoDeviceSurface(g, New SizeF(side * g.DpiX / 100.0F, side * g.DpiY / 100.0F)), False)
-            sdd.ViewWorldSize = New SdoSize(_sdoPage.PaperWorldSize.Width + 20.0R, _sdoPage.PaperWorldSize.Height + 20.0R)
-            sdd.ViewWorldLeftTop = New SdoPoint(0, sdd.ViewWorldSize.Height)
+            Dim range As SdoRectRegion = _sdoPage.Shapes.GetAllRangeRect()
+            range.Optimize()
+            Dim worldSide As Double = Math.Max(Math.Max(range.Width, range.Height) + 40.0R, 1000.0R)
+            sdd.ViewWorldSize = New SdoSize(worldSide, worldSide)
+            sdd.ViewWorldLeftTop = New SdoPoint(range.X1 - 20.0R, range.Y2 + 20.0R)
             g.TranslateTransform(graphArea.Left * g.DpiX / 100.0F, graphArea.Top * g.DpiY / 100.0F)
             Dim args As New SdoShapeDrawArgs(sdd)
             args.ShapeColor = Color.Empty
