@@ -362,6 +362,12 @@ Namespace C1.Win.TreeView
             If n IsNot Nothing Then RaiseEvent ItemDrag(Me, New C1TreeViewItemDragEventArgs({CType(n.Tag, C1TreeNode)}))
         End Sub
 
+        ''' <summary>A tree that allows drops takes a dragged item as a move; a DragOver handler may refuse it.</summary>
+        Protected Overrides Sub OnDragOver(ByVal e As DragEventArgs)
+            e.Effect = e.AllowedEffect And DragDropEffects.Move
+            MyBase.OnDragOver(e)
+        End Sub
+
         Public Sub BeginInit() Implements System.ComponentModel.ISupportInitialize.BeginInit
         End Sub
         Public Sub EndInit() Implements System.ComponentModel.ISupportInitialize.EndInit

@@ -279,8 +279,8 @@ Namespace OutputTests
                     Using manager As New DialogObjects.CentralizedControlEquipmentDialog(s.Root, s.Root.ActiveDocument)
                         manager.Show()
                         Dim tree As Func(Of String, TreeView) = Function(name) CType(manager.Controls.Find(name, True)(0), TreeView)
-                        Drop(manager, tree("classC1TreeView").Nodes(0), tree("instanceC1TreeView"), Nothing)
-                        Drop(manager, tree("systemC1TreeView").Nodes(0), tree("instanceC1TreeView"), tree("instanceC1TreeView").Nodes(0).Nodes(0))
+                        Drop(tree("classC1TreeView").Nodes(0), tree("instanceC1TreeView"), Nothing)
+                        Drop(tree("systemC1TreeView").Nodes(0), tree("instanceC1TreeView"), tree("instanceC1TreeView").Nodes(0).Nodes(0))
                         CType(manager.Controls.Find("_okButton", True)(0), Button).PerformClick()
                     End Using
                     ' The print dialog lists the top controller; its diagram is previewed as the dialog does.
@@ -414,11 +414,16 @@ Namespace OutputTests
             Return New PointF(CSng(xs.Average()), CSng(ys.Average()))
         End Function
 
-        ''' <summary>Drops a node of one of the manager's trees on its instance tree, on a node of it or below its nodes.</summary>
-        Private Shared Sub Drop(ByVal manager As Form, ByVal node As TreeNode, ByVal tree As TreeView, ByVal target As TreeNode)
+        ''' <summary>
+        ''' Drops a node of one of the manager's trees on its instance tree, on a node of it or below
+        ''' its nodes: the tree must take it as it is dragged over, then it is dropped.
+        ''' </summary>
+        Private Shared Sub Drop(ByVal node As TreeNode, ByVal tree As TreeView, ByVal target As TreeNode)
             Dim at As Drawing.Point = tree.PointToScreen(If(target Is Nothing, New Drawing.Point(5, tree.ClientSize.Height - 5), New Drawing.Point(target.Bounds.X + 2, target.Bounds.Y + 2)))
-            Dim args As New DragEventArgs(New DataObject(node.Tag), 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.All)
-            GetType(DialogObjects.CentralizedControlEquipmentDialog).GetMethod("instanceC1TreeView_DragDrop", Flags).Invoke(manager, {tree, args})
+            Dim args As New DragEventArgs(New DataObject(node.Tag), 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.None)
+            GetType(Control).GetMethod("OnDragOver", Flags).Invoke(tree, {args})
+            Assert.Equal(DragDropEffects.Move, args.Effect)
+            GetType(Control).GetMethod("OnDragDrop", Flags).Invoke(tree, {args})
         End Sub
 
     End Class
