@@ -553,6 +553,7 @@ Partial Friend Class printItemEditDialog
 				' Dialog で入力した情報を印刷項目に反映する。
 				Dim blockCount As Integer = printItem.BlockCount
 				dialog.ReflectionInputData(printItem)
+				selectedNode.Text = printItem.Text
 				If printItem.BlockCount <> blockCount Then RefreshPage(printItem)
 				OnPrintItemTreeView_NodeClick(selectedNode)
 			End If
