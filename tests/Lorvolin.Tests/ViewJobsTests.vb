@@ -118,4 +118,54 @@ Namespace ViewJobsTests
 
     End Class
 
+    ''' <summary>View and option jobs of the Japanese edition, run from its main window.</summary>
+    <Collection("FixedDatas")>
+    Public Class WindowViewTests
+
+        <Fact>
+        Public Sub ATubesLengthShowsInItsLabelOnlyWhileTheTotalLengthIsShown()
+            Dim labels As New List(Of Boolean)
+            DrawingJobsTests.JapaneseSession.Run(
+                Sub(s)
+                    s.PlaceSystem(1)
+                    s.Menu("toolAutoTubingMenuItem")
+                    s.System.Tubes.ItemAt(0).Length = 12
+                    For Each item As String In {"viewShowTotalLengthMenuItem1", "viewHideLengthMenuItem"}
+                        s.Menu(item)
+                        labels.Add(s.Page.Shapes.OfType(Of SdoTextShape)().Any(Function(shape) shape.Text.Contains("[12.0]")))
+                    Next
+                End Sub)
+
+            Assert.Equal({True, False}, labels)
+        End Sub
+
+        <Fact>
+        Public Sub ACommentDraggedInThePositionSettingsIsWrittenAsItsOffset()
+            Dim offsets As New List(Of SdoPoint)
+            DrawingJobsTests.JapaneseSession.Run(
+                Sub(s)
+                    offsets.Add(s.Root.AppConfig(AppConfig.TextOffsetKeys.OutdoorUnit_Comment))
+                    Using dialog As New CommentSettingsDialog(s.Root)
+                        dialog.Show()
+                        Dim page As SdoPage = CType(GetType(CommentSettingsDialog).GetProperty("_sdoPage", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(dialog), SdoPage)
+                        Dim comment As SdoShape = page.Shapes.Cast(Of SdoShape)().Single(Function(shape) AppConfig.TextOffsetKeys.OutdoorUnit_Comment.Equals(shape.Tag))
+                        ' The comment is dragged 60 units left and 100 down, as the mouse does it, then OK.
+                        Dim from As Point = page.ScreenDevice.GetDevicePoint(comment.Pin)
+                        Dim [to] As Point = page.ScreenDevice.GetDevicePoint(New SdoPoint(comment.Pin.X - 60, comment.Pin.Y - 100))
+                        page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, from.X, from.Y, 0))
+                        page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, from.X, from.Y, 0))
+                        page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, [to].X, [to].Y, 0))
+                        page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, [to].X, [to].Y, 0))
+                        CType(dialog.Controls.Find("okButton", True)(0), Button).PerformClick()
+                    End Using
+                    offsets.Add(s.Root.AppConfig(AppConfig.TextOffsetKeys.OutdoorUnit_Comment))
+                End Sub)
+
+            ' The offset from the unit moves with the drag, to the nearest 10 units it snaps to.
+            Assert.InRange(offsets(1).X, offsets(0).X - 70, offsets(0).X - 50)
+            Assert.InRange(offsets(1).Y, offsets(0).Y - 110, offsets(0).Y - 90)
+        End Sub
+
+    End Class
+
 End Namespace
