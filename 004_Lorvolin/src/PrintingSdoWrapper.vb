@@ -14,9 +14,9 @@ Public Class PrintingSdoWrapper
         _printItem = printItem
     End Sub
 
-    Public Overrides Sub InitializeSdoPage(ByVal sdoPage As SdoPage)
-        MyBase.InitializeSdoPage(sdoPage)
-        sdoPage.PaperOriginalSize = New System.Drawing.Size(200 * _printItem.BlockCount, 200 * _printItem.BlockCount)
+    ''' <summary>The paper of a printed or exported diagram, without the screen's grid lines.</summary>
+    Protected Overrides Sub InitializeSdoPageBackGround(ByVal page As SdoPage)
+        page.PaperOriginalSize = New System.Drawing.Size(200 * _printItem.BlockCount, 200 * _printItem.BlockCount)
     End Sub
 
 End Class

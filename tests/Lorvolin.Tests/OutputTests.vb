@@ -338,7 +338,7 @@ Namespace OutputTests
         End Sub
 
         <Fact>
-        Public Sub TheDxfScaleSettingScalesTheExportedCoordinates()
+        Public Sub ASchematicDxfIsScaledByTheScaleSettingAndLeavesOutTheGrid()
             Dim extents As New List(Of Double)
             Run(Sub(s, folder)
                     For Each scale As Integer In {1, 3}
@@ -346,6 +346,10 @@ Namespace OutputTests
                         Dim stream As New DirectDXFStream()
                         stream.LoadFile(file)
                         extents.Add(stream.Items.GetItemListOfName("VERTEX").Max(Function(item) CDbl(item.Values.GetData(10))))
+                        ' The diagram's layers are written, the screen's grid is not.
+                        Dim layers As List(Of String) = stream.Items.GetItemListOfName("LAYER").Select(Function(item) CStr(item.Values.GetData(2))).ToList()
+                        Assert.Contains("REFRIGERANTTUBING", layers)
+                        Assert.DoesNotContain("GRID", layers)
                         stream.Dispose()
                     Next
                 End Sub)
