@@ -166,6 +166,23 @@ Namespace ViewJobsTests
             Assert.InRange(offsets(1).Y, offsets(0).Y - 110, offsets(0).Y - 90)
         End Sub
 
+        <Fact>
+        Public Sub AnUndoResetPostedToTheMainWindowClearsTheSystemsUndoOnceTheLoopRunsIt()
+            Dim canUndo As New List(Of Boolean)
+            DrawingJobsTests.JapaneseSession.Run(
+                Sub(s)
+                    s.PlaceSystem(1)
+                    canUndo.Add(s.Page.UndoBuffers.CanUndo())
+                    ' The reset is posted to the window's message loop, which runs it after this step.
+                    s.Window.ResetUndoBuffers()
+                    canUndo.Add(s.Page.UndoBuffers.CanUndo())
+                    Application.DoEvents()
+                    canUndo.Add(s.Page.UndoBuffers.CanUndo())
+                End Sub)
+
+            Assert.Equal({True, True, False}, canUndo)
+        End Sub
+
     End Class
 
 End Namespace
