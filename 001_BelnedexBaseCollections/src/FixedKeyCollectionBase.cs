@@ -10,6 +10,7 @@ using Belnedex.Utilities;
 namespace Belnedex.BaseCollections
 {
 	/// <summary>ObjectCreatItem() のための引数のデータクラス</summary>
+	[Serializable]
 	public class ObjectCreateItemArgs
 	{
 		/// <summary>ItemType</summary>

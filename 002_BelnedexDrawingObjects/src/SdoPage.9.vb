@@ -6,7 +6,7 @@ Partial Public NotInheritable Class SdoPage
     Implements IDisposable
 
 
-    <NonSerialized()> Private WithEvents _shapes As SdoShapeCollection
+    Private WithEvents _shapes As SdoShapeCollection
 
     '動作用
 

@@ -127,6 +127,8 @@ Namespace DrawingJobsTests
     Friend Class JapaneseSession
         Public Root As Root
         Public Window As MainWindow
+        ''' <summary>Answers a dialog a job opens (True when it did); other windows go on as below.</summary>
+        Public Answer As Func(Of Form, Boolean)
         Private ReadOnly _failures As New List(Of String)
         Private _step As Integer
         Private _ticks As Integer
@@ -166,7 +168,8 @@ Namespace DrawingJobsTests
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If TypeOf form Is MainWindow OrElse TypeOf form Is SplashScreen Then Continue For
                 Dim buttons As List(Of Button) = Controls(Of Button)(form)
-                If form.GetType().Name = "filePropertyDialog" Then
+                If Answer IsNot Nothing AndAlso Answer(form) Then
+                ElseIf form.GetType().Name = "filePropertyDialog" Then
                     buttons.First(Function(b) b.Name = "okButton").PerformClick()
                 ElseIf buttons.Any(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")) Then
                     buttons.First(Function(b) b.Text.Contains("Yes") OrElse b.Text.Contains("はい")).PerformClick()

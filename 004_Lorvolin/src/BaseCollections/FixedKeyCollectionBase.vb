@@ -314,7 +314,8 @@ Namespace BaseCollections
 		Public Overridable Overloads Sub MovePositionBefore(ByVal item As TItem, ByVal afterItem As TItem)
 			' No anchor item means move to the end.
 			Dim index As Integer = Count
-			If afterItem IsNot Nothing Then index = IndexOf(afterItem)
+			' Removing the item first shifts later items down by one, as in MovePositionAfter.
+			If afterItem IsNot Nothing Then index = IndexOf(afterItem) + If(IndexOf(item) < IndexOf(afterItem), -1, 0)
 			SetIndex(item, index)
 		End Sub
 

@@ -96,7 +96,7 @@ Namespace FixedDataObjects
         ''' Bound 3 gives four elements, matching the In1 to In4 column groups.
         ''' </summary>
         Public PowerSupplyWiringItem(3) As IndoorUnitPowerWiringItem
-        Public Class IndoorUnitPowerWiringItem
+        <Serializable()> Public Class IndoorUnitPowerWiringItem
             Public [MinWidth] As String
             ''' <summary>
             ''' Bound 5 gives six elements, matching the Length1 to Length6 columns.

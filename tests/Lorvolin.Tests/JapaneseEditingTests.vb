@@ -1,0 +1,196 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
+Imports Lorvolin
+Imports Lorvolin.DialogObjects
+Imports Lorvolin.DocumentObjects
+Imports Lorvolin.FixedDataObjects
+Imports DrawingJobsTests
+
+Namespace JapaneseEditingTests
+
+    ''' <summary>
+    ''' The editing jobs of the Japanese edition's schematic mode, from its start (JapaneseSession):
+    ''' systems, property dialogs, wiring, clipboard and inline input, and the Tool menu's checks.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class SchematicEditingJobsTests
+
+        ''' <summary>Runs the steps with each dialog they open (other than a Yes/No question) going to the answer.</summary>
+        Private Shared Sub Answering(ByVal s As JapaneseSession, ByVal answer As Action(Of Form), ByVal steps As Action)
+            s.Answer = Function(form)
+                           If form.GetType().Name = "MessageBoxForm" Then Return False
+                           answer(form)
+                           Return True
+                       End Function
+            Try
+                steps()
+            Finally
+                s.Answer = Nothing
+            End Try
+        End Sub
+
+        Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
+            Return CType(owner.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
+        End Function
+
+        Private Shared Sub Select1(ByVal s As JapaneseSession, ParamArray ByVal shapes As SdoShape())
+            s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+            s.Page.Selection.Clear()
+            For Each shape As SdoShape In shapes
+                s.Page.Selection.Add(shape)
+            Next
+            ' What opening the Edit menu does before an item is clicked.
+            s.Window.RefreshEditMenuEnabled()
+        End Sub
+
+        <Fact>
+        Public Sub SystemsAreAddedCopiedReorderedByTabResizedAndDeleted()
+            Dim names As New List(Of String)
+            Dim pins As New List(Of Double)
+            JapaneseSession.Run(Sub(s)
+                                    Dim systems As TubingSystems = s.Root.ActiveDocument.TubingSystems
+                                    Dim tabs As TabControl = s.Find(Of TabControl)("systemC1DockingTab")
+                                    Dim order As Func(Of String) = Function() String.Join(",", systems.Cast(Of TubingSystem)().Select(Function(t) t.Text & ":" & t.IndoorUnits.Count)) & "|" & String.Join(",", tabs.TabPages.Cast(Of TabPage)().Select(Function(p) p.Text))
+                                    s.PlaceSystem(1)
+                                    s.Menu("editSystemAddSchematicMenuItem")
+                                    names.Add(order())
+                                    tabs.SelectedIndex = 0
+                                    s.Menu("editSystemCopyMenuItem")
+                                    names.Add(order())
+                                    ' The copy (third tab) is dragged onto the first tab.
+                                    Dim mouse As Action(Of String, Rectangle) = Sub(name, r) tabs.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tabs, {New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0)})
+                                    mouse("OnMouseDown", tabs.GetTabRect(2))
+                                    mouse("OnMouseMove", tabs.GetTabRect(0))
+                                    mouse("OnMouseUp", tabs.GetTabRect(0))
+                                    names.Add(order())
+                                    ' Two blocks more move every shape of the copy up by 400.
+                                    pins.Add(s.Root.ActiveDocument.ActiveSystem.OutdoorUnits.ItemAt(0).Shape.Pin.Y)
+                                    Answering(s, Sub(dialog)
+                                                  Dim blocks As NumericUpDown = Member(Of NumericUpDown)(dialog, "blockSizeNumericUpDown")
+                                                  blocks.Value += 2
+                                                  Member(Of Button)(dialog, "okButton").PerformClick()
+                                              End Sub, Sub() s.Menu("editSystemPropertyMenuItem"))
+                                    pins.Add(s.Root.ActiveDocument.ActiveSystem.OutdoorUnits.ItemAt(0).Shape.Pin.Y)
+                                    pins.Add(s.Root.ActiveDocument.ActiveSystem.CanvasBlockCount)
+                                    s.Menu("editSystemDeleteMenuItem")
+                                    names.Add(order())
+                                End Sub)
+
+            Assert.Equal({"系統1:1,系統2:0|系統1,系統2", "系統1:1,系統2:0,系統3:1|系統1,系統2,系統3",
+                          "系統3:1,系統1:1,系統2:0|系統3,系統1,系統2", "系統1:1,系統2:0|系統1,系統2"}, names)
+            Assert.Equal({700.0, 1100.0, 11.0}, pins)
+        End Sub
+
+        <Fact>
+        Public Sub UnitPropertyDialogsOpenFromTheEditMenuAndAUnitPlacedWithoutAModelIsRemovedOnCancel()
+            Dim opened As New List(Of String)
+            Dim counts As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    Answering(s, Sub(dialog)
+                                                  opened.Add(dialog.GetType().Name)
+                                                  Member(Of Button)(dialog, If(dialog.GetType().Name = "IndoorUnitProperty" AndAlso opened.Count = 3, "cancel_Button", "okButton")).PerformClick()
+                                              End Sub,
+                                              Sub()
+                                                  Select1(s, s.System.OutdoorUnits.ItemAt(0).Shape)
+                                                  s.Menu("editPropertyMenuItem")
+                                                  Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                                                  s.Menu("editPropertyMenuItem")
+                                                  ' A division node of the toolbox has no model: its dialog opens on placing.
+                                                  Dim division As FixedIndoorUnitDivision = s.System.IndoorUnits.ItemAt(0).MasterDivision
+                                                  s.Wrapper.StartUserShapeMode(division)
+                                                  s.Click(New SdoPoint(1100, 300))
+                                              End Sub)
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    counts.Add(s.Page.Shapes.Cast(Of SdoShape)().Count(Function(shape) TypeOf shape.Tag Is IndoorUnit))
+                                End Sub)
+
+            Assert.Equal({"OutdoorUnitProperty", "IndoorUnitProperty", "IndoorUnitProperty"}, opened)
+            Assert.Equal({1, 1}, counts)
+        End Sub
+
+        <Fact>
+        Public Sub AutomaticWiringByModeGroupControlAndDeleteAllOfEachMode()
+            Dim counts As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("viewControlWiringMenuItem")
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    counts.Add(s.System.ControlWires.Count)
+                                    Select1(s, s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.Shape).ToArray())
+                                    s.Window.popupGroupingMenuItem.PerformClick()
+                                    counts.Add(s.System.IndoorUnits.Cast(Of IndoorUnit)().Count(Function(iu) iu.ControlWiringGroupKey > 0))
+                                    s.Window.RefreshEditMenuEnabled()
+                                    s.Window.popupUnGroupingMenuItem.PerformClick()
+                                    counts.Add(s.System.IndoorUnits.Cast(Of IndoorUnit)().Count(Function(iu) iu.ControlWiringGroupKey > 0))
+                                    s.Menu("viewPowerSupplyMenuItem")
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    counts.Add(s.System.PowerWires.Count)
+                                    ' Delete All clears only the wiring of the mode it runs in.
+                                    s.Menu("toolClearMenuItem")
+                                    counts.Add(s.System.PowerWires.Count)
+                                    counts.Add(s.System.ControlWires.Count)
+                                    s.Menu("viewControlWiringMenuItem")
+                                    s.Menu("toolClearMenuItem")
+                                    counts.Add(s.System.ControlWires.Count)
+                                End Sub)
+
+            Assert.True(counts(0) >= 2)
+            Assert.Equal({2, 0}, counts.Skip(1).Take(2))
+            Assert.True(counts(3) >= 2)
+            Assert.Equal({0, counts(0), 0}, counts.Skip(4))
+        End Sub
+
+        <Fact>
+        Public Sub ACutIndoorUnitPastesBackThroughTheClipboardWithItsModel()
+            Dim units As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                                    s.Menu("editCutMenuItem")
+                                    units.Add(s.System.IndoorUnits.Count.ToString())
+                                    s.Menu("editPasteMenuItem")
+                                    s.Click(New SdoPoint(1100, 300))
+                                    units.AddRange(s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.Shape.Pin.X & ":" & iu.Master.ModelName))
+                                End Sub)
+
+            Assert.Equal({"1", "700:AI-056C", "1100:AI-056C"}, units)
+        End Sub
+
+        <Fact>
+        Public Sub TheLengthCheckOpensTheFirstUnsetTubeAndCommentTubeDeleteAndElevationInputEditTheSystem()
+            Dim found As New List(Of Object)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    ' Every tube is still unmeasured: the check opens the first one's inline input.
+                                    s.Menu("ToolPipingLengthCheckMenuItem")
+                                    Dim box As TextBox = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()
+                                    found.Add(s.Wrapper.SdoWrapperActionMode)
+                                    found.Add(box.Tag Is s.System.Tubes.ItemAt(0).Shape)
+                                    box.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.Escape)})
+                                    ' Elevation input on the first indoor unit, ended with Enter.
+                                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                                    s.Window.popupInputHeightMenuItem.PerformClick()
+                                    box = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()
+                                    box.Text = "3.5"
+                                    box.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.Return)})
+                                    found.Add(s.System.IndoorUnits.ItemAt(0).Elevation)
+                                    box = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()
+                                    box.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.Escape)})
+                                    ' The length label of a tube, selected, deletes that tube.
+                                    Dim label As Comment = s.System.Comments.Cast(Of Comment)().First(Function(c) TypeOf c.OwnerObject Is Tube)
+                                    Dim tubes As Integer = s.System.Tubes.Count
+                                    Select1(s, label.Shape)
+                                    s.Window.popupDeleteTheCorrespondingPipeMenuItem.PerformClick()
+                                    found.Add(tubes - s.System.Tubes.Count)
+                                    found.Add(s.System.Tubes.Contains(CType(label.OwnerObject, Tube).Key))
+                                End Sub)
+
+            Assert.Equal(New Object() {PPGDSSdoWrapper.SdoWrapperActionModeKeys.配管長入力, True, 3.5, 1, False}, found.ToArray())
+        End Sub
+
+    End Class
+
+End Namespace
