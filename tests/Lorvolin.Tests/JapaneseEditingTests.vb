@@ -143,6 +143,35 @@ Namespace JapaneseEditingTests
         End Sub
 
         <Fact>
+        Public Sub ACommentPlacedFromTheToolboxTakesItsTextFromTheDialogAndTheEditMenuChangesIt()
+            Dim texts As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    Dim typed As String = "配管スペース"
+                                    Answering(s, Sub(dialog)
+                                                     Member(Of TextBox)(dialog, "commentTextBox").Text = typed
+                                                     Member(Of Button)(dialog, "okButton").PerformClick()
+                                                 End Sub,
+                                              Sub()
+                                                  ' What the toolbox's comment node sets, then a click on the page.
+                                                  s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                                  s.Page.ActionMode = CType(51, SdoActionModes)
+                                                  s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.テキスト入力
+                                                  s.Click(New SdoPoint(1300, 1300))
+                                                  Dim comment As SdoTextShape = s.Page.Shapes.OfType(Of SdoTextShape)().Single(Function(t) t.Text = typed)
+                                                  texts.Add(comment.Text & "@" & comment.LayerKey)
+                                                  s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
+                                                  typed = "天井内"
+                                                  Select1(s, comment)
+                                                  s.Menu("editPropertyMenuItem")
+                                                  texts.Add(comment.Text)
+                                              End Sub)
+                                End Sub)
+
+            Assert.Equal({"配管スペース@" & CInt(ReservedLayerKeys.FreeText_RefrigerantTubing), "天井内"}, texts)
+        End Sub
+
+        <Fact>
         Public Sub ACutIndoorUnitPastesBackThroughTheClipboardWithItsModel()
             Dim units As New List(Of String)
             JapaneseSession.Run(Sub(s)

@@ -315,7 +315,7 @@ Partial Friend Class TextProperty
         txtShape.TextColor = colorSamplePictureBox.BackColor
 
         'コメント種別
-        txtShape.LayerKey = _schematicDiagramTypeList.Keys(schematicDiagramTypeComboBox.SelectedIndex)
+        If schematicDiagramTypeComboBox.SelectedIndex >= 0 Then txtShape.LayerKey = _schematicDiagramTypeList.Keys(schematicDiagramTypeComboBox.SelectedIndex)
 
         txtShape.Refresh()
 
