@@ -370,7 +370,7 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
                 If del_flg Then
                     ' Snaps the pin to the centre of its 200-unit grid cell: X = 450 gives 400 +
                     ' 100 = 500. Integer division truncates toward zero, so X = -50 maps to 100.
-                    Dim pp As New SdoPoint(img.Pin.X \ 200 * 200 + 100, img.Pin.Y \ 200 * 200 + 100)
+                    Dim pp As New SdoPoint((img.Pin.X \ 200) * 200 + 100, (img.Pin.Y \ 200) * 200 + 100)
 
                     Dim hitShape As SdoShape = SearchSdoShapeEx(Me._sdoActivePage, pp, PpgGlobalModule.ReservedLayerKeys.None, SdoShapeTypes.イメージ, Nothing)
                     'エラーチェック

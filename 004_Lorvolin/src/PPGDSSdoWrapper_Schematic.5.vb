@@ -127,7 +127,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             ' example X = 437 gives 437 \ 200 * 200 + 100 = 500 and a delta of
                             ' -63. CType to Long rounds before the integer division. The first
                             ' matching unit or controller sets this delta for the whole drag.
-                            _dropDelta = New SdoPoint(shape.Pin.X - (CType(shape.Pin.X, Long) \ 200 * 200 + 100), shape.Pin.Y - (CType(shape.Pin.Y, Long) \ 200 * 200 + 100))
+                            _dropDelta = New SdoPoint(shape.Pin.X - ((CType(shape.Pin.X, Long) \ 200) * 200 + 100), shape.Pin.Y - ((CType(shape.Pin.Y, Long) \ 200) * 200 + 100))
                             _drop = True
                             Exit For
                         End If
@@ -173,7 +173,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             ' moves the whole shape by the same amount. For example, a vertex
                             ' X of 123 gives (128 \ 10) * 10 = 120, a delta of 3, and a pin
                             ' shifted by -3.
-                            Dim pinDelta As SdoPoint = New SdoPoint(shape.Vertexes.Item(0).X - CType(shape.Vertexes.Item(0).X + 5, Long) \ 10 * 10, shape.Vertexes.Item(0).Y - CType(shape.Vertexes.Item(0).Y + 5, Long) \ 10 * 10)
+                            Dim pinDelta As SdoPoint = New SdoPoint(shape.Vertexes.Item(0).X - (CType(shape.Vertexes.Item(0).X + 5, Long) \ 10) * 10, shape.Vertexes.Item(0).Y - (CType(shape.Vertexes.Item(0).Y + 5, Long) \ 10) * 10)
                             shape.Pin = New SdoPoint(shape.Pin.X - pinDelta.X, shape.Pin.Y - pinDelta.Y)
                             shape.Refresh()
                             If shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso TypeOf shape.Tag Is Tube Then
@@ -185,7 +185,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         If TypeOf shape.Tag Is ShapeTagItem Then
                             Select Case CType(shape.Tag, ShapeTagItem).ItemType
                                 Case ObjectTypeKeys.室外機, ObjectTypeKeys.室内機, ObjectTypeKeys.コントローラアダプタ
-                                    shape.Pin = New SdoPoint(CType(shape.Pin.X, Long) \ 200 * 200 + 100, CType(shape.Pin.Y, Long) \ 200 * 200 + 100)
+                                    shape.Pin = New SdoPoint((CType(shape.Pin.X, Long) \ 200) * 200 + 100, (CType(shape.Pin.Y, Long) \ 200) * 200 + 100)
                                 ' VB cases do not fall through. These empty cases leave the
                                 ' pin where it was dropped, and only ヘッダー runs the 10-unit
                                 ' rounding below.
@@ -208,7 +208,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                 Case ObjectTypeKeys.トリプル
                                     shape.Pin = New SdoPoint(Math.Round(shape.Pin.X / 10) * 10, Math.Round(shape.Pin.Y / 10) * 10)
                                 Case ObjectTypeKeys.インテリジェントコントローラ, ObjectTypeKeys.マルチコントローラ, ObjectTypeKeys.システムコントローラ, ObjectTypeKeys.スケジュールタイマー, ObjectTypeKeys.ゲートウェイ, ObjectTypeKeys.通信アダプタ
-                                    shape.Pin = New SdoPoint(CType(shape.Pin.X, Long) \ 200 * 200 + 100, CType(shape.Pin.Y, Long) \ 200 * 200 + 100)
+                                    shape.Pin = New SdoPoint((CType(shape.Pin.X, Long) \ 200) * 200 + 100, (CType(shape.Pin.Y, Long) \ 200) * 200 + 100)
                                 Case ObjectTypeKeys.ボールバルブ
                                     shape.Pin = New SdoPoint(Math.Round(shape.Pin.X / 10) * 10, Math.Round(shape.Pin.Y / 10) * 10)
                                 Case ObjectTypeKeys.ガス管弁キット
@@ -228,11 +228,11 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             ' for units and controllers, and to the nearest 10 otherwise.
                             Dim temp As ObjectTypeKeys = PpgGlobalModule.GetObjectType(shape.Tag)
                             If temp = ObjectTypeKeys.室外機 OrElse temp = ObjectTypeKeys.室内機 OrElse temp = ObjectTypeKeys.HRBox OrElse temp = ObjectTypeKeys.コントローラアダプタ Then
-                                shape.Pin = New SdoPoint(CType(shape.Pin.X, Long) \ 200 * 200 + 100, CType(shape.Pin.Y, Long) \ 200 * 200 + 100)
+                                shape.Pin = New SdoPoint((CType(shape.Pin.X, Long) \ 200) * 200 + 100, (CType(shape.Pin.Y, Long) \ 200) * 200 + 100)
                             ElseIf temp = ObjectTypeKeys.インテリジェントコントローラ OrElse temp = ObjectTypeKeys.マルチコントローラ OrElse temp = ObjectTypeKeys.システムコントローラ OrElse temp = ObjectTypeKeys.スケジュールタイマー OrElse temp = ObjectTypeKeys.ゲートウェイ OrElse temp = ObjectTypeKeys.通信アダプタ Then
-                                shape.Pin = New SdoPoint(CType(shape.Pin.X, Long) \ 200 * 200 + 100, CType(shape.Pin.Y, Long) \ 200 * 200 + 100)
+                                shape.Pin = New SdoPoint((CType(shape.Pin.X, Long) \ 200) * 200 + 100, (CType(shape.Pin.Y, Long) \ 200) * 200 + 100)
                             Else
-                                Dim pinDelta As SdoPoint = New SdoPoint(shape.Pin.X - (CType(shape.Pin.X + 5, Long) \ 10 * 10), shape.Pin.Y - (CType(shape.Pin.Y + 5, Long) \ 10 * 10)) ' ずれ計算
+                                Dim pinDelta As SdoPoint = New SdoPoint(shape.Pin.X - ((CType(shape.Pin.X + 5, Long) \ 10) * 10), shape.Pin.Y - ((CType(shape.Pin.Y + 5, Long) \ 10) * 10)) ' ずれ計算
                                 shape.Pin = New SdoPoint(shape.Pin.X - pinDelta.X, shape.Pin.Y - pinDelta.Y)
                                 shape.Refresh()
                             End If

@@ -172,6 +172,24 @@ Namespace JapaneseEditingTests
         End Sub
 
         <Fact>
+        Public Sub AMovedUnitLandsInTheCentreOfTheCellItWasDroppedIn()
+            Dim pins As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                    Dim unit As SdoShape = s.System.IndoorUnits.ItemAt(1).Shape
+                                    ' The drop of a drag: two cells and a little to the right, a little down.
+                                    s.Page.MoveShapes(New SdoShapeList(unit), New SdoPoint(437, -30))
+                                    pins.Add(unit.Pin.X & "/" & unit.Pin.Y)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    Dim tube As Tube = CType(s.System.IndoorUnits.ItemAt(1).InItems(0), Tube)
+                                    pins.Add(tube.Shape.Vertexes.Item(tube.Shape.Vertexes.Count - 1).X.ToString())
+                                End Sub)
+
+            Assert.Equal({"1100/300", "1100"}, pins)
+        End Sub
+
+        <Fact>
         Public Sub ACutIndoorUnitPastesBackThroughTheClipboardWithItsModel()
             Dim units As New List(Of String)
             JapaneseSession.Run(Sub(s)
