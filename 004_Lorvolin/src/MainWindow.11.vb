@@ -271,15 +271,15 @@ Partial Public Class MainWindow
             ' objects are built.
             SelectSdoWrapper(TubingSystem.DrawingMode, False)
 
+            ' Create SystemTabPage, add to C1DockingTab ,Create SdoPages
+            ' (added before its floor pages are made, so their windows are made on the shown tab)
+            systemC1DockingTab.TabPages.Add(TubingSystem.TabPage)
             ' Update Floor Tab Pages and Create Floor SdoPages
             If TubingSystem.DrawingMode <> DrawingModeKeys.系統図 Then
                 TubingSystem.RefreshFloorTabPages()
             End If
             If TubingSystem.SystemName = "GPAC-2-3-0" Then
             End If
-            ' Create SystemTabPage, add to C1DockingTab ,Create SdoPages
-
-            systemC1DockingTab.TabPages.Add(TubingSystem.TabPage)
             ' Building Schematic objects call
             TubingSystem.AfterOpenProcedure()
         Next

@@ -130,12 +130,14 @@ Namespace DrawingJobsTests
         Private ReadOnly _failures As New List(Of String)
         Private _step As Integer
         Private _ticks As Integer
+        ''' <summary>A test's own answer to the windows of its job, tried first; True when it answered the window.</summary>
+        Public Shared Answer As Func(Of Form, Boolean)
 
         Public Shared Sub Run(ByVal job As Action(Of JapaneseSession))
             Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "003_Lorvolin", "src", "Data")
             Dim placed As List(Of String) = MasterDataTests.ShippedData.PlaceNextToTestHost("003_Lorvolin")
             Dim rra As New RootRunArgs With {.ObjectCreator = New ObjectCreator_JP(Nothing), .MaxAddChargeCount = 6, .MaxSizeUpIndex = 6, .HRBoxSizeUpIndex = 6,
-                .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Path.Combine(data, "Pictures"),
+                .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Path.Combine(data, "Pictures"), .CADDataTopFolder = Path.Combine(data, "DxfData"),
                 .NewSystemBaseName = "系統", .DataSet = "Japanese_Lorvolin", .DefaultFileExtension = ".ppg40jp",
                 .NormalTextBaseHeight = 18, .InfomationTextBaseHeight = 18, .DebugTextBaseHeight = 15, .InformationFontName = "MS UI Gothic", .InformationFontSize = 9.0F}
             rra.MasterDataExcelFilePath = rra.MasterDataBasePath
@@ -152,6 +154,7 @@ Namespace DrawingJobsTests
                 Try
                     session.Root.Run(rra)
                 Finally
+                    Answer = Nothing
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
@@ -165,6 +168,7 @@ Namespace DrawingJobsTests
             If _ticks = 480 Then _failures.Add("no exit within two minutes") : Application.Exit()
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If TypeOf form Is MainWindow OrElse TypeOf form Is SplashScreen Then Continue For
+                If Answer IsNot Nothing AndAlso Answer(form) Then Return
                 Dim buttons As List(Of Button) = Controls(Of Button)(form)
                 If form.GetType().Name = "filePropertyDialog" Then
                     buttons.First(Function(b) b.Name = "okButton").PerformClick()

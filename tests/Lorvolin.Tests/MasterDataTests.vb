@@ -79,7 +79,7 @@ Namespace MasterDataTests
         Public Function PlaceNextToTestHost(ByVal edition As String) As List(Of String)
             Dim data As String = Path.Combine(RepositoryFolder(), edition, "src", "Data")
             Dim placed As New List(Of String)
-            For Each name As String In {"SystemData.xml", "MasterData", "Pictures"}
+            For Each name As String In {"SystemData.xml", "MasterData", "Pictures", "ExportDatas"}
                 Dim target As String = Path.Combine(Application.StartupPath, name)
                 Remove({target})
                 If name.EndsWith(".xml") Then File.Copy(Path.Combine(data, name), target) Else FileIO.FileSystem.CopyDirectory(Path.Combine(data, name), target)

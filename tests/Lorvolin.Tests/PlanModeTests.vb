@@ -1,4 +1,11 @@
+Imports System.Drawing.Printing
+Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
 Imports C1.Win.C1FlexGrid
+Imports DrawingJobsTests
+Imports Lorvolin
+Imports Lorvolin.FixedDataObjects
+Imports Lorvolin.PrintObjects
 Imports Lorvolin.DialogObjects
 Imports Lorvolin.DocumentObjects
 Imports ViewJobsTests
@@ -30,5 +37,230 @@ Namespace PlanModeTests
         End Sub
 
     End Class
+
+    ''' <summary>
+    ''' The plan (drawing-capture) jobs of the Japanese edition, from its start: a new plan project
+    ''' whose floors the floor manager makes, units placed on a floor page, then the jobs that rest
+    ''' on a plan system.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class PlanDrawingJobsTests
+
+        <Fact>
+        Public Sub ANewPlanProjectTakesTheAutomaticFloorsAndItsUnitsGoOnTheActiveFloor()
+            Dim floors As New List(Of String), system As TubingSystem = Nothing, onActiveFloor As New List(Of Boolean)
+            PlanSession.Run(3, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   floors.AddRange(s.Root.ActiveDocument.Floors.Cast(Of Floor)().Select(Function(f) f.FloorName & If(f.IsGLFloor, " GL", "")))
+                                   system = s.System
+                                   Dim page As SdoPage = s.System.ActiveFloor.Page
+                                   onActiveFloor.Add(page.Shapes.Contains(s.System.OutdoorUnits.ItemAt(0).Shape))
+                                   onActiveFloor.AddRange(s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(unit) page.Shapes.Contains(unit.Shape)))
+                               End Sub)
+
+            Assert.Equal({"3F", "2F", "1F GL"}, floors)
+            Assert.Equal(3, system.FloorList.Count)
+            Assert.Equal(DrawingModeKeys.平面図, system.DrawingMode)
+            Assert.Equal({True, True, True}, onActiveFloor)
+        End Sub
+
+        <Fact>
+        Public Sub AutomaticTubingInPlanBranchesFromTheOutdoorUnitToEveryIndoorUnit()
+            Dim system As TubingSystem = Nothing
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   system = s.System
+                               End Sub)
+
+            Assert.Equal(1, system.Branches.Count)
+            Assert.IsType(Of Tube)(system.OutdoorUnits.ItemAt(0).OutItems(0))
+            For Each iu As IndoorUnit In system.IndoorUnits
+                Assert.IsType(Of Tube)(iu.InItems(0))
+                Assert.Same(system.ActiveFloor, CType(iu.InItems(0), Tube).Floor)
+            Next
+        End Sub
+
+        <Fact>
+        Public Sub ATubedPlanSystemGeneratesASchematicSystemWithTheSameUnits()
+            Dim systems As New List(Of TubingSystem)
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   s.Menu("toolGenerateSchematicMenuItem")
+                                   systems.AddRange(s.Root.ActiveDocument.TubingSystems.Cast(Of TubingSystem)())
+                               End Sub)
+
+            Assert.Equal(2, systems.Count)
+            Dim schematic As TubingSystem = systems(1)
+            Assert.Equal(DrawingModeKeys.系統図, schematic.DrawingMode)
+            Assert.IsNotType(Of TubingSystemConnection_Drawing)(schematic.Connection)
+            Assert.Equal("AX-224M", schematic.OutdoorUnits.ItemAt(0).Master.ModelName)
+            Assert.Equal(2, schematic.IndoorUnits.Count)
+            Assert.Equal(systems(0).Tubes.Count, schematic.Tubes.Count)
+            Assert.Equal(1, schematic.Branches.Count)
+        End Sub
+
+        <Fact>
+        Public Sub ATubedPlanSystemPrintsItsCaptureModeDiagramAPageAFloor()
+            Dim pages As Integer, floors As Integer
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   Dim diagram As PrintDocumentBase = s.Root.ObjectCreator.CreatePrintCaptureModeSystemDiagram(s.Root, s.System)
+                                   Dim controller As New PreviewPrintController()
+                                   diagram.PrintDocument.PrintController = controller
+                                   diagram.OutputMode = PrintDocumentBase.OutputModes.Preview
+                                   diagram.Print()
+                                   pages = controller.GetPreviewPageInfo().Length
+                                   floors = s.System.FloorList.Count
+                               End Sub)
+
+            Assert.Equal(floors, pages)
+        End Sub
+
+        <Fact>
+        Public Sub APlanDxfExportDrawsEachUnitFromTheDetailLinesOfItsDxfData()
+            Dim folder As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(folder)
+            Dim units As Integer
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   units = s.System.OutdoorUnits.Count + s.System.IndoorUnits.Count
+                                   s.Menu("fileExportDXFFileMenuItem")
+                               End Sub,
+                               Function(form, posted) ExportDxf(form, posted, folder))
+
+            ' Each unit of the shipped DxfData is four DETAIL lines, and the floor page has no other LINE.
+            Dim exported As String() = Directory.GetFiles(folder, "*.dxf")
+            Assert.Equal(2, exported.Length)
+            Assert.Equal(units * 4, exported.Sum(Function(f) File.ReadAllLines(f).Count(Function(line) line.Trim() = "LINE")))
+        End Sub
+
+        <Fact>
+        Public Sub AReopenedPlanProjectShowsItsFloorPage()
+            Dim filePath As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N") & ".ppg40jp")
+            Dim shown As Color, grey As Color
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Root.ActiveDocument.FilePath = filePath
+                                   s.Menu("fileSaveMenuItem")
+                                   s.Menu("fileCloseMenuItem")
+                                   CType(s.Find(Of MenuStrip)("mainMenuStrip").Items("fileMenuItem"), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)().First(Function(item) filePath.Equals(item.Tag)).PerformClick()
+                                   Application.DoEvents()
+                                   ' What the screen shows at the corner of the floor page's window.
+                                   Dim box As Control = s.Page.OwnerContainer.Controls(0).Controls.Cast(Of Control)().First(Function(c) TypeOf c Is PictureBox)
+                                   Using shot As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(shot)
+                                       g.CopyFromScreen(box.PointToScreen(New Point(2, 2)), Point.Empty, New Size(1, 1))
+                                       shown = shot.GetPixel(0, 0)
+                                   End Using
+                                   grey = box.Parent.BackColor
+                               End Sub)
+
+            ' A window that is never shown leaves the grey of the panel under it; the page paints its own background.
+            Assert.NotEqual(grey.ToArgb(), shown.ToArgb())
+        End Sub
+
+        Private Shared Function ExportDxf(ByVal form As Form, ByVal posted As HashSet(Of Form), ByVal folder As String) As Boolean
+            If TypeOf form Is DXFExportDialog Then
+                Dim dialog As DXFExportDialog = CType(form, DXFExportDialog)
+                If Not posted.Add(form) Then
+                    dialog.closeButton.PerformClick()
+                    Return True
+                End If
+                dialog.DrawingCaptureModeRadioButton.Checked = True
+                For Each floorNode As TreeNode In dialog.exportItemTreeView.Nodes(0).Nodes
+                    floorNode.Checked = True
+                Next
+                dialog.exportFolderTextBox.Text = folder
+                form.BeginInvoke(New MethodInvoker(AddressOf dialog.exportButton.PerformClick))
+                Return True
+            End If
+            ' The message that the export ended well.
+            If Not PlanSession.BoxText(form).Contains("DXF") Then Return False
+            CType(form.Controls.Cast(Of Control)().First(Function(c) TypeOf c Is Button), Button).PerformClick()
+            Return True
+        End Function
+
+    End Class
+
+    ''' <summary>
+    ''' The Japanese session on a new plan project: the drawing-capture radio of the new-project
+    ''' dialog, its floors made by the floor manager's automatic floors, all of them taken by the
+    ''' first system; the offer to save at once is answered No.
+    ''' </summary>
+    Friend Module PlanSession
+        Public ReadOnly OutdoorAt As New SdoPoint(5000, 9000)
+        Public ReadOnly IndoorAt As SdoPoint() = {New SdoPoint(3000, 4000), New SdoPoint(8000, 4000), New SdoPoint(12000, 4000)}
+
+        Public Sub Run(ByVal floors As Integer, ByVal job As Action(Of JapaneseSession), Optional ByVal more As Func(Of Form, HashSet(Of Form), Boolean) = Nothing)
+            Dim posted As New HashSet(Of Form)
+            JapaneseSession.Answer = Function(form) (more IsNot Nothing AndAlso more(Application.OpenForms.Cast(Of Form)().Last(), posted)) OrElse Answer(form, floors, posted)
+            JapaneseSession.Run(job)
+        End Sub
+
+        Private Function Answer(ByVal form As Form, ByVal floors As Integer, ByVal posted As HashSet(Of Form)) As Boolean
+            ' The window on top is the one waiting for an answer.
+            form = Application.OpenForms.Cast(Of Form)().Last()
+            Select Case form.GetType().Name
+                Case "filePropertyDialog"
+                    Dim dialog As filePropertyDialog = CType(form, filePropertyDialog)
+                    If dialog.Document IsNot Nothing AndAlso dialog.Document.Floors.Count > 0 Then
+                        dialog.okButton.PerformClick()
+                    ElseIf posted.Add(form) Then
+                        dialog.drawingCaptureRadioButton.Checked = True
+                        form.BeginInvoke(New MethodInvoker(AddressOf dialog._floorManagerButton.PerformClick))
+                    End If
+                Case "FloorManagerDialog"
+                    Dim dialog As FloorManagerDialog = CType(form, FloorManagerDialog)
+                    If dialog.mainGrid.Rows.Count > 1 Then
+                        Press(form, "okButton")
+                    ElseIf posted.Add(form) Then
+                        form.BeginInvoke(New MethodInvoker(AddressOf dialog.autoCreateButton.PerformClick))
+                    End If
+                Case "floorAutoGenerateDialog"
+                    CType(form, floorAutoGenerateDialog).floorNumericUpDown.Value = floors
+                    Press(form, "okButton")
+                Case "systemPropertyDialog"
+                    For Each item As ListViewItem In CType(form, systemPropertyDialog).floorListView.Items
+                        item.Checked = True
+                    Next
+                    Press(form, "okButton")
+                Case "MessageBoxForm"
+                    ' The offer to save the new project at once is answered No.
+                    If Not BoxText(form).Contains("保存しますか") Then Return False
+                    Press(form, "No")
+                Case Else
+                    Return False
+            End Select
+            Return True
+        End Function
+
+        ''' <summary>One outdoor unit (AX-224M) and the given number of indoor units (AI-056C) placed on the active floor page.</summary>
+        Public Sub PlaceUnits(ByVal s As JapaneseSession, ByVal indoorUnits As Integer)
+            s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-224M"))
+            s.Click(OutdoorAt)
+            Dim indoor As FixedIndoorUnit = FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C")
+            For Each at As SdoPoint In IndoorAt.Take(indoorUnits)
+                s.Wrapper.StartUserShapeMode(indoor)
+                s.Click(at)
+            Next
+        End Sub
+
+        ''' <summary>The text of a message box (Mono's MessageBoxForm), else "".</summary>
+        Public Function BoxText(ByVal form As Form) As String
+            If form.GetType().Name <> "MessageBoxForm" Then Return ""
+            Return CStr(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
+        End Function
+
+        Private Sub Press(ByVal form As Form, ByVal nameOrText As String)
+            CType(All(form).First(Function(c) TypeOf c Is Button AndAlso (c.Name = nameOrText OrElse c.Text = nameOrText)), Button).PerformClick()
+        End Sub
+
+        Private Function All(ByVal parent As Control) As IEnumerable(Of Control)
+            Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(All(c)))
+        End Function
+    End Module
 
 End Namespace

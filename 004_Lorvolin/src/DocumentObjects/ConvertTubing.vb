@@ -295,7 +295,7 @@ Namespace DocumentObjects
             '系統作成
             _ts_Schematic = _root.ActiveDocument.TubingSystems.Add(_ts_Drawing.Text, workMode)
             '図面オブジェクトを使用 単線にする
-            _ts_Schematic.Import(_ts_Drawing, False, False, False)
+            _ts_Schematic.Import(_ts_Drawing, False, False, False, True)
             ' Set after Import so the schematic mode holds over whatever Import copies.
             _ts_Schematic.DrawingMode = workMode
             'タブページ
