@@ -181,15 +181,15 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
     Public Overrides Sub CollectPolygonShapes(shapes As Belnedex.DrawingObjects.SdoShapeCollection, layerKey As PpgGlobalModule.ReservedLayerKeys,
                                      Optional undoBuffer As Belnedex.DrawingObjects.SdoUndoBuffer = Nothing, Optional Floor As Lorvolin.DocumentObjects.Floor = Nothing, Optional undoCancel As Boolean = False)
         Dim undo As Belnedex.DrawingObjects.SdoUndoBuffer = Nothing
-        ' Uses the caller's undo buffer, else the active one, else a new one. From here on, undo
+        ' Uses the caller's undo buffer, else the active one of the shapes' page, else a new one. From here on, undo
         ' is never Nothing.
         If undoBuffer IsNot Nothing Then
             undo = undoBuffer
         Else
-            undo = _sdoActivePage.UndoBuffers.ActiveItem
+            undo = shapes.Page.UndoBuffers.ActiveItem
         End If
         If undo Is Nothing Then
-            undo = _sdoActivePage.UndoBuffers.Add()
+            undo = shapes.Page.UndoBuffers.Add()
         End If
 
         Dim recursiveFlag As Boolean = False

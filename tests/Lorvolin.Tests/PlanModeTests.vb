@@ -82,6 +82,23 @@ Namespace PlanModeTests
         End Sub
 
         <Fact>
+        Public Sub AutomaticTubingJoinsUnitsOnTwoFloorsThroughAPairOfRisers()
+            Dim risers As New List(Of String), fed As New List(Of Boolean)
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.System.SetActiveFloorTab(s.System.FloorList.Values.Last())
+                                   s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
+                                   s.Click(PlanSession.IndoorAt(1))
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   risers.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.Floor.FloorName))
+                                   fed.AddRange(s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.InItems.Count = 1 AndAlso TypeOf iu.InItems(0) Is Tube))
+                               End Sub)
+
+            Assert.Equal({"1F", "2F"}, risers.OrderBy(Function(name) name))
+            Assert.Equal({True, True}, fed)
+        End Sub
+
+        <Fact>
         Public Sub ATubedPlanSystemGeneratesASchematicSystemWithTheSameUnits()
             Dim systems As New List(Of TubingSystem)
             PlanSession.Run(2, Sub(s)
