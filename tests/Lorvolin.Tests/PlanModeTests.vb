@@ -65,6 +65,21 @@ Namespace PlanModeTests
         End Sub
 
         <Fact>
+        Public Sub APlanSystemIsAddedOnTheChosenFloorsAndAPlanSystemIsCopiedWithItsUnits()
+            Dim systems As New List(Of String)
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Menu("editSystemAddCaptureMenuItem")
+                                   s.Window.systemC1DockingTab.SelectedIndex = 0
+                                   s.Menu("editSystemCopyMenuItem")
+                                   systems.AddRange(s.Root.ActiveDocument.TubingSystems.Cast(Of TubingSystem)().Select(
+                                       Function(ts) String.Format("{0} {1} {2} {3}+{4}", ts.Text, ts.DrawingMode, ts.FloorList.Count, ts.OutdoorUnits.Count, ts.IndoorUnits.Count)))
+                               End Sub)
+
+            Assert.Equal({"系統1 平面図 2 1+2", "系統2 平面図 2 0+0", "系統3 平面図 2 1+2"}, systems)
+        End Sub
+
+        <Fact>
         Public Sub AutomaticTubingInPlanBranchesFromTheOutdoorUnitToEveryIndoorUnit()
             Dim system As TubingSystem = Nothing
             PlanSession.Run(2, Sub(s)
