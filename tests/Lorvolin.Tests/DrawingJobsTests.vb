@@ -128,7 +128,7 @@ Namespace DrawingJobsTests
         Public Root As Root
         Public Window As MainWindow
         ''' <summary>Answers a dialog a job opens (True when it did); other windows go on as below.</summary>
-        Public Answer As Func(Of Form, Boolean)
+        Public Shared Answer As Func(Of Form, Boolean)
         Private ReadOnly _failures As New List(Of String)
         Private _step As Integer
         Private _ticks As Integer
@@ -139,7 +139,7 @@ Namespace DrawingJobsTests
             Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "003_Lorvolin", "src", "Data")
             Dim placed As List(Of String) = MasterDataTests.ShippedData.PlaceNextToTestHost("003_Lorvolin")
             Dim rra As New RootRunArgs With {.ObjectCreator = New ObjectCreator_JP(Nothing), .MaxAddChargeCount = 6, .MaxSizeUpIndex = 6, .HRBoxSizeUpIndex = 6,
-                .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Path.Combine(data, "Pictures"),
+                .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Path.Combine(data, "Pictures"), .CADDataTopFolder = Path.Combine(data, "DxfData"),
                 .NewSystemBaseName = "系統", .DataSet = "Japanese_Lorvolin", .DefaultFileExtension = ".ppg40jp",
                 .NormalTextBaseHeight = 18, .InfomationTextBaseHeight = 18, .DebugTextBaseHeight = 15, .InformationFontName = "MS UI Gothic", .InformationFontSize = 9.0F}
             rra.MasterDataExcelFilePath = rra.MasterDataBasePath
@@ -156,6 +156,7 @@ Namespace DrawingJobsTests
                 Try
                     session.Root.Run(rra)
                 Finally
+                    Answer = Nothing
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
