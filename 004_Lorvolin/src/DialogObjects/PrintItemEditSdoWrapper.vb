@@ -230,7 +230,7 @@ Namespace DialogObjects
                                 ' centre of its 200-unit block, so the unit lands on a centre and
                                 ' the rest keep their relative offsets. For example, Pin.X 437
                                 ' gives 437 \ 200 * 200 + 100 = 500 and an offset of -63.
-                                moveOffset = New SdoPoint(shape.Pin.X - (Math.Round(shape.Pin.X) \ 200 * 200 + 100), shape.Pin.Y - (Math.Round(shape.Pin.Y) \ 200 * 200 + 100))
+                                moveOffset = New SdoPoint(shape.Pin.X - ((Math.Round(shape.Pin.X) \ 200) * 200 + 100), shape.Pin.Y - ((Math.Round(shape.Pin.Y) \ 200) * 200 + 100))
                                 isOyaKiOn = True
                                 Exit For
                         End Select
@@ -245,7 +245,7 @@ Namespace DialogObjects
                                 Dim oyakiTypeKey As ObjectTypeKeys = GetObjectType(childShape.Tag)
                                 Select Case oyakiTypeKey
                                     Case ObjectTypeKeys.ヒートポンプ室外機, ObjectTypeKeys.ヒートポンプ室内機, ObjectTypeKeys.氷蓄熱システム
-                                        moveOffset = New SdoPoint(childShape.Pin.X - (Math.Round(childShape.Pin.X) \ 200 * 200 + 100), childShape.Pin.Y - (Math.Round(childShape.Pin.Y) \ 200 * 200 + 100))
+                                        moveOffset = New SdoPoint(childShape.Pin.X - ((Math.Round(childShape.Pin.X) \ 200) * 200 + 100), childShape.Pin.Y - ((Math.Round(childShape.Pin.Y) \ 200) * 200 + 100))
                                         isOyaKiOn = True
                                         Exit For
                                 End Select
@@ -268,7 +268,7 @@ Namespace DialogObjects
                             ' Snaps the first vertex to the nearest multiple of 10 and shifts the
                             ' whole shape by the same amount, so its form is kept. For example, X
                             ' 23 gives (23 + 5) \ 10 * 10 = 20, so Pin.X drops by 3.
-                            Dim vertOrg As New SdoPoint(shape.Vertexes.Item(0).X - ((shape.Vertexes.Item(0).X + 5) \ 10 * 10), shape.Vertexes.Item(0).Y - ((shape.Vertexes.Item(0).Y + 5) \ 10 * 10))
+                            Dim vertOrg As New SdoPoint(shape.Vertexes.Item(0).X - (((shape.Vertexes.Item(0).X + 5) \ 10) * 10), shape.Vertexes.Item(0).Y - (((shape.Vertexes.Item(0).Y + 5) \ 10) * 10))
                             shape.Pin = New SdoPoint(shape.Pin.X - vertOrg.X, shape.Pin.Y - vertOrg.Y)
                             shape.Refresh()
 
@@ -278,7 +278,7 @@ Namespace DialogObjects
                                 If familyKey = ObjectTypeKeys.ヒートポンプ室外機 Or familyKey = ObjectTypeKeys.ヒートポンプ室内機 Or familyKey = ObjectTypeKeys.氷蓄熱システム Then
                                     ' These unit types snap to the centre of a 200-unit block. Any
                                     ' other body snaps to the nearest 10, for example 437 to 440.
-                                    shape.Pin = New SdoPoint((Math.Round(shape.Pin.X) \ 200 * 200 + 100), (Math.Round(shape.Pin.Y) \ 200 * 200 + 100))
+                                    shape.Pin = New SdoPoint(((Math.Round(shape.Pin.X) \ 200) * 200 + 100), ((Math.Round(shape.Pin.Y) \ 200) * 200 + 100))
                                 Else
                                     shape.Pin = New SdoPoint(Math.Round(shape.Pin.X / 10) * 10, Math.Round(shape.Pin.Y / 10) * 10)
                                 End If
@@ -291,7 +291,7 @@ Namespace DialogObjects
                                         ObjectTypeKeys.分岐菅, ObjectTypeKeys.[集合電磁弁],
                                         ObjectTypeKeys.[HRBox]
                                     Case ObjectTypeKeys.[室外機], ObjectTypeKeys.[室内機]
-                                        shape.Pin = New SdoPoint((Math.Round(shape.Pin.X) \ 200 * 200 + 100), (Math.Round(shape.Pin.Y) \ 200 * 200 + 100))
+                                        shape.Pin = New SdoPoint(((Math.Round(shape.Pin.X) \ 200) * 200 + 100), ((Math.Round(shape.Pin.Y) \ 200) * 200 + 100))
                                     Case ObjectTypeKeys.[ヘッダー]
                                         shape.Pin = New SdoPoint(Math.Round(shape.Pin.X / 10) * 10, Math.Round(shape.Pin.Y / 10) * 10)
                                     Case ObjectTypeKeys.[トリプル], ObjectTypeKeys.[電磁弁], ObjectTypeKeys.[ボールバルブ], ObjectTypeKeys.[ガス管弁キット], ObjectTypeKeys.[安全しゃ断弁キット]
