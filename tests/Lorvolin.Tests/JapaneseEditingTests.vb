@@ -115,6 +115,7 @@ Namespace JapaneseEditingTests
             Dim counts As New List(Of Integer)
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
                                     s.Menu("viewControlWiringMenuItem")
                                     s.Menu("toolAutoTubingMenuItem")
                                     counts.Add(s.System.ControlWires.Count)
@@ -134,12 +135,17 @@ Namespace JapaneseEditingTests
                                     s.Menu("viewControlWiringMenuItem")
                                     s.Menu("toolClearMenuItem")
                                     counts.Add(s.System.ControlWires.Count)
+                                    ' The tubes go with their labels.
+                                    s.Menu("viewRefrigerantTubingMenuItem")
+                                    s.Menu("toolClearMenuItem")
+                                    counts.Add(s.System.Tubes.Count)
+                                    counts.Add(s.Page.Shapes.OfType(Of SdoTextShape)().Count(Function(t) TypeOf t.Tag Is Comment AndAlso TypeOf CType(t.Tag, Comment).OwnerObject Is Tube))
                                 End Sub)
 
             Assert.True(counts(0) >= 2)
             Assert.Equal({2, 0}, counts.Skip(1).Take(2))
             Assert.True(counts(3) >= 2)
-            Assert.Equal({0, counts(0), 0}, counts.Skip(4))
+            Assert.Equal({0, counts(0), 0, 0, 0}, counts.Skip(4))
         End Sub
 
         <Fact>

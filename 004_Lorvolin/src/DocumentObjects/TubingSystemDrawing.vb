@@ -1189,6 +1189,8 @@ Namespace DocumentObjects
 
 			' チューブを全て削除
 			For Each tb As Tube In _tubingSystem.Tubes
+				' Its size and length labels go with it; the information refresh keeps the labels of tubes it finds.
+				ClearPipeSizeTexts(tb)
 				If (tb.Shape IsNot Nothing AndAlso _tubingSystem.SdoPage.Shapes.Contains(tb.Shape)) Then
 					_tubingSystem.SdoPage.Shapes.Remove(tb.Shape, True)
 				End If
