@@ -212,6 +212,23 @@ Namespace JapaneseEditingTests
         End Sub
 
         <Fact>
+        Public Sub IndoorUnitsCopiedWithTheirTubesPasteAsANewTubedPart()
+            Dim counts As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    Select1(s, s.Page.Shapes.Cast(Of SdoShape)().Where(Function(shape) TypeOf shape.Tag Is IndoorUnit OrElse TypeOf shape.Tag Is Tube).ToArray())
+                                    s.Menu("editCopyMenuItem")
+                                    s.Menu("editPasteMenuItem")
+                                    s.Click(New SdoPoint(1300, 900))
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    counts.Add(s.System.Tubes.Count)
+                                End Sub)
+
+            Assert.Equal({4, 6}, counts)
+        End Sub
+
+        <Fact>
         Public Sub TheLengthCheckOpensTheFirstUnsetTubeAndCommentTubeDeleteAndElevationInputEditTheSystem()
             Dim found As New List(Of Object)
             JapaneseSession.Run(Sub(s)
