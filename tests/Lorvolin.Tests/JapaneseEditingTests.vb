@@ -115,6 +115,7 @@ Namespace JapaneseEditingTests
             Dim counts As New List(Of Integer)
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
                                     s.Menu("viewControlWiringMenuItem")
                                     s.Menu("toolAutoTubingMenuItem")
                                     counts.Add(s.System.ControlWires.Count)
@@ -134,12 +135,17 @@ Namespace JapaneseEditingTests
                                     s.Menu("viewControlWiringMenuItem")
                                     s.Menu("toolClearMenuItem")
                                     counts.Add(s.System.ControlWires.Count)
+                                    ' The tubes go with their labels.
+                                    s.Menu("viewRefrigerantTubingMenuItem")
+                                    s.Menu("toolClearMenuItem")
+                                    counts.Add(s.System.Tubes.Count)
+                                    counts.Add(s.Page.Shapes.OfType(Of SdoTextShape)().Count(Function(t) TypeOf t.Tag Is Comment AndAlso TypeOf CType(t.Tag, Comment).OwnerObject Is Tube))
                                 End Sub)
 
             Assert.True(counts(0) >= 2)
             Assert.Equal({2, 0}, counts.Skip(1).Take(2))
             Assert.True(counts(3) >= 2)
-            Assert.Equal({0, counts(0), 0}, counts.Skip(4))
+            Assert.Equal({0, counts(0), 0, 0, 0}, counts.Skip(4))
         End Sub
 
         <Fact>
@@ -203,6 +209,23 @@ Namespace JapaneseEditingTests
                                 End Sub)
 
             Assert.Equal({"1", "700:AI-056C", "1100:AI-056C"}, units)
+        End Sub
+
+        <Fact>
+        Public Sub IndoorUnitsCopiedWithTheirTubesPasteAsANewTubedPart()
+            Dim counts As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    Select1(s, s.Page.Shapes.Cast(Of SdoShape)().Where(Function(shape) TypeOf shape.Tag Is IndoorUnit OrElse TypeOf shape.Tag Is Tube).ToArray())
+                                    s.Menu("editCopyMenuItem")
+                                    s.Menu("editPasteMenuItem")
+                                    s.Click(New SdoPoint(1300, 900))
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    counts.Add(s.System.Tubes.Count)
+                                End Sub)
+
+            Assert.Equal({4, 6}, counts)
         End Sub
 
         <Fact>
