@@ -226,6 +226,17 @@ Partial Public Class PPGDSSdoWrapper
     Public Overridable Function SpgAddSdoImageShape(shapes As SdoShapeCollection, pt As SdoPoint, size As SdoSize, image As Image, shapeType As ObjectTypeKeys, layerKey As ReservedLayerKeys, imageName As String) As SdoImageShape
         Dim shape As SdoImageShape = shapes.AddImage(pt, size, image, layerKey)
         shape.PinType = SdoShapePinTypes.CenterMiddle
+        If shapeType = ObjectTypeKeys.HRBox Then
+            ' A new HR box faces down (AllDown) with the ports RotateHRBox gives it: the two side
+            ' ports at ± half its width, then the indoor ports 20 apart, 10 below the pin (a 4x2
+            ' box has four at each end).
+            Dim w As Double = size.Width / 2
+            shape.FunctionPoints.Add(0, pt.X - w, pt.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(0, pt.X + w, pt.Y, 0, False, False, "")
+            For i As Integer = 0 To If(imageName = "hrbox_4x2port", 7, CInt(w / 10) - 1)
+                shape.FunctionPoints.Add(0, If(imageName = "hrbox_4x2port" AndAlso i >= 4, pt.X + w - 80 + 10 + (i - 4) * 20, pt.X - w + 10 + i * 20), pt.Y - 10, 0, False, False, "")
+            Next
+        End If
         shape.Refresh()
         Return shape
     End Function
