@@ -249,7 +249,8 @@ Public Class SdoWrapperBase
                 ReservedLayerKeys.DrawingCaptureBalanceTube, _
                 ReservedLayerKeys.PrintRange, _
                 ReservedLayerKeys.TerminalConnection, _
-                ReservedLayerKeys.PowerInformation
+                ReservedLayerKeys.PowerInformation, _
+                ReservedLayerKeys.TubingSystemCheckEmpty, ReservedLayerKeys.GeneralIndoorTextExtention, ReservedLayerKeys.GeneralIndoorTextScale, ReservedLayerKeys.GeneralIndoorComments, ReservedLayerKeys.TubingAccessoriesFreeLift
                 layer.Enabled = False
                 layer.PointSearch = False
             Case ReservedLayerKeys.DrawingCaptureBackgroundPicture

@@ -5,6 +5,7 @@ Imports Lorvolin
 Imports Lorvolin.DialogObjects
 Imports Lorvolin.DocumentObjects
 Imports Lorvolin.FixedDataObjects
+Imports Lorvolin.PpgGlobalModule
 
 Namespace OverseasJobsTests
 
@@ -50,6 +51,30 @@ Namespace OverseasJobsTests
 
             Assert.Equal(1, placedWhilePlacing)
             Assert.Equal({refused, "IndoorUnitProperty"}, session.Seen)
+        End Sub
+
+        <Fact>
+        Public Sub AnHRBoxFromTheToolboxGetsItsPortsAndARightClickTurnsItUp()
+            Dim ports As New List(Of Integer)
+            Dim direction As HRBoxDirectionKeys = HRBoxDirectionKeys.AllDown
+            OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224R", New SdoPoint(300, 700))
+                    Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
+                    s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
+                    s.Click(New SdoPoint(500, 300))
+                    s.Click(New SdoPoint(500, 300), MouseButtons.Right)
+                    Dim box As HRBox = s.System.HRBoxes.Cast(Of HRBox)().Single()
+                    ports.Add(box.Shape.FunctionPoints.Count)
+                    s.Click(box.Shape.Pin)
+                    s.Click(box.Shape.Pin, MouseButtons.Right)
+                    ports.Add(box.Shape.FunctionPoints.Count)
+                    direction = box.Direction
+                End Sub)
+
+            ' The two side ports and one for each of the HB-4's four indoor units, before and after the turn.
+            Assert.Equal({6, 6}, ports)
+            Assert.Equal(HRBoxDirectionKeys.AllUp, direction)
         End Sub
 
     End Class
