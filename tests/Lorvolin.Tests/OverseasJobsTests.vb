@@ -77,6 +77,37 @@ Namespace OverseasJobsTests
             Assert.Equal(HRBoxDirectionKeys.AllUp, direction)
         End Sub
 
+        <Fact>
+        Public Sub AutomaticTubingForAnHRBoxJointPipesTheSelectedIndoorUnitsFromIt()
+            Dim box As HRBox = Nothing
+            Dim system As TubingSystem = Nothing
+            OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224R", New SdoPoint(300, 700))
+                    Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
+                    s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
+                    s.Click(New SdoPoint(500, 500))
+                    s.Click(New SdoPoint(500, 500), MouseButtons.Right)
+                    s.Place("OI-022C", New SdoPoint(300, 300))
+                    s.Click(New SdoPoint(700, 300))
+                    s.Click(New SdoPoint(700, 300), MouseButtons.Right)
+                    system = s.System
+                    box = system.HRBoxes.Cast(Of HRBox)().Single()
+                    s.Page.Selection.Clear()
+                    s.Page.Selection.Add(box.Shape)
+                    For Each iu As IndoorUnit In system.IndoorUnits
+                        s.Page.Selection.Add(iu.Shape)
+                    Next
+                    ' The canvas menu's "Auto Tubing for HRBox Joint".
+                    GetType(MainWindow).GetMethod("popupAutoHRBoxTubingMenuItem_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s.Window, {Nothing, EventArgs.Empty})
+                End Sub)
+
+            Assert.Equal(2, box.OutItems.Count)
+            For Each iu As IndoorUnit In system.IndoorUnits
+                Assert.Contains(iu.InItems(0), box.OutItems.Cast(Of Object)())
+            Next
+        End Sub
+
     End Class
 
     ''' <summary>
