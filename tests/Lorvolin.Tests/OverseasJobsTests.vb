@@ -5,6 +5,7 @@ Imports Lorvolin
 Imports Lorvolin.DialogObjects
 Imports Lorvolin.DocumentObjects
 Imports Lorvolin.FixedDataObjects
+Imports Lorvolin.PpgGlobalModule
 
 Namespace OverseasJobsTests
 
@@ -50,6 +51,61 @@ Namespace OverseasJobsTests
 
             Assert.Equal(1, placedWhilePlacing)
             Assert.Equal({refused, "IndoorUnitProperty"}, session.Seen)
+        End Sub
+
+        <Fact>
+        Public Sub AnHRBoxFromTheToolboxGetsItsPortsAndARightClickTurnsItUp()
+            Dim ports As New List(Of Integer)
+            Dim direction As HRBoxDirectionKeys = HRBoxDirectionKeys.AllDown
+            OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224R", New SdoPoint(300, 700))
+                    Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
+                    s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
+                    s.Click(New SdoPoint(500, 300))
+                    s.Click(New SdoPoint(500, 300), MouseButtons.Right)
+                    Dim box As HRBox = s.System.HRBoxes.Cast(Of HRBox)().Single()
+                    ports.Add(box.Shape.FunctionPoints.Count)
+                    s.Click(box.Shape.Pin)
+                    s.Click(box.Shape.Pin, MouseButtons.Right)
+                    ports.Add(box.Shape.FunctionPoints.Count)
+                    direction = box.Direction
+                End Sub)
+
+            ' The two side ports and one for each of the HB-4's four indoor units, before and after the turn.
+            Assert.Equal({6, 6}, ports)
+            Assert.Equal(HRBoxDirectionKeys.AllUp, direction)
+        End Sub
+
+        <Fact>
+        Public Sub AutomaticTubingForAnHRBoxJointPipesTheSelectedIndoorUnitsFromIt()
+            Dim box As HRBox = Nothing
+            Dim system As TubingSystem = Nothing
+            OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224R", New SdoPoint(300, 700))
+                    Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
+                    s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
+                    s.Click(New SdoPoint(500, 500))
+                    s.Click(New SdoPoint(500, 500), MouseButtons.Right)
+                    s.Place("OI-022C", New SdoPoint(300, 300))
+                    s.Click(New SdoPoint(700, 300))
+                    s.Click(New SdoPoint(700, 300), MouseButtons.Right)
+                    system = s.System
+                    box = system.HRBoxes.Cast(Of HRBox)().Single()
+                    s.Page.Selection.Clear()
+                    s.Page.Selection.Add(box.Shape)
+                    For Each iu As IndoorUnit In system.IndoorUnits
+                        s.Page.Selection.Add(iu.Shape)
+                    Next
+                    ' The canvas menu's "Auto Tubing for HRBox Joint".
+                    GetType(MainWindow).GetMethod("popupAutoHRBoxTubingMenuItem_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s.Window, {Nothing, EventArgs.Empty})
+                End Sub)
+
+            Assert.Equal(2, box.OutItems.Count)
+            For Each iu As IndoorUnit In system.IndoorUnits
+                Assert.Contains(iu.InItems(0), box.OutItems.Cast(Of Object)())
+            Next
         End Sub
 
     End Class
