@@ -81,13 +81,17 @@ Namespace PlanModeTests
 
         <Fact>
         Public Sub AutomaticTubingInPlanBranchesFromTheOutdoorUnitToEveryIndoorUnit()
-            Dim system As TubingSystem = Nothing
+            Dim system As TubingSystem = Nothing, errors As Integer = -1
             PlanSession.Run(2, Sub(s)
                                    PlanSession.PlaceUnits(s, 2)
                                    s.Menu("toolAutoTubingMenuItem")
                                    system = s.System
+                                   errors = s.System.ErrorLists.Count
                                End Sub)
 
+            ' Sized up and checked after the edit, the wired system has no error left.
+            Assert.Equal(0, errors)
+            Assert.Equal(3, system.Tubes.Count)
             Assert.Equal(1, system.Branches.Count)
             Assert.IsType(Of Tube)(system.OutdoorUnits.ItemAt(0).OutItems(0))
             For Each iu As IndoorUnit In system.IndoorUnits
