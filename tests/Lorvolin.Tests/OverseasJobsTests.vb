@@ -124,14 +124,15 @@ Namespace OverseasJobsTests
         Public ReadOnly Offered As New List(Of String)
         Private ReadOnly _failures As New List(Of String)
         Private _useWizard As Boolean
+        Private _answer As Func(Of Form, Boolean)
         Private _step As Integer
         Private _ticks As Integer
 
-        Public Shared Function Run(ByVal job As Action(Of OverseasSession), Optional ByVal useWizard As Boolean = False) As OverseasSession
+        Public Shared Function Run(ByVal job As Action(Of OverseasSession), Optional ByVal useWizard As Boolean = False, Optional ByVal answer As Func(Of Form, Boolean) = Nothing) As OverseasSession
             Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "005_Lorvolin", "src", "Data")
             Dim placed As List(Of String) = MasterDataTests.ShippedData.PlaceNextToTestHost("005_Lorvolin")
             Dim rra As New RootRunArgs With {.ObjectCreator = New ObjectCreator_OS(Nothing), .MaxAddChargeCount = 7, .MaxSizeUpIndex = 9, .HRBoxSizeUpIndex = 7,
-                .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Application.StartupPath & "\Pictures",
+                .MasterDataBasePath = Path.Combine(data, "MasterData", "master.mdb"), .PictureTopFolder = Application.StartupPath & "\Pictures", .CADDataTopFolder = Path.Combine(data, "DxfData"),
                 .NewSystemBaseName = "System", .DataSet = "English_Lorvolin", .DefaultFileExtension = ".ppg20e",
                 .NormalTextBaseHeight = 15, .InfomationTextBaseHeight = 15, .DebugTextBaseHeight = 15, .InformationFontName = "Arial", .InformationFontSize = 8.0F}
             rra.MasterDataExcelFilePath = rra.MasterDataBasePath
@@ -140,7 +141,7 @@ Namespace OverseasJobsTests
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 form.Dispose()
             Next
-            Dim session As New OverseasSession With {.Root = New Root_OS({""}), ._useWizard = useWizard}
+            Dim session As New OverseasSession With {.Root = New Root_OS({""}), ._useWizard = useWizard, ._answer = answer}
             Dim failed As Threading.ThreadExceptionEventHandler = Sub(sender, e) session._failures.Add(e.Exception.ToString())
             Using timer As New Timer With {.Interval = 250}, answerer As New Timer With {.Interval = 100}
                 AddHandler timer.Tick, Sub() session.Drive(job)
@@ -201,6 +202,7 @@ Namespace OverseasJobsTests
         Private Sub Answer()
             For Each form As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
                 If TypeOf form Is MainWindow OrElse TypeOf form Is SplashScreen OrElse Not form.Visible Then Continue For
+                If _answer IsNot Nothing AndAlso _answer(form) Then Return
                 If TypeOf form Is RegionSetting Then
                     Find(Of Button)(form, "ok_Button").PerformClick()
                 ElseIf form.GetType().Name = "filePropertyDialog" Then
