@@ -516,7 +516,7 @@ Public Class SdoWrapperBase
         Dim foundShape As SdoShape = page.Shapes.Search(searchPt, startShape)
         Do While Not foundShape Is Nothing
             If (layerKey = ReservedLayerKeys.None Or foundShape.LayerKey = layerKey) AndAlso _
-                (shapeType = SdoShapeTypes.None Or foundShape.ShapeType = shapeType) Then
+                (shapeType = SdoShapeTypes.None Or foundShape.ShapeType = shapeType Or (shapeType = SdoShapeTypes.グループ AndAlso foundShape.IsGroup())) Then
                 Exit Do
             End If
             foundShape = page.Shapes.Search(searchPt, foundShape)
