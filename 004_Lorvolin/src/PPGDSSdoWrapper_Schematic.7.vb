@@ -548,6 +548,11 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     End If
 
                 End If
+                ' An ice storage unit is tubed at two side points, 0 and 1 (EcoIceAutoTubing, the connection refresh).
+                If objectType = ObjectTypeKeys.氷蓄熱ユニット Then
+                    sdoShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, sdoShape.Pin.X - 20, sdoShape.Pin.Y, 0, False, False, "")
+                    sdoShape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, sdoShape.Pin.X + 20, sdoShape.Pin.Y, 0, False, False, "")
+                End If
 
             End If
 

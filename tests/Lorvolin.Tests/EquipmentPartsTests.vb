@@ -1,0 +1,86 @@
+Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
+Imports Lorvolin
+Imports Lorvolin.DialogObjects
+Imports Lorvolin.DocumentObjects
+Imports Lorvolin.FixedDataObjects
+Imports Lorvolin.PpgGlobalModule
+Imports DrawingJobsTests
+
+Namespace EquipmentPartsTests
+
+    ''' <summary>
+    ''' The equipment parts of the Japanese edition the sample systems did not reach: ice thermal
+    ''' storage units, triple branches, controllers and adaptors, header joints; each from the
+    ''' toolbox node the program builds for it, through the real main window (JapaneseSession).
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class EquipmentPartsJobsTests
+
+        ''' <summary>The toolbox node whose tag passes the test, as RefreshComponentTreeView_JP built it.</summary>
+        Private Shared Function Node(ByVal s As JapaneseSession, ByVal test As Func(Of Object, Boolean)) As TreeNode
+            Dim all As Func(Of TreeNodeCollection, IEnumerable(Of TreeNode)) = Nothing
+            all = Function(nodes) nodes.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(all(n.Nodes)))
+            Return all(s.Find(Of TreeView)("equipmentTreeView").Nodes).FirstOrDefault(Function(n) n.Tag IsNot Nothing AndAlso test(n.Tag))
+        End Function
+
+        Private Shared Sub Place(ByVal s As JapaneseSession, ByVal tag As Object, ByVal at As SdoPoint)
+            s.Wrapper.StartUserShapeMode(tag)
+            s.Click(at)
+        End Sub
+
+        Private Shared Sub Select1(ByVal s As JapaneseSession, ByVal shape As SdoShape)
+            s.Page.Selection.Clear()
+            s.Page.Selection.Add(shape)
+            s.Window.RefreshEditMenuEnabled()
+        End Sub
+
+        <Fact>
+        Public Sub AnIceUnitFromTheToolboxOfAnIceDivisionTakesItsDialogsValues()
+            Dim system As TubingSystem = Nothing
+            JapaneseSession.Run(Sub(s)
+                                    Place(s, FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AXI-224M"), New SdoPoint(300, 700))
+                                    Place(s, Node(s, Function(t) TypeOf t Is FixedIceThermalStorageUnit).Tag, New SdoPoint(700, 700))
+                                    JapaneseSession.Answer = Function(form)
+                                                                 Dim dialog As IceThermalStorageUnitProperty = TryCast(form, IceThermalStorageUnitProperty)
+                                                                 If dialog Is Nothing Then Return False
+                                                                 dialog.roomNameTextBox.Text = "機械室"
+                                                                 dialog.okButton.PerformClick()
+                                                                 Return True
+                                                             End Function
+                                    Select1(s, s.System.IceThermalStorageUnits.ItemAt(0).Shape)
+                                    s.Menu("editPropertyMenuItem")
+                                    JapaneseSession.Answer = Nothing
+                                    system = s.System
+                                End Sub)
+
+            Dim unit As IceThermalStorageUnit = system.IceThermalStorageUnits.ItemAt(0)
+            Assert.Equal({"IT-100", "機械室"}, {unit.Master.ModelName, unit.RoomName})
+        End Sub
+
+        <Fact>
+        Public Sub ATripleBranchFromTheToolboxRotatesToTheDirectionChosenInThePopup()
+            Dim directions As New List(Of BranchDirectionKeys), image As String = Nothing, inlet As Double = 0
+            JapaneseSession.Run(Sub(s)
+                                    s.Answers = {"Yes", "はい", "OK"}
+                                    Place(s, FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-112S"), New SdoPoint(300, 700))
+                                    Place(s, Node(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.トリプル AndAlso CType(t, ShapeTagItem).Count = 2).Tag, New SdoPoint(500, 500))
+                                    Dim triple As TripleBranch = s.System.TripleBranches.ItemAt(0)
+                                    directions.Add(triple.Direction)
+                                    Select1(s, triple.Shape)
+                                    s.Window.popupRotateTripleRightMenuItem.PerformClick()
+                                    directions.Add(triple.Direction)
+                                    image = triple.GetImageKey()
+                                    ' The connection refresh finds its inlet tube at function point 0, now on the right.
+                                    inlet = triple.Shape.FunctionPoints(0).Location.X - triple.Shape.Pin.X
+                                End Sub)
+
+            Assert.Equal({BranchDirectionKeys.Top, BranchDirectionKeys.Right}, directions.ToArray())
+            Assert.Equal("triple_right", image)
+            Assert.Equal(20.0, inlet)
+        End Sub
+
+
+    End Class
+
+End Namespace
