@@ -101,6 +101,27 @@ Namespace PlanModeTests
         End Sub
 
         <Fact>
+        Public Sub ATubeDrawnByHandFromTheOutdoorUnitToAnIndoorUnitConnectsBoth()
+            Dim tube As Tube = Nothing, indoor As IndoorUnit = Nothing, outdoor As OutdoorUnit = Nothing
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   outdoor = s.System.OutdoorUnits.ItemAt(0)
+                                   indoor = s.System.IndoorUnits.ItemAt(0)
+                                   ' Plan mode offers the free-angle line (Ctrl+D), from pin to pin.
+                                   s.Menu("editInputFreeAngleLineMenuItem")
+                                   For Each at As SdoPoint In {outdoor.Shape.Pin, New SdoPoint(outdoor.Shape.Pin.X, indoor.Shape.Pin.Y), indoor.Shape.Pin}
+                                       s.Click(at)
+                                   Next
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
+                                   tube = s.System.Tubes.ItemAt(0)
+                               End Sub)
+
+            Assert.Same(outdoor, tube.InItems(0))
+            Assert.Same(indoor, tube.OutItems(0))
+            Assert.Same(tube, indoor.InItems(0))
+        End Sub
+
+        <Fact>
         Public Sub AutomaticTubingJoinsUnitsOnTwoFloorsThroughAPairOfRisers()
             Dim risers As New List(Of String), fed As New List(Of Boolean), linked As New List(Of Boolean)
             Dim errors As Integer = -1, heightDifference As Double = -1
