@@ -268,7 +268,7 @@ Namespace PlanModeTests
             JapaneseSession.Run(job)
         End Sub
 
-        Private Function Answer(ByVal form As Form, ByVal floors As Integer, ByVal posted As HashSet(Of Form)) As Boolean
+        Public Function Answer(ByVal form As Form, ByVal floors As Integer, ByVal posted As HashSet(Of Form)) As Boolean
             ' The window on top is the one waiting for an answer.
             form = Application.OpenForms.Cast(Of Form)().Last()
             Select Case form.GetType().Name
@@ -297,7 +297,7 @@ Namespace PlanModeTests
                     Press(form, "okButton")
                 Case "MessageBoxForm"
                     ' The offer to save the new project at once is answered No.
-                    If Not BoxText(form).Contains("保存しますか") Then Return False
+                    If Not BoxText(form).Contains("保存しますか") AndAlso BoxText(form) <> "Save the project file now?" Then Return False
                     Press(form, "No")
                 Case Else
                     Return False
