@@ -124,6 +124,29 @@ Namespace DrawingJobsTests
     ''' master and SystemData.xml next to the running executable, so they are put there for the
     ''' run. A confirmation is answered Yes; any other window fails the test.
     ''' </summary>
+    Friend Module SessionWindows
+        ''' <summary>
+        ''' Stops the main window's timers: the window never disposes its components (the program
+        ''' ends with it), so its memory-figure timer, a full collection each second, would tick on
+        ''' through every later test of the run and slow it to a standstill.
+        ''' </summary>
+        Public Sub StopTimers(ByVal window As MainWindow)
+            If window Is Nothing Then Return
+            For Each field As FieldInfo In GetType(MainWindow).GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).Where(Function(f) f.FieldType Is GetType(Timer))
+                CType(field.GetValue(window), Timer)?.Dispose()
+            Next
+        End Sub
+
+        ''' <summary>Ends a run that did not end itself: the exit asks nothing, every window closes.</summary>
+        Public Sub Leave(ByVal root As Root)
+            If root.MainWindow IsNot Nothing Then GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(root.MainWindow, True)
+            For Each form As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
+                form.Close()
+            Next
+            Application.Exit()
+        End Sub
+    End Module
+
     Friend Class JapaneseSession
         Public Root As Root
         Public Window As MainWindow
@@ -157,6 +180,7 @@ Namespace DrawingJobsTests
                     session.Root.Run(rra)
                 Finally
                     Answer = Nothing
+                    StopTimers(session.Root.MainWindow)
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
@@ -167,7 +191,8 @@ Namespace DrawingJobsTests
         ' Runs on every tick, also inside the modal loops the steps open; a failure is noted, never thrown.
         Private Sub Drive(ByVal job As Action(Of JapaneseSession))
             _ticks += 1
-            If _ticks = 480 Then _failures.Add("no exit within two minutes") : Application.Exit()
+            If _ticks = 480 Then _failures.Add("no exit within two minutes")
+            If _ticks >= 480 AndAlso _ticks Mod 40 = 0 Then Leave(Root)
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If TypeOf form Is MainWindow OrElse TypeOf form Is SplashScreen Then Continue For
                 Dim buttons As List(Of Button) = Controls(Of Button)(form)

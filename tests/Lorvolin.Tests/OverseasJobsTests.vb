@@ -159,6 +159,7 @@ Namespace OverseasJobsTests
                     session.Root.Run(rra)
                 Finally
                     RemoveHandler Application.ThreadException, failed
+                    DrawingJobsTests.StopTimers(session.Root.MainWindow)
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
@@ -169,13 +170,8 @@ Namespace OverseasJobsTests
 
         Private Sub Drive(ByVal job As Action(Of OverseasSession))
             _ticks += 1
-            If _ticks = 480 Then
-                _failures.Add("no exit within two minutes")
-                For Each form As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
-                    form.Close()
-                Next
-                Application.Exit()
-            End If
+            If _ticks = 480 Then _failures.Add("no exit within two minutes")
+            If _ticks >= 480 AndAlso _ticks Mod 40 = 0 Then DrawingJobsTests.Leave(Root)
             Window = Root.MainWindow
             If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.Count > 1 Then Return
             If _step = 0 Then

@@ -194,6 +194,7 @@ Namespace ProjectFileTests
                     _root.Run(rra)
                 Finally
                     RemoveHandler Application.ThreadException, failed
+                    DrawingJobsTests.StopTimers(_root.MainWindow)
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try

@@ -77,6 +77,7 @@ Namespace StartupTests
                 Try
                     root.Run(rra)
                 Finally
+                    DrawingJobsTests.StopTimers(root.MainWindow)
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try

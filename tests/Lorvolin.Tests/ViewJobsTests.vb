@@ -22,6 +22,7 @@ Namespace ViewJobsTests
             _temporaryFiles = New Utilitys.TemporaryFiles
             _dialogs = New Dialogs(Me)
             _mainWindow = New MainWindow(Me, "")
+            DrawingJobsTests.StopTimers(_mainWindow)
         End Sub
     End Class
 
