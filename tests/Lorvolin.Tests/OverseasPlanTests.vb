@@ -55,6 +55,24 @@ Namespace OverseasPlanTests
             Assert.Equal(1, pages)
         End Sub
 
+        <Fact>
+        Public Sub AShortOverseasPlanSystemHasNoEquivalentLengthErrorAndAnOverLongOneHasIt()
+            Dim listed As New List(Of Boolean)
+            Run(2, Sub(s)
+                   PlaceUnits(s, 2)
+                   s.Menu("toolAutoTubingMenuItem")
+                   For Each length As Double In {0, 120}
+                       ' The drawn tubes are a few metres; then the main tube alone passes 90 m.
+                       If length > 0 Then s.System.MainTube.Length = length
+                       s.Wrapper.SetRefreshFlg_All(True)
+                       s.Wrapper.AfterEditProcedure(False, Nothing, Nothing)
+                       listed.Add(s.System.ErrorLists.Cast(Of ErrorListItem)().Any(Function(item) item.ErrorTypeKey = ErrorListTypeKeys.相当長90m超))
+                   Next
+               End Sub)
+
+            Assert.Equal({False, True}, listed)
+        End Sub
+
         Private Shared ReadOnly OutdoorAt As New SdoPoint(5000, 9000)
         Private Shared ReadOnly IndoorAt As SdoPoint() = {New SdoPoint(3000, 4000), New SdoPoint(8000, 4000), New SdoPoint(12000, 4000)}
 
