@@ -728,9 +728,10 @@ Partial Public Class MainWindow
             End If
             categoryNode.Expand()
 
-            ' Controllers and the power switch are offered only in plan view. Hidden adapters and
-            ' RAC-option adapters are left out.
-            If _activeSystem.DrawingMode = DrawingModeKeys.平面図 Then
+            ' Controllers and the power switch are offered only in the schematic, where the wrapper
+            ' makes their objects (as in the overseas edition). Hidden adapters and RAC-option
+            ' adapters are left out.
+            If _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
                 '制御機器
                 categoryNode = equipmentTreeView.Nodes.Add(_root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, 504))
                 categoryNode.ImageKey = "seripara_io"
@@ -744,6 +745,7 @@ Partial Public Class MainWindow
                         itemNode.SelectedImageKey = adapter.ImageName
                     End If
                 Next
+                AddControllerNodes(categoryNode)
 
                 categoryNode.Expand()
 
@@ -781,6 +783,34 @@ Partial Public Class MainWindow
         equipmentTreeView.EndUpdate()
         Me.ResumeLayout()
 
+    End Sub
+
+    ''' <summary>
+    ''' Adds to a toolbox category the central-control devices and the link tool whose icons
+    ''' LoadUnitImageList registers (the ON/OFF controller only in the domestic edition). A device
+    ''' node starts placing it through StartUserShapeMode; the link node starts link input.
+    ''' </summary>
+    Protected Sub AddControllerNodes(ByVal categoryNode As TreeNode)
+        Dim devices As New List(Of Tuple(Of ObjectTypeKeys, String, String)) From {
+            Tuple.Create(ObjectTypeKeys.インテリジェントコントローラ, _root.TextManager.GetText(TextResourceKeys.オブジェクト_インテリジェントコントローラ), "toolbox_ic"),
+            Tuple.Create(ObjectTypeKeys.マルチコントローラ, _root.TextManager.GetText(TextResourceKeys.オブジェクト_マルチコントローラ), "toolbox_mc"),
+            Tuple.Create(ObjectTypeKeys.システムコントローラ, _root.TextManager.GetText(TextResourceKeys.オブジェクト_システムコントローラ), "toolbox_sc"),
+            Tuple.Create(ObjectTypeKeys.ゲートウェイ, _root.TextManager.GetText(TextResourceKeys.オブジェクト_ゲートウェイ), "toolbox_gw"),
+            Tuple.Create(ObjectTypeKeys.通信アダプタ, _root.TextManager.GetText(TextResourceKeys.オブジェクト_通信アダプタ), "toolbox_ca"),
+            Tuple.Create(ObjectTypeKeys.スケジュールタイマー, _root.TextManager.GetText(TextResourceKeys.オブジェクト_スケジュールタイマー), "toolbox_st")}
+        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
+            devices.Add(Tuple.Create(ObjectTypeKeys.ONOFF集中コントローラ, "ON/OFF集中コントローラー", "toolbox_oc"))
+        End If
+        For Each device As Tuple(Of ObjectTypeKeys, String, String) In devices
+            Dim itemNode As TreeNode = categoryNode.Nodes.Add(device.Item2)
+            itemNode.Tag = New ShapeTagItem(device.Item1, Nothing)
+            itemNode.ImageKey = device.Item3
+            itemNode.SelectedImageKey = device.Item3
+        Next
+        Dim linkNode As TreeNode = categoryNode.Nodes.Add(_root.TextManager.GetText(TextResourceKeys.オブジェクト_リンク))
+        linkNode.Tag = InputModeTypes.リンク
+        linkNode.ImageKey = "toolbox_link"
+        linkNode.SelectedImageKey = linkNode.ImageKey
     End Sub
 
 #End Region

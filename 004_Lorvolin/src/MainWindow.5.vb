@@ -640,6 +640,7 @@ Partial Public Class MainWindow
                         modelNode.SelectedImageKey = fca.ImageName
                     End If
                 Next
+                AddControllerNodes(tubingNode)
 
                 tubingNode.Expand()
 
