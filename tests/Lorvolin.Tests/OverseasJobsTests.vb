@@ -313,4 +313,229 @@ Namespace OverseasJobsTests
         End Function
     End Class
 
+    ''' <summary>
+    ''' The editing jobs of the overseas edition's schematic mode, from its start (OverseasSession):
+    ''' systems, unit dialogs, hand-drawn tubes with their inputs and checks, control wiring, moves.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class OverseasEditingJobsTests
+
+        Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
+            Return CType(owner.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
+        End Function
+
+        Private Shared Sub Select1(ByVal s As OverseasSession, ParamArray ByVal shapes As SdoShape())
+            s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+            s.Page.Selection.Clear()
+            For Each shape As SdoShape In shapes
+                s.Page.Selection.Add(shape)
+            Next
+            s.Window.RefreshEditMenuEnabled()
+        End Sub
+
+        ''' <summary>A line through the points in the input mode of the current view, ended with Enter.</summary>
+        Private Shared Sub DrawLine(ByVal s As OverseasSession, ParamArray ByVal points As SdoPoint())
+            s.Menu("editInputLineMenuItem")
+            For Each point As SdoPoint In points
+                s.Click(point)
+            Next
+            s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
+        End Sub
+
+        ''' <summary>Types into the page's inline input box and ends it with the key (Escape closes any box left).</summary>
+        Private Shared Sub Inline(ByVal s As OverseasSession, ByVal text As String, ByVal key As Keys)
+            For Each box As TextBox In s.Page.WindowClient.Controls.OfType(Of TextBox)().ToList()
+                If text IsNot Nothing Then box.Text = text
+                box.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(key)})
+                Return
+            Next
+        End Sub
+
+        ''' <summary>OX-224M below three indoor units (OI-056C, OI-056C, OI-071C), tubed by hand through two branches.</summary>
+        Private Shared Sub DrawSystem(ByVal s As OverseasSession)
+            s.Place("OX-224M", New SdoPoint(300, 700))
+            s.Place("OI-056C", New SdoPoint(300, 300))
+            s.Place("OI-056C", New SdoPoint(700, 300))
+            s.Place("OI-071C", New SdoPoint(900, 300))
+            s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+            DrawLine(s, New SdoPoint(300, 700), New SdoPoint(300, 450))
+            DrawLine(s, New SdoPoint(300, 450), New SdoPoint(300, 300))
+            DrawLine(s, New SdoPoint(300, 450), New SdoPoint(700, 450))
+            DrawLine(s, New SdoPoint(700, 450), New SdoPoint(700, 300))
+            DrawLine(s, New SdoPoint(700, 450), New SdoPoint(900, 450), New SdoPoint(900, 300))
+        End Sub
+
+        Private Shared Function TubeSizes(ByVal system As TubingSystem) As String()
+            Return system.Tubes.Cast(Of Tube)().Select(Function(t) t.InItems(0).GetType().Name & ">" & CType(t.OutItems(0), Object).GetType().Name & ":" & t.Master.GasPipeSize & "/" & t.Master.LiquidPipeSize).OrderBy(Function(x) x).ToArray()
+        End Function
+
+        <Fact>
+        Public Sub HandDrawnTubesTakeTheOverseasSizesAndTheLengthInputsAndChecksReachTheErrorList()
+            Dim found As New List(Of Object)
+            Dim sizes As String() = Nothing
+            Dim session As OverseasSession = OverseasSession.Run(
+                Sub(s)
+                    DrawSystem(s)
+                    sizes = TubeSizes(s.System)
+                    ' Every tube is unmeasured: the check opens the first one's inline input, and Enter goes to the next.
+                    s.Menu("ToolPipingLengthCheckMenuItem")
+                    found.Add(s.Wrapper.SdoWrapperActionMode)
+                    Inline(s, "12", Keys.Return)
+                    Inline(s, Nothing, Keys.Escape)
+                    found.Add(s.System.Tubes.ItemAt(0).Length)
+                    ' The canvas menu's length input on the main tube: 160 m is past the OX-224M's 150 m.
+                    Dim main As Tube = s.System.Tubes.Cast(Of Tube)().Single(Function(t) TypeOf t.InItems(0) Is OutdoorUnit)
+                    Select1(s, main.Shape)
+                    s.Window.popupInputLengthMenuItem.PerformClick()
+                    Inline(s, "160", Keys.Return)
+                    Inline(s, Nothing, Keys.Escape)
+                    Dim item As ErrorListItem = s.System.ErrorLists.Cast(Of ErrorListItem)().Single()
+                    found.Add(item.ErrorTypeKey)
+                    ' A double-click on its row selects the object it names.
+                    Dim list As ListView = OverseasSession.Find(Of ListView)(s.Window, "errorListView")
+                    Select1(s)
+                    list.Items(0).Selected = True
+                    GetType(MainWindow).GetMethod("errorListView_MouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s.Window, {list, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)})
+                    found.Add(s.Page.Selection.Item(0).Tag Is item.RelatedObject)
+                    ' Elevation input on an indoor unit, then every length entered: the check has nothing left to open.
+                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                    s.Window.popupInputHeightMenuItem.PerformClick()
+                    Inline(s, "4.5", Keys.Return)
+                    Inline(s, Nothing, Keys.Escape)
+                    found.Add(s.System.IndoorUnits.ItemAt(0).Elevation)
+                    For Each t As Tube In s.System.Tubes
+                        If t.Length = 0 Then t.Length = 10
+                    Next
+                    s.Menu("ToolPipingLengthCheckMenuItem")
+                End Sub)
+
+            Assert.Equal({"Branch>Branch:15.88/9.52", "Branch>IndoorUnit_OS:12.7/6.35", "Branch>IndoorUnit_OS:12.7/6.35", "Branch>IndoorUnit_OS:15.88/9.52", "OutdoorUnit_OS>Branch:19.05/9.52"}, sizes)
+            Assert.Equal(New Object() {PPGDSSdoWrapper.SdoWrapperActionModeKeys.配管長入力, 12.0, ErrorListTypeKeys.最大配管長, True, 4.5}, found.ToArray())
+            Assert.Equal({"All tubing lengths have been entered."}, session.Seen)
+        End Sub
+
+        <Fact>
+        Public Sub AModelChangedInAUnitDialogIsKeptAndItsTubesAreResized()
+            Dim found As New List(Of String)
+            OverseasSession.Run(
+                Sub(s)
+                    DrawSystem(s)
+                    Select1(s, s.System.OutdoorUnits.ItemAt(0).Shape)
+                    s.Menu("editPropertyMenuItem")
+                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                    s.Menu("editPropertyMenuItem")
+                    found.Add(s.System.OutdoorUnits.ItemAt(0).Master.ModelName)
+                    found.Add(s.System.IndoorUnits.ItemAt(0).Master.ModelName)
+                    found.AddRange(TubeSizes(s.System))
+                End Sub,
+                answer:=Function(dialog)
+                            ' The outdoor unit becomes the OX-280M, the first indoor unit the last model of its division.
+                            If dialog.GetType().Name = "OutdoorUnitProperty" Then
+                                Member(Of ComboBox)(dialog, "outdoorUnitComboBox").SelectedIndex = 1
+                            ElseIf dialog.GetType().Name = "IndoorUnitProperty" Then
+                                Dim models As ComboBox = Member(Of ComboBox)(dialog, "indoorUnitComboBox")
+                                models.SelectedIndex = models.Items.Count - 1
+                            Else
+                                Return False
+                            End If
+                            Member(Of Button)(dialog, "okButton").PerformClick()
+                            Return True
+                        End Function)
+
+            ' The main tube takes the OX-280M's 22.22 and the first indoor unit's tube the OI-071C's 15.88.
+            Assert.Equal({"OX-280M", "OI-071C", "Branch>Branch:15.88/9.52", "Branch>IndoorUnit_OS:12.7/6.35", "Branch>IndoorUnit_OS:15.88/9.52",
+                          "Branch>IndoorUnit_OS:15.88/9.52", "OutdoorUnit_OS>Branch:22.22/9.52"}, found)
+        End Sub
+
+        <Fact>
+        Public Sub ControlWiresDrawnByHandAndAutomaticallyGoWithDeleteAllOfTheirModeOnly()
+            Dim counts As New List(Of Integer)
+            OverseasSession.Run(
+                Sub(s)
+                    DrawSystem(s)
+                    s.Menu("viewControlWiringMenuItem")
+                    DrawLine(s, New SdoPoint(300, 700), New SdoPoint(500, 700), New SdoPoint(500, 300), New SdoPoint(300, 300))
+                    counts.Add(s.System.ControlWires.Count)
+                    s.Menu("toolAutoTubingMenuItem")
+                    counts.Add(s.System.ControlWires.Count)
+                    s.Menu("toolClearMenuItem")
+                    counts.Add(s.System.ControlWires.Count)
+                    counts.Add(s.System.Tubes.Count)
+                    s.Menu("viewRefrigerantTubingMenuItem")
+                    s.Menu("toolClearMenuItem")
+                    counts.Add(s.System.Tubes.Count)
+                End Sub)
+
+            ' Automatic wiring links the outdoor unit and each indoor unit in turn: three units, five wires.
+            Assert.Equal({1, 5, 0, 5, 0}, counts)
+        End Sub
+
+        <Fact>
+        Public Sub AMovedSystemKeepsItsTubingUndoAndRedoMoveItBackAndAMovedBranchLineDropsItsBranch()
+            Dim found As New List(Of String)
+            OverseasSession.Run(
+                Sub(s)
+                    DrawSystem(s)
+                    Dim shapes As New SdoShapeList()
+                    For Each shape As SdoShape In s.Page.Shapes
+                        If TypeOf shape.Tag Is Tube OrElse TypeOf shape.Tag Is IndoorUnit OrElse TypeOf shape.Tag Is OutdoorUnit Then shapes.Add(shape)
+                    Next
+                    Dim state As Func(Of String) = Function() s.System.OutdoorUnits.ItemAt(0).Shape.Pin.X & ":" & s.System.Branches.Count & ":" & s.System.Tubes.Count & ":" & s.System.Tubes.Cast(Of Tube)().Count(Function(t) t.InItems.Count = 1 AndAlso t.OutItems.Count = 1)
+                    s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                    s.Page.MoveShapes(shapes, New SdoPoint(400, 0))
+                    found.Add(state())
+                    s.Menu("editUndoMenuItem")
+                    found.Add(state())
+                    s.Menu("editRedoMenuItem")
+                    found.Add(state())
+                    ' The last indoor unit's tube, dragged up off its branch: the two tubes left there join.
+                    Dim branchLine As Tube = CType(s.System.IndoorUnits.ItemAt(2).InItems(0), Tube)
+                    s.Page.MoveShapes(New SdoShapeList(branchLine.Shape), New SdoPoint(0, 100))
+                    found.Add(state())
+                End Sub)
+
+            ' Every tube stays connected through the move and back; the dragged tube is left loose beside three connected ones.
+            Assert.Equal({"700:2:5:5", "300:2:5:5", "700:2:5:5", "700:1:4:3"}, found)
+        End Sub
+
+        <Fact>
+        Public Sub SystemsAreAddedCopiedReorderedByTabResizedAndDeleted()
+            Dim names As New List(Of String)
+            Dim pins As New List(Of Double)
+            OverseasSession.Run(
+                Sub(s)
+                    Dim systems As TubingSystems = s.Root.ActiveDocument.TubingSystems
+                    Dim tabs As TabControl = OverseasSession.Find(Of TabControl)(s.Window, "systemC1DockingTab")
+                    Dim order As Func(Of String) = Function() String.Join(",", systems.Cast(Of TubingSystem)().Select(Function(t) t.Text & ":" & t.Tubes.Count)) & "|" & String.Join(",", tabs.TabPages.Cast(Of TabPage)().Select(Function(p) p.Text))
+                    DrawSystem(s)
+                    s.Menu("editSystemAddSchematicMenuItem")
+                    tabs.SelectedIndex = 0
+                    s.Menu("editSystemCopyMenuItem")
+                    names.Add(order())
+                    ' The copy (third tab) is dragged onto the first tab.
+                    Dim mouse As Action(Of String, Rectangle) = Sub(name, r) tabs.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tabs, {New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0)})
+                    mouse("OnMouseDown", tabs.GetTabRect(2))
+                    mouse("OnMouseMove", tabs.GetTabRect(0))
+                    mouse("OnMouseUp", tabs.GetTabRect(0))
+                    names.Add(order())
+                    pins.Add(s.System.OutdoorUnits.ItemAt(0).Shape.Pin.Y)
+                    s.Menu("editSystemPropertyMenuItem")
+                    pins.Add(s.System.OutdoorUnits.ItemAt(0).Shape.Pin.Y)
+                    s.Menu("editSystemDeleteMenuItem")
+                    names.Add(order())
+                End Sub,
+                answer:=Function(dialog)
+                            If dialog.GetType().Name <> "systemPropertyDialog" Then Return False
+                            ' Two blocks more move every shape of the system up by 400.
+                            Member(Of NumericUpDown)(dialog, "blockSizeNumericUpDown").Value += 2
+                            Member(Of Button)(dialog, "okButton").PerformClick()
+                            Return True
+                        End Function)
+
+            Assert.Equal({"System1:5,System2:0,System3:5|System1,System2,System3", "System3:5,System1:5,System2:0|System3,System1,System2", "System1:5,System2:0|System1,System2"}, names)
+            Assert.Equal({700.0, 1100.0}, pins)
+        End Sub
+
+    End Class
+
 End Namespace
