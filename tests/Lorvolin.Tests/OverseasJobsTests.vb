@@ -425,16 +425,18 @@ Namespace OverseasJobsTests
                     Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
                     s.Menu("editPropertyMenuItem")
                     found.Add(s.System.OutdoorUnits.ItemAt(0).Master.ModelName)
-                    found.Add(s.System.IndoorUnits.ItemAt(0).Master.ModelName)
+                    found.Add(s.System.IndoorUnits.ItemAt(0).Master.ModelName & " " & s.System.IndoorUnits.ItemAt(0).DrawingNumber & " " & s.System.IndoorUnits.ItemAt(0).Elevation)
                     found.AddRange(TubeSizes(s.System))
                 End Sub,
                 answer:=Function(dialog)
-                            ' The outdoor unit becomes the OX-280M, the first indoor unit the last model of its division.
+                            ' The outdoor unit becomes the OX-280M, the first indoor unit the last model of its division, with a drawing number and an elevation.
                             If dialog.GetType().Name = "OutdoorUnitProperty" Then
                                 Member(Of ComboBox)(dialog, "outdoorUnitComboBox").SelectedIndex = 1
                             ElseIf dialog.GetType().Name = "IndoorUnitProperty" Then
                                 Dim models As ComboBox = Member(Of ComboBox)(dialog, "indoorUnitComboBox")
                                 models.SelectedIndex = models.Items.Count - 1
+                                Member(Of TextBox)(dialog, "drawingNumberTextBox").Text = "A-1"
+                                Member(Of TextBox)(dialog, "elevationTextBox").Text = "2.5"
                             Else
                                 Return False
                             End If
@@ -443,7 +445,7 @@ Namespace OverseasJobsTests
                         End Function)
 
             ' The main tube takes the OX-280M's 22.22 and the first indoor unit's tube the OI-071C's 15.88.
-            Assert.Equal({"OX-280M", "OI-071C", "Branch>Branch:15.88/9.52", "Branch>IndoorUnit_OS:12.7/6.35", "Branch>IndoorUnit_OS:15.88/9.52",
+            Assert.Equal({"OX-280M", "OI-071C A-1 2.5", "Branch>Branch:15.88/9.52", "Branch>IndoorUnit_OS:12.7/6.35", "Branch>IndoorUnit_OS:15.88/9.52",
                           "Branch>IndoorUnit_OS:15.88/9.52", "OutdoorUnit_OS>Branch:22.22/9.52"}, found)
         End Sub
 
