@@ -315,7 +315,8 @@ Namespace OverseasJobsTests
 
     ''' <summary>
     ''' The editing jobs of the overseas edition's schematic mode, from its start (OverseasSession):
-    ''' systems, unit dialogs, hand-drawn tubes with their inputs and checks, control wiring, moves.
+    ''' systems, unit dialogs, hand-drawn tubes with their inputs and checks, control wiring, moves; and
+    ''' the plan toolbar's rotation of units.
     ''' </summary>
     <Collection("FixedDatas")>
     Public Class OverseasEditingJobsTests
@@ -498,6 +499,27 @@ Namespace OverseasJobsTests
 
             ' Every tube stays connected through the move and back; the dragged tube is left loose beside three connected ones.
             Assert.Equal({"700:2:5:5", "300:2:5:5", "700:2:5:5", "700:1:4:3"}, found)
+        End Sub
+
+        <Fact>
+        Public Sub PlanUnitsTurnByFortyFiveDegreesFromTheToolbarWithinAFullTurn()
+            Dim angles As New List(Of Double)
+            Dim posted As New HashSet(Of Form)
+            OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224M", New SdoPoint(5000, 9000))
+                    s.Place("OI-022C", New SdoPoint(3000, 4000))
+                    Dim unit As SdoShape = s.System.IndoorUnits.ItemAt(0).Shape
+                    Select1(s, unit)
+                    s.Window.rotateLeftToolStripButton.PerformClick()
+                    angles.Add(unit.Angle)
+                    s.Window.rotateRightToolStripButton.PerformClick()
+                    s.Window.rotateRightToolStripButton.PerformClick()
+                    angles.Add(unit.Angle)
+                End Sub,
+                answer:=Function(form) PlanModeTests.PlanSession.Answer(form, 1, posted))
+
+            Assert.Equal({45.0, 315.0}, angles)
         End Sub
 
         <Fact>
