@@ -34,7 +34,7 @@ Namespace JapaneseEditingTests
             Return CType(owner.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
         End Function
 
-        Private Shared Sub Select1(ByVal s As JapaneseSession, ParamArray ByVal shapes As SdoShape())
+        Friend Shared Sub Select1(ByVal s As JapaneseSession, ParamArray ByVal shapes As SdoShape())
             s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
             s.Page.Selection.Clear()
             For Each shape As SdoShape In shapes
@@ -259,6 +259,140 @@ Namespace JapaneseEditingTests
                                 End Sub)
 
             Assert.Equal(New Object() {PPGDSSdoWrapper.SdoWrapperActionModeKeys.配管長入力, True, 3.5, 1, False}, found.ToArray())
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' The canvas jobs of the Japanese schematic that follow an edit: the error list's
+    ''' double-click, wiring drawn by hand, moving units with their tubes, and the popup's
+    ''' length input and size-up.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class SchematicCanvasJobsTests
+
+        Private Shared ReadOnly OutdoorAt As New SdoPoint(300, 700)
+        Private Shared ReadOnly IndoorAt As New SdoPoint(300, 300)
+
+        ''' <summary>A drag of the left button on the page, from one world point to another.</summary>
+        Private Shared Sub Drag(ByVal s As JapaneseSession, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
+            Dim a As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(from)
+            Dim b As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint([to])
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, a.X, a.Y, 0))
+            s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, a.X, a.Y, 0))
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, (a.X + b.X) \ 2, (a.Y + b.Y) \ 2, 0))
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, b.X, b.Y, 0))
+            s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, b.X, b.Y, 0))
+        End Sub
+
+        Private Shared Function Errors(ByVal s As JapaneseSession) As List(Of String)
+            Return s.Find(Of ListView)("errorListView").Items.Cast(Of ListViewItem)().Select(Function(item) item.SubItems(1).Text).ToList()
+        End Function
+
+        <Fact>
+        Public Sub TheCanvasMenuTakesATubesLengthAndSizesItUpOneStep()
+            Dim found As New List(Of Object)
+            Dim warned As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.Answer = Function(form)
+                                                   If form.GetType().Name <> "MessageBoxForm" Then Return False
+                                                   warned.Add(form.Text)
+                                                   form.Close()
+                                                   Return True
+                                               End Function
+                                    s.PlaceSystem(1)
+                                    s.DrawLine(OutdoorAt, IndoorAt)
+                                    Dim tube As Tube = s.System.Tubes.ItemAt(0)
+                                    SchematicEditingJobsTests.Select1(s, tube.Shape)
+                                    s.Window.popupInputLengthMenuItem.PerformClick()
+                                    Dim box As TextBox = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()
+                                    box.Text = "200"
+                                    box.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.Return)})
+                                    For Each left As TextBox In s.Page.WindowClient.Controls.OfType(Of TextBox)().ToList()
+                                        left.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(left, {New KeyEventArgs(Keys.Escape)})
+                                    Next
+                                    found.Add(tube.Length)
+                                    found.Add(Errors(s).Contains("最大配管長が200mで、上限の150mを超えています。"))
+                                    ' Size-up: AX-224M's 19.05 / 9.52 takes the next gas size of the master's size-up row.
+                                    SchematicEditingJobsTests.Select1(s, tube.Shape)
+                                    s.Window.popupTubeSizeUpMenuItem.PerformClick()
+                                    found.Add(tube.SizeUpIndex)
+                                    found.Add(tube.Master.GasPipeSize)
+                                    found.Add(tube.Master.LiquidPipeSize)
+                                    found.Add(tube.Shape.LineWidth)
+                                End Sub)
+
+            Assert.Equal(New Object() {200.0, True, 1, 22.22D, 9.52D, 5.0F}, found.ToArray())
+            ' The program then warns of the sized-up tube (text 7270), once.
+            Assert.Single(warned)
+        End Sub
+
+        <Fact>
+        Public Sub ADoubleClickOnAnErrorRowGoesBackToTheTubingModeAndSelectsItsUnit()
+            Dim found As New List(Of Object)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    s.DrawLine(OutdoorAt, IndoorAt)
+                                    s.System.Tubes.ItemAt(0).Length = 200
+                                    s.Wrapper.SetRefreshFlg_All(True)
+                                    s.Wrapper.AfterEditProcedure(False, Nothing, Nothing)
+                                    s.Menu("viewPowerSupplyMenuItem")
+                                    found.Add(s.Wrapper.InputMode)
+                                    Dim list As ListView = s.Find(Of ListView)("errorListView")
+                                    list.Items.Cast(Of ListViewItem)().First(Function(item) TypeOf item.Tag Is ErrorListItem AndAlso CType(item.Tag, ErrorListItem).ErrorTypeKey = ErrorListTypeKeys.最大配管長).Selected = True
+                                    list.GetType().GetMethod("OnMouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(list, {New MouseEventArgs(MouseButtons.Left, 2, 5, 5, 0)})
+                                    found.Add(s.Wrapper.InputMode)
+                                    found.Add(s.Page.Selection.Cast(Of SdoShape)().Single().Tag Is s.System.IndoorUnits.ItemAt(0))
+                                End Sub)
+
+            Assert.Equal(New Object() {InputModeTypes.電源配線, InputModeTypes.冷媒配管, True}, found.ToArray())
+        End Sub
+
+        <Fact>
+        Public Sub AMovedUnitLeavesItsTubeUntilTheTubeEndIsDraggedOntoIt()
+            Dim found As New List(Of Object)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    s.DrawLine(OutdoorAt, IndoorAt)
+                                    Dim tube As Tube = s.System.Tubes.ItemAt(0)
+                                    Dim unit As IndoorUnit = s.System.IndoorUnits.ItemAt(0)
+                                    SchematicEditingJobsTests.Select1(s)
+                                    Drag(s, IndoorAt, New SdoPoint(700, 300))
+                                    found.Add(unit.Shape.Pin.X)
+                                    found.Add(unit.InItems.Count)
+                                    found.Add(Errors(s).Contains("冷媒配管が接続されていない室内機があります。"))
+                                    ' The tube's end handle dragged onto the unit: the tube bends to it and connects.
+                                    SchematicEditingJobsTests.Select1(s, tube.Shape)
+                                    Drag(s, IndoorAt, New SdoPoint(700, 300))
+                                    Dim last As SdoPoint = tube.Shape.Vertexes.Item(tube.Shape.Vertexes.Count - 1)
+                                    found.Add(last.X & "," & last.Y)
+                                    found.Add(unit.InItems.Contains(tube))
+                                    found.Add(Errors(s).Any(Function(text) text.Contains("接続されていない")))
+                                End Sub)
+
+            Assert.Equal(New Object() {700.0, 0, True, "700,300", True, False}, found.ToArray())
+        End Sub
+
+        <Fact>
+        Public Sub WiresDrawnByHandInTheWiringModesJoinTheSystemsControlAndPowerWiring()
+            Dim found As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("viewControlWiringMenuItem")
+                                    s.DrawLine(OutdoorAt, New SdoPoint(300, 500), New SdoPoint(500, 500))
+                                    s.DrawLine(New SdoPoint(500, 500), New SdoPoint(500, 300), IndoorAt)
+                                    s.Menu("viewPowerSupplyMenuItem")
+                                    s.DrawLine(OutdoorAt, New SdoPoint(700, 500), New SdoPoint(700, 300))
+                                    For Each wire As SdoShape In s.System.ControlWires.Cast(Of ControlWire)().Select(Function(w) CType(w.Shape, SdoShape)).Concat(s.System.PowerWires.Cast(Of PowerWire)().Select(Function(w) CType(w.Shape, SdoShape)))
+                                        found.Add(wire.LayerKey & ":" & String.Join(";", Enumerable.Range(0, wire.Vertexes.Count).Select(Function(k) wire.Vertexes.Item(k).X & "," & wire.Vertexes.Item(k).Y)))
+                                    Next
+                                    found.Add(s.System.Tubes.Count.ToString())
+                                End Sub)
+
+            Dim control As Integer = ReservedLayerKeys.ControlWiring
+            Dim power As Integer = ReservedLayerKeys.PowerWiring
+            ' The second control wire starts where the first ended: the two join into one.
+            Assert.Equal({control & ":300,700;300,500;500,500;500,300;300,300", power & ":300,700;700,500;700,300", "0"}, found)
         End Sub
 
     End Class
