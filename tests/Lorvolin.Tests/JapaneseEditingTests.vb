@@ -294,7 +294,7 @@ Namespace JapaneseEditingTests
             Dim found As New List(Of Object)
             Dim warned As New List(Of String)
             JapaneseSession.Run(Sub(s)
-                                    s.Answer = Function(form)
+                                    JapaneseSession.Answer = Function(form)
                                                    If form.GetType().Name <> "MessageBoxForm" Then Return False
                                                    warned.Add(form.Text)
                                                    form.Close()
