@@ -137,6 +137,19 @@ Namespace DrawingJobsTests
             Next
         End Sub
 
+        ''' <summary>
+        ''' After a run: disposes the top-level windows it left besides the closed main window (menu
+        ''' drop-downs, context menus, tool tips, forms); each would keep its X window and the whole
+        ''' session alive.
+        ''' </summary>
+        Public Sub Release()
+            Dim windows As Collections.Hashtable = CType(GetType(NativeWindow).GetField("window_collection", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Collections.Hashtable)
+            For Each window As Object In windows.Values.Cast(Of Object)().ToList()
+                Dim owner As Control = CType(window.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(window), Control)
+                If owner IsNot Nothing AndAlso owner.Parent Is Nothing AndAlso owner.GetType() IsNot GetType(Control) Then owner.Dispose()
+            Next
+        End Sub
+
         ''' <summary>Ends a run that did not end itself: the exit asks nothing, every window closes.</summary>
         Public Sub Leave(ByVal root As Root)
             If root.MainWindow IsNot Nothing Then GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(root.MainWindow, True)
@@ -180,7 +193,7 @@ Namespace DrawingJobsTests
                     session.Root.Run(rra)
                 Finally
                     Answer = Nothing
-                    StopTimers(session.Root.MainWindow)
+                    Release()
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
@@ -208,6 +221,7 @@ Namespace DrawingJobsTests
                 Return
             Next
             Window = Root.MainWindow
+            StopTimers(Window)
             If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
             ' Each step is posted, so the modal windows it opens leave this timer free to answer them.
             If _step = 0 Then

@@ -159,7 +159,7 @@ Namespace OverseasJobsTests
                     session.Root.Run(rra)
                 Finally
                     RemoveHandler Application.ThreadException, failed
-                    DrawingJobsTests.StopTimers(session.Root.MainWindow)
+                    DrawingJobsTests.Release()
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
@@ -173,6 +173,7 @@ Namespace OverseasJobsTests
             If _ticks = 480 Then _failures.Add("no exit within two minutes")
             If _ticks >= 480 AndAlso _ticks Mod 40 = 0 Then DrawingJobsTests.Leave(Root)
             Window = Root.MainWindow
+            DrawingJobsTests.StopTimers(Window)
             If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.Count > 1 Then Return
             If _step = 0 Then
                 _step = 1

@@ -194,7 +194,7 @@ Namespace ProjectFileTests
                     _root.Run(rra)
                 Finally
                     RemoveHandler Application.ThreadException, failed
-                    DrawingJobsTests.StopTimers(_root.MainWindow)
+                    DrawingJobsTests.Release()
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
@@ -241,6 +241,7 @@ Namespace ProjectFileTests
             _ticks += 1
             If _ticks = 300 Then Failures.Add("not done within a minute") : Application.Exit()
             Dim window As MainWindow = _root.MainWindow
+            DrawingJobsTests.StopTimers(window)
             If window Is Nothing OrElse Not window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
             Try
                 If _steps.Count > 0 Then _steps.Dequeue()(_root) Else Click("fileExitMenuItem")

@@ -77,7 +77,7 @@ Namespace StartupTests
                 Try
                     root.Run(rra)
                 Finally
-                    DrawingJobsTests.StopTimers(root.MainWindow)
+                    DrawingJobsTests.Release()
                     Environment.SetEnvironmentVariable("XDG_DATA_HOME", settings)
                     MasterDataTests.ShippedData.Remove(placed)
                 End Try
@@ -102,6 +102,7 @@ Namespace StartupTests
             Next
             If _ticks = 240 Then OtherWindows.Add("no exit within a minute") : Application.Exit()
             Dim window As MainWindow = root.MainWindow
+            DrawingJobsTests.StopTimers(window)
             If _exited OrElse window Is Nothing OrElse Not window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
             _exited = True
             Try
