@@ -68,6 +68,8 @@ Partial Public Class PPGDSSdoWrapper
             children.Add(page.Shapes.AddLine(pt.X - d, pt.Y + d, pt.X + d, pt.Y - d, layerKey))
         End If
         Dim group As SdoGroupShape = page.Shapes.AddGroup(children, layerKey)
+        ' The group carries its type until the riser or up/down it stands for takes the tag.
+        group.Tag = objectType
         group.Refresh()
         Return group
     End Function

@@ -331,4 +331,101 @@ Namespace PlanModeTests
         End Function
     End Module
 
+    ''' <summary>
+    ''' Risers and up/downs of the Japanese plan, from the plan toolbox's nodes, the canvas menu and
+    ''' Edit > Property, each dialog answered as a user would.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class PlanRiserJobsTests
+
+        <Fact>
+        Public Sub AFreeRiserPairsTwoFloorsABranchedRiserReachesTheThirdAndTheRiserPropertySetsItsHeight()
+            Dim free As New List(Of String), branched As New List(Of String), height As Decimal = -1
+            PlanSession.Run(3, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Wrapper.StartUserShapeMode(ToolboxNode(s, ObjectTypeKeys.ライザー))
+                                   s.Click(New SdoPoint(10000, 9000))
+                                   free.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.Floor.FloorName & ">" & r.ConnectedRiser.Floor.FloorName))
+                                   Dim riser As Riser = s.System.Risers.Cast(Of Riser)().First(Function(r) r.Floor Is s.System.ActiveFloor)
+                                   ' The riser is picked on its ring for the canvas menu's branched riser, and again for Edit > Property.
+                                   s.Page.ZoomArea(New SdoRectRegion(riser.Shape.Pin.X - 400, riser.Shape.Pin.Y - 400, riser.Shape.Pin.X + 400, riser.Shape.Pin.Y + 400))
+                                   s.Click(New SdoPoint(riser.Shape.Pin.X - 100, riser.Shape.Pin.Y))
+                                   s.Window.addRiserBranchSetToolStripMenuItem.PerformClick()
+                                   branched.AddRange(s.System.Risers.Cast(Of Riser)().Skip(2).Select(Function(r) r.Floor.FloorName & " " & r.State.ToString()))
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   s.Click(New SdoPoint(riser.Shape.Pin.X - 100, riser.Shape.Pin.Y))
+                                   s.Menu("editPropertyMenuItem")
+                                   height = CDec(riser.HeightAboveFloor)
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is RiserPropertyDialog Then Return False
+                                   Dim dialog As RiserPropertyDialog = CType(form, RiserPropertyDialog)
+                                   If dialog.CheckedFloor Is Nothing Then
+                                       dialog.floorListView.Items(0).Checked = True
+                                   Else
+                                       ' An existing riser's dialog shows its floor checked; its height is entered.
+                                       dialog.AboveHeightDirectInput = True
+                                       dialog.AbobeFloor = 1.2
+                                   End If
+                                   dialog.okButton.PerformClick()
+                                   Return True
+                               End Function)
+
+            ' From 3F to the first floor offered (2F), then from that riser to the floor left (1F), through a middle riser on 2F only.
+            Assert.Equal({"3F>2F", "2F>3F"}, free)
+            Assert.Equal({"1F 下階", "2F 中間階", "3F 上階"}, branched.OrderBy(Function(r) r))
+            Assert.Equal(1.2D, height)
+        End Sub
+
+        <Fact>
+        Public Sub AnUpDownPlacedOnAPlanTubeTakesItsDialogHeightAndItsPropertyTurnsItIntoAFall()
+            Dim placed As String = "", edited As String = "", onTube As Boolean
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   Dim tube As Tube = s.System.Tubes.ItemAt(0)
+                                   Dim a As SdoPoint = tube.Shape.Vertexes.Item(2), b As SdoPoint = tube.Shape.Vertexes.Item(3)
+                                   Dim at As New SdoPoint((a.X + b.X) / 2, (a.Y + b.Y) / 2)
+                                   ' Zoomed in, as the symbol must be dropped on the tube's line.
+                                   s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                                   s.Wrapper.StartUserShapeMode(ToolboxNode(s, ObjectTypeKeys.立上り立下がり))
+                                   s.Click(at)
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   Dim ud As UpDown = s.System.UpDowns.ItemAt(0)
+                                   placed = ud.UpDownType.ToString() & " " & ud.UpDownHeight
+                                   onTube = Enumerable.Range(0, tube.Shape.Vertexes.Count).Any(Function(k) tube.Shape.Vertexes.Item(k).Identical(ud.Shape.Pin))
+                                   ' Its own texts cover the symbol, so it is taken with a selection box, then Edit > Property.
+                                   Drag(s, New SdoPoint(at.X - 120, at.Y + 400), New SdoPoint(at.X + 120, at.Y - 120))
+                                   s.Menu("editPropertyMenuItem")
+                                   edited = ud.UpDownType.ToString() & " " & ud.UpDownHeight & " " & s.Page.Shapes.Contains(ud.Shape)
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is UpDownPropertyDialog Then Return False
+                                   Dim dialog As UpDownPropertyDialog = CType(form, UpDownPropertyDialog)
+                                   dialog.UpDownHeight = If(dialog.UpDownHeight = 0, 1.5D, -2D)
+                                   dialog.okButton.PerformClick()
+                                   Return True
+                               End Function)
+
+            Assert.Equal("立上り 1.50", placed)
+            Assert.True(onTube)
+            Assert.Equal("立下がり -2.00 True", edited)
+        End Sub
+
+        ''' <summary>The tag of the plan toolbox's node for a riser or an up/down.</summary>
+        Private Shared Function ToolboxNode(ByVal s As JapaneseSession, ByVal type As ObjectTypeKeys) As ShapeTagItem
+            Dim nodes As IEnumerable(Of TreeNode) = s.Find(Of TreeView)("equipmentTreeView").Nodes.Cast(Of TreeNode)()
+            Return nodes.SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Select(Function(n) TryCast(n.Tag, ShapeTagItem)).First(Function(t) t IsNot Nothing AndAlso t.ItemType = type)
+        End Function
+
+        Private Shared Sub Drag(ByVal s As JapaneseSession, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
+            Dim p1 As Point = s.Page.ScreenDevice.GetDevicePoint(from), p2 As Point = s.Page.ScreenDevice.GetDevicePoint([to])
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, p1.X, p1.Y, 0))
+            s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p1.X, p1.Y, 0))
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, p2.X, p2.Y, 0))
+            s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p2.X, p2.Y, 0))
+        End Sub
+
+    End Class
+
 End Namespace

@@ -31,9 +31,9 @@ Namespace PpgGlobalModuleTests
             Assert.Equal(ObjectTypeKeys.室内機, GetObjectType(ts.IndoorUnits.ItemAt(0)))
             Assert.Equal(ObjectTypeKeys.配管, GetObjectType(ts.Tubes.ItemAt(0)))
             Assert.Equal(ObjectTypeKeys.分岐菅, GetObjectType(ts.Branches.Add()))
-            ' Shapes not yet placed carry a ShapeTagItem or the key itself.
+            ' Shapes not yet placed carry a ShapeTagItem; a riser symbol being placed carries the bare key, and is no riser yet.
             Assert.Equal(ObjectTypeKeys.ヘッダー, GetObjectType(New ShapeTagItem(ObjectTypeKeys.ヘッダー, Nothing)))
-            Assert.Equal(ObjectTypeKeys.ライザー, GetObjectType(ObjectTypeKeys.ライザー))
+            Assert.Equal(ObjectTypeKeys.None, GetObjectType(ObjectTypeKeys.ライザー))
             Assert.Equal(ObjectTypeKeys.None, GetObjectType("text"))
             Assert.Equal(ObjectTypeKeys.None, GetObjectType(Nothing))
         End Sub

@@ -133,7 +133,7 @@ Namespace DocumentObjects
                 For Each floor_For_Risers As Floor In FloorList.Values
 
                   If Not (index <= Math.Min(primaryFloorIndex, secondaryFloorIndex)) AndAlso _
-                           (index <= Math.Max(primaryFloorIndex, secondaryFloorIndex)) Then
+                           (index < Math.Max(primaryFloorIndex, secondaryFloorIndex)) Then
 
                     Dim middleRiser As Riser = Risers.Add()
                     middleRiser.RiserName = dialog.RiserName
