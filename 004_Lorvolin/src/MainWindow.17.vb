@@ -650,9 +650,9 @@ Partial Public Class MainWindow
 
     Private Sub popupAutoHeaderJointTubingMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles popupAutoHeaderJointTubingMenuItem.Click
 
-        ' Routing works on the active system. The screen is refreshed only when
-        ' HeaderJointAutoTubing returns True.
-        Dim at As New AutoTubing(Me._root, Me._activeSystem)
+        ' Routing works on the active system, a plan through its own routing. The screen is
+        ' refreshed only when HeaderJointAutoTubing returns True.
+        Dim at As AutoTubing = If(Me._activeSystem.DrawingMode = DrawingModeKeys.平面図, New AutoTubing_Drawing(Me._root, Me._activeSystem), New AutoTubing(Me._root, Me._activeSystem))
         Me.Cursor = Cursors.WaitCursor
         If at.HeaderJointAutoTubing = True Then
             ' After routing every refresh flag is set, since routing can change any part of

@@ -226,10 +226,11 @@ Partial Public Class PPGDSSdoWrapper
     Public Overridable Function SpgAddSdoImageShape(shapes As SdoShapeCollection, pt As SdoPoint, size As SdoSize, image As Image, shapeType As ObjectTypeKeys, layerKey As ReservedLayerKeys, imageName As String) As SdoImageShape
         Dim shape As SdoImageShape = shapes.AddImage(pt, size, image, layerKey)
         shape.PinType = SdoShapePinTypes.CenterMiddle
-        If shapeType = ObjectTypeKeys.HRBox Then
+        If shapeType = ObjectTypeKeys.HRBox OrElse shapeType = ObjectTypeKeys.ヘッダー Then
             ' A new HR box faces down (AllDown) with the ports RotateHRBox gives it: the two side
             ' ports at ± half its width, then the indoor ports 20 apart, 10 below the pin (a 4x2
-            ' box has four at each end).
+            ' box has four at each end). A header joint has the same: inlets in1 and in2 at its
+            ' ends, then 4 outlets (80 wide) or 8 (160 wide).
             Dim w As Double = size.Width / 2
             shape.FunctionPoints.Add(0, pt.X - w, pt.Y, 0, False, False, "")
             shape.FunctionPoints.Add(0, pt.X + w, pt.Y, 0, False, False, "")

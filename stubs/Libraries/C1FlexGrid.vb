@@ -817,12 +817,12 @@ Namespace C1.Win.C1FlexGrid
             Return If(StyleOf(row, col).DataMap, If(_rows(row).DataMap, _cols(col).DataMap))
         End Function
 
-        ''' <summary>The text a cell shows: its data through the data map, if any.</summary>
+        ''' <summary>The text a cell shows: its data through the data map, if any (a fixed row shows its own text).</summary>
         Private Function DisplayText(ByVal row As Integer, ByVal col As Integer) As String
             Dim data As Object = GetData(row, col)
             If data Is Nothing Then Return ""
             Dim map As IDictionary = DataMapOf(row, col)
-            If map IsNot Nothing AndAlso map.Contains(data) Then Return Convert.ToString(map(data))
+            If map IsNot Nothing AndAlso row >= _rows.Fixed AndAlso map.Contains(data) Then Return Convert.ToString(map(data))
             Return data.ToString()
         End Function
 

@@ -332,11 +332,12 @@ Namespace PlanModeTests
     End Module
 
     ''' <summary>
-    ''' Risers and up/downs of the Japanese plan, from the plan toolbox's nodes, the canvas menu and
-    ''' Edit > Property, each dialog answered as a user would.
+    ''' The tools of the Japanese plan: risers, up/downs and header joints from the plan toolbox, the
+    ''' canvas menu's jobs on them and on tubes, Edit > Property and the room manager, each dialog
+    ''' answered as a user would.
     ''' </summary>
     <Collection("FixedDatas")>
-    Public Class PlanRiserJobsTests
+    Public Class PlanToolJobsTests
 
         <Fact>
         Public Sub AFreeRiserPairsTwoFloorsABranchedRiserReachesTheThirdAndTheRiserPropertySetsItsHeight()
@@ -412,7 +413,125 @@ Namespace PlanModeTests
             Assert.Equal("立下がり -2.00 True", edited)
         End Sub
 
-        ''' <summary>The tag of the plan toolbox's node for a riser or an up/down.</summary>
+        <Fact>
+        Public Sub AHeaderJointsAutomaticTubingJoinsTheSelectedIndoorUnitsToItsOutletsOnTheFloor()
+            Dim tubes As New List(Of String), errors As Integer = -1
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Wrapper.StartUserShapeMode(ToolboxNode(s, ObjectTypeKeys.ヘッダー))
+                                   s.Click(New SdoPoint(5500, 6500))
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   Dim header As HeaderJoint = s.System.HeaderJoints.ItemAt(0)
+                                   s.Page.Selection.Add(header.Shape)
+                                   For Each iu As IndoorUnit In s.System.IndoorUnits
+                                       s.Page.Selection.Add(iu.Shape)
+                                   Next
+                                   s.Window.popupAutoHeaderJointTubingMenuItem.PerformClick()
+                                   tubes.AddRange(s.System.Tubes.Cast(Of Tube)().Select(Function(t) String.Format("{0} {1}>{2} {3}", t.Floor.FloorName, t.InItems(0).GetType().Name, t.OutItems(0).GetType().Name,
+                                       Enumerable.Range(2, 4).First(Function(k) header.Shape.FunctionPoints(k).Location.Identical(t.Shape.Vertexes.Item(t.Shape.Vertexes.Count - 1))))))
+                                   ' The main tube drawn by hand from the outdoor unit to the header's inlet completes the system.
+                                   Dim inlet As SdoPoint = header.Shape.FunctionPoints(0).Location, ou As SdoPoint = s.System.OutdoorUnits.ItemAt(0).Shape.Pin
+                                   s.Menu("editInputFreeAngleLineMenuItem")
+                                   For Each at As SdoPoint In {ou, New SdoPoint(inlet.X - 500, ou.Y), New SdoPoint(inlet.X - 500, inlet.Y), inlet}
+                                       s.Click(at)
+                                   Next
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
+                                   errors = s.System.ErrorLists.Count
+                               End Sub)
+
+            ' Left to right, the indoor units take the header's first outlets.
+            Assert.Equal({"2F HeaderJoint>IndoorUnit 2", "2F HeaderJoint>IndoorUnit 3"}, tubes)
+            Assert.Equal(0, errors)
+        End Sub
+
+        <Fact>
+        Public Sub ABendPointIsAddedWhereTheCursorIsOnAPlanTubeAndRemovedAgain()
+            Dim counts As New List(Of Integer), added As Boolean, enabled As New List(Of Boolean)
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   Dim line As SdoShape = s.System.Tubes.ItemAt(0).Shape
+                                   Dim at As New SdoPoint(line.Vertexes.Item(2).X, (line.Vertexes.Item(2).Y + line.Vertexes.Item(3).Y) / 2)
+                                   s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                                   ' The canvas menu acts where the cursor stood when it opened.
+                                   Cursor.Position = s.Page.OwnerContainer.PointToScreen(s.Page.ScreenDevice.GetDevicePoint(at))
+                                   counts.Add(line.Vertexes.Count)
+                                   s.Window.RefreshEditMenuEnabled()
+                                   s.Window.popupAddBendPointToolStripMenuItem.PerformClick()
+                                   counts.Add(line.Vertexes.Count)
+                                   ' On the tube's line, within a screen pixel of the cursor.
+                                   added = Math.Abs(line.Vertexes.Item(3).X - at.X) < 0.001 AndAlso Math.Abs(line.Vertexes.Item(3).Y - at.Y) < 2
+                                   s.Window.RefreshEditMenuEnabled()
+                                   enabled.Add(s.Window.popupAddBendPointToolStripMenuItem.Enabled)
+                                   enabled.Add(s.Window.popupRemoveBendPointToolStripMenuItem.Enabled)
+                                   s.Window.popupRemoveBendPointToolStripMenuItem.PerformClick()
+                                   counts.Add(line.Vertexes.Count)
+                               End Sub)
+
+            Assert.Equal({6, 7, 6}, counts)
+            Assert.True(added)
+            ' On the new bend point only its removal is offered.
+            Assert.Equal({False, True}, enabled)
+        End Sub
+
+        <Fact>
+        Public Sub ATubeLengthEnteredInItsDialogStandsAsADirectInput()
+            Dim length As Double, direct As Boolean, shown As Double
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   Dim tube As Tube = s.System.Tubes.ItemAt(0)
+                                   Dim at As New SdoPoint(tube.Shape.Vertexes.Item(2).X, (tube.Shape.Vertexes.Item(2).Y + tube.Shape.Vertexes.Item(3).Y) / 2)
+                                   s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   s.Click(at)
+                                   s.Window.popupInputLengthMenuItem.PerformClick()
+                                   length = tube.Length
+                                   direct = tube.IsDirectInput
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is InputTubeLengthDialog Then Return False
+                                   Dim dialog As InputTubeLengthDialog = CType(form, InputTubeLengthDialog)
+                                   shown = dialog.TubeLength
+                                   dialog.TubeLength = 12.5
+                                   dialog.okButton.PerformClick()
+                                   Return True
+                               End Function)
+
+            ' The dialog showed the drawn length (6.98 m); the entered one replaces it.
+            Assert.Equal(6.98, shown)
+            Assert.Equal(12.5, length)
+            Assert.True(direct)
+        End Sub
+
+        <Fact>
+        Public Sub TheRoomManagerAddsMovesAndRemovesRoomsAndGivesThemTheirFloors()
+            Dim rooms As New List(Of String)
+            PlanSession.Run(2, Sub(s)
+                                   s.Menu("editRoomManagerMenuItem")
+                                   rooms.AddRange(s.Root.ActiveDocument.Rooms.Cast(Of Room)().Select(Function(r) r.RoomName & "@" & If(r.Floor Is Nothing, "", r.Floor.FloorName)))
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is RoomManagerDialog Then Return False
+                                   If Not posted.Add(form) Then Return True
+                                   Dim dialog As RoomManagerDialog = CType(form, RoomManagerDialog)
+                                   For i As Integer = 1 To 3
+                                       dialog.addRoomToolStripButton.PerformClick()
+                                   Next
+                                   ' The second room goes on the first floor listed (2F) and moves to the top; the third is removed.
+                                   dialog.mainGrid(2, 2) = 1
+                                   dialog.mainGrid.Select(2, 1)
+                                   dialog.moveUpToolStripButton.PerformClick()
+                                   dialog.mainGrid.Select(3, 1)
+                                   dialog.removeRoomToolStripButton.PerformClick()
+                                   CType(form.Controls.Find("okButton", True)(0), Button).PerformClick()
+                                   Return True
+                               End Function)
+
+            Assert.Equal({"ルーム(1)@2F", "ルーム@"}, rooms)
+        End Sub
+
+        ''' <summary>The tag of the plan toolbox's node for a riser, an up/down or a header joint.</summary>
         Private Shared Function ToolboxNode(ByVal s As JapaneseSession, ByVal type As ObjectTypeKeys) As ShapeTagItem
             Dim nodes As IEnumerable(Of TreeNode) = s.Find(Of TreeView)("equipmentTreeView").Nodes.Cast(Of TreeNode)()
             Return nodes.SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Select(Function(n) TryCast(n.Tag, ShapeTagItem)).First(Function(t) t IsNot Nothing AndAlso t.ItemType = type)

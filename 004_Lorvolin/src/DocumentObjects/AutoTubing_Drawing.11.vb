@@ -12,6 +12,8 @@ Namespace DocumentObjects
         ''' </summary>
         Public Overrides Function HeaderJointAutoTubing() As Boolean
             Dim ret As Boolean = False
+            Me._currentFloor = Me._ts.ActiveFloor
+            Me._currentPage = Me._currentFloor.Page
             Dim hdr_polyline As SdoPolylineShape
             Dim tube As Tube
             ' ヘッダーの位置
@@ -188,6 +190,8 @@ Namespace DocumentObjects
         ''' </summary>
         Public Overrides Function HRBoxJointAutoTubing() As Boolean
             Dim ret As Boolean = False
+            Me._currentFloor = Me._ts.ActiveFloor
+            Me._currentPage = Me._currentFloor.Page
             Dim hdr_polyline As SdoPolylineShape
             Dim tube As Tube
             ' ヘッダーの位置
