@@ -331,4 +331,220 @@ Namespace PlanModeTests
         End Function
     End Module
 
+    ''' <summary>
+    ''' The tools of the Japanese plan: risers, up/downs and header joints from the plan toolbox, the
+    ''' canvas menu's jobs on them and on tubes, Edit > Property and the room manager, each dialog
+    ''' answered as a user would.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class PlanToolJobsTests
+
+        <Fact>
+        Public Sub AFreeRiserPairsTwoFloorsABranchedRiserReachesTheThirdAndTheRiserPropertySetsItsHeight()
+            Dim free As New List(Of String), branched As New List(Of String), height As Decimal = -1
+            PlanSession.Run(3, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Wrapper.StartUserShapeMode(ToolboxNode(s, ObjectTypeKeys.ライザー))
+                                   s.Click(New SdoPoint(10000, 9000))
+                                   free.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.Floor.FloorName & ">" & r.ConnectedRiser.Floor.FloorName))
+                                   Dim riser As Riser = s.System.Risers.Cast(Of Riser)().First(Function(r) r.Floor Is s.System.ActiveFloor)
+                                   ' The riser is picked on its ring for the canvas menu's branched riser, and again for Edit > Property.
+                                   s.Page.ZoomArea(New SdoRectRegion(riser.Shape.Pin.X - 400, riser.Shape.Pin.Y - 400, riser.Shape.Pin.X + 400, riser.Shape.Pin.Y + 400))
+                                   s.Click(New SdoPoint(riser.Shape.Pin.X - 100, riser.Shape.Pin.Y))
+                                   s.Window.addRiserBranchSetToolStripMenuItem.PerformClick()
+                                   branched.AddRange(s.System.Risers.Cast(Of Riser)().Skip(2).Select(Function(r) r.Floor.FloorName & " " & r.State.ToString()))
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   s.Click(New SdoPoint(riser.Shape.Pin.X - 100, riser.Shape.Pin.Y))
+                                   s.Menu("editPropertyMenuItem")
+                                   height = CDec(riser.HeightAboveFloor)
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is RiserPropertyDialog Then Return False
+                                   Dim dialog As RiserPropertyDialog = CType(form, RiserPropertyDialog)
+                                   If dialog.CheckedFloor Is Nothing Then
+                                       dialog.floorListView.Items(0).Checked = True
+                                   Else
+                                       ' An existing riser's dialog shows its floor checked; its height is entered.
+                                       dialog.AboveHeightDirectInput = True
+                                       dialog.AbobeFloor = 1.2
+                                   End If
+                                   dialog.okButton.PerformClick()
+                                   Return True
+                               End Function)
+
+            ' From 3F to the first floor offered (2F), then from that riser to the floor left (1F), through a middle riser on 2F only.
+            Assert.Equal({"3F>2F", "2F>3F"}, free)
+            Assert.Equal({"1F 下階", "2F 中間階", "3F 上階"}, branched.OrderBy(Function(r) r))
+            Assert.Equal(1.2D, height)
+        End Sub
+
+        <Fact>
+        Public Sub AnUpDownPlacedOnAPlanTubeTakesItsDialogHeightAndItsPropertyTurnsItIntoAFall()
+            Dim placed As String = "", edited As String = "", onTube As Boolean
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   Dim tube As Tube = s.System.Tubes.ItemAt(0)
+                                   Dim a As SdoPoint = tube.Shape.Vertexes.Item(2), b As SdoPoint = tube.Shape.Vertexes.Item(3)
+                                   Dim at As New SdoPoint((a.X + b.X) / 2, (a.Y + b.Y) / 2)
+                                   ' Zoomed in, as the symbol must be dropped on the tube's line.
+                                   s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                                   s.Wrapper.StartUserShapeMode(ToolboxNode(s, ObjectTypeKeys.立上り立下がり))
+                                   s.Click(at)
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   Dim ud As UpDown = s.System.UpDowns.ItemAt(0)
+                                   placed = ud.UpDownType.ToString() & " " & ud.UpDownHeight
+                                   onTube = Enumerable.Range(0, tube.Shape.Vertexes.Count).Any(Function(k) tube.Shape.Vertexes.Item(k).Identical(ud.Shape.Pin))
+                                   ' Its own texts cover the symbol, so it is taken with a selection box, then Edit > Property.
+                                   Drag(s, New SdoPoint(at.X - 120, at.Y + 400), New SdoPoint(at.X + 120, at.Y - 120))
+                                   s.Menu("editPropertyMenuItem")
+                                   edited = ud.UpDownType.ToString() & " " & ud.UpDownHeight & " " & s.Page.Shapes.Contains(ud.Shape)
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is UpDownPropertyDialog Then Return False
+                                   Dim dialog As UpDownPropertyDialog = CType(form, UpDownPropertyDialog)
+                                   dialog.UpDownHeight = If(dialog.UpDownHeight = 0, 1.5D, -2D)
+                                   dialog.okButton.PerformClick()
+                                   Return True
+                               End Function)
+
+            Assert.Equal("立上り 1.50", placed)
+            Assert.True(onTube)
+            Assert.Equal("立下がり -2.00 True", edited)
+        End Sub
+
+        <Fact>
+        Public Sub AHeaderJointsAutomaticTubingJoinsTheSelectedIndoorUnitsToItsOutletsOnTheFloor()
+            Dim tubes As New List(Of String), errors As Integer = -1
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Wrapper.StartUserShapeMode(ToolboxNode(s, ObjectTypeKeys.ヘッダー))
+                                   s.Click(New SdoPoint(5500, 6500))
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   Dim header As HeaderJoint = s.System.HeaderJoints.ItemAt(0)
+                                   s.Page.Selection.Add(header.Shape)
+                                   For Each iu As IndoorUnit In s.System.IndoorUnits
+                                       s.Page.Selection.Add(iu.Shape)
+                                   Next
+                                   s.Window.popupAutoHeaderJointTubingMenuItem.PerformClick()
+                                   tubes.AddRange(s.System.Tubes.Cast(Of Tube)().Select(Function(t) String.Format("{0} {1}>{2} {3}", t.Floor.FloorName, t.InItems(0).GetType().Name, t.OutItems(0).GetType().Name,
+                                       Enumerable.Range(2, 4).First(Function(k) header.Shape.FunctionPoints(k).Location.Identical(t.Shape.Vertexes.Item(t.Shape.Vertexes.Count - 1))))))
+                                   ' The main tube drawn by hand from the outdoor unit to the header's inlet completes the system.
+                                   Dim inlet As SdoPoint = header.Shape.FunctionPoints(0).Location, ou As SdoPoint = s.System.OutdoorUnits.ItemAt(0).Shape.Pin
+                                   s.Menu("editInputFreeAngleLineMenuItem")
+                                   For Each at As SdoPoint In {ou, New SdoPoint(inlet.X - 500, ou.Y), New SdoPoint(inlet.X - 500, inlet.Y), inlet}
+                                       s.Click(at)
+                                   Next
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
+                                   errors = s.System.ErrorLists.Count
+                               End Sub)
+
+            ' Left to right, the indoor units take the header's first outlets.
+            Assert.Equal({"2F HeaderJoint>IndoorUnit 2", "2F HeaderJoint>IndoorUnit 3"}, tubes)
+            Assert.Equal(0, errors)
+        End Sub
+
+        <Fact>
+        Public Sub ABendPointIsAddedWhereTheCursorIsOnAPlanTubeAndRemovedAgain()
+            Dim counts As New List(Of Integer), added As Boolean, enabled As New List(Of Boolean)
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   Dim line As SdoShape = s.System.Tubes.ItemAt(0).Shape
+                                   Dim at As New SdoPoint(line.Vertexes.Item(2).X, (line.Vertexes.Item(2).Y + line.Vertexes.Item(3).Y) / 2)
+                                   s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                                   ' The canvas menu acts where the cursor stood when it opened.
+                                   Cursor.Position = s.Page.OwnerContainer.PointToScreen(s.Page.ScreenDevice.GetDevicePoint(at))
+                                   counts.Add(line.Vertexes.Count)
+                                   s.Window.RefreshEditMenuEnabled()
+                                   s.Window.popupAddBendPointToolStripMenuItem.PerformClick()
+                                   counts.Add(line.Vertexes.Count)
+                                   ' On the tube's line, within a screen pixel of the cursor.
+                                   added = Math.Abs(line.Vertexes.Item(3).X - at.X) < 0.001 AndAlso Math.Abs(line.Vertexes.Item(3).Y - at.Y) < 2
+                                   s.Window.RefreshEditMenuEnabled()
+                                   enabled.Add(s.Window.popupAddBendPointToolStripMenuItem.Enabled)
+                                   enabled.Add(s.Window.popupRemoveBendPointToolStripMenuItem.Enabled)
+                                   s.Window.popupRemoveBendPointToolStripMenuItem.PerformClick()
+                                   counts.Add(line.Vertexes.Count)
+                               End Sub)
+
+            Assert.Equal({6, 7, 6}, counts)
+            Assert.True(added)
+            ' On the new bend point only its removal is offered.
+            Assert.Equal({False, True}, enabled)
+        End Sub
+
+        <Fact>
+        Public Sub ATubeLengthEnteredInItsDialogStandsAsADirectInput()
+            Dim length As Double, direct As Boolean, shown As Double
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 1)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   Dim tube As Tube = s.System.Tubes.ItemAt(0)
+                                   Dim at As New SdoPoint(tube.Shape.Vertexes.Item(2).X, (tube.Shape.Vertexes.Item(2).Y + tube.Shape.Vertexes.Item(3).Y) / 2)
+                                   s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                   s.Click(at)
+                                   s.Window.popupInputLengthMenuItem.PerformClick()
+                                   length = tube.Length
+                                   direct = tube.IsDirectInput
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is InputTubeLengthDialog Then Return False
+                                   Dim dialog As InputTubeLengthDialog = CType(form, InputTubeLengthDialog)
+                                   shown = dialog.TubeLength
+                                   dialog.TubeLength = 12.5
+                                   dialog.okButton.PerformClick()
+                                   Return True
+                               End Function)
+
+            ' The dialog showed the drawn length (6.98 m); the entered one replaces it.
+            Assert.Equal(6.98, shown)
+            Assert.Equal(12.5, length)
+            Assert.True(direct)
+        End Sub
+
+        <Fact>
+        Public Sub TheRoomManagerAddsMovesAndRemovesRoomsAndGivesThemTheirFloors()
+            Dim rooms As New List(Of String)
+            PlanSession.Run(2, Sub(s)
+                                   s.Menu("editRoomManagerMenuItem")
+                                   rooms.AddRange(s.Root.ActiveDocument.Rooms.Cast(Of Room)().Select(Function(r) r.RoomName & "@" & If(r.Floor Is Nothing, "", r.Floor.FloorName)))
+                               End Sub,
+                               Function(form, posted)
+                                   If Not TypeOf form Is RoomManagerDialog Then Return False
+                                   If Not posted.Add(form) Then Return True
+                                   Dim dialog As RoomManagerDialog = CType(form, RoomManagerDialog)
+                                   For i As Integer = 1 To 3
+                                       dialog.addRoomToolStripButton.PerformClick()
+                                   Next
+                                   ' The second room goes on the first floor listed (2F) and moves to the top; the third is removed.
+                                   dialog.mainGrid(2, 2) = 1
+                                   dialog.mainGrid.Select(2, 1)
+                                   dialog.moveUpToolStripButton.PerformClick()
+                                   dialog.mainGrid.Select(3, 1)
+                                   dialog.removeRoomToolStripButton.PerformClick()
+                                   CType(form.Controls.Find("okButton", True)(0), Button).PerformClick()
+                                   Return True
+                               End Function)
+
+            Assert.Equal({"ルーム(1)@2F", "ルーム@"}, rooms)
+        End Sub
+
+        ''' <summary>The tag of the plan toolbox's node for a riser, an up/down or a header joint.</summary>
+        Private Shared Function ToolboxNode(ByVal s As JapaneseSession, ByVal type As ObjectTypeKeys) As ShapeTagItem
+            Dim nodes As IEnumerable(Of TreeNode) = s.Find(Of TreeView)("equipmentTreeView").Nodes.Cast(Of TreeNode)()
+            Return nodes.SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Select(Function(n) TryCast(n.Tag, ShapeTagItem)).First(Function(t) t IsNot Nothing AndAlso t.ItemType = type)
+        End Function
+
+        Private Shared Sub Drag(ByVal s As JapaneseSession, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
+            Dim p1 As Point = s.Page.ScreenDevice.GetDevicePoint(from), p2 As Point = s.Page.ScreenDevice.GetDevicePoint([to])
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, p1.X, p1.Y, 0))
+            s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p1.X, p1.Y, 0))
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, p2.X, p2.Y, 0))
+            s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p2.X, p2.Y, 0))
+        End Sub
+
+    End Class
+
 End Namespace
