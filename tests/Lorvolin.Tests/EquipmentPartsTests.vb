@@ -80,6 +80,29 @@ Namespace EquipmentPartsTests
             Assert.Equal(20.0, inlet)
         End Sub
 
+        <Fact>
+        Public Sub AnIceStorageSystemTubedAutomaticallySizesUpThroughItsIceUnit()
+            Dim system As TubingSystem = Nothing
+            JapaneseSession.Run(Sub(s)
+                                    Place(s, FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AXI-224M"), New SdoPoint(300, 700))
+                                    Place(s, Node(s, Function(t) TypeOf t Is FixedIceThermalStorageUnit).Tag, New SdoPoint(700, 500))
+                                    For Each x As Double In {300, 700, 900}
+                                        Place(s, FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"), New SdoPoint(x, 300))
+                                    Next
+                                    ' The size-up after the tubing ran without its box "抽象化データへの変換に失敗しました" (the session fails on an unanswered box).
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    system = s.System
+                                End Sub)
+
+            ' The outdoor unit feeds the ice unit, which feeds the main tube; both tubes take AXI-224M's sizes (19.05 / 9.52).
+            Dim ice As IceThermalStorageUnit = system.IceThermalStorageUnits.ItemAt(0)
+            Dim master As FixedOutdoorUnit = system.OutdoorUnits.ItemAt(0).Master
+            For Each tb As Tube In {CType(ice.InItems(0), Tube), CType(ice.OutItems(0), Tube)}
+                Assert.Equal({CDec(master.GasPipeSize), CDec(master.LiquidPipeSize)}, {tb.Master.GasPipeSize, tb.Master.LiquidPipeSize})
+            Next
+            Assert.True(CType(ice.OutItems(0), Tube).IsMainTube)
+        End Sub
+
 
     End Class
 

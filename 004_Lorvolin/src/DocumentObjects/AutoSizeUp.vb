@@ -2005,6 +2005,16 @@ Namespace DocumentObjects
 
                 Case ObjectTypeKeys.氷蓄熱ユニット
                     'ここには入れない
+                    ' An ice unit in series between the outdoor unit and the main tube passes the
+                    ' walk on to its inlet tube, as GetTopConnectedTubeLength reads it.
+                    Dim ice As IceThermalStorageUnit = obj
+                    Dim ao As AbstructionObject = AddObject(ts, ice)
+                    For Each iObj In ice.InItems
+                        Dim ac As AbstructionConnector = AddUpStream(ts, iObj)
+                        ao.InConnectors.Add(ac)
+                        ac.OutObject = ao
+                    Next
+                    Return ao
 
                 Case ObjectTypeKeys.レデューサー
                     'ここには入れない
