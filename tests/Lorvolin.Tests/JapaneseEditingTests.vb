@@ -30,18 +30,22 @@ Namespace JapaneseEditingTests
             End Try
         End Sub
 
-        Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
+        Friend Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
             Return CType(owner.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
         End Function
 
         Friend Shared Sub Select1(ByVal s As JapaneseSession, ParamArray ByVal shapes As SdoShape())
-            s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
-            s.Page.Selection.Clear()
+            Select1(s.Page, s.Window, shapes)
+        End Sub
+
+        Friend Shared Sub Select1(ByVal page As SdoPage, ByVal window As MainWindow, ParamArray ByVal shapes As SdoShape())
+            page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+            page.Selection.Clear()
             For Each shape As SdoShape In shapes
-                s.Page.Selection.Add(shape)
+                page.Selection.Add(shape)
             Next
             ' What opening the Edit menu does before an item is clicked.
-            s.Window.RefreshEditMenuEnabled()
+            window.RefreshEditMenuEnabled()
         End Sub
 
         <Fact>

@@ -323,16 +323,11 @@ Namespace OverseasJobsTests
     Public Class OverseasEditingJobsTests
 
         Private Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
-            Return CType(owner.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
+            Return JapaneseEditingTests.SchematicEditingJobsTests.Member(Of T)(owner, name)
         End Function
 
         Private Shared Sub Select1(ByVal s As OverseasSession, ParamArray ByVal shapes As SdoShape())
-            s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
-            s.Page.Selection.Clear()
-            For Each shape As SdoShape In shapes
-                s.Page.Selection.Add(shape)
-            Next
-            s.Window.RefreshEditMenuEnabled()
+            JapaneseEditingTests.SchematicEditingJobsTests.Select1(s.Page, s.Window, shapes)
         End Sub
 
         ''' <summary>A line through the points in the input mode of the current view, ended with Enter.</summary>
