@@ -412,6 +412,34 @@ Namespace OverseasJobsTests
         End Sub
 
         <Fact>
+        Public Sub TheCanvasMenusSizeUpGivesTheMainTubeOfASizeUpGroupTheNextRowAndItsLabelShowsIt()
+            Dim sizes As New List(Of Decimal)
+            Dim label As String = Nothing
+            OverseasSession.Run(
+                Sub(s)
+                    ' OX-224N's division stands in group O30, one the edition's size-up steps (356 and 396 get no step).
+                    s.Place("OX-224N", New SdoPoint(300, 700))
+                    s.Place("OI-056C", New SdoPoint(300, 300))
+                    s.Place("OI-056C", New SdoPoint(700, 300))
+                    s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                    DrawLine(s, New SdoPoint(300, 700), New SdoPoint(300, 450))
+                    DrawLine(s, New SdoPoint(300, 450), New SdoPoint(300, 300))
+                    DrawLine(s, New SdoPoint(300, 450), New SdoPoint(700, 450), New SdoPoint(700, 300))
+                    Dim main As Tube = s.System.Tubes.Cast(Of Tube)().Single(Function(t) TypeOf t.InItems(0) Is OutdoorUnit)
+                    sizes.Add(main.Master.GasPipeSize)
+                    s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                    s.Click(New SdoPoint(300, 510), MouseButtons.Right)
+                    s.Window.popupTubeSizeUpMenuItem.PerformClick()
+                    sizes.Add(main.Master.GasPipeSize)
+                    label = main.SizeText.Shape.Text
+                End Sub)
+
+            ' Row D (19.05); its size-up key leads to row E (22.22).
+            Assert.Equal({19.05D, 22.22D}, sizes)
+            Assert.Equal("E", label)
+        End Sub
+
+        <Fact>
         Public Sub AModelChangedInAUnitDialogIsKeptAndItsTubesAreResized()
             Dim found As New List(Of String)
             OverseasSession.Run(
