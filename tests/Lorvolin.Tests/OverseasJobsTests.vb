@@ -440,6 +440,38 @@ Namespace OverseasJobsTests
         End Sub
 
         <Fact>
+        Public Sub ATubeOverThirtyMetresFromABranchedHRBoxIsSizedUpAfterItsLengthIsEntered()
+            Dim sizes As New List(Of Decimal)
+            OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224R", New SdoPoint(300, 700))
+                    Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
+                    s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
+                    s.Click(New SdoPoint(700, 500))
+                    s.Click(New SdoPoint(700, 500), MouseButtons.Right)
+                    s.Place("OI-071C", New SdoPoint(500, 300))
+                    s.Click(New SdoPoint(900, 300))
+                    s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                    ' A branch feeds the first indoor unit and the HR box's side port; the box's joint tubing feeds the second unit.
+                    DrawLine(s, New SdoPoint(300, 700), New SdoPoint(300, 600))
+                    DrawLine(s, New SdoPoint(300, 600), New SdoPoint(500, 600), New SdoPoint(500, 300))
+                    DrawLine(s, New SdoPoint(300, 600), New SdoPoint(300, 500), New SdoPoint(660, 500))
+                    Select1(s, s.System.HRBoxes.Cast(Of HRBox)().Single().Shape, s.System.IndoorUnits.ItemAt(1).Shape)
+                    GetType(MainWindow).GetMethod("popupAutoHRBoxTubingMenuItem_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s.Window, {Nothing, EventArgs.Empty})
+                    Dim far As Tube = CType(s.System.IndoorUnits.ItemAt(1).InItems(0), Tube)
+                    sizes.Add(far.Master.GasPipeSize)
+                    Select1(s, far.Shape)
+                    s.Window.popupInputLengthMenuItem.PerformClick()
+                    Inline(s, "40", Keys.Return)
+                    Inline(s, Nothing, Keys.Escape)
+                    sizes.Add(far.Master.GasPipeSize)
+                End Sub)
+
+            ' The HR box rule of the automatic size-up after each edit: 15.88 becomes the next row's 19.05.
+            Assert.Equal({15.88D, 19.05D}, sizes)
+        End Sub
+
+        <Fact>
         Public Sub AModelChangedInAUnitDialogIsKeptAndItsTubesAreResized()
             Dim found As New List(Of String)
             OverseasSession.Run(

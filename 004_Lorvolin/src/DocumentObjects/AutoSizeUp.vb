@@ -2464,7 +2464,7 @@ Namespace DocumentObjects
             ' Rules run in the declared order of SizeUpTypes between these two values. A type
             ' outside the range never runs, and a type inside it with no Case creates no rule.
             ' Later rules see the marks earlier rules left on the shared connectors.
-            For i As SizeUpTypes = SizeUpTypes.相当長90m超 To SizeUpTypes.室内機接続配管長30m超_特定機種
+            For i As SizeUpTypes = SizeUpTypes.First To SizeUpTypes.Last
                 Dim sui As SizeUpItemBase = Nothing
                 Select Case i
                     Case SizeUpTypes.メイン配管長50m超
