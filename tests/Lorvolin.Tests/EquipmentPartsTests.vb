@@ -104,6 +104,28 @@ Namespace EquipmentPartsTests
         End Sub
 
 
+        <Fact>
+        Public Sub AnIceUnitBesideItsOutdoorUnitAboveTheIndoorUnitsIsWiredToTheOutdoorRun()
+            Dim ends As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    Place(s, FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AXI-224M"), New SdoPoint(300, 700))
+                                    Place(s, Node(s, Function(t) TypeOf t Is FixedIceThermalStorageUnit).Tag, New SdoPoint(700, 700))
+                                    For Each x As Double In {300, 700, 900}
+                                        Place(s, FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"), New SdoPoint(x, 300))
+                                    Next
+                                    ' Before, the wires' polyline collection never ended for this layout.
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    For Each w As ControlWire In s.System.ControlWires
+                                        Dim v As SdoPointCollection = w.Shape.Vertexes
+                                        ends.Add(v.Item(0).X & "," & v.Item(0).Y & " " & v.Item(v.Count - 1).X & "," & v.Item(v.Count - 1).Y)
+                                    Next
+                                End Sub)
+
+            ' The outdoor unit's run along the row's bottom (600) rises at the ice block's left edge
+            ' (610) to where the link to the ice unit begins.
+            Assert.Contains(ends, Function(e) e = "300,670 610,610" OrElse e = "610,610 300,670")
+        End Sub
+
     End Class
 
 End Namespace

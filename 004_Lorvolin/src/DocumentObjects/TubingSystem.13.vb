@@ -437,6 +437,11 @@ Partial Public Class TubingSystem
             ElseIf ouLocation = UnitLocation.Left AndAlso o2Location <> UnitLocation.None Then
 
                 Dim ouRect = GetBlockRect(endOuShape.Pin)
+                ' With o2Location Top, AutoControlWiringCreateOu left the run at ouRect.Bottom (as
+                ' AutoControlWiringCreateOuIuLink starts at Bottom for Top); this riser meets it.
+                If o2Location = UnitLocation.Top Then
+                    ConnectVertices(New SdoPoint(GetBlockRect(leftTopIuShape.Pin).Left + unitKeepDistance, ouRect.Bottom), New SdoPoint(GetBlockRect(leftTopIuShape.Pin).Left + unitKeepDistance, ouRect.Bottom + offsetY))
+                End If
                 ConnectVertices(New SdoPoint(GetBlockRect(leftTopIuShape.Pin).Left + unitKeepDistance, ouRect.Bottom + offsetY), New SdoPoint(leftTopIuShape.Pin.X, ouRect.Bottom + offsetY))
 
             Else
