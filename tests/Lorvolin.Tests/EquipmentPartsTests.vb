@@ -104,16 +104,24 @@ Namespace EquipmentPartsTests
         End Sub
 
 
-        <Fact>
-        Public Sub AnIceUnitBesideItsOutdoorUnitAboveTheIndoorUnitsIsWiredToTheOutdoorRun()
+        ''' <summary>
+        ''' Layouts whose control wire pieces did not meet: the ice unit right of its outdoor unit, above
+        ''' the indoor units (the wires' polyline collection never ended); below it, the indoor units to
+        ''' its right (a stub past the turn); below and left of it, the indoor units to its left (the run
+        ''' to them began 10 short of the turn).
+        ''' </summary>
+        <Theory>
+        <InlineData(300, 700, 700, 700, "300,700,900", 300, "300,670 610,610")>
+        <InlineData(300, 1100, 300, 700, "700,900", 700, "300,670 700,780")>
+        <InlineData(1100, 700, 700, 300, "300,500", 300, "620,200 300,380")>
+        Public Sub AnIceUnitsControlWireMeetsTheNextRunInEachLayout(ox As Double, oy As Double, ix As Double, iy As Double, indoorXs As String, indoorY As Double, wire As String)
             Dim ends As New List(Of String)
             JapaneseSession.Run(Sub(s)
-                                    Place(s, FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AXI-224M"), New SdoPoint(300, 700))
-                                    Place(s, Node(s, Function(t) TypeOf t Is FixedIceThermalStorageUnit).Tag, New SdoPoint(700, 700))
-                                    For Each x As Double In {300, 700, 900}
-                                        Place(s, FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"), New SdoPoint(x, 300))
+                                    Place(s, FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AXI-224M"), New SdoPoint(ox, oy))
+                                    Place(s, Node(s, Function(t) TypeOf t Is FixedIceThermalStorageUnit).Tag, New SdoPoint(ix, iy))
+                                    For Each x As String In indoorXs.Split(","c)
+                                        Place(s, FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"), New SdoPoint(CDbl(x), indoorY))
                                     Next
-                                    ' Before, the wires' polyline collection never ended for this layout.
                                     s.Menu("toolAutoTubingMenuItem")
                                     For Each w As ControlWire In s.System.ControlWires
                                         Dim v As SdoPointCollection = w.Shape.Vertexes
@@ -121,9 +129,8 @@ Namespace EquipmentPartsTests
                                     Next
                                 End Sub)
 
-            ' The outdoor unit's run along the row's bottom (600) rises at the ice block's left edge
-            ' (610) to where the link to the ice unit begins.
-            Assert.Contains(ends, Function(e) e = "300,670 610,610" OrElse e = "610,610 300,670")
+            ' One wire runs between the two points, either way round.
+            Assert.Contains(ends, Function(e) e = wire OrElse e = String.Join(" ", wire.Split(" "c).Reverse()))
         End Sub
 
     End Class

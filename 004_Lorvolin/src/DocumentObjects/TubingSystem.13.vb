@@ -177,7 +177,7 @@ Partial Public Class TubingSystem
                     If ouShp.Equals(endOuShape) Then
                         ConnectVertices(ouBottomPin, New SdoPoint(GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY, _ouRect.Bottom + offsetY))
                         ConnectVertices(New SdoPoint(GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY, _ouRect.Bottom + offsetY), New SdoPoint(GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY, _ouRect.Bottom))
-                        ouLeftRangeRect.X = GetBlockRect(ouShp.Pin).Left + offsetY
+                        ouLeftRangeRect.X = GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY
                         ' Example: with a unit left edge of 400 and an indoor range right edge of
                         ' 500, 410 < 500, so the riser moves to 490.
                         If GetBlockRect(ouShp.Pin).Left + offsetY < _iuRangeRect.Right Then
@@ -204,7 +204,7 @@ Partial Public Class TubingSystem
                 ElseIf ouShp.Pin.Y = endOuShape.Pin.Y AndAlso ouLocation = UnitLocation.Left AndAlso linkLocation = UnitLocation.Top Then
 
                     If ouShp.Equals(endOuShape) Then
-                        ConnectVertices(ouBottomPin, New SdoPoint(GetBlockRect(ouShp.Pin).Left + offsetY, _ouRect.Bottom + offsetY))
+                        ConnectVertices(ouBottomPin, New SdoPoint(GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY, _ouRect.Bottom + offsetY))
                         ConnectVertices(New SdoPoint(GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY, _ouRect.Bottom + offsetY), New SdoPoint(GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY, _ouRect.Bottom))
                         ConnectVertices(New SdoPoint(GetBlockRect(ouShp.Pin).Left + unitKeepDistance + offsetY, _ouRect.Bottom), New SdoPoint(ouShp.Pin.X, _ouRect.Bottom))
                         ' Uses the right neighbour's right edge less 10 when it reaches past the
