@@ -213,7 +213,7 @@ Partial Public NotInheritable Class SdoPage : Implements IDisposable
     <NonSerialized> Private _actionMouseSaveCursor As Cursor
 
     ' Point Search
-    <NonSerialized> Private _actionSearchPointEnabled As Boolean
+    <NonSerialized> Private _actionSearchPointEnabled As Boolean = True
 
     ' selection
     <NonSerialized> Private _actionSelectionMouseDownd As Boolean

@@ -378,6 +378,38 @@ Namespace JapaneseEditingTests
         End Sub
 
         <Fact>
+        Public Sub InAReopenedProjectABranchLineMovedAlongTheMainTakesItsBranchAndItsEndSnapsBackOntoTheUnit()
+            Dim found As New List(Of String)
+            Dim filePath As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N") & ".ppg40jp")
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(3)
+                                    s.DrawLine(OutdoorAt, New SdoPoint(300, 450))
+                                    s.DrawLine(New SdoPoint(300, 450), IndoorAt)
+                                    s.DrawLine(New SdoPoint(300, 450), New SdoPoint(700, 450))
+                                    s.DrawLine(New SdoPoint(700, 450), New SdoPoint(700, 300))
+                                    s.DrawLine(New SdoPoint(700, 450), New SdoPoint(900, 450), New SdoPoint(900, 300))
+                                    s.Root.ActiveDocument.FilePath = filePath
+                                    s.Menu("fileSaveMenuItem")
+                                    s.Menu("fileCloseMenuItem")
+                                    s.Find(Of MenuStrip)("mainMenuStrip").Items.OfType(Of ToolStripMenuItem)().First(Function(i) i.Name = "fileMenuItem").DropDownItems.Cast(Of ToolStripItem)().First(Function(i) filePath.Equals(i.Tag)).PerformClick()
+                                    Dim state As Func(Of String) = Function() String.Join(" ", s.System.Branches.Cast(Of Branch)().Select(Function(b) b.Shape.Pin.X & "," & b.Shape.Pin.Y).OrderBy(Function(p) p)) & "|" & s.System.Tubes.Cast(Of Tube)().Count(Function(t) t.InItems.Count = 1 AndAlso t.OutItems.Count = 1 AndAlso t.Master IsNot Nothing) & "|" & Errors(s).Count & "|" & s.Page.Shapes.Cast(Of SdoShape)().Count(Function(shape) shape.LayerKey = ReservedLayerKeys.SystemBorder)
+                                    ' The second unit's tube, moved one cell to the right: its branch goes with it and the unit is left.
+                                    Dim branchLine As Tube = CType(s.System.IndoorUnits.ItemAt(1).InItems(0), Tube)
+                                    SchematicEditingJobsTests.Select1(s)
+                                    s.Page.MoveShapes(New SdoShapeList(branchLine.Shape), New SdoPoint(100, 0))
+                                    found.Add(state())
+                                    ' Its end handle dropped a little off the unit: it snaps onto it and the tube bends to it.
+                                    SchematicEditingJobsTests.Select1(s, branchLine.Shape)
+                                    Drag(s, New SdoPoint(800, 300), New SdoPoint(704, 303))
+                                    found.Add(state())
+                                    found.Add(String.Join(";", Enumerable.Range(0, branchLine.Shape.Vertexes.Count).Select(Function(k) branchLine.Shape.Vertexes.Item(k).X & "," & branchLine.Shape.Vertexes.Item(k).Y)))
+                                End Sub)
+            File.Delete(filePath)
+
+            Assert.Equal({"300,450 800,450|0|2|1", "300,450 800,450|5|0|1", "700,300;700,375;800,375;800,450"}, found)
+        End Sub
+
+        <Fact>
         Public Sub WiresDrawnByHandInTheWiringModesJoinTheSystemsControlAndPowerWiring()
             Dim found As New List(Of String)
             JapaneseSession.Run(Sub(s)

@@ -64,7 +64,7 @@ Namespace DocumentObjects
                 borderRect.X2 = (CLng(borderRect.X2 - 1) \ 200) * 200 + 200
                 borderRect.Y1 = (CLng(borderRect.Y1) \ 200) * 200
 
-                Dim oShape As Belnedex.DrawingObjects.SdoShape = _sdoPage.Shapes.AddRectangle(borderRect.X1, borderRect.Y1, borderRect.X2, borderRect.Y2, 105)
+                Dim oShape As Belnedex.DrawingObjects.SdoShape = _sdoPage.Shapes.AddRectangle(borderRect.X1, borderRect.Y1, borderRect.X2, borderRect.Y2, PpgGlobalModule.ReservedLayerKeys.SystemBorder)
                 oShape.LineColor = PpgGlobalModule.SpgDrawingConfig.SystemBorderColor
 
                 ' Placed in front of LastGridShape only while that shape is still on the page.
