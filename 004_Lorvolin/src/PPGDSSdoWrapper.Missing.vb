@@ -75,18 +75,39 @@ Partial Public Class PPGDSSdoWrapper
     End Function
 
     ''' <summary>
-    ''' Puts an up/down point on the tube at pt: the point becomes a vertex of the tube line.
-    ''' Returns False when pt is not on the tube.
+    ''' Puts an up/down point on the tube at pt: the tube ends there and a new tube of its kind
+    ''' goes on from it, as the connection search and the deletion of a tube link them (tube,
+    ''' up/down, tube). Returns False when pt is not on the tube or is one of its ends.
     ''' </summary>
     Public Function RefreshUpDown(ByVal tube As Tube, ByVal pt As SdoPoint) As Boolean
         If tube Is Nothing OrElse tube.Shape Is Nothing Then Return False
         Dim line As SdoShape = tube.Shape
         Dim onVertex As Boolean = False
         Dim index As Integer = PointOnSdoPolyline(pt, line, onVertex)
-        If index < 0 Then Return False
-        If Not onVertex Then
-            line.Vertexes.Insert(index + 1, pt)
-            line.Refresh()
+        If index < 0 OrElse index = line.Vertexes.Count - 1 OrElse (onVertex AndAlso index = 0) Then Return False
+        Dim drawn As Double = line.Length()
+        Dim rest As Tube = _activeSystem.Tubes.Add
+        rest.Import(tube, False)
+        rest.Floor = tube.Floor
+        rest.Shape = tube.Floor.Page.Shapes.AddPolyline(-1)
+        Dim restLine As SdoShape = rest.Shape
+        restLine.Import(line)
+        restLine.Vertexes.Clear()
+        restLine.Vertexes.Add(pt)
+        For i As Integer = index + 1 To line.Vertexes.Count - 1
+            restLine.Vertexes.Add(line.Vertexes.Item(i))
+        Next
+        restLine.Tag = rest
+        restLine.Refresh()
+        line.Vertexes.Remove(index + 1, line.Vertexes.Count - index - 1)
+        If Not onVertex Then line.Vertexes.Add(pt)
+        line.Refresh()
+        tube.RefreshLength()
+        rest.RefreshLength()
+        ' An entered length is shared in proportion to the drawn pieces.
+        If tube.IsDirectInput AndAlso drawn > 0 Then
+            rest.Length = Math.Round(tube.Length * restLine.Length() / drawn, 2, MidpointRounding.AwayFromZero)
+            tube.Length -= rest.Length
         End If
         Return True
     End Function

@@ -73,6 +73,97 @@ Namespace OverseasPlanTests
             Assert.Equal({False, True}, listed)
         End Sub
 
+        <Fact>
+        Public Sub ThePlanToolboxsRisersAndUpDownsTakeTheirDialogsAndTheCanvasMenuAndTubeJobsWork()
+            Dim offered As New List(Of String), risers As New List(Of String), height As Decimal = -1
+            Dim longer As Double, linked As String = "", length As Double, bends As New List(Of Integer), rooms As New List(Of String)
+            Run(3, Sub(s)
+                       PlaceUnits(s, 2)
+                       offered.AddRange(ToolboxTags(s).Select(Function(t) t.ItemType.ToString()))
+                       ' A free riser from 3F to the first floor offered (2F), then a branched riser from the canvas menu and its property.
+                       s.Wrapper.StartUserShapeMode(ToolboxTags(s).First(Function(t) t.ItemType = ObjectTypeKeys.ライザー))
+                       s.Click(New SdoPoint(10000, 9000))
+                       Dim riser As Riser = s.System.Risers.Cast(Of Riser)().First(Function(r) r.Floor Is s.System.ActiveFloor)
+                       For Each item As String In {"addRiserBranchSetToolStripMenuItem", "editPropertyMenuItem"}
+                           JapaneseEditingTests.SchematicEditingJobsTests.Select1(s.Page, s.Window, riser.Shape)
+                           If item.StartsWith("edit") Then s.Menu(item) Else s.Window.addRiserBranchSetToolStripMenuItem.PerformClick()
+                       Next
+                       risers.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.Floor.FloorName & " " & r.State.ToString()))
+                       height = CDec(riser.HeightAboveFloor)
+                       ' An up/down dropped on the middle of the main tube's longest run, zoomed in.
+                       s.Menu("toolAutoTubingMenuItem")
+                       Dim before As Double = s.System.LengthCheckItems(TubingLengthCheckItemKeys.最大配管長).Value
+                       Dim main As SdoShape = s.System.MainTube.Shape
+                       Dim k As Integer = Enumerable.Range(0, main.Vertexes.Count - 1).OrderBy(Function(i) -SdoTools.GetPointDistance(main.Vertexes.Item(i), main.Vertexes.Item(i + 1))).First()
+                       Dim at As New SdoPoint((main.Vertexes.Item(k).X + main.Vertexes.Item(k + 1).X) / 2, (main.Vertexes.Item(k).Y + main.Vertexes.Item(k + 1).Y) / 2)
+                       s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                       s.Wrapper.StartUserShapeMode(ToolboxTags(s).First(Function(t) t.ItemType = ObjectTypeKeys.立上り立下がり))
+                       s.Click(at)
+                       Dim ud As UpDown = s.System.UpDowns.ItemAt(0)
+                       linked = String.Join(">", {ud.InItems(0), ud, ud.OutItems(0)}.Select(Function(o) If(TypeOf o Is Tube, "Tube", o.GetType().Name)))
+                       longer = s.System.LengthCheckItems(TubingLengthCheckItemKeys.最大配管長).Value - before
+                       ' The canvas menu's tube length on a branch tube, then a bend point where the cursor stands on it.
+                       Dim branchTube As Tube = CType(s.System.IndoorUnits.ItemAt(0).InItems(0), Tube)
+                       JapaneseEditingTests.SchematicEditingJobsTests.Select1(s.Page, s.Window, branchTube.Shape)
+                       s.Window.popupInputLengthMenuItem.PerformClick()
+                       length = branchTube.Length
+                       Dim line As SdoShape = branchTube.Shape
+                       at = New SdoPoint((line.Vertexes.Item(0).X + line.Vertexes.Item(1).X) / 2, (line.Vertexes.Item(0).Y + line.Vertexes.Item(1).Y) / 2)
+                       s.Page.ZoomArea(New SdoRectRegion(at.X - 200, at.Y - 200, at.X + 200, at.Y + 200))
+                       Cursor.Position = s.Page.OwnerContainer.PointToScreen(s.Page.ScreenDevice.GetDevicePoint(at))
+                       bends.Add(line.Vertexes.Count)
+                       s.Window.RefreshEditMenuEnabled()
+                       s.Window.popupAddBendPointToolStripMenuItem.PerformClick()
+                       bends.Add(line.Vertexes.Count)
+                       s.Menu("editRoomManagerMenuItem")
+                       rooms.AddRange(s.Root.ActiveDocument.Rooms.Cast(Of Room)().Select(Function(r) r.RoomName))
+                   End Sub,
+                   Function(form)
+                       If TypeOf form Is RiserPropertyDialog Then
+                           Dim dialog As RiserPropertyDialog = CType(form, RiserPropertyDialog)
+                           If dialog.CheckedFloor Is Nothing Then
+                               dialog.floorListView.Items(0).Checked = True
+                           Else
+                               dialog.AboveHeightDirectInput = True
+                               dialog.AbobeFloor = 1.2
+                           End If
+                           dialog.okButton.PerformClick()
+                       ElseIf TypeOf form Is UpDownPropertyDialog Then
+                           CType(form, UpDownPropertyDialog).UpDownHeight = 1.5D
+                           CType(form, UpDownPropertyDialog).okButton.PerformClick()
+                       ElseIf TypeOf form Is InputTubeLengthDialog Then
+                           CType(form, InputTubeLengthDialog).TubeLength = 12.5
+                           CType(form, InputTubeLengthDialog).okButton.PerformClick()
+                       ElseIf TypeOf form Is RoomManagerDialog AndAlso form.Tag Is Nothing Then
+                           form.Tag = form
+                           CType(form, RoomManagerDialog).addRoomToolStripButton.PerformClick()
+                           CType(form.Controls.Find("okButton", True)(0), Button).PerformClick()
+                       Else
+                           Return TypeOf form Is RoomManagerDialog
+                       End If
+                       Return True
+                   End Function)
+
+            ' The overseas plan toolbox offers the free tube, the up/down and the riser, no header joint or HR box.
+            ' The free pair (3F down to 2F) and the branched set from its top riser down to 1F through a middle riser on 2F.
+            Assert.Equal({"立上り立下がり", "ライザー"}, offered)
+            Assert.Equal({"1F 下階", "2F 下階", "2F 中間階", "3F 上階", "3F 上階"}, risers.OrderBy(Function(r) r))
+            Assert.Equal(1.2D, height)
+            ' The tube ends at the up/down and goes on from it, so its height counts in the longest tubing.
+            Assert.Equal("Tube>UpDown>Tube", linked)
+            Assert.Equal(1.5, longer, 2)
+            Assert.Equal(12.5, length)
+            Assert.Equal(bends(0) + 1, bends(1))
+            Assert.Single(rooms)
+        End Sub
+
+        ''' <summary>The tags of the plan toolbox's risers, up/downs, header joints and HR boxes, in their order.</summary>
+        Private Shared Function ToolboxTags(ByVal s As OverseasSession) As IEnumerable(Of ShapeTagItem)
+            Dim tree As TreeView = OverseasSession.Find(Of TreeView)(s.Window, "equipmentTreeView")
+            Return tree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Select(Function(n) TryCast(n.Tag, ShapeTagItem)).
+                Where(Function(t) t IsNot Nothing AndAlso {ObjectTypeKeys.立上り立下がり, ObjectTypeKeys.ライザー, ObjectTypeKeys.ヘッダー, ObjectTypeKeys.HRBox}.Contains(t.ItemType)).ToList()
+        End Function
+
         Private Shared ReadOnly OutdoorAt As New SdoPoint(5000, 9000)
         Private Shared ReadOnly IndoorAt As SdoPoint() = {New SdoPoint(3000, 4000), New SdoPoint(8000, 4000), New SdoPoint(12000, 4000)}
 
@@ -89,9 +180,9 @@ Namespace OverseasPlanTests
         ''' dialog, its floors made by the floor manager's automatic floors, all of them taken by the
         ''' first system.
         ''' </summary>
-        Private Shared Function Run(ByVal floors As Integer, ByVal job As Action(Of OverseasSession)) As OverseasSession
+        Private Shared Function Run(ByVal floors As Integer, ByVal job As Action(Of OverseasSession), Optional ByVal more As Func(Of Form, Boolean) = Nothing) As OverseasSession
             Dim posted As New HashSet(Of Form)
-            Return OverseasSession.Run(job, answer:=Function(form) PlanSession.Answer(form, floors, posted))
+            Return OverseasSession.Run(job, answer:=Function(form) (more IsNot Nothing AndAlso more(form)) OrElse PlanSession.Answer(form, floors, posted))
         End Function
 
     End Class
