@@ -38,4 +38,35 @@ Namespace EditFixTests
         End Sub
     End Class
 
+    ''' <summary>Tool > Table Edit on a placed system: every shown column of its three grids carries a header.</summary>
+    <Collection("FixedDatas")>
+    Public Class TableEditHeaderTests
+
+        <Fact>
+        Public Sub TheTableEditDialogNamesEveryShownColumnOfItsThreeGrids()
+            Dim unnamed As New List(Of String)
+            Dim opened As Boolean = False
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    JapaneseSession.Answer = Function(form)
+                                                                 If Not TypeOf form Is Lorvolin.DialogObjects.TableEditDialog Then Return False
+                                                                 opened = True
+                                                                 For Each name As String In {"systemC1FlexGrid", "outdoorUnitC1FlexGrid", "indoorUnitC1FlexGrid"}
+                                                                     Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, name)
+                                                                     For c As Integer = 0 To grid.Cols.Count - 1
+                                                                         Dim col As Integer = c
+                                                                         ' A header missing from the text master reads empty, a stand-in reads "... (3nn)".
+                                                                         If grid.Cols(c).Visible AndAlso Not Enumerable.Range(0, grid.Rows.Fixed).Any(Function(r) Not String.IsNullOrEmpty(CStr(grid(r, col))) AndAlso Not Text.RegularExpressions.Regex.IsMatch(CStr(grid(r, col)), "\(\d+\)$")) Then unnamed.Add(name & " " & c)
+                                                                     Next
+                                                                 Next
+                                                                 form.Close()
+                                                                 Return True
+                                                             End Function
+                                    s.Menu("toolTableEditMenuItem")
+                                End Sub)
+            Assert.True(opened)
+            Assert.Empty(unnamed)
+        End Sub
+    End Class
+
 End Namespace
