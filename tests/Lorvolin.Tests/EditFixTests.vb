@@ -69,4 +69,23 @@ Namespace EditFixTests
         End Sub
     End Class
 
+    ''' <summary>The line input item of the Edit menu and the canvas menu, as the input mode names it.</summary>
+    <Collection("FixedDatas")>
+    Public Class LineInputItemTextTests
+
+        <Fact>
+        Public Sub BackInTheRefrigerantModeTheLineItemNamesTheRightAngleTubeInputItRuns()
+            Dim texts As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.Menu("viewControlWiringMenuItem")
+                                    s.Menu("viewRefrigerantTubingMenuItem")
+                                    texts.AddRange({s.Window.editInputLineMenuItem.Text, s.Window.popupInputLineMenuItem.Text, s.Root.TextManager.GetText(4301)})
+                                    ' The item draws right-angle tubes (the free-angle item is the other one).
+                                    s.Window.editInputLineMenuItem.PerformClick()
+                                    texts.Add(s.Page.ActionMode.ToString())
+                                End Sub)
+            Assert.Equal({"配管入力(&L)", "配管入力(&L)", "配管入力(&L)", SdoActionModes.直角ポリライン.ToString()}, texts)
+        End Sub
+    End Class
+
 End Namespace
