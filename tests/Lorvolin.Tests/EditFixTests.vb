@@ -88,4 +88,33 @@ Namespace EditFixTests
         End Sub
     End Class
 
+    ''' <summary>Tool > Calculation Table of Actual Capacity on a tubed system: its rows are named cooling and heating.</summary>
+    <Collection("FixedDatas")>
+    Public Class ActualCapacityTableTests
+
+        <Fact>
+        Public Sub TheActualCapacityTableNamesItsCoolingAndHeatingRows()
+            Dim cells As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    JapaneseSession.Answer = Function(form)
+                                                                 If form.GetType().Name <> "actualCapacity_Dialog" Then Return False
+                                                                 Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, "actualCapacityOfIndoorUnitC1FlexGrid")
+                                                                 For r As Integer = 0 To grid.Rows.Count - 1
+                                                                     For c As Integer = 0 To grid.Cols.Count - 1
+                                                                         cells.Add(CStr(grid(r, c)))
+                                                                     Next
+                                                                 Next
+                                                                 form.Close()
+                                                                 Return True
+                                                             End Function
+                                    s.Menu("toolActualCapacityMenuItem")
+                                End Sub)
+            ' Each of the two indoor units has a cooling and a heating row (text master 70311, 70312).
+            Assert.Equal(2, cells.Where(Function(t) t = "冷房").Count())
+            Assert.Equal(2, cells.Where(Function(t) t = "暖房").Count())
+        End Sub
+    End Class
+
 End Namespace
