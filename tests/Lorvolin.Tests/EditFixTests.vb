@@ -38,4 +38,83 @@ Namespace EditFixTests
         End Sub
     End Class
 
+    ''' <summary>Tool > Table Edit on a placed system: every shown column of its three grids carries a header.</summary>
+    <Collection("FixedDatas")>
+    Public Class TableEditHeaderTests
+
+        <Fact>
+        Public Sub TheTableEditDialogNamesEveryShownColumnOfItsThreeGrids()
+            Dim unnamed As New List(Of String)
+            Dim opened As Boolean = False
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    JapaneseSession.Answer = Function(form)
+                                                                 If Not TypeOf form Is Lorvolin.DialogObjects.TableEditDialog Then Return False
+                                                                 opened = True
+                                                                 For Each name As String In {"systemC1FlexGrid", "outdoorUnitC1FlexGrid", "indoorUnitC1FlexGrid"}
+                                                                     Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, name)
+                                                                     For c As Integer = 0 To grid.Cols.Count - 1
+                                                                         Dim col As Integer = c
+                                                                         ' A header missing from the text master reads empty, a stand-in reads "... (3nn)".
+                                                                         If grid.Cols(c).Visible AndAlso Not Enumerable.Range(0, grid.Rows.Fixed).Any(Function(r) Not String.IsNullOrEmpty(CStr(grid(r, col))) AndAlso Not Text.RegularExpressions.Regex.IsMatch(CStr(grid(r, col)), "\(\d+\)$")) Then unnamed.Add(name & " " & c)
+                                                                     Next
+                                                                 Next
+                                                                 form.Close()
+                                                                 Return True
+                                                             End Function
+                                    s.Menu("toolTableEditMenuItem")
+                                End Sub)
+            Assert.True(opened)
+            Assert.Empty(unnamed)
+        End Sub
+    End Class
+
+    ''' <summary>The line input item of the Edit menu and the canvas menu, as the input mode names it.</summary>
+    <Collection("FixedDatas")>
+    Public Class LineInputItemTextTests
+
+        <Fact>
+        Public Sub BackInTheRefrigerantModeTheLineItemNamesTheRightAngleTubeInputItRuns()
+            Dim texts As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.Menu("viewControlWiringMenuItem")
+                                    s.Menu("viewRefrigerantTubingMenuItem")
+                                    texts.AddRange({s.Window.editInputLineMenuItem.Text, s.Window.popupInputLineMenuItem.Text, s.Root.TextManager.GetText(4301)})
+                                    ' The item draws right-angle tubes (the free-angle item is the other one).
+                                    s.Window.editInputLineMenuItem.PerformClick()
+                                    texts.Add(s.Page.ActionMode.ToString())
+                                End Sub)
+            Assert.Equal({"配管入力(&L)", "配管入力(&L)", "配管入力(&L)", SdoActionModes.直角ポリライン.ToString()}, texts)
+        End Sub
+    End Class
+
+    ''' <summary>Tool > Calculation Table of Actual Capacity on a tubed system: its rows are named cooling and heating.</summary>
+    <Collection("FixedDatas")>
+    Public Class ActualCapacityTableTests
+
+        <Fact>
+        Public Sub TheActualCapacityTableNamesItsCoolingAndHeatingRows()
+            Dim cells As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    JapaneseSession.Answer = Function(form)
+                                                                 If form.GetType().Name <> "actualCapacity_Dialog" Then Return False
+                                                                 Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, "actualCapacityOfIndoorUnitC1FlexGrid")
+                                                                 For r As Integer = 0 To grid.Rows.Count - 1
+                                                                     For c As Integer = 0 To grid.Cols.Count - 1
+                                                                         cells.Add(CStr(grid(r, c)))
+                                                                     Next
+                                                                 Next
+                                                                 form.Close()
+                                                                 Return True
+                                                             End Function
+                                    s.Menu("toolActualCapacityMenuItem")
+                                End Sub)
+            ' Each of the two indoor units has a cooling and a heating row (text master 70311, 70312).
+            Assert.Equal(2, cells.Where(Function(t) t = "冷房").Count())
+            Assert.Equal(2, cells.Where(Function(t) t = "暖房").Count())
+        End Sub
+    End Class
+
 End Namespace
