@@ -81,32 +81,70 @@ Namespace OverseasJobsTests
         Public Sub AutomaticTubingForAnHRBoxJointPipesTheSelectedIndoorUnitsFromIt()
             Dim box As HRBox = Nothing
             Dim system As TubingSystem = Nothing
+            Dim offered As Boolean = False
             OverseasSession.Run(
                 Sub(s)
-                    s.Place("OX-224R", New SdoPoint(300, 700))
-                    Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
-                    s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
-                    s.Click(New SdoPoint(500, 500))
-                    s.Click(New SdoPoint(500, 500), MouseButtons.Right)
-                    s.Place("OI-022C", New SdoPoint(300, 300))
-                    s.Click(New SdoPoint(700, 300))
-                    s.Click(New SdoPoint(700, 300), MouseButtons.Right)
+                    box = PlaceHRBoxAboveTwoUnits(s)
                     system = s.System
-                    box = system.HRBoxes.Cast(Of HRBox)().Single()
-                    s.Page.Selection.Clear()
-                    s.Page.Selection.Add(box.Shape)
-                    For Each iu As IndoorUnit In system.IndoorUnits
-                        s.Page.Selection.Add(iu.Shape)
-                    Next
-                    ' The canvas menu's "Auto Tubing for HRBox Joint".
-                    GetType(MainWindow).GetMethod("popupAutoHRBoxTubingMenuItem_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s.Window, {Nothing, EventArgs.Empty})
+                    offered = RunHRBoxJointTubing(s)
                 End Sub)
 
+            Assert.True(offered)
             Assert.Equal(2, box.OutItems.Count)
             For Each iu As IndoorUnit In system.IndoorUnits
                 Assert.Contains(iu.InItems(0), box.OutItems.Cast(Of Object)())
             Next
         End Sub
+
+        <Fact>
+        Public Sub AnHRBoxTurnedUpByARightClickAboveItsIndoorUnitsIsRefusedAndGetsNoTubes()
+            Dim box As HRBox = Nothing
+            Dim refused As String = Nothing
+            Dim session As OverseasSession = OverseasSession.Run(
+                Sub(s)
+                    box = PlaceHRBoxAboveTwoUnits(s)
+                    ' A right click on the box alone turns its ports up.
+                    s.Click(box.Shape.Pin)
+                    s.Click(box.Shape.Pin, MouseButtons.Right)
+                    RunHRBoxJointTubing(s)
+                    refused = s.Root.TextManager.GetText(5017)
+                End Sub)
+
+            ' An up-facing box must lie below its indoor units: "Auto tubing cannot be run on this layout."
+            Assert.Equal(HRBoxDirectionKeys.AllUp, box.Direction)
+            Assert.Contains(session.Seen, Function(t) t.StartsWith(refused))
+            Assert.Empty(box.OutItems)
+        End Sub
+
+        ''' <summary>An outdoor unit, an HB-4 (facing down) and, 200 below it, two indoor units, all from the toolbox.</summary>
+        Private Shared Function PlaceHRBoxAboveTwoUnits(ByVal s As OverseasSession) As HRBox
+            s.Place("OX-224R", New SdoPoint(300, 700))
+            Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
+            s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
+            s.Click(New SdoPoint(500, 500))
+            s.Click(New SdoPoint(500, 500), MouseButtons.Right)
+            s.Place("OI-022C", New SdoPoint(300, 300))
+            s.Click(New SdoPoint(700, 300))
+            s.Click(New SdoPoint(700, 300), MouseButtons.Right)
+            Return s.System.HRBoxes.Cast(Of HRBox)().Single()
+        End Function
+
+        ''' <summary>
+        ''' A rubber band round the box and the units, a right click on a unit (the canvas menu) and its
+        ''' "Auto Tubing for HRBox Joint"; returns whether the menu offered the item.
+        ''' </summary>
+        Private Shared Function RunHRBoxJointTubing(ByVal s As OverseasSession) As Boolean
+            Dim a As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(New SdoPoint(150, 580)), b As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(New SdoPoint(850, 220))
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, a.X, a.Y, 0))
+            s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, a.X, a.Y, 0))
+            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, b.X, b.Y, 0))
+            s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, b.X, b.Y, 0))
+            s.Click(New SdoPoint(725, 315), MouseButtons.Right)
+            Dim offered As Boolean = s.Window.popupAutoHRBoxTubingMenuItem.Available
+            s.Window.popupAutoHRBoxTubingMenuItem.PerformClick()
+            s.Window.popupEditMenuStrip.Close()
+            Return offered
+        End Function
 
     End Class
 
