@@ -157,6 +157,52 @@ Namespace OverseasPlanTests
             Assert.Single(rooms)
         End Sub
 
+        <Fact>
+        Public Sub AnUpDownDraggedAlongItsTubeTakesBothTubeEndsWithItAndKeepsTheirLength()
+            Dim links As String = "", oldEnds As Integer = -1, lengths As New List(Of Double), errors As New List(Of String)
+            Run(2, Sub(s)
+                       PlaceUnits(s, 2)
+                       s.Menu("toolAutoTubingMenuItem")
+                       Dim main As SdoShape = s.System.MainTube.Shape
+                       Dim k As Integer = Enumerable.Range(0, main.Vertexes.Count - 1).OrderBy(Function(i) -SdoTools.GetPointDistance(main.Vertexes.Item(i), main.Vertexes.Item(i + 1))).First()
+                       Dim a As SdoPoint = main.Vertexes.Item(k), b As SdoPoint = main.Vertexes.Item(k + 1)
+                       Dim at As New SdoPoint((a.X + b.X) / 2, (a.Y + b.Y) / 2), [to] As New SdoPoint((a.X + 3 * b.X) / 4, (a.Y + 3 * b.Y) / 4)
+                       s.Page.ZoomArea(New SdoRectRegion(Math.Min(at.X, [to].X) - 400, Math.Min(at.Y, [to].Y) - 400, Math.Max(at.X, [to].X) + 400, Math.Max(at.Y, [to].Y) + 400))
+                       s.Wrapper.StartUserShapeMode(ToolboxTags(s).First(Function(t) t.ItemType = ObjectTypeKeys.立上り立下がり))
+                       s.Click(at)
+                       s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                       Dim ud As UpDown = s.System.UpDowns.ItemAt(0)
+                       lengths.Add(s.System.Tubes.Cast(Of Tube)().Sum(Function(t) t.Length))
+                       errors.Add(String.Join(",", s.System.ErrorLists.Cast(Of ErrorListItem)().Select(Function(e) e.ErrorTypeKey.ToString())))
+                       ' The placed up/down, selected, is dragged a quarter of the run further along the tube.
+                       s.Page.Selection.Add(ud.Shape)
+                       s.Page._windowPictureBox_MouseMove(Nothing, s.MouseAt(at, MouseButtons.None, 0))
+                       s.Page._windowPictureBox_MouseDown(Nothing, s.MouseAt(at, MouseButtons.Left, 1))
+                       s.Page._windowPictureBox_MouseMove(Nothing, s.MouseAt([to], MouseButtons.Left, 0))
+                       s.Page._windowPictureBox_MouseUp(Nothing, s.MouseAt([to], MouseButtons.Left, 1))
+                       Dim pin As SdoPoint = ud.Shape.Pin
+                       links = s.System.UpDowns.Count & " " & String.Join(">", {ud.InItems(0), ud, ud.OutItems(0)}.Select(Function(o) If(TypeOf o Is Tube, "Tube", o.GetType().Name))) & " " &
+                               CType(ud.InItems(0), Tube).Shape.Vertexes.Item(CType(ud.InItems(0), Tube).Shape.Vertexes.Count - 1).Identical(pin) & " " & CType(ud.OutItems(0), Tube).Shape.Vertexes.Item(0).Identical(pin)
+                       oldEnds = s.System.Tubes.Cast(Of Tube)().Count(Function(t) t.Shape.Vertexes.Item(0).Identical(at) OrElse t.Shape.Vertexes.Item(t.Shape.Vertexes.Count - 1).Identical(at))
+                       lengths.Add(s.System.Tubes.Cast(Of Tube)().Sum(Function(t) t.Length))
+                       errors.Add(String.Join(",", s.System.ErrorLists.Cast(Of ErrorListItem)().Select(Function(e) e.ErrorTypeKey.ToString())))
+                   End Sub,
+                   Function(form)
+                       If Not TypeOf form Is UpDownPropertyDialog Then Return False
+                       CType(form, UpDownPropertyDialog).UpDownHeight = 1.5D
+                       CType(form, UpDownPropertyDialog).okButton.PerformClick()
+                       Return True
+                   End Function)
+
+            ' One up/down, at the new spot, with the tube before it ending there and the tube after it starting there; nothing is left at the old spot.
+            Assert.Equal("1 Tube>UpDown>Tube True True", links)
+            Assert.Equal(0, oldEnds)
+            ' The drawn lengths are rounded per tube.
+            Assert.InRange(lengths(1), lengths(0) - 0.05, lengths(0) + 0.05)
+            ' No tube is left unconnected: the error list is the one the placed up/down had.
+            Assert.Equal(errors(0), errors(1))
+        End Sub
+
         ''' <summary>The tags of the plan toolbox's risers, up/downs, header joints and HR boxes, in their order.</summary>
         Private Shared Function ToolboxTags(ByVal s As OverseasSession) As IEnumerable(Of ShapeTagItem)
             Dim tree As TreeView = OverseasSession.Find(Of TreeView)(s.Window, "equipmentTreeView")

@@ -329,7 +329,7 @@ Partial Public Class TubingSystem
                             td.Shape.Refresh()
                             td.SizeTextResetFlg = True
                             td.RefreshLength()
-                            Exit For
+                            ' No Exit For: both tubes that meet at the up/down (tube, up/down, tube) follow it.
                         End If
                     End If
                 Next
