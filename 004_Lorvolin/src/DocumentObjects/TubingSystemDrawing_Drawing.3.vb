@@ -282,7 +282,7 @@ Namespace DocumentObjects
                         Dim st_second As SdoPoint = New SdoPoint(outUnit.Shape.RectRegion.X1 - 50, outUnit.Shape.RectRegion.Y2 + 50)
                         Dim ed_second As SdoPoint = New SdoPoint(outUnit.Shape.RectRegion.X2 + 50, outUnit.Shape.RectRegion.Y1 - 50)
                         Dim rectangle1 As SdoRectangleShape
-                        rectangle1 = outUnit.Floor.Page.Shapes.AddRectangle(st_second, ed_second)
+                        rectangle1 = outUnit.Floor.Page.Shapes.AddRectangle(st_second, ed_second, ReservedLayerKeys.Information)
                         rectangle1.LineColor = Color.Red
                         rectangle1.LinePrintWidth.Items.Clear()
                         rectangle1.LineWidth = 50
@@ -365,7 +365,7 @@ Namespace DocumentObjects
                         Dim st_second As SdoPoint = New SdoPoint(IceThermalStorageUnit.Shape.RectRegion.X1 - 50, IceThermalStorageUnit.Shape.RectRegion.Y2 + 50)
                         Dim ed_second As SdoPoint = New SdoPoint(IceThermalStorageUnit.Shape.RectRegion.X2 + 50, IceThermalStorageUnit.Shape.RectRegion.Y1 - 50)
                         Dim rectangle1 As SdoRectangleShape
-                        rectangle1 = IceThermalStorageUnit.Floor.Page.Shapes.AddRectangle(st_second, ed_second)
+                        rectangle1 = IceThermalStorageUnit.Floor.Page.Shapes.AddRectangle(st_second, ed_second, ReservedLayerKeys.Information)
                         rectangle1.LineColor = Color.Red
                         rectangle1.LinePrintWidth.Items.Clear()
                         rectangle1.LineWidth = 50
@@ -616,7 +616,7 @@ Namespace DocumentObjects
                         Dim st_second As SdoPoint = New SdoPoint(inUnit.Shape.RectRegion.X1 - 50, inUnit.Shape.RectRegion.Y2 + 50)
                         Dim ed_second As SdoPoint = New SdoPoint(inUnit.Shape.RectRegion.X2 + 50, inUnit.Shape.RectRegion.Y1 - 50)
                         Dim rectangle1 As SdoRectangleShape
-                        rectangle1 = inUnit.Floor.Page.Shapes.AddRectangle(st_second, ed_second)
+                        rectangle1 = inUnit.Floor.Page.Shapes.AddRectangle(st_second, ed_second, ReservedLayerKeys.Information)
                         rectangle1.LineColor = Color.Red
                         rectangle1.LinePrintWidth.Items.Clear()
                         rectangle1.LineWidth = 50
