@@ -363,8 +363,9 @@ SkipCreateTube:
                 Return
             End If
         End If
-        ' Moving shapes never triggers automatic tube or wire creation.
-        If Not e.ActionType = ShapeEventActionTypes.Move Then
+        ' Shapes that undo or redo put back get no new tubes and are not collected again, as in
+        ' ShapeDeleted: collecting would add an undo buffer in place of the redo history.
+        If Not e.ActionType = ShapeEventActionTypes.UndoRedo Then
             Select Case Me._inputMode
                 Case InputModeTypes.冷媒配管
                     '室外機を新規に描画した場合のチューブ自動生成

@@ -99,6 +99,27 @@ Namespace DrawingJobsTests
         End Sub
 
         <Fact>
+        Public Sub TheFirstEditAfterAutomaticTubingUndoneCanBeRedone()
+            Dim counts As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(3)
+                                    ' Automatic tubing clears the history, so the delete is the page's first edit; the
+                                    ' Normal mode ends the unit placing, as picking a tool does, so the click selects.
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
+                                    s.Click(IndoorAt(2))
+                                    s.Menu("editDeleteMenuItem")
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    s.Menu("editUndoMenuItem")
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    s.Menu("editRedoMenuItem")
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                End Sub)
+
+            Assert.Equal({2, 3, 2}, counts)
+        End Sub
+
+        <Fact>
         Public Sub AutomaticTubingConnectsEveryPlacedUnit()
             Dim system As TubingSystem = Nothing
             JapaneseSession.Run(Sub(s)
