@@ -1419,11 +1419,11 @@ RETURN_BRUSH:
             'ボックスサイズが設定されていない時、文字列の描画を行って大きさから、ボックスのサイズを決める
             '文字列の左下位置を求めるようにする
             Dim image As New Bitmap(1, 1) '画像データの設定
-            ' A 1x1 bitmap only supplies a Graphics for measuring. PageUnit and the font unit
-            ' are both Millimeter, so MeasureString returns millimetres, the same unit as
-            ' Width, Height and the margins.
+            ' A 1x1 bitmap only supplies a Graphics for measuring. The font unit is Millimeter;
+            ' MeasureString returns pixels (Mono's ignores a Millimeter PageUnit), which the
+            ' bitmap's DPI turns into millimetres, the unit of Width, Height and the margins.
             Dim measureGraphics As Graphics = Graphics.FromImage(image)
-            measureGraphics.PageUnit = GraphicsUnit.Millimeter
+            measureGraphics.PageUnit = GraphicsUnit.Pixel
             Dim measureFormat As New StringFormat
             measureFormat.FormatFlags = measureFormat.FormatFlags Or StringFormatFlags.NoWrap
             If Me.TextOrientation = SdoTextOrientationTypes.Vertical Then measureFormat.FormatFlags = measureFormat.FormatFlags Or StringFormatFlags.DirectionVertical
@@ -1434,8 +1434,8 @@ RETURN_BRUSH:
             ' size. Example: text measured at 30 x 7 mm with all margins 2 gives a 34 x 11 mm
             ' box.
             Dim textSizeF As SizeF = measureGraphics.MeasureString(If(Me.Text.Length = 0, " ", Me.Text), textFont, New PointF(0, 0), measureFormat)
-            Me.Width = textSizeF.Width + Me.TextMarginLeft + Me.TextMarginRight
-            Me.Height = textSizeF.Height + Me.TextMarginTop + Me.TextMarginBottom
+            Me.Width = textSizeF.Width * 25.4 / measureGraphics.DpiX + Me.TextMarginLeft + Me.TextMarginRight
+            Me.Height = textSizeF.Height * 25.4 / measureGraphics.DpiY + Me.TextMarginTop + Me.TextMarginBottom
             textFont.Dispose()
             measureGraphics.Dispose()
             image.Dispose()

@@ -84,6 +84,21 @@ Namespace LabelLayersTests
             Assert.DoesNotContain(False, shown(1))
         End Sub
 
+        <Fact>
+        Public Sub TheOverseasOutdoorUnitsModelLabelStandsClearOfTheSystemName()
+            Dim model As SdoRectRegion = Nothing, name As SdoRectRegion = Nothing
+            OverseasJobsTests.OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224M", New SdoPoint(300, 700))
+                    model = ObjectLabels(s.Page).Single(Function(t) t.Text = "(1) OX-224M").RectRegion
+                    name = s.System.NameComment.Shape.RectRegion
+                End Sub)
+
+            ' Each text's box is measured in millimetres: the model above the unit, the name at the border's top left.
+            Assert.InRange(model.Height, 10, 25)
+            Assert.False(model.IsContact(name))
+        End Sub
+
         ''' <summary>The texts of a page that label an object of its system.</summary>
         Private Shared Function ObjectLabels(ByVal page As SdoPage) As List(Of SdoTextShape)
             Return page.Shapes.Cast(Of SdoShape)().OfType(Of SdoTextShape)().Where(Function(t) TypeOf t.Tag Is Comment AndAlso CType(t.Tag, Comment).OwnerObject IsNot Nothing).ToList()
