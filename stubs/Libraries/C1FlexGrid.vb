@@ -1012,9 +1012,12 @@ Namespace C1.Win.C1FlexGrid
                     While result.c1 > 0 AndAlso DisplayText(row, result.c1 - 1) = text : result.c1 -= 1 : End While
                     While result.c2 < _cols.Count - 1 AndAlso DisplayText(row, result.c2 + 1) = text : result.c2 += 1 : End While
                 End If
-                If _cols(col).AllowMerging AndAlso result.c1 = result.c2 Then
+                ' A column's caption set over its fixed rows is one header cell (table edit's unit grids
+                ' flag only column 0); a flagged column merges below them too.
+                Dim lastRow As Integer = If(_cols(col).AllowMerging, _rows.Count, _rows.Fixed) - 1
+                If (_cols(col).AllowMerging OrElse row < _rows.Fixed) AndAlso result.c1 = result.c2 Then
                     While result.r1 > 0 AndAlso DisplayText(result.r1 - 1, col) = text : result.r1 -= 1 : End While
-                    While result.r2 < _rows.Count - 1 AndAlso DisplayText(result.r2 + 1, col) = text : result.r2 += 1 : End While
+                    While result.r2 < lastRow AndAlso DisplayText(result.r2 + 1, col) = text : result.r2 += 1 : End While
                 End If
             End If
             Return result
