@@ -88,32 +88,44 @@ Namespace EditFixTests
         End Sub
     End Class
 
-    ''' <summary>Tool > Calculation Table of Actual Capacity on a tubed system: its rows are named cooling and heating.</summary>
+    ''' <summary>Tool > Calculation Table of Actual Capacity on a tubed system, in both editions: its rows and columns are named.</summary>
     <Collection("FixedDatas")>
     Public Class ActualCapacityTableTests
 
+        ' Reads every cell of the dialog's two grids (captions and rows) into the list, then closes it.
+        Private Shared Function ReadCells(ByVal form As Form, ByVal cells As List(Of String)) As Boolean
+            If form.GetType().Name <> "actualCapacity_Dialog" Then Return False
+            For Each name As String In {"systemInformationC1FlexGrid", "actualCapacityOfIndoorUnitC1FlexGrid"}
+                Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, name)
+                For r As Integer = 0 To grid.Rows.Count - 1
+                    For c As Integer = 0 To grid.Cols.Count - 1
+                        cells.Add(CStr(grid(r, c)))
+                    Next
+                Next
+            Next
+            form.Close()
+            Return True
+        End Function
+
         <Fact>
-        Public Sub TheActualCapacityTableNamesItsCoolingAndHeatingRows()
-            Dim cells As New List(Of String)
+        Public Sub TheActualCapacityTableNamesItsRowsAndColumnsInBothEditions()
+            Dim jp As New List(Of String)
+            Dim os As New List(Of String)
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(2)
                                     s.Menu("toolAutoTubingMenuItem")
-                                    JapaneseSession.Answer = Function(form)
-                                                                 If form.GetType().Name <> "actualCapacity_Dialog" Then Return False
-                                                                 Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, "actualCapacityOfIndoorUnitC1FlexGrid")
-                                                                 For r As Integer = 0 To grid.Rows.Count - 1
-                                                                     For c As Integer = 0 To grid.Cols.Count - 1
-                                                                         cells.Add(CStr(grid(r, c)))
-                                                                     Next
-                                                                 Next
-                                                                 form.Close()
-                                                                 Return True
-                                                             End Function
+                                    JapaneseSession.Answer = Function(form) ReadCells(form, jp)
                                     s.Menu("toolActualCapacityMenuItem")
                                 End Sub)
-            ' Each of the two indoor units has a cooling and a heating row (text master 70311, 70312).
-            Assert.Equal(2, cells.Where(Function(t) t = "冷房").Count())
-            Assert.Equal(2, cells.Where(Function(t) t = "暖房").Count())
+            OverseasJobsTests.OverseasSession.Run(Sub(s) s.Menu("toolActualCapacityMenuItem"), useWizard:=True, answer:=Function(form) ReadCells(form, os))
+            ' The system and each of the two indoor units have a cooling and a heating row (text master 70311, 70312).
+            Assert.Equal(3, jp.Where(Function(t) t = "冷房").Count())
+            Assert.Equal(3, jp.Where(Function(t) t = "暖房").Count())
+            Assert.Equal(3, os.Where(Function(t) t = "Heating").Count())
+            ' No caption is a text master placeholder such as "実能力計算結果確認 (320)" or "Message 70314 $$1".
+            Assert.DoesNotMatch("(結果確認|results) \(\d+\)|(メッセージ|Message) 7\d{4}", String.Join(vbLf, jp.Concat(os)))
+            Assert.Contains("室外機", jp)
+            Assert.Contains("Outdoor unit", os)
         End Sub
     End Class
 
