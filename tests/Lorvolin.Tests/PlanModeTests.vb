@@ -198,16 +198,17 @@ Namespace PlanModeTests
                                    after.AddRange(OverUnits(s))
                                End Sub)
 
-            ' The units, rebuilt on the floor page, are drawn as before; a connected unit has no red frame of an unconnected one.
+            ' The units, rebuilt on the floor page, are drawn as before; a connected unit has no red frame of an unconnected one;
+            ' the branch's "[n]" label, refreshed again, keeps the size it was made with.
             Assert.Equal(3, after.Where(Function(shape) shape.StartsWith("SdoImageShape 10 ")).Count())
             Assert.Equal(before, after)
         End Sub
 
-        ''' <summary>Each shape the active floor page draws over a unit: its type, layer and bounds.</summary>
+        ''' <summary>Each shape the active floor page draws over a unit or on the branch information layer: its type, layer and bounds.</summary>
         Private Shared Function OverUnits(ByVal s As JapaneseSession) As List(Of String)
             Dim units As List(Of SdoRectRegion) = s.System.OutdoorUnits.Cast(Of OutdoorUnit)().Select(Function(u) u.Shape.RectRegion).Concat(
                 s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(u) u.Shape.RectRegion)).ToList()
-            Return s.System.ActiveFloor.Page.Shapes.Cast(Of SdoShape)().Where(Function(shape) shape.Layer.Visible AndAlso units.Any(Function(r) r.IsContact(shape.RectRegion))).Select(
+            Return s.System.ActiveFloor.Page.Shapes.Cast(Of SdoShape)().Where(Function(shape) shape.Layer.Visible AndAlso (shape.LayerKey = ReservedLayerKeys.BranchInfomation OrElse units.Any(Function(r) r.IsContact(shape.RectRegion)))).Select(
                 Function(shape) String.Format("{0} {1} {2:F0} {3:F0} {4:F0} {5:F0}", shape.GetType().Name, shape.LayerKey, shape.RectRegion.X1, shape.RectRegion.Y1, shape.RectRegion.X2, shape.RectRegion.Y2)).OrderBy(Function(shape) shape).ToList()
         End Function
 

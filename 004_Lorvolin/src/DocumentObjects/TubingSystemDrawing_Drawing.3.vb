@@ -717,6 +717,7 @@ Namespace DocumentObjects
                             sdo.Y += 50
                             branch_coment.Pin = sdo
                             branch_coment.TextFontName = _root.RootRunArgs.InformationFontName
+                            branch_coment.TextFontHeight = (_root.RootRunArgs.DebugTextBaseHeight - 5) * 10 * ZoomRatio
                             branch_coment.TextColor = Color.DarkGreen
                             branch_coment.Refresh()
                         Else
