@@ -126,6 +126,9 @@ Namespace EditFixTests
             Assert.DoesNotMatch("(結果確認|results) \(\d+\)|(メッセージ|Message) 7\d{4}", String.Join(vbLf, jp.Concat(os)))
             Assert.Contains("室外機", jp)
             Assert.Contains("Outdoor unit", os)
+            ' The system's equivalent length is shown as the actual length times its coefficient (70314), and percentages as "%".
+            Assert.Contains(jp, Function(t) t IsNot Nothing AndAlso t.StartsWith("実長×"))
+            Assert.DoesNotContain("Percent", String.Join(vbLf, jp.Concat(os)))
         End Sub
     End Class
 
