@@ -166,7 +166,7 @@ Namespace OverseasPlanTests
                        Dim main As SdoShape = s.System.MainTube.Shape
                        Dim k As Integer = Enumerable.Range(0, main.Vertexes.Count - 1).OrderBy(Function(i) -SdoTools.GetPointDistance(main.Vertexes.Item(i), main.Vertexes.Item(i + 1))).First()
                        Dim a As SdoPoint = main.Vertexes.Item(k), b As SdoPoint = main.Vertexes.Item(k + 1)
-                       Dim at As New SdoPoint((a.X + b.X) / 2, (a.Y + b.Y) / 2), [to] As New SdoPoint((a.X + 3 * b.X) / 4, (a.Y + 3 * b.Y) / 4)
+                       Dim at As New SdoPoint((2 * a.X + b.X) / 3, (2 * a.Y + b.Y) / 3), [to] As New SdoPoint((a.X + 2 * b.X) / 3, (a.Y + 2 * b.Y) / 3)
                        s.Page.ZoomArea(New SdoRectRegion(Math.Min(at.X, [to].X) - 400, Math.Min(at.Y, [to].Y) - 400, Math.Max(at.X, [to].X) + 400, Math.Max(at.Y, [to].Y) + 400))
                        s.Wrapper.StartUserShapeMode(ToolboxTags(s).First(Function(t) t.ItemType = ObjectTypeKeys.立上り立下がり))
                        s.Click(at)
@@ -174,7 +174,7 @@ Namespace OverseasPlanTests
                        Dim ud As UpDown = s.System.UpDowns.ItemAt(0)
                        lengths.Add(s.System.Tubes.Cast(Of Tube)().Sum(Function(t) t.Length))
                        errors.Add(String.Join(",", s.System.ErrorLists.Cast(Of ErrorListItem)().Select(Function(e) e.ErrorTypeKey.ToString())))
-                       ' The placed up/down, selected, is dragged a quarter of the run further along the tube.
+                       ' The up/down placed a third of the way along the run, selected, is dragged to two thirds.
                        s.Page.Selection.Add(ud.Shape)
                        s.Page._windowPictureBox_MouseMove(Nothing, s.MouseAt(at, MouseButtons.None, 0))
                        s.Page._windowPictureBox_MouseDown(Nothing, s.MouseAt(at, MouseButtons.Left, 1))
