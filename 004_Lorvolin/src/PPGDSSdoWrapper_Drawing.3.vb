@@ -119,7 +119,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         ' The wiring modes need no tube refresh here.
         Select Case _inputMode
             Case PpgGlobalModule.InputModeTypes.冷媒配管, InputModeTypes.冷媒配管_フリー
-                CollectPolygonShapes(_sdoActivePage.Shapes, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing, False)
+                ' Shapes that undo or redo put back are not collected again, as in the schematic view:
+                ' collecting would add an undo buffer in place of the redo history.
+                If e.ActionType <> ShapeEventActionTypes.UndoRedo Then CollectPolygonShapes(_sdoActivePage.Shapes, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing, False)
                 For Each tube As DocumentObjects.Tube In _activeSystem.Tubes
                     tube.RefreshLength()
                 Next

@@ -354,8 +354,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         Next
 
         ' A paste also raises this event, but polygon shapes are collected again only for real
-        ' deletions.
-        If e.ActionType <> ShapeEventActionTypes.Paste Then  '「貼り付け」の時以外
+        ' deletions; not for undo or redo either, as in the schematic view (collecting would add an
+        ' undo buffer in place of the redo history).
+        If e.ActionType <> ShapeEventActionTypes.Paste AndAlso e.ActionType <> ShapeEventActionTypes.UndoRedo Then  '「貼り付け」の時以外
             Select Case _inputMode
                 Case PpgGlobalModule.InputModeTypes.冷媒配管_フリー, PpgGlobalModule.InputModeTypes.冷媒配管 'refrigerant tubing
                     CollectPolygonShapes(_sdoActivePage.Shapes, ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing, False)

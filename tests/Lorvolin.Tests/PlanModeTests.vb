@@ -555,6 +555,35 @@ Namespace PlanModeTests
             Assert.Equal({"ルーム(1)@2F", "ルーム@"}, rooms)
         End Sub
 
+        <Fact>
+        Public Sub AFloorPagesFirstEditUndoneCanBeRedoneWhetherItDeletedOrPlacedAUnit()
+            Dim counts As New List(Of Integer)
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   ' Automatic tubing clears the history, so each edit after it is the floor page's first;
+                                   ' the Normal mode ends the unit placing, so the click selects.
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
+                                   s.Click(PlanSession.IndoorAt(1))
+                                   s.Menu("editDeleteMenuItem")
+                                   counts.Add(s.System.IndoorUnits.Count)
+                                   s.Menu("editUndoMenuItem")
+                                   counts.Add(s.System.IndoorUnits.Count)
+                                   s.Menu("editRedoMenuItem")
+                                   counts.Add(s.System.IndoorUnits.Count)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
+                                   s.Click(PlanSession.IndoorAt(2))
+                                   counts.Add(s.System.IndoorUnits.Count)
+                                   s.Menu("editUndoMenuItem")
+                                   counts.Add(s.System.IndoorUnits.Count)
+                                   s.Menu("editRedoMenuItem")
+                                   counts.Add(s.System.IndoorUnits.Count)
+                               End Sub)
+
+            Assert.Equal({1, 2, 1, 2, 1, 2}, counts)
+        End Sub
+
         ''' <summary>The tag of the plan toolbox's node for a riser, an up/down or a header joint.</summary>
         Private Shared Function ToolboxNode(ByVal s As JapaneseSession, ByVal type As ObjectTypeKeys) As ShapeTagItem
             Dim nodes As IEnumerable(Of TreeNode) = s.Find(Of TreeView)("equipmentTreeView").Nodes.Cast(Of TreeNode)()
