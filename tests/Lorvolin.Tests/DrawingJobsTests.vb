@@ -103,20 +103,25 @@ Namespace DrawingJobsTests
             Dim counts As New List(Of Integer)
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(3)
-                                    ' Automatic tubing clears the history, so the delete is the page's first edit; the
-                                    ' Normal mode ends the unit placing, as picking a tool does, so the click selects.
-                                    s.Menu("toolAutoTubingMenuItem")
-                                    s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
-                                    s.Click(IndoorAt(2))
-                                    s.Menu("editDeleteMenuItem")
-                                    counts.Add(s.System.IndoorUnits.Count)
-                                    s.Menu("editUndoMenuItem")
-                                    counts.Add(s.System.IndoorUnits.Count)
-                                    s.Menu("editRedoMenuItem")
-                                    counts.Add(s.System.IndoorUnits.Count)
+                                    DeleteUndoRedo(s, IndoorAt(2), counts)
                                 End Sub)
 
             Assert.Equal({2, 3, 2}, counts)
+        End Sub
+
+        ''' <summary>
+        ''' Automatic tubing clears the history, so the delete of the unit clicked at is the page's first
+        ''' edit; the Normal mode ends the unit placing, as picking a tool does, so the click selects. The
+        ''' indoor-unit count after the delete, its undo and its redo is added to counts.
+        ''' </summary>
+        Friend Shared Sub DeleteUndoRedo(ByVal s As JapaneseSession, ByVal at As SdoPoint, ByVal counts As List(Of Integer))
+            s.Menu("toolAutoTubingMenuItem")
+            s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
+            s.Click(at)
+            For Each item As String In {"editDeleteMenuItem", "editUndoMenuItem", "editRedoMenuItem"}
+                s.Menu(item)
+                counts.Add(s.System.IndoorUnits.Count)
+            Next
         End Sub
 
         <Fact>

@@ -118,16 +118,21 @@ Namespace OverseasJobsTests
 
         ''' <summary>An outdoor unit, an HB-4 (facing down) and, 200 below it, two indoor units, all from the toolbox.</summary>
         Private Shared Function PlaceHRBoxAboveTwoUnits(ByVal s As OverseasSession) As HRBox
-            s.Place("OX-224R", New SdoPoint(300, 700))
-            Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
-            s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
-            s.Click(New SdoPoint(500, 500))
-            s.Click(New SdoPoint(500, 500), MouseButtons.Right)
+            PlaceHRBox(s, New SdoPoint(500, 500))
             s.Place("OI-022C", New SdoPoint(300, 300))
             s.Click(New SdoPoint(700, 300))
             s.Click(New SdoPoint(700, 300), MouseButtons.Right)
             Return s.System.HRBoxes.Cast(Of HRBox)().Single()
         End Function
+
+        ''' <summary>An OX-224R and, at the point given, the first HR box of the master, placed from the toolbox.</summary>
+        Friend Shared Sub PlaceHRBox(ByVal s As OverseasSession, ByVal at As SdoPoint)
+            s.Place("OX-224R", New SdoPoint(300, 700))
+            Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
+            s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
+            s.Click(at)
+            s.Click(at, MouseButtons.Right)
+        End Sub
 
         ''' <summary>
         ''' A rubber band round the box and the units, a right click on a unit (the canvas menu) and its
@@ -482,11 +487,7 @@ Namespace OverseasJobsTests
             Dim sizes As New List(Of Decimal)
             OverseasSession.Run(
                 Sub(s)
-                    s.Place("OX-224R", New SdoPoint(300, 700))
-                    Dim master As FixedHRBox = FixedDatas.HRBoxes.Cast(Of FixedHRBox)().First()
-                    s.Wrapper.StartUserShapeMode(New ShapeTagItem(ObjectTypeKeys.HRBox, master) With {.Count = master.IndoorUnits})
-                    s.Click(New SdoPoint(700, 500))
-                    s.Click(New SdoPoint(700, 500), MouseButtons.Right)
+                    OverseasSchematicJobsTests.PlaceHRBox(s, New SdoPoint(700, 500))
                     s.Place("OI-071C", New SdoPoint(500, 300))
                     s.Click(New SdoPoint(900, 300))
                     s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))

@@ -561,25 +561,16 @@ Namespace PlanModeTests
             Dim counts As New List(Of Integer)
             PlanSession.Run(2, Sub(s)
                                    PlanSession.PlaceUnits(s, 2)
-                                   ' Automatic tubing clears the history, so each edit after it is the floor page's first;
-                                   ' the Normal mode ends the unit placing, so the click selects.
-                                   s.Menu("toolAutoTubingMenuItem")
-                                   s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
-                                   s.Click(PlanSession.IndoorAt(1))
-                                   s.Menu("editDeleteMenuItem")
-                                   counts.Add(s.System.IndoorUnits.Count)
-                                   s.Menu("editUndoMenuItem")
-                                   counts.Add(s.System.IndoorUnits.Count)
-                                   s.Menu("editRedoMenuItem")
-                                   counts.Add(s.System.IndoorUnits.Count)
+                                   SchematicDrawingJobsTests.DeleteUndoRedo(s, PlanSession.IndoorAt(1), counts)
+                                   ' Automatic tubing again, then a placed unit is the floor page's first edit.
                                    s.Menu("toolAutoTubingMenuItem")
                                    s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
                                    s.Click(PlanSession.IndoorAt(2))
                                    counts.Add(s.System.IndoorUnits.Count)
-                                   s.Menu("editUndoMenuItem")
-                                   counts.Add(s.System.IndoorUnits.Count)
-                                   s.Menu("editRedoMenuItem")
-                                   counts.Add(s.System.IndoorUnits.Count)
+                                   For Each item As String In {"editUndoMenuItem", "editRedoMenuItem"}
+                                       s.Menu(item)
+                                       counts.Add(s.System.IndoorUnits.Count)
+                                   Next
                                End Sub)
 
             Assert.Equal({1, 2, 1, 2, 1, 2}, counts)
