@@ -997,7 +997,9 @@ Namespace C1.Win.C1FlexGrid
 
         ''' <summary>The range a cell is drawn in: a merged range, or the cell alone.</summary>
         Private Function MergedRangeOf(ByVal row As Integer, ByVal col As Integer) As CellRange
-            If AllowMerging = AllowMergingEnum.Custom Then
+            ' Under Free merging the ranges set apart come first too (the actual-capacity dialog's B
+            ' system grid adds its headings, its two-row values and, to keep them apart, its split cells).
+            If AllowMerging = AllowMergingEnum.Custom OrElse AllowMerging = AllowMergingEnum.Free Then
                 For Each cr As CellRange In _mergedRanges
                     If cr.Contains(row, col) Then Return GetCellRange(cr.TopRow, cr.LeftCol, cr.BottomRow, cr.RightCol)
                 Next
