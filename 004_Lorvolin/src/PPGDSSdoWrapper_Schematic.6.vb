@@ -435,6 +435,9 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                 End Select
             Next
         End If
+        ' A unit put back by undo or redo loses its labels, as a moved one does, so they are
+        ' drawn anew at its restored place below.
+        DeleteMovedUnitComment(e)
         ' All refresh flags are set, because a restore can change connections, model names,
         ' errors, results and accessories.
         _refreshConnection = True

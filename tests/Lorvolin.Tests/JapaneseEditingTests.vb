@@ -378,6 +378,30 @@ Namespace JapaneseEditingTests
         End Sub
 
         <Fact>
+        Public Sub AMovedUnitsModelLabelComesBackWithItOnUndoAndGoesWithItOnRedo()
+            Dim found As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    Dim unit As IndoorUnit = s.System.IndoorUnits.ItemAt(1)
+                                    Dim label As Func(Of String) = Function()
+                                                                       Dim model As SdoShape = s.System.Comments.Cast(Of Comment)().Single(Function(c) c.Status = CommentStatusKeys.IU_ModelNumber AndAlso c.OwnerObject Is unit).Shape
+                                                                       Return unit.Shape.Pin.X & ":" & (model.Pin.X - unit.Shape.Pin.X) & "," & (model.Pin.Y - unit.Shape.Pin.Y)
+                                                                   End Function
+                                    found.Add(label())
+                                    SchematicEditingJobsTests.Select1(s)
+                                    s.Page.MoveShapes(New SdoShapeList(unit.Shape), New SdoPoint(400, 0))
+                                    found.Add(label())
+                                    s.Menu("editUndoMenuItem")
+                                    found.Add(label())
+                                    s.Menu("editRedoMenuItem")
+                                    found.Add(label())
+                                End Sub)
+
+            Dim offset As String = found(0).Substring(found(0).IndexOf(":"c))
+            Assert.Equal({"700" & offset, "1100" & offset, "700" & offset, "1100" & offset}, found)
+        End Sub
+
+        <Fact>
         Public Sub InAReopenedProjectABranchLineMovedAlongTheMainTakesItsBranchAndItsEndSnapsBackOntoTheUnit()
             Dim found As New List(Of String)
             Dim filePath As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N") & ".ppg40jp")
