@@ -152,10 +152,14 @@ Namespace PlanModeTests
         <Fact>
         Public Sub ATubedPlanSystemGeneratesASchematicSystemWithTheSameUnits()
             Dim systems As New List(Of TubingSystem)
+            Dim shapes As New List(Of Integer)
             PlanSession.Run(2, Sub(s)
                                    PlanSession.PlaceUnits(s, 2)
                                    s.Menu("toolAutoTubingMenuItem")
+                                   Dim page As SdoPage = s.System.SdoPage
+                                   shapes.Add(page.Shapes.Count)
                                    s.Menu("toolGenerateSchematicMenuItem")
+                                   shapes.Add(page.Shapes.Count)
                                    systems.AddRange(s.Root.ActiveDocument.TubingSystems.Cast(Of TubingSystem)())
                                End Sub)
 
@@ -167,6 +171,8 @@ Namespace PlanModeTests
             Assert.Equal(2, schematic.IndoorUnits.Count)
             Assert.Equal(systems(0).Tubes.Count, schematic.Tubes.Count)
             Assert.Equal(1, schematic.Branches.Count)
+            ' The conversion's scratch tubes leave no shapes on the plan system's floor page.
+            Assert.Equal(shapes(0), shapes(1))
         End Sub
 
         <Fact>

@@ -351,7 +351,7 @@ Namespace DocumentObjects
                 tempTb = _root.ObjectCreator.CreateTube(tu.OwnerCollection)
                 ' The scratch tube collects length and valve data when ObjectNextItem folds risers
                 ' and up/down pieces into this connection.
-                tempTb.Import(tu)
+                tempTb.Import(tu, False)
 
                 If GetObjectType(tu.OutItems(0)) = ObjectTypeKeys.ライザー OrElse GetObjectType(tu.OutItems(0)) = ObjectTypeKeys.立上り立下がり Then
                     resultObj = ObjectNextItem(tu.OutItems(0), tempTb, True)
@@ -385,7 +385,7 @@ Namespace DocumentObjects
                 Dim mainTb As Tube = _ts_Drawing.InMainTube
                 Dim tempTb As Tube
                 tempTb = _root.ObjectCreator.CreateTube(mainTb.OwnerCollection)
-                tempTb.Import(mainTb)
+                tempTb.Import(mainTb, False)
 
                 If GetObjectType(mainTb.OutItems(0)) = ObjectTypeKeys.ライザー OrElse GetObjectType(mainTb.OutItems(0)) = ObjectTypeKeys.立上り立下がり Then
                     resultObj = ObjectNextItem(mainTb.OutItems(0), tempTb, True)
@@ -458,7 +458,7 @@ Namespace DocumentObjects
                         Call DrawOutdoorUnits(br.InItems(outdoorUnitConnectA), drawXpoint, drawYpoint)
 
                         Dim tempTb As Tube = _root.ObjectCreator.CreateTube(CType(br.InItems(outdoorUnitConnectA), Tube).OwnerCollection)
-                        tempTb.Import(br.InItems(outdoorUnitConnectB))
+                        tempTb.Import(br.InItems(outdoorUnitConnectB), False)
                         Dim resultObj As Object = ObjectNextItem(CType(br.InItems(outdoorUnitConnectB), Tube).InItems(0), tempTb, False)
 
                         ' The second unit sits at drawXpoint + 200, but drawXpoint itself is not
@@ -489,7 +489,7 @@ Namespace DocumentObjects
                     Dim t As Tube = CType(startObject, Tube)
                     Dim tempTb2 As Tube
                     tempTb2 = _root.ObjectCreator.CreateTube(t.OwnerCollection)
-                    tempTb2.Import(t)
+                    tempTb2.Import(t, False)
                     If GetObjectType(t.InItems(0)) = ObjectTypeKeys.室外機 Then
                         Dim workList As New List(Of Double())
                         workList.Add(New Double() {drawXpoint, drawYpoint})
@@ -562,7 +562,7 @@ Namespace DocumentObjects
 
                             Dim tempTb As Tube = _root.ObjectCreator.CreateTube(t.OwnerCollection)
 
-                            tempTb.Import(t)
+                            tempTb.Import(t, False)
 
                             Call DrawLine(workList, tempTb, t.IsMainTube)
 
@@ -576,7 +576,7 @@ Namespace DocumentObjects
                             workList.Add(New Double() {drawXpoint, drawYpoint - 200})
 
                             Dim tempTb As Tube = _root.ObjectCreator.CreateTube(t.OwnerCollection)
-                            tempTb.Import(t)
+                            tempTb.Import(t, False)
 
                             Call DrawLine(workList, tempTb, t.IsMainTube)
 
@@ -590,7 +590,7 @@ Namespace DocumentObjects
                             workList.Add(New Double() {drawXpoint, drawYpoint - 200})
 
                             Dim tempTb As Tube = _root.ObjectCreator.CreateTube(t.OwnerCollection)
-                            tempTb.Import(t)
+                            tempTb.Import(t, False)
 
                             Call DrawLine(workList, tempTb, t.IsMainTube)
 
@@ -605,7 +605,7 @@ Namespace DocumentObjects
                             workList.Add(New Double() {drawXpoint, drawYpoint - 200})
 
                             Dim tempTb As Tube = _root.ObjectCreator.CreateTube(t.OwnerCollection)
-                            tempTb.Import(t)
+                            tempTb.Import(t, False)
 
                             Call DrawLine(workList, tempTb, t.IsMainTube)
 
@@ -616,7 +616,7 @@ Namespace DocumentObjects
 
 
                             Dim tempTb As Tube = _root.ObjectCreator.CreateTube(t.OwnerCollection)
-                            tempTb.Import(t)
+                            tempTb.Import(t, False)
 
                             Dim resultObj As Object = ObjectNextItem(t.OutItems(0), tempTb, True)
 
@@ -657,7 +657,7 @@ Namespace DocumentObjects
 
 
                             Dim tempTb As Tube = _root.ObjectCreator.CreateTube(t.OwnerCollection)
-                            tempTb.Import(t)
+                            tempTb.Import(t, False)
                             Dim resultObj As Object = ObjectNextItem(t.OutItems(0), tempTb, True)
 
                             If GetObjectType(resultObj) = ObjectTypeKeys.分岐菅 Then
@@ -793,7 +793,7 @@ Namespace DocumentObjects
                                 workList.Add(New Double() {drawXpoint, drawYpoint - 100})
 
                                 Dim tempTb1 As Tube = _root.ObjectCreator.CreateTube(tempTb.OwnerCollection)
-                                tempTb1.Import(tempTb)
+                                tempTb1.Import(tempTb, False)
 
                                 Call DrawLine(workList, tempTb1, tempTb.IsMainTube)
                                 ImportObject(tempTb.OutItems(0), New Belnedex.DrawingObjects.SdoPoint(drawXpoint, drawYpoint - 100))
@@ -807,7 +807,7 @@ Namespace DocumentObjects
 
                                 '配列管
                                 Dim tempTb1 As Tube = _root.ObjectCreator.CreateTube(tempTb.OwnerCollection)
-                                tempTb1.Import(tempTb)
+                                tempTb1.Import(tempTb, False)
 
                                 Call DrawLine(workList, tempTb1, tempTb.IsMainTube)
 
@@ -820,14 +820,14 @@ Namespace DocumentObjects
 
                                 '配列管
                                 Dim tempTb1 As Tube = _root.ObjectCreator.CreateTube(tempTb.OwnerCollection)
-                                tempTb1.Import(tempTb)
+                                tempTb1.Import(tempTb, False)
 
                                 Call DrawLine(workList, tempTb1, tempTb.IsMainTube)
 
                                 DrawSchematicShape(tempTb.OutItems(0), drawXpoint, drawYpoint - 200)
                             Case ObjectTypeKeys.ライザー
                                 Dim tempTb1 As Tube = _root.ObjectCreator.CreateTube(tempTb.OwnerCollection)
-                                tempTb1.Import(tempTb)
+                                tempTb1.Import(tempTb, False)
                                 Dim tempObj As Object = ObjectNextItem(tempTb.OutItems(0), tempTb1, True)
 
                                 If GetObjectType(tempObj) = ObjectTypeKeys.室内機 Then
@@ -851,7 +851,7 @@ Namespace DocumentObjects
                                 End If
                             Case ObjectTypeKeys.立上り立下がり
                                 Dim tempTb1 As Tube = _root.ObjectCreator.CreateTube(tempTb.OwnerCollection)
-                                tempTb1.Import(tempTb)
+                                tempTb1.Import(tempTb, False)
                                 Dim tempObj As Object = ObjectNextItem(tempTb.OutItems(0), tempTb1, True)
 
                                 If GetObjectType(tempObj) = ObjectTypeKeys.室内機 Then
@@ -927,7 +927,7 @@ Namespace DocumentObjects
                 ' InItems(0) and InItems(1) are the two inlets, and the unit needs both.
                 startTb = CType(indoorUnit.InItems(index), Tube)
                 tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-                tempTb.Import(startTb)
+                tempTb.Import(startTb, False)
                 If _
                     GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.ライザー OrElse
                     GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.立上り立下がり Then
@@ -954,7 +954,7 @@ Namespace DocumentObjects
             ' The main tube line is 200 long, and drawYpoint then sits on the row where the branch
             ' chain begins.
             tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-            tempTb.Import(startTb)
+            tempTb.Import(startTb, False)
             If _
                 GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.ライザー OrElse
                 GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.立上り立下がり Then
@@ -981,7 +981,7 @@ Namespace DocumentObjects
                 Dim outOv As Boolean = False
                 For Each startTb In br.InItems
                     tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-                    tempTb.Import(startTb)
+                    tempTb.Import(startTb, False)
                     If GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.ライザー OrElse
                         GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.立上り立下がり Then
 
@@ -1066,7 +1066,7 @@ Namespace DocumentObjects
             For index As Integer = 0 To 1
                 startTb = CType(indoorUnit.InItems(index), Tube)
                 tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-                tempTb.Import(startTb)
+                tempTb.Import(startTb, False)
                 tempObj = startTb.InItems(0)
 
                 If _
@@ -1104,7 +1104,7 @@ Namespace DocumentObjects
                     Dim outOv As Boolean = False
                     For Each startTb In br.InItems
                         tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-                        tempTb.Import(startTb)
+                        tempTb.Import(startTb, False)
                         If GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.ライザー OrElse
                         GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.立上り立下がり Then
 
@@ -1193,7 +1193,7 @@ Namespace DocumentObjects
 
                 startTb = CType(indoorUnit.InItems(_index), Tube)
                 tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-                tempTb.Import(startTb)
+                tempTb.Import(startTb, False)
                 If _
                     GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.ライザー OrElse
                     GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.立上り立下がり Then
@@ -1244,7 +1244,7 @@ Namespace DocumentObjects
 
                     startTb = CType(tempou.OutItems(0), Tube)
                     tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-                    tempTb.Import(startTb)
+                    tempTb.Import(startTb, False)
                     Dim tempObj As Object
 
                     If _
@@ -1277,7 +1277,7 @@ Namespace DocumentObjects
                         End If
                     Next
                     tempTb = _root.ObjectCreator.CreateTube(startTb.OwnerCollection)
-                    tempTb.Import(startTb)
+                    tempTb.Import(startTb, False)
 
                     If _
                         GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.ライザー OrElse
@@ -1349,7 +1349,7 @@ Namespace DocumentObjects
                     Dim t As Tube = CType(startObject, Tube)
                     Dim tempTb As Tube
                     tempTb = _root.ObjectCreator.CreateTube(t.OwnerCollection)
-                    tempTb.Import(t)
+                    tempTb.Import(t, False)
 
                     Dim tempObj As Object = t.OutItems(0)
                     If GetObjectType(tempObj) = ObjectTypeKeys.ライザー OrElse GetObjectType(tempObj) = ObjectTypeKeys.立上り立下がり Then
