@@ -463,6 +463,7 @@ Partial Public Class MainWindow
                 Dim tagItem As PpgGlobalModule.ShapeTagItem = CType(e.Node.Tag, PpgGlobalModule.ShapeTagItem)
                 ' Valves get their own action modes. Any other shape tag starts placing a user
                 ' shape with that tag.
+                Me._sdoWrapper.ActivePage.ActionMode = CType(0, SdoActionModes)
                 If tagItem.ItemType = PpgGlobalModule.ObjectTypeKeys.ボールバルブ Then
                     _sdoWrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.ボールバルブ入力
                 ElseIf tagItem.ItemType = PpgGlobalModule.ObjectTypeKeys.ガス管弁キット Then

@@ -133,6 +133,67 @@ Namespace EquipmentPartsTests
             Assert.Contains(ends, Function(e) e = wire OrElse e = String.Join(" ", wire.Split(" "c).Reverse()))
         End Sub
 
+        ''' <summary>A click on the toolbox node, through the handler the tree view raises.</summary>
+        Private Shared Sub Pick(ByVal s As JapaneseSession, ByVal test As Func(Of Object, Boolean))
+            Dim n As TreeNode = Node(s, test)
+            Dim tree As TreeView = s.Find(Of TreeView)("equipmentTreeView")
+            GetType(MainWindow).GetMethod("equipmentTreeView_NodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.Window,
+                {tree, New TreeNodeMouseClickEventArgs(n, MouseButtons.Left, 1, n.Bounds.X + n.Bounds.Width \ 2, n.Bounds.Y + n.Bounds.Height \ 2)})
+        End Sub
+
+        ''' <summary>
+        ''' The tube parts of the toolbox on an auto-tubed system (AX-224M, two AI-056C): the ball valve
+        ''' and the gas valve kit toggle on the clicked tube and take their models; the safety shutoff
+        ''' kit splits the tube to a single unit (its capacity refuses the main tube) and is deleted and
+        ''' undone; the power switch lands on the page. The valve modes end the unit placement still
+        ''' running before them (the click pasted another indoor unit or power switch on the tube).
+        ''' </summary>
+        <Fact>
+        Public Sub TheToolboxsTubePartsLandOnTheClickedTubeAndThePowerSwitchOnThePage()
+            Dim seen As New List(Of String), boxes As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    JapaneseSession.Answer = Function(f)
+                                                                 Dim field As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                                                 If field IsNot Nothing Then boxes.Add(CStr(field.GetValue(f)))
+                                                                 Return False
+                                                             End Function
+                                    s.Answers = {"OK", "Yes", "はい"}
+                                    s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    boxes.Clear()
+                                    Dim toUnit1 As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) t.Shape.Vertexes.Count = 2)
+                                    Dim toUnit2 As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) t.Shape.Vertexes.Count = 3 AndAlso TypeOf t.OutItems.Item(0) Is IndoorUnit)
+                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.ボールバルブ)
+                                    s.Click(New SdoPoint(300, 340))
+                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.ガス管弁キット)
+                                    s.Click(New SdoPoint(500, 380))
+                                    seen.Add(toUnit1.BallValveMaster.ModelName & " " & toUnit2.RAPValveMaster.ModelName & " " & s.System.IndoorUnits.Count)
+                                    ' Two units below the main tube are more than SSV-56 takes; the tube to unit 2 takes it.
+                                    Pick(s, Function(t) TypeOf t Is FixedSafetyShutoffValveKit)
+                                    s.Click(New SdoPoint(210, 500))
+                                    Pick(s, Function(t) TypeOf t Is FixedSafetyShutoffValveKit)
+                                    s.Click(New SdoPoint(700, 340))
+                                    Dim kit As SafetyShutoffValveKit = s.System.SafetyShutoffValveKits.ItemAt(0)
+                                    seen.Add(kit.Master.ModelName & " " & s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
+                                    Select1(s, kit.Shape)
+                                    s.Menu("editDeleteMenuItem")
+                                    seen.Add(s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
+                                    s.Menu("editUndoMenuItem")
+                                    seen.Add(s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
+                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.電源開閉器)
+                                    s.Click(New SdoPoint(800, 700))
+                                    Dim switch As PowerSwitch = s.System.PowerSwitches.ItemAt(0)
+                                    seen.Add(switch.Shape.Pin.X & "," & switch.Shape.Pin.Y & " " & (switch.Shape.LayerKey = ReservedLayerKeys.PowerSupplyWiring))
+                                    ' A second click with the ball valve takes it off again.
+                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.ボールバルブ)
+                                    s.Click(New SdoPoint(300, 340))
+                                    seen.Add(toUnit1.BallValveConnected & " " & (toUnit1.BallValveMaster Is Nothing) & " " & s.System.PowerSwitches.Count)
+                                End Sub)
+
+            Assert.Equal({"BV-22 RV-56 2", "SSV-56 1 4", "0 3", "1 4", "800,700 True", "False True 1"}, seen.ToArray())
+            Assert.Equal({"下流の室内機の合計容量が安全しゃ断弁キットの容量を超えています。"}, boxes.ToArray())
+        End Sub
+
     End Class
 
 End Namespace
