@@ -518,16 +518,16 @@ Public Class PPGDSSdoWrapper_JP
                                         ' length.
                                         Modelname = Modelname & vbCrLf & tb.Length.ToString(ConvertFormat("0.0")) & " " & _root.TextManager.GetText(56001)
                                     Case ObjectTypeKeys.ボールバルブ
-                                        Dim bv As BallValve = CType(sp.Tag, BallValve)
+                                        Dim bv As FixedBallValve = CType(CType(sp.Tag, ShapeTagItem).SubItem, Tube).BallValveMaster
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59010)
-                                        If bv.Master IsNot Nothing Then
-                                            Modelname = bv.Master.ModelName
+                                        If bv IsNot Nothing Then
+                                            Modelname = bv.ModelName
                                         End If
                                     Case ObjectTypeKeys.ガス管弁キット
-                                        Dim rap As RAPValve = CType(sp.Tag, RAPValve)
+                                        Dim rap As FixedRAPValve = CType(CType(sp.Tag, ShapeTagItem).SubItem, Tube).RAPValveMaster
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(59011)
-                                        If rap.Master IsNot Nothing Then
-                                            Modelname = rap.Master.ModelName
+                                        If rap IsNot Nothing Then
+                                            Modelname = rap.ModelName
                                         End If
                                     Case ObjectTypeKeys.トリプル
                                         Dim lj As TripleBranch = CType(sp.Tag, TripleBranch)

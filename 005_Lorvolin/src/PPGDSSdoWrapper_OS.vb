@@ -478,13 +478,13 @@ Public Class PPGDSSdoWrapper_OS
 
                 Case ObjectTypeKeys.ボールバルブ
 
-                    Dim bv As BallValve = CType(hitShape.Tag, BallValve)
+                    Dim bv As FixedBallValve = CType(CType(hitShape.Tag, ShapeTagItem).SubItem, Tube).BallValveMaster
 
                     pt = New Point(e.Location.X + 15, e.Location.Y + 15)
 
                     _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ボールバルブ)
 
-                    If bv.Master IsNot Nothing Then txt = bv.Master.ModelName
+                    If bv IsNot Nothing Then txt = bv.ModelName
 
                 Case ObjectTypeKeys.SieveTube
 

@@ -168,6 +168,11 @@ Namespace EquipmentPartsTests
                                     Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.ガス管弁キット)
                                     s.Click(New SdoPoint(500, 380))
                                     seen.Add(toUnit1.BallValveMaster.ModelName & " " & toUnit2.RAPValveMaster.ModelName & " " & s.System.IndoorUnits.Count)
+                                    ' Hovering a valve shows its model (the tip cast the valve's tag item to a valve object).
+                                    For Each valve As SdoShape In s.Page.Shapes.Cast(Of SdoShape)().Where(Function(sh) TypeOf sh.Tag Is ShapeTagItem AndAlso CType(sh.Tag, ShapeTagItem).SubItem IsNot Nothing).ToList()
+                                        Dim p As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(valve.Pin)
+                                        s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0))
+                                    Next
                                     ' Two units below the main tube are more than SSV-56 takes; the tube to unit 2 takes it.
                                     Pick(s, Function(t) TypeOf t Is FixedSafetyShutoffValveKit)
                                     s.Click(New SdoPoint(210, 500))
