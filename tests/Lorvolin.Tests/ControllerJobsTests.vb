@@ -20,7 +20,7 @@ Namespace ControllerJobsTests
     Public Class ControllerJobsTests
 
         ''' <summary>A click on the label of the first toolbox node whose tag passes the test, as the mouse gives it.</summary>
-        Private Shared Sub Pick(ByVal window As MainWindow, ByVal test As Func(Of Object, Boolean))
+        Friend Shared Sub Pick(ByVal window As MainWindow, ByVal test As Func(Of Object, Boolean))
             Dim all As Func(Of TreeNodeCollection, IEnumerable(Of TreeNode)) = Nothing
             all = Function(nodes) nodes.Cast(Of TreeNode)().SelectMany(Function(n) {n}.Concat(all(n.Nodes)))
             Dim tree As TreeView = CType(window.Controls.Find("equipmentTreeView", True)(0), TreeView)
@@ -30,7 +30,7 @@ Namespace ControllerJobsTests
                 Invoke(window, {tree, New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, node.Bounds.Left + 2, node.Bounds.Top + node.Bounds.Height \ 2)})
         End Sub
 
-        Private Shared Function Device(ByVal type As ObjectTypeKeys) As Func(Of Object, Boolean)
+        Friend Shared Function Device(ByVal type As ObjectTypeKeys) As Func(Of Object, Boolean)
             Return Function(tag) TypeOf tag Is ShapeTagItem AndAlso CType(tag, ShapeTagItem).ItemType = type
         End Function
 

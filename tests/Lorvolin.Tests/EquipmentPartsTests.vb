@@ -133,14 +133,6 @@ Namespace EquipmentPartsTests
             Assert.Contains(ends, Function(e) e = wire OrElse e = String.Join(" ", wire.Split(" "c).Reverse()))
         End Sub
 
-        ''' <summary>A click on the toolbox node, through the handler the tree view raises.</summary>
-        Private Shared Sub Pick(ByVal s As JapaneseSession, ByVal test As Func(Of Object, Boolean))
-            Dim n As TreeNode = Node(s, test)
-            Dim tree As TreeView = s.Find(Of TreeView)("equipmentTreeView")
-            GetType(MainWindow).GetMethod("equipmentTreeView_NodeMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(s.Window,
-                {tree, New TreeNodeMouseClickEventArgs(n, MouseButtons.Left, 1, n.Bounds.X + n.Bounds.Width \ 2, n.Bounds.Y + n.Bounds.Height \ 2)})
-        End Sub
-
         ''' <summary>
         ''' The tube parts of the toolbox on an auto-tubed system (AX-224M, two AI-056C): the ball valve
         ''' and the gas valve kit toggle on the clicked tube and take their models; the safety shutoff
@@ -163,9 +155,9 @@ Namespace EquipmentPartsTests
                                     boxes.Clear()
                                     Dim toUnit1 As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) t.Shape.Vertexes.Count = 2)
                                     Dim toUnit2 As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) t.Shape.Vertexes.Count = 3 AndAlso TypeOf t.OutItems.Item(0) Is IndoorUnit)
-                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.ボールバルブ)
+                                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ボールバルブ))
                                     s.Click(New SdoPoint(300, 340))
-                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.ガス管弁キット)
+                                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ガス管弁キット))
                                     s.Click(New SdoPoint(500, 380))
                                     seen.Add(toUnit1.BallValveMaster.ModelName & " " & toUnit2.RAPValveMaster.ModelName & " " & s.System.IndoorUnits.Count)
                                     ' Hovering a valve shows its model (the tip cast the valve's tag item to a valve object).
@@ -174,9 +166,9 @@ Namespace EquipmentPartsTests
                                         s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, p.X, p.Y, 0))
                                     Next
                                     ' Two units below the main tube are more than SSV-56 takes; the tube to unit 2 takes it.
-                                    Pick(s, Function(t) TypeOf t Is FixedSafetyShutoffValveKit)
+                                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, Function(t) TypeOf t Is FixedSafetyShutoffValveKit)
                                     s.Click(New SdoPoint(210, 500))
-                                    Pick(s, Function(t) TypeOf t Is FixedSafetyShutoffValveKit)
+                                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, Function(t) TypeOf t Is FixedSafetyShutoffValveKit)
                                     s.Click(New SdoPoint(700, 340))
                                     Dim kit As SafetyShutoffValveKit = s.System.SafetyShutoffValveKits.ItemAt(0)
                                     seen.Add(kit.Master.ModelName & " " & s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
@@ -185,18 +177,45 @@ Namespace EquipmentPartsTests
                                     seen.Add(s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
                                     s.Menu("editUndoMenuItem")
                                     seen.Add(s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
-                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.電源開閉器)
+                                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.電源開閉器))
                                     s.Click(New SdoPoint(800, 700))
                                     Dim switch As PowerSwitch = s.System.PowerSwitches.ItemAt(0)
                                     seen.Add(switch.Shape.Pin.X & "," & switch.Shape.Pin.Y & " " & (switch.Shape.LayerKey = ReservedLayerKeys.PowerSupplyWiring))
                                     ' A second click with the ball valve takes it off again.
-                                    Pick(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.ボールバルブ)
+                                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ボールバルブ))
                                     s.Click(New SdoPoint(300, 340))
                                     seen.Add(toUnit1.BallValveConnected & " " & (toUnit1.BallValveMaster Is Nothing) & " " & s.System.PowerSwitches.Count)
                                 End Sub)
 
             Assert.Equal({"BV-22 RV-56 2", "SSV-56 1 4", "0 3", "1 4", "800,700 True", "False True 1"}, seen.ToArray())
             Assert.Equal({"下流の室内機の合計容量が安全しゃ断弁キットの容量を超えています。"}, boxes.ToArray())
+        End Sub
+
+        ''' <summary>The overseas toolbox's ball valve and gas valve kit on an auto-tubed system, hovered (the tip threw as in the Japanese edition).</summary>
+        <Fact>
+        Public Sub TheOverseasBallValveAndGasValveKitLandOnTheClickedTubes()
+            Dim seen As New List(Of String)
+            OverseasJobsTests.OverseasSession.Run(
+                Sub(s)
+                    s.Place("OX-224M", New SdoPoint(300, 700))
+                    s.Place("OI-056C", New SdoPoint(300, 300))
+                    s.Place("OI-056C", New SdoPoint(700, 300))
+                    s.Menu("toolAutoTubingMenuItem")
+                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ボールバルブ))
+                    s.Click(New SdoPoint(300, 340))
+                    ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ガス管弁キット))
+                    s.Click(New SdoPoint(500, 380))
+                    For Each tb As Tube In s.System.Tubes
+                        If tb.BallValveConnected Then seen.Add(tb.BallValveMaster.ModelName)
+                        If tb.RAPValveConnected Then seen.Add(tb.RAPValveMaster.ModelName)
+                    Next
+                    seen.Add(s.System.IndoorUnits.Count.ToString())
+                    For Each valve As SdoShape In s.Page.Shapes.Cast(Of SdoShape)().Where(Function(sh) TypeOf sh.Tag Is ShapeTagItem AndAlso CType(sh.Tag, ShapeTagItem).SubItem IsNot Nothing).ToList()
+                        s.Page._windowPictureBox_MouseMove(Nothing, s.MouseAt(valve.Pin, MouseButtons.None, 0))
+                    Next
+                End Sub)
+
+            Assert.Equal({"BV-22", "RV-56", "2"}, seen.ToArray())
         End Sub
 
     End Class
