@@ -30,6 +30,14 @@ Namespace JapaneseEditingTests
             End Try
         End Sub
 
+        ''' <summary>Drags the system tab at index from onto the tab at index to, through the tab control's own mouse handlers.</summary>
+        Friend Shared Sub DragTab(ByVal tabs As TabControl, ByVal from As Integer, ByVal [to] As Integer)
+            Dim mouse As Action(Of String, Rectangle) = Sub(name, r) tabs.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tabs, {New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0)})
+            mouse("OnMouseDown", tabs.GetTabRect(from))
+            mouse("OnMouseMove", tabs.GetTabRect([to]))
+            mouse("OnMouseUp", tabs.GetTabRect([to]))
+        End Sub
+
         Friend Shared Function Member(Of T)(ByVal owner As Object, ByVal name As String) As T
             Return CType(owner.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
         End Function
@@ -63,10 +71,7 @@ Namespace JapaneseEditingTests
                                     s.Menu("editSystemCopyMenuItem")
                                     names.Add(order())
                                     ' The copy (third tab) is dragged onto the first tab.
-                                    Dim mouse As Action(Of String, Rectangle) = Sub(name, r) tabs.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tabs, {New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0)})
-                                    mouse("OnMouseDown", tabs.GetTabRect(2))
-                                    mouse("OnMouseMove", tabs.GetTabRect(0))
-                                    mouse("OnMouseUp", tabs.GetTabRect(0))
+                                    DragTab(tabs, 2, 0)
                                     names.Add(order())
                                     ' Two blocks more move every shape of the copy up by 400.
                                     pins.Add(s.Root.ActiveDocument.ActiveSystem.OutdoorUnits.ItemAt(0).Shape.Pin.Y)

@@ -632,10 +632,7 @@ Namespace OverseasJobsTests
                     s.Menu("editSystemCopyMenuItem")
                     names.Add(order())
                     ' The copy (third tab) is dragged onto the first tab.
-                    Dim mouse As Action(Of String, Rectangle) = Sub(name, r) tabs.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tabs, {New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 5, 0)})
-                    mouse("OnMouseDown", tabs.GetTabRect(2))
-                    mouse("OnMouseMove", tabs.GetTabRect(0))
-                    mouse("OnMouseUp", tabs.GetTabRect(0))
+                    JapaneseEditingTests.SchematicEditingJobsTests.DragTab(tabs, 2, 0)
                     names.Add(order())
                     pins.Add(s.System.OutdoorUnits.ItemAt(0).Shape.Pin.Y)
                     s.Menu("editSystemPropertyMenuItem")
