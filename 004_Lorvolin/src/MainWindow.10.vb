@@ -318,6 +318,7 @@ Partial Public Class MainWindow
                 ' after the new shape exists. Undo needs both entries in this order.
                 undoBuffer.AddShape(SdoUndoActionTypes.Delete, shape.Key, False, False)
                 _sdoActivePage.Shapes.Remove(shape, True)
+                _sdoActivePage.Selection.Remove(shape)
 
                 ' The TripleBranch object is kept and only its shape is replaced. GetImageKey runs
                 ' after Direction is set, so the new image matches the chosen direction.

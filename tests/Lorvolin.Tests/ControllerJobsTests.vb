@@ -140,6 +140,41 @@ Namespace ControllerJobsTests
             Assert.All(systems, Sub(ts) Assert.Equal(1, ts.LinkSystemNumber))
         End Sub
 
+        ''' <summary>
+        ''' The canvas menu of the control wiring mode on an auto-tubed system (AX-224M, three AI-056C):
+        ''' Set Group Control joins the two selected units by a wire numbered "*1" on the group-wire
+        ''' layer (it was drawn on the system border's layer, whose refresh took it away again), and
+        ''' Cancel takes it off. A unit put 20 m high, against the others' system elevation of 50 m,
+        ''' passes the 15 m allowed between indoor units: the error list names it, as the results pane does.
+        ''' </summary>
+        <Fact>
+        Public Sub GroupControlDrawsItsNumberedWireAndAnElevationPastItsLimitIsListed()
+            Dim seen As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(3)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    s.Menu("viewControlWiringMenuItem")
+                                    Dim units As List(Of SdoShape) = s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) CType(iu.Shape, SdoShape)).ToList()
+                                    Dim group As Func(Of String) = Function() String.Join(" ", s.Page.Shapes.Cast(Of SdoShape)().Where(Function(sh) sh.LayerKey = ReservedLayerKeys.GroupControlWire).
+                                                                                          Select(Function(sh) If(TypeOf sh Is SdoTextShape, CType(sh, SdoTextShape).Text, "-")).Distinct())
+                                    JapaneseEditingTests.SchematicEditingJobsTests.Select1(s, units(0), units(1))
+                                    s.Window.popupGroupingMenuItem.PerformClick()
+                                    seen.Add(group())
+                                    s.Window.popupUnGroupingMenuItem.PerformClick()
+                                    seen.Add(group())
+                                    JapaneseEditingTests.SchematicEditingJobsTests.Select1(s, units(0))
+                                    s.Window.popupInputHeightMenuItem.PerformClick()
+                                    For Each key As Keys In {Keys.Return, Keys.Escape}
+                                        Dim box As TextBox = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()
+                                        If key = Keys.Return Then box.Text = "20"
+                                        box.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(key)})
+                                    Next
+                                    seen.AddRange(s.Find(Of ListView)("errorListView").Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).Where(Function(t) t.Contains("高低差")))
+                                End Sub)
+
+            Assert.Equal({"- *1", "", "室内機間最大高低差が30mで、上限の15mを超えています。"}, seen.ToArray())
+        End Sub
+
     End Class
 
 End Namespace

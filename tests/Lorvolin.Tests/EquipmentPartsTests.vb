@@ -73,9 +73,15 @@ Namespace EquipmentPartsTests
                                     image = triple.GetImageKey()
                                     ' The connection refresh finds its inlet tube at function point 0, now on the right.
                                     inlet = triple.Shape.FunctionPoints(0).Location.X - triple.Shape.Pin.X
+                                    ' A right click on it turns it again (the replaced shape stayed selected, and the undo step threw on it).
+                                    Dim p As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(triple.Shape.Pin)
+                                    s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Right, 1, p.X, p.Y, 0))
+                                    s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Right, 1, p.X, p.Y, 0))
+                                    s.Window.popupRotateTripleBottomMenuItem.PerformClick()
+                                    directions.Add(triple.Direction)
                                 End Sub)
 
-            Assert.Equal({BranchDirectionKeys.Top, BranchDirectionKeys.Right}, directions.ToArray())
+            Assert.Equal({BranchDirectionKeys.Top, BranchDirectionKeys.Right, BranchDirectionKeys.Bottom}, directions.ToArray())
             Assert.Equal("triple_right", image)
             Assert.Equal(20.0, inlet)
         End Sub

@@ -2928,7 +2928,7 @@ Namespace DocumentObjects
 							' From the previous unit, a diagonal 30 by 30 and then a line to the
 							' block edge at +100. The line ends 10 short when the next unit is not
 							' in the block directly to the right.
-							n_line = _tubingSystem.SdoPage.Shapes.AddLine(insPt.X, insPt.Y, insPt.X + 30, insPt.Y - 30, 104)
+							n_line = _tubingSystem.SdoPage.Shapes.AddLine(insPt.X, insPt.Y, insPt.X + 30, insPt.Y - 30, PpgGlobalModule.ReservedLayerKeys.GroupControlWire)
 							n_line.LineColor = PpgGlobalModule.SpgDrawingConfig.GroupingWire
 							n_line.LineWidth = 1
 
@@ -2936,7 +2936,7 @@ Namespace DocumentObjects
 							If newBkPt.X <> prvBkPt.X + 1 Then prvOfset.X -= 10
 
 							Dim p_line As SdoShape
-							p_line = _tubingSystem.SdoPage.Shapes.AddLine(prvOfset.X, prvOfset.Y, insPt.X + 30, insPt.Y - 30, 104)
+							p_line = _tubingSystem.SdoPage.Shapes.AddLine(prvOfset.X, prvOfset.Y, insPt.X + 30, insPt.Y - 30, PpgGlobalModule.ReservedLayerKeys.GroupControlWire)
 							p_line.LineColor = PpgGlobalModule.SpgDrawingConfig.GroupingWire
 							p_line.LineWidth = 1
 							basPt.X = (insPt.X + 30 + insPt.X + 100) / 2
@@ -2951,13 +2951,13 @@ Namespace DocumentObjects
 							AddSlush(basPt, 2, ReservedLayerKeys.GroupControlWire, Drawing.Color.Empty)
 							basPt.Y -= 5
 
-							Dim txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(basPt.X, basPt.Y, "*" + n1.ToString, 104)
+							Dim txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(basPt.X, basPt.Y, "*" + n1.ToString, PpgGlobalModule.ReservedLayerKeys.GroupControlWire)
 							txt.TextFontName = _root.RootRunArgs.InformationFontName
 							txt.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
 							txt.PinType = SdoShapePinTypes.CenterTop
 							txt.Refresh()
 
-							n_line = _tubingSystem.SdoPage.Shapes.AddLine(nowPt.X, nowPt.Y, nowPt.X - 30, nowPt.Y - 30, 104)
+							n_line = _tubingSystem.SdoPage.Shapes.AddLine(nowPt.X, nowPt.Y, nowPt.X - 30, nowPt.Y - 30, PpgGlobalModule.ReservedLayerKeys.GroupControlWire)
 							n_line.LineColor = PpgGlobalModule.SpgDrawingConfig.GroupingWire
 							n_line.LineWidth = 1
 
@@ -2965,7 +2965,7 @@ Namespace DocumentObjects
 							' the previous one.
 							prvOfset = New SdoPoint(nowPt.X - 100, nowPt.Y - 30)
 							If newBkPt.X <> prvBkPt.X + 1 Then prvOfset.X += 10
-							p_line = _tubingSystem.SdoPage.Shapes.AddLine(prvOfset.X, prvOfset.Y, nowPt.X - 30, nowPt.Y - 30, 104)
+							p_line = _tubingSystem.SdoPage.Shapes.AddLine(prvOfset.X, prvOfset.Y, nowPt.X - 30, nowPt.Y - 30, PpgGlobalModule.ReservedLayerKeys.GroupControlWire)
 							p_line.LineColor = PpgGlobalModule.SpgDrawingConfig.GroupingWire
 							p_line.LineWidth = 1
 							If newBkPt.Y = prvBkPt.Y And newBkPt.X = prvBkPt.X + 1 Then
@@ -2976,7 +2976,7 @@ Namespace DocumentObjects
 								AddSlush(basPt, 2, ReservedLayerKeys.GroupControlWire, Drawing.Color.Empty)
 								basPt.Y -= 5
 
-								Dim txt2 As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(basPt.X, basPt.Y, "*" + n1.ToString, 104)
+								Dim txt2 As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(basPt.X, basPt.Y, "*" + n1.ToString, PpgGlobalModule.ReservedLayerKeys.GroupControlWire)
 								txt2.TextFontName = _root.RootRunArgs.InformationFontName
 								txt2.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
 								txt2.PinType = SdoShapePinTypes.CenterTop

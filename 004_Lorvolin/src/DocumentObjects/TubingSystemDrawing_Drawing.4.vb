@@ -323,7 +323,7 @@ Namespace DocumentObjects
                             isFirst = True
                         Else
                             'グループ頭出し配線の作成（送り線）
-                            Dim ln As SdoLineShape = _tubingSystem.SdoPage.Shapes.AddLine(priorPoint.X, priorPoint.Y, priorPoint.X + 30, priorPoint.Y - 30, 104)
+                            Dim ln As SdoLineShape = _tubingSystem.SdoPage.Shapes.AddLine(priorPoint.X, priorPoint.Y, priorPoint.X + 30, priorPoint.Y - 30, ReservedLayerKeys.GroupControlWire)
                             ln.LineColor = SpgDrawingConfig.GroupingWire
                             ln.LineWidth = 1
                             Dim elbowPoint = New SdoPoint(priorPoint.X + 100, priorPoint.Y - 30)
@@ -333,7 +333,7 @@ Namespace DocumentObjects
                             If currentIndex.X <> priorIndex.X + 1 Then
                                 elbowPoint.X -= 10
                             End If
-                            ln = _tubingSystem.SdoPage.Shapes.AddLine(elbowPoint.X, elbowPoint.Y, priorPoint.X + 30, priorPoint.Y - 30, 104)
+                            ln = _tubingSystem.SdoPage.Shapes.AddLine(elbowPoint.X, elbowPoint.Y, priorPoint.X + 30, priorPoint.Y - 30, ReservedLayerKeys.GroupControlWire)
                             ln.LineColor = SpgDrawingConfig.GroupingWire
                             ln.LineWidth = 1
                             textPoint.X = (priorPoint.X + 30 + priorPoint.X + 100) / 2
@@ -352,19 +352,19 @@ Namespace DocumentObjects
                             ' The group number sits 5 units off the wire, centred over the slash
                             ' marks.
                             textPoint.Y -= 5
-                            Dim txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(textPoint.X, textPoint.Y, "*" & groupNumber.ToString, 104)
+                            Dim txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(textPoint.X, textPoint.Y, "*" & groupNumber.ToString, ReservedLayerKeys.GroupControlWire)
                             txt.TextFontName = _root.RootRunArgs.InformationFontName
                             txt.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
                             txt.PinType = SdoShapePinTypes.CenterMiddle
                             txt.Refresh()
 
                             'グループ頭出し配線の作成（受け線とグループ番号）
-                            ln = _tubingSystem.SdoPage.Shapes.AddLine(iuPoint.X, iuPoint.Y, iuPoint.X - 30, iuPoint.Y - 30, 104)
+                            ln = _tubingSystem.SdoPage.Shapes.AddLine(iuPoint.X, iuPoint.Y, iuPoint.X - 30, iuPoint.Y - 30, ReservedLayerKeys.GroupControlWire)
                             ln.LineColor = SpgDrawingConfig.GroupingWire
                             ln.LineWidth = 1
                             elbowPoint = New SdoPoint(iuPoint.X - 100, iuPoint.Y - 30)
                             If currentIndex.X <> priorIndex.X + 1 Then elbowPoint.X += 10
-                            ln = _tubingSystem.SdoPage.Shapes.AddLine(elbowPoint.X, elbowPoint.Y, iuPoint.X - 30, iuPoint.Y - 30, 104)
+                            ln = _tubingSystem.SdoPage.Shapes.AddLine(elbowPoint.X, elbowPoint.Y, iuPoint.X - 30, iuPoint.Y - 30, ReservedLayerKeys.GroupControlWire)
                             ln.LineColor = SpgDrawingConfig.GroupingWire
                             ln.LineWidth = 1
                             ' The receive end gets its own slashes and number only when the wire
@@ -377,7 +377,7 @@ Namespace DocumentObjects
                                 AddSlush(textPoint, 2, ReservedLayerKeys.GroupControlWire, Color.Empty, True)
 
                                 textPoint.Y -= 5
-                                txt = _tubingSystem.SdoPage.Shapes.AddText(textPoint.X, textPoint.Y, "*" & groupNumber.ToString, 104)
+                                txt = _tubingSystem.SdoPage.Shapes.AddText(textPoint.X, textPoint.Y, "*" & groupNumber.ToString, ReservedLayerKeys.GroupControlWire)
                                 txt.TextFontName = _root.RootRunArgs.InformationFontName
                                 txt.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
                                 txt.PinType = SdoShapePinTypes.CenterMiddle

@@ -126,6 +126,20 @@ Namespace DocumentObjects
                 Dim item As ErrorListItem = ts.ErrorLists.Add(ErrorListTypeKeys.相当長90m超, _root.TextManager.GetText(7220), ErrorLevelKeys.Exclamation, Nothing)
                 item.SubMessage &= _root.TextManager.GetText(7221)
             End If
+            ' The other items the results pane marks past their limit (elevations, first branch, branch
+            ' to unit, total length...) are listed as the plan check lists them, in text 7213.
+            For Each item As TubingLengthCheckItem In ts.LengthCheckItems.Values
+                Select Case item.ItemType
+                    Case TubingLengthCheckItemKeys.最大配管長, TubingLengthCheckItemKeys.メイン配管長, TubingLengthCheckItemKeys.最大配管相当長, TubingLengthCheckItemKeys.限界濃度,
+                         TubingLengthCheckItemKeys.限界濃度_最下階, TubingLengthCheckItemKeys.室内最低床面積, TubingLengthCheckItemKeys.吐出管追加冷媒量
+                    Case Else
+                        If item.IsError Then
+                            Dim itemUnit As String = _root.TextManager.GetText(CType(item.TextKey + 2, TextResourceKeys))
+                            ts.ErrorLists.Add(If(item.ItemType = TubingLengthCheckItemKeys.第一分岐から最長最短, ErrorListTypeKeys.第一分岐から最長最短, ErrorListTypeKeys.冷媒配管長_据付高低差),
+                                              _root.TextManager.GetFormattedText(7213, _root.TextManager.GetText(item.TextKey), item.Value.ToString("#.#") & itemUnit, item.MaxValue.ToString("#.#") & itemUnit), ErrorLevelKeys.Exclamation, Nothing)
+                        End If
+                End Select
+            Next
 
             Dim maxLength As Double = ts.OutdoorUnits.Typical.Master.MaxTubeLength
             If maxLength <= 0 Then Return
