@@ -126,6 +126,14 @@ Namespace DocumentObjects
                 Dim item As ErrorListItem = ts.ErrorLists.Add(ErrorListTypeKeys.相当長90m超, _root.TextManager.GetText(7220), ErrorLevelKeys.Exclamation, Nothing)
                 item.SubMessage &= _root.TextManager.GetText(7221)
             End If
+            ' The height differences the results pane shows in red, reported as the plan check does.
+            For Each key As TubingLengthCheckItemKeys In {TubingLengthCheckItemKeys.室外室内高低差, TubingLengthCheckItemKeys.室内間高低差}
+                If Not ts.LengthCheckItems.ContainsKey(key) OrElse Not ts.LengthCheckItems(key).IsError Then Continue For
+                Dim check As TubingLengthCheckItem = ts.LengthCheckItems(key)
+                Dim textUnit As String = _root.TextManager.GetText(CType(check.TextKey + 2, TextResourceKeys))
+                ts.ErrorLists.Add(ErrorListTypeKeys.冷媒配管長_据付高低差, _root.TextManager.GetFormattedText(7213, _root.TextManager.GetText(check.TextKey),
+                                  check.Value.ToString("#.#") & textUnit, check.MaxValue.ToString("#.#") & textUnit), ErrorLevelKeys.Exclamation, Nothing)
+            Next
 
             Dim maxLength As Double = ts.OutdoorUnits.Typical.Master.MaxTubeLength
             If maxLength <= 0 Then Return
