@@ -82,8 +82,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             Dim RAPValveMaster As FixedRAPValve = Nothing
             Dim flagToolTip As Boolean = False
 
-            'Get type of Tag object.
-            ObjectType = PpgGlobalModule.GetObjectType(targetShape.Tag)
+            'Get type of Tag object. A tag item (a valve drawn on its tube) is read as TagItem below.
+            ObjectType = If(TypeOf targetShape.Tag Is PpgGlobalModule.ShapeTagItem, PpgGlobalModule.ObjectTypeKeys.TagItem, PpgGlobalModule.GetObjectType(targetShape.Tag))
             ' RAPValveMaster stays Nothing unless the tag item is a ガス管弁キット whose tube has a
             ' connected RAP valve master.
             If ObjectType = PpgGlobalModule.ObjectTypeKeys.TagItem Then

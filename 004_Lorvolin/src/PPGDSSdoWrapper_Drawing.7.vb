@@ -190,10 +190,13 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             Case SdoWrapperActionModeKeys.ボールバルブ入力, SdoWrapperActionModeKeys.ガス管弁キット入力
                 If e.Button = System.Windows.Forms.MouseButtons.Left Then
                     Dim m As SdoPoint = Me._sdoActivePage.ScreenDevice.GetWorldPoint(e.Location)
-                    ' Snaps the click to a 10-unit grid before the hit-test. Math.Round rounds
-                    ' halves to even, so a click at (123.4, 47) becomes (120, 50), and x = 125
-                    ' becomes 120 while x = 135 becomes 140.
-                    Dim n As New SdoPoint(Math.Round(m.X / 10) * 10, Math.Round(m.Y / 10) * 10)
+                    ' Plan tubes lie anywhere, off the schematic's 10-unit grid, so the click is
+                    ' moved onto the first tube of the page within the page's point margin of it
+                    ' (it stays where it is when none is) before the hit-test.
+                    Dim n As SdoPoint = m
+                    For Each tubeShape As SdoShape In Me._sdoActivePage.Shapes
+                        If (TypeOf tubeShape.Tag Is Tube) AndAlso tubeShape.SearchPointOnLine(m, n) Then Exit For
+                    Next
                     '配管上にあるかどうかをチェック
                     Dim blnSelect As Boolean = False
                     Dim selectedShape As SdoShape = Me.SearchSdoShapeEx(Me._sdoActivePage, n, ReservedLayerKeys.RefrigerantTubing, SdoShapeTypes.ポリライン, Nothing)

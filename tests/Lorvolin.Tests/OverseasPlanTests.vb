@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports Belnedex.DrawingObjects
 Imports Lorvolin
@@ -201,6 +202,41 @@ Namespace OverseasPlanTests
             Assert.InRange(lengths(1), lengths(0) - 0.05, lengths(0) + 0.05)
             ' No tube is left unconnected: the error list is the one the placed up/down had.
             Assert.Equal(errors(0), errors(1))
+        End Sub
+
+        ''' <summary>
+        ''' The ball valve and the gas valve kit picked in the toolbox, clicked on plan tubes: the automatic
+        ''' tubes run off the 10-unit grid (the click was rounded onto it and missed them), and the tip of the
+        ''' valve drawn on its tube reads the tube behind its tag item (it cast the tag item to a valve object).
+        ''' </summary>
+        <Fact>
+        Public Sub APlanTubeOffTheGridTakesTheValvesClickedOnItAndTheirTipsShow()
+            Dim seen As New List(Of String), tips As New List(Of String), boxes As List(Of String) = Nothing
+            Dim session As OverseasSession = Run(2, Sub(s)
+                       PlaceUnits(s, 2)
+                       s.Menu("toolAutoTubingMenuItem")
+                       Dim main As SdoShape = s.System.MainTube.Shape, branch As Tube = CType(s.System.IndoorUnits.ItemAt(1).InItems(0), Tube)
+                       Dim a As SdoPoint = main.Vertexes.Item(2), b As SdoPoint = main.Vertexes.Item(3), c As SdoPoint = branch.Shape.Vertexes.Item(1), d As SdoPoint = branch.Shape.Vertexes.Item(2)
+                       seen.Add((a.X Mod 10 <> 0) & " " & (c.X Mod 10 <> 0))
+                       ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ボールバルブ))
+                       s.Click(New SdoPoint(a.X + 7, (a.Y + b.Y) / 2))
+                       ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ガス管弁キット))
+                       s.Click(New SdoPoint(c.X, (c.Y + d.Y) / 2 + 9))
+                       seen.Add(s.System.MainTube.BallValveMaster.ModelName & " " & branch.RAPValveMaster.ModelName)
+                       Dim tip As PropertyInfo = GetType(PPGDSSdoWrapper).GetProperty("_toolTip", BindingFlags.NonPublic Or BindingFlags.Instance)
+                       For Each valve As SdoShape In s.Page.Shapes.Cast(Of SdoShape)().Where(Function(sh) TypeOf sh.Tag Is ShapeTagItem AndAlso CType(sh.Tag, ShapeTagItem).SubItem IsNot Nothing).ToList()
+                           s.Page._windowPictureBox_MouseMove(Nothing, s.MouseAt(valve.Pin, MouseButtons.None, 0))
+                           tips.Add(CType(tip.GetValue(s.Wrapper), ToolTip).ToolTipTitle)
+                       Next
+                       ' The same click again takes the ball valve off.
+                       ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ボールバルブ))
+                       s.Click(New SdoPoint(a.X - 7, (a.Y + b.Y) / 2))
+                       seen.Add(s.System.MainTube.BallValveConnected.ToString())
+                   End Sub)
+
+            Assert.Equal({"True True", "BV-22 RV-56", "False"}, seen)
+            Assert.Equal({"Ball valve", "Gas tube valve kit"}, tips.Distinct().OrderBy(Function(t) t))
+            Assert.DoesNotContain(session.Seen, Function(text) text.Contains("cannot be placed"))
         End Sub
 
         ''' <summary>The tags of the plan toolbox's risers, up/downs, header joints and HR boxes, in their order.</summary>
