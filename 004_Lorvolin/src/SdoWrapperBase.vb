@@ -200,7 +200,7 @@ Public Class SdoWrapperBase
         layers.Add(ReservedLayerKeys.PowerInformation, "PowerInformation")              '2.6.0.1 ADD
         ' The editions' own annotation layers (keys from 300 on), e.g. the elevation input's HeightLayer.
         For Each key As ReservedLayerKeys In [Enum].GetValues(GetType(ReservedLayerKeys))
-            If key >= ReservedLayerKeys.AccessoriesAndFunctions AndAlso Not layers.ContainsKey(key) Then layers.Add(key, key.ToString())
+            If key >= ReservedLayerKeys.CommentRevised AndAlso Not layers.ContainsKey(key) Then layers.Add(key, key.ToString())
         Next
 
         For Each layerPair As KeyValuePair(Of ReservedLayerKeys, String) In layers

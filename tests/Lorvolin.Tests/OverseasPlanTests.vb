@@ -222,7 +222,7 @@ Namespace OverseasPlanTests
                        s.Click(New SdoPoint(a.X + 7, (a.Y + b.Y) / 2))
                        ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ガス管弁キット))
                        s.Click(New SdoPoint(c.X, (c.Y + d.Y) / 2 + 9))
-                       seen.Add(s.System.MainTube.BallValveMaster.ModelName & " " & branch.RAPValveMaster.ModelName)
+                       seen.Add(s.System.MainTube.BallValveMaster.ModelName & " " & branch.RAPValveMaster.ModelName & " " & BallValveSymbols(s))
                        Dim tip As PropertyInfo = GetType(PPGDSSdoWrapper).GetProperty("_toolTip", BindingFlags.NonPublic Or BindingFlags.Instance)
                        For Each valve As SdoShape In s.Page.Shapes.Cast(Of SdoShape)().Where(Function(sh) TypeOf sh.Tag Is ShapeTagItem AndAlso CType(sh.Tag, ShapeTagItem).SubItem IsNot Nothing).ToList()
                            s.Page._windowPictureBox_MouseMove(Nothing, s.MouseAt(valve.Pin, MouseButtons.None, 0))
@@ -231,13 +231,18 @@ Namespace OverseasPlanTests
                        ' The same click again takes the ball valve off.
                        ControllerJobsTests.ControllerJobsTests.Pick(s.Window, ControllerJobsTests.ControllerJobsTests.Device(ObjectTypeKeys.ボールバルブ))
                        s.Click(New SdoPoint(a.X - 7, (a.Y + b.Y) / 2))
-                       seen.Add(s.System.MainTube.BallValveConnected.ToString())
+                       seen.Add(s.System.MainTube.BallValveConnected.ToString() & " " & BallValveSymbols(s))
                    End Sub)
 
-            Assert.Equal({"True True", "BV-22 RV-56", "False"}, seen)
+            Assert.Equal({"True True", "BV-22 RV-56 1", "False 0"}, seen)
             Assert.Equal({"Ball valve", "Gas tube valve kit"}, tips.Distinct().OrderBy(Function(t) t))
             Assert.DoesNotContain(session.Seen, Function(text) text.Contains("cannot be placed"))
         End Sub
+
+        ''' <summary>The ball-valve symbols on the active floor page (each refresh draws them anew).</summary>
+        Private Shared Function BallValveSymbols(ByVal s As OverseasSession) As Integer
+            Return s.Page.Shapes.Cast(Of SdoShape)().Count(Function(sh) TypeOf sh.Tag Is ShapeTagItem AndAlso CType(sh.Tag, ShapeTagItem).ItemType = ObjectTypeKeys.ボールバルブ)
+        End Function
 
         ''' <summary>The tags of the plan toolbox's risers, up/downs, header joints and HR boxes, in their order.</summary>
         Private Shared Function ToolboxTags(ByVal s As OverseasSession) As IEnumerable(Of ShapeTagItem)
