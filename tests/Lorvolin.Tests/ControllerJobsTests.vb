@@ -144,7 +144,7 @@ Namespace ControllerJobsTests
         ''' The canvas menu of the control wiring mode on an auto-tubed system (AX-224M, three AI-056C):
         ''' Set Group Control joins the two selected units by a wire numbered "*1" on the group-wire
         ''' layer (it was drawn on the system border's layer, whose refresh took it away again), and
-        ''' Cancel takes it off. A unit put 20 m high, against the others' system elevation of 50 m,
+        ''' Cancel takes it off. A unit put 20 m high, against the others' system elevation of 0 m,
         ''' passes the 15 m allowed between indoor units: the error list names it, as the results pane does.
         ''' </summary>
         <Fact>
@@ -172,7 +172,7 @@ Namespace ControllerJobsTests
                                     seen.AddRange(s.Find(Of ListView)("errorListView").Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).Where(Function(t) t.Contains("高低差")))
                                 End Sub)
 
-            Assert.Equal({"- *1", "", "室内機間最大高低差が30mで、上限の15mを超えています。"}, seen.ToArray())
+            Assert.Equal({"- *1", "", "室内機間最大高低差が20mで、上限の15mを超えています。"}, seen.ToArray())
         End Sub
 
     End Class

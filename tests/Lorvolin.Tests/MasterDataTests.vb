@@ -1,6 +1,9 @@
 Imports System.Windows.Forms
+Imports Belnedex.DrawingObjects
 Imports Lorvolin
+Imports Lorvolin.DocumentObjects
 Imports Lorvolin.FixedDataObjects
+Imports Lorvolin.PpgGlobalModule
 
 Namespace MasterDataTests
 
@@ -54,6 +57,73 @@ Namespace MasterDataTests
             Assert.Equal(gas, CDbl(tube.GasPipeSize))
             Assert.Equal(liquid, CDbl(tube.LiquidPipeSize))
             Assert.Contains(FixedDatas.TubeSizeTable_MainTube.Values, Function(row) row.TableKey = unit.Division.TubingTableKey)
+        End Sub
+
+    End Class
+
+    ''' <summary>
+    ''' The system elevation stands in for every indoor unit whose own elevation is 0, as each new unit's is
+    ''' (its label shows [0.0]), so the shipped default (Default Value, 最大高低差) is 0: in either edition a new
+    ''' system of the small outdoor unit (30 m allowed), tubed automatically, has no outdoor-indoor elevation
+    ''' error in the results pane or the error list; 35 m entered in the system property dialog brings it to
+    ''' both, and 0 takes it away.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class DefaultElevationTests
+
+        Private Shared Function State(ByVal system As TubingSystem, ByVal window As MainWindow) As String
+            Dim item As TubingLengthCheckItem = system.LengthCheckItems(TubingLengthCheckItemKeys.室外室内高低差)
+            Dim errors As ListView = OverseasJobsTests.OverseasSession.Find(Of ListView)(window, "errorListView")
+            Return item.Value & If(item.IsError, " red", "") & String.Concat(errors.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).
+                                                                           Where(Function(t) t.Contains("高低差") OrElse t.Contains("height")).Select(Function(t) " " & t))
+        End Function
+
+        ' Answers the system property dialog with the given elevation.
+        Private Shared Function Entering(ByVal elevation As String) As Func(Of Form, Boolean)
+            Return Function(dialog)
+                       If dialog.GetType().Name <> "systemPropertyDialog" Then Return False
+                       JapaneseEditingTests.SchematicEditingJobsTests.Member(Of TextBox)(dialog, "elevationTextBox").Text = elevation
+                       JapaneseEditingTests.SchematicEditingJobsTests.Member(Of Button)(dialog, "okButton").PerformClick()
+                       Return True
+                   End Function
+        End Function
+
+        <Fact>
+        Public Sub ANewSystemHasNoElevationErrorUntilTheSystemPropertyGivesOne()
+            Dim japanese As New List(Of String)
+            DrawingJobsTests.JapaneseSession.Run(Sub(s)
+                                                     s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-112S"))
+                                                     s.Click(New SdoPoint(300, 700))
+                                                     For Each x As Double In {300, 700}
+                                                         s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
+                                                         s.Click(New SdoPoint(x, 300))
+                                                     Next
+                                                     s.Menu("toolAutoTubingMenuItem")
+                                                     japanese.Add(State(s.System, s.Window))
+                                                     For Each elevation As String In {"35.0", "0.0"}
+                                                         DrawingJobsTests.JapaneseSession.Answer = Entering(elevation)
+                                                         s.Menu("editSystemPropertyMenuItem")
+                                                         DrawingJobsTests.JapaneseSession.Answer = Nothing
+                                                         japanese.Add(State(s.System, s.Window))
+                                                     Next
+                                                 End Sub)
+            Dim overseas As New List(Of String)
+            Dim answer As Func(Of Form, Boolean) = Function(form) False
+            OverseasJobsTests.OverseasSession.Run(Sub(s)
+                                                      s.Place("OX-112S", New SdoPoint(300, 700))
+                                                      s.Place("OI-056C", New SdoPoint(300, 300))
+                                                      s.Menu("toolAutoTubingMenuItem")
+                                                      overseas.Add(State(s.System, s.Window))
+                                                      For Each elevation As String In {"35.0", "0.0"}
+                                                          answer = Entering(elevation)
+                                                          s.Menu("editSystemPropertyMenuItem")
+                                                          answer = Function(form) False
+                                                          overseas.Add(State(s.System, s.Window))
+                                                      Next
+                                                  End Sub, answer:=Function(form) answer(form))
+
+            Assert.Equal({"0", "35 red 室外室内最大高低差が35mで、上限の30mを超えています。", "0"}, japanese)
+            Assert.Equal({"0", "35 red Outdoor-indoor height difference 35m exceeds the limit of 30m.", "0"}, overseas)
         End Sub
 
     End Class
