@@ -168,6 +168,9 @@ Partial Public Class MainWindow
 
             Case Root.ApplicationModeKeys.国内
                 tubingLengthCheckPictureBox2.Refresh()
+                ' The picture's paint re-lays out the lists only when its height changes; a system of
+                ' another operation mode (renewal or not) must still get its own list.
+                RefreshTubingSizeListViewPosition()
 
             Case Root.ApplicationModeKeys.海外版
                 ' Overseas mode sizes the box to the last drawn Y plus 6. For example, 120.4

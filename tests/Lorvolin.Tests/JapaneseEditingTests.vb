@@ -92,6 +92,25 @@ Namespace JapaneseEditingTests
         End Sub
 
         <Fact>
+        Public Sub EachSystemsResultsPaneListsItsTubesAsARenewalSystemOrNot()
+            Dim renewal As New List(Of Boolean)
+            JapaneseSession.Run(Sub(s)
+                                    s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-224MR"))
+                                    s.Click(New SdoPoint(300, 700))
+                                    Application.OpenForms.OfType(Of RenewalInfoDialog)().First().Close()
+                                    renewal.Add(s.Window.RenewalListView.Visible)
+                                    s.Menu("editSystemAddSchematicMenuItem")
+                                    s.PlaceSystem(1)
+                                    renewal.Add(s.Window.RenewalListView.Visible)
+                                    renewal.Add(s.Window.tubeListView.Visible)
+                                    s.Find(Of TabControl)("systemC1DockingTab").SelectedIndex = 0
+                                    renewal.Add(s.Window.RenewalListView.Visible)
+                                End Sub)
+
+            Assert.Equal({True, False, True, True}, renewal)
+        End Sub
+
+        <Fact>
         Public Sub UnitPropertyDialogsOpenFromTheEditMenuAndAUnitPlacedWithoutAModelIsRemovedOnCancel()
             Dim opened As New List(Of String)
             Dim counts As New List(Of Integer)
