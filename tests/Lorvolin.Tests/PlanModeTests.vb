@@ -124,9 +124,10 @@ Namespace PlanModeTests
         <Fact>
         Public Sub AutomaticTubingJoinsUnitsOnTwoFloorsThroughAPairOfRisers()
             Dim risers As New List(Of String), fed As New List(Of Boolean), linked As New List(Of Boolean)
-            Dim errors As Integer = -1, heightDifference As Double = -1
+            Dim errors As Integer = -1, branches As Integer = -1, heightDifference As Double = -1
             PlanSession.Run(2, Sub(s)
-                                   PlanSession.PlaceUnits(s, 1)
+                                   ' Two indoor units beside the outdoor unit: the trunk to the riser must keep its branch apart from the first unit's.
+                                   PlanSession.PlaceUnits(s, 2)
                                    ' The outdoor unit stands 1 m above its floor (an indoor unit level with it would read as unset, 0).
                                    s.System.OutdoorUnits.ElevationAboveFloor = 1
                                    s.System.SetActiveFloorTab(s.System.FloorList.Values.Last())
@@ -137,11 +138,13 @@ Namespace PlanModeTests
                                    fed.AddRange(s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.InItems.Count = 1 AndAlso TypeOf iu.InItems(0) Is Tube))
                                    linked.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.InItems.Count = 1 AndAlso r.OutItems.Count = 1))
                                    errors = s.System.ErrorLists.Count
+                                   branches = s.System.Branches.Count
                                    heightDifference = s.System.LengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).Value
                                End Sub)
 
             Assert.Equal({"1F", "2F"}, risers.OrderBy(Function(name) name))
-            Assert.Equal({True, True}, fed)
+            Assert.Equal({True, True, True}, fed)
+            Assert.Equal(2, branches)
             ' The connection search finds each riser (a group found through its ring) and joins the tubes through it.
             Assert.Equal({True, True}, linked)
             Assert.Equal(0, errors)
