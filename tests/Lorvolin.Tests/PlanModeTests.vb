@@ -131,8 +131,11 @@ Namespace PlanModeTests
                                    ' The outdoor unit stands 1 m above its floor (an indoor unit level with it would read as unset, 0).
                                    s.System.OutdoorUnits.ElevationAboveFloor = 1
                                    s.System.SetActiveFloorTab(s.System.FloorList.Values.Last())
-                                   s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
-                                   s.Click(PlanSession.IndoorAt(1))
+                                   ' Three on the other floor: its tubes are found on its own page, not on the page that holds a shape of the same key, so it branches too.
+                                   For Each at As SdoPoint In PlanSession.IndoorAt
+                                       s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
+                                       s.Click(at)
+                                   Next
                                    s.Menu("toolAutoTubingMenuItem")
                                    risers.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.Floor.FloorName))
                                    fed.AddRange(s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.InItems.Count = 1 AndAlso TypeOf iu.InItems(0) Is Tube))
@@ -143,12 +146,12 @@ Namespace PlanModeTests
                                End Sub)
 
             Assert.Equal({"1F", "2F"}, risers.OrderBy(Function(name) name))
-            Assert.Equal({True, True, True}, fed)
-            Assert.Equal(2, branches)
+            Assert.Equal({True, True, True, True, True}, fed)
+            Assert.Equal(4, branches)
             ' The connection search finds each riser (a group found through its ring) and joins the tubes through it.
             Assert.Equal({True, True}, linked)
             Assert.Equal(0, errors)
-            ' The two indoor units stand one floor (5 m) apart.
+            ' The indoor units of the two floors stand one floor (5 m) apart.
             Assert.Equal(5.0, heightDifference)
         End Sub
 
