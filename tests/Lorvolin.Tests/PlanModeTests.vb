@@ -124,28 +124,34 @@ Namespace PlanModeTests
         <Fact>
         Public Sub AutomaticTubingJoinsUnitsOnTwoFloorsThroughAPairOfRisers()
             Dim risers As New List(Of String), fed As New List(Of Boolean), linked As New List(Of Boolean)
-            Dim errors As Integer = -1, heightDifference As Double = -1
+            Dim errors As Integer = -1, branches As Integer = -1, heightDifference As Double = -1
             PlanSession.Run(2, Sub(s)
-                                   PlanSession.PlaceUnits(s, 1)
+                                   ' Two indoor units beside the outdoor unit: the trunk to the riser must keep its branch apart from the first unit's.
+                                   PlanSession.PlaceUnits(s, 2)
                                    ' The outdoor unit stands 1 m above its floor (an indoor unit level with it would read as unset, 0).
                                    s.System.OutdoorUnits.ElevationAboveFloor = 1
                                    s.System.SetActiveFloorTab(s.System.FloorList.Values.Last())
-                                   s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
-                                   s.Click(PlanSession.IndoorAt(1))
+                                   ' Three on the other floor: its tubes are found on its own page, not on the page that holds a shape of the same key, so it branches too.
+                                   For Each at As SdoPoint In PlanSession.IndoorAt
+                                       s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
+                                       s.Click(at)
+                                   Next
                                    s.Menu("toolAutoTubingMenuItem")
                                    risers.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.Floor.FloorName))
                                    fed.AddRange(s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.InItems.Count = 1 AndAlso TypeOf iu.InItems(0) Is Tube))
                                    linked.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.InItems.Count = 1 AndAlso r.OutItems.Count = 1))
                                    errors = s.System.ErrorLists.Count
+                                   branches = s.System.Branches.Count
                                    heightDifference = s.System.LengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).Value
                                End Sub)
 
             Assert.Equal({"1F", "2F"}, risers.OrderBy(Function(name) name))
-            Assert.Equal({True, True}, fed)
+            Assert.Equal({True, True, True, True, True}, fed)
+            Assert.Equal(4, branches)
             ' The connection search finds each riser (a group found through its ring) and joins the tubes through it.
             Assert.Equal({True, True}, linked)
             Assert.Equal(0, errors)
-            ' The two indoor units stand one floor (5 m) apart.
+            ' The indoor units of the two floors stand one floor (5 m) apart.
             Assert.Equal(5.0, heightDifference)
         End Sub
 
