@@ -440,10 +440,10 @@ Namespace OverseasJobsTests
                     ' Elevation input on an indoor unit, then every length entered: the check has nothing left to open.
                     Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
                     s.Window.popupInputHeightMenuItem.PerformClick()
-                    Inline(s, "4.5", Keys.Return)
+                    Inline(s, "20.5", Keys.Return)
                     Inline(s, Nothing, Keys.Escape)
                     found.Add(s.System.IndoorUnits.ItemAt(0).Elevation)
-                    ' The others keep the system's 50 m: the 45.5 m between indoor units is listed as the pane shows it.
+                    ' The others stand at 0 m: the 20.5 m between indoor units is listed as the pane shows it.
                     found.Add(s.System.ErrorLists.Cast(Of ErrorListItem)().Single(Function(e) e.ErrorTypeKey = ErrorListTypeKeys.冷媒配管長_据付高低差).ErrorMessage)
                     For Each t As Tube In s.System.Tubes
                         If t.Length = 0 Then t.Length = 10
@@ -452,7 +452,7 @@ Namespace OverseasJobsTests
                 End Sub)
 
             Assert.Equal({"Branch>Branch:15.88/9.52", "Branch>IndoorUnit_OS:12.7/6.35", "Branch>IndoorUnit_OS:12.7/6.35", "Branch>IndoorUnit_OS:15.88/9.52", "OutdoorUnit_OS>Branch:19.05/9.52"}, sizes)
-            Assert.Equal(New Object() {PPGDSSdoWrapper.SdoWrapperActionModeKeys.配管長入力, 12.0, ErrorListTypeKeys.最大配管長, True, 4.5, "Height difference between indoor units 45.5m exceeds the limit of 15m."}, found.ToArray())
+            Assert.Equal(New Object() {PPGDSSdoWrapper.SdoWrapperActionModeKeys.配管長入力, 12.0, ErrorListTypeKeys.最大配管長, True, 20.5, "Height difference between indoor units 20.5m exceeds the limit of 15m."}, found.ToArray())
             Assert.Equal({"All tubing lengths have been entered."}, session.Seen)
         End Sub
 
