@@ -1158,7 +1158,14 @@ Namespace C1.Win.C1FlexGrid
                 Return
             End If
             [Select](r, c)
-            If e.Button = MouseButtons.Left AndAlso CheckOf(r, c).HasValue Then ToggleCheck(r, c)
+            If e.Button <> MouseButtons.Left Then Return
+            If CheckOf(r, c).HasValue Then
+                ToggleCheck(r, c)
+            ElseIf ListOf(c) <> "" OrElse DataMapOf(r, c) IsNot Nothing OrElse TypeOf _cols(c).Editor Is ComboBox Then
+                ' A cell with a list (the room manager's floors, the wizard's types and rooms) opens it at the click.
+                StartEditing(r, c, Nothing)
+                If TypeOf _editor Is ComboBox Then CType(_editor, ComboBox).DroppedDown = True
+            End If
         End Sub
 
         Protected Overrides Sub OnMouseDoubleClick(ByVal e As MouseEventArgs)
@@ -1241,14 +1248,14 @@ Namespace C1.Win.C1FlexGrid
             If e.Cancel Then Return
             RaiseEvent StartEdit(Me, e)
             If e.Cancel Then Return
-            Dim list As String = If(_cols(c).ComboList <> "", _cols(c).ComboList, ComboList)
+            Dim list As String = ListOf(c)
             Dim map As IDictionary = DataMapOf(r, c)
             Dim ed As Control = _cols(c).Editor
             If ed Is Nothing AndAlso (list <> "" OrElse map IsNot Nothing) Then
                 Dim cb As New ComboBox With {.DropDownStyle = If(list.StartsWith("|") OrElse map IsNot Nothing AndAlso list <> "", ComboBoxStyle.DropDown, ComboBoxStyle.DropDownList)}
                 If map IsNot Nothing Then
                     For Each v As Object In map.Values
-                        cb.Items.Add(CStr(v))
+                        cb.Items.Add(Convert.ToString(v))
                     Next
                 Else
                     cb.Items.AddRange(list.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
@@ -1272,11 +1279,16 @@ Namespace C1.Win.C1FlexGrid
                 tb.SelectionStart = tb.TextLength
             ElseIf TypeOf ed Is ComboBox AndAlso firstChar.HasValue AndAlso CType(ed, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then
                 ed.Text = firstChar.Value
+                CType(ed, ComboBox).SelectionStart = 1
             End If
             AddHandler ed.KeyDown, AddressOf Editor_KeyDown
             AddHandler ed.KeyPress, AddressOf Editor_KeyPress
             AddHandler ed.Leave, AddressOf Editor_Leave
         End Sub
+
+        Private Function ListOf(ByVal c As Integer) As String
+            Return If(_cols(c).ComboList <> "", _cols(c).ComboList, ComboList)
+        End Function
 
         Private Sub Editor_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
             Dim a As New KeyEditEventArgs(_editRow, _editCol, e.KeyData)
@@ -1315,7 +1327,7 @@ Namespace C1.Win.C1FlexGrid
                 Dim map As IDictionary = DataMapOf(r, c)
                 If map IsNot Nothing Then
                     For Each k As Object In map.Keys
-                        If CStr(map(k)) = ed.Text Then value = k
+                        If Convert.ToString(map(k)) = ed.Text Then value = k
                     Next
                 End If
                 SetData(r, c, value)

@@ -102,6 +102,8 @@ Namespace EditFixTests
                         cells.Add(CStr(grid(r, c)))
                     Next
                 Next
+                ' The system grid has no scroll bars: its rows must fit in it, above the unit grid.
+                If grid.ScrollBars = ScrollBars.None AndAlso grid.Rows.Cast(Of C1.Win.C1FlexGrid.Row)().Sum(Function(r) r.HeightDisplay) > grid.ClientSize.Height Then cells.Add("cut off: " & name)
             Next
             form.Close()
             Return True
@@ -129,6 +131,48 @@ Namespace EditFixTests
             ' The system's equivalent length is shown as the actual length times its coefficient (70314), and percentages as "%".
             Assert.Contains(jp, Function(t) t IsNot Nothing AndAlso t.StartsWith("実長×"))
             Assert.DoesNotContain("Percent", String.Join(vbLf, jp.Concat(os)))
+            Assert.DoesNotContain(jp.Concat(os), Function(t) t IsNot Nothing AndAlso t.StartsWith("cut off"))
+        End Sub
+    End Class
+
+    ''' <summary>Edit > Room Manager on a plan project: a click on a room's floor cell opens the floor list, and the floor picked is the room's, also after the manager's next OK.</summary>
+    <Collection("FixedDatas")>
+    Public Class RoomFloorPickTests
+
+        <Fact>
+        Public Sub AClickOnARoomsFloorCellOpensTheFloorListAndOkGivesTheRoomThePickedFloorWhichTheNextOkKeeps()
+            Dim opened As Boolean = False
+            Dim rooms As New List(Of String)
+            PlanModeTests.PlanSession.Run(2, Sub(s)
+                                                 s.Menu("editRoomManagerMenuItem")
+                                                 s.Menu("editRoomManagerMenuItem")
+                                                 rooms.AddRange(s.Root.ActiveDocument.Rooms.Cast(Of Room)().Select(Function(r) r.RoomName & "@" & If(r.Floor Is Nothing, "", r.Floor.FloorName)))
+                                             End Sub,
+                                          Function(form, posted)
+                                              If Not TypeOf form Is Lorvolin.DialogObjects.RoomManagerDialog OrElse Not posted.Add(form) Then Return TypeOf form Is Lorvolin.DialogObjects.RoomManagerDialog
+                                              Dim dialog As Lorvolin.DialogObjects.RoomManagerDialog = CType(form, Lorvolin.DialogObjects.RoomManagerDialog)
+                                              ' The second opening finds the room and only presses OK (its floor is kept, not looked up in a system).
+                                              If dialog.mainGrid.Rows.Count = 1 Then
+                                                  dialog.addRoomToolStripButton.PerformClick()
+                                                  ' A left click in the new room's floor cell (row 1, column 2), as the mouse gives it.
+                                                  Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = dialog.mainGrid
+                                                  Dim at As New MouseEventArgs(MouseButtons.Left, 1, grid.Cols(0).WidthDisplay + grid.Cols(1).WidthDisplay + 5, grid.Rows(0).HeightDisplay + 5, 0)
+                                                  GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {at})
+                                                  Dim list As ComboBox = TryCast(grid.Editor, ComboBox)
+                                                  opened = list IsNot Nothing AndAlso list.DroppedDown
+                                                  If list IsNot Nothing Then
+                                                      list.SelectedIndex = list.Items.IndexOf("1F")
+                                                      list.DroppedDown = False
+                                                  End If
+                                              End If
+                                              ' The user's click on OK takes the focus from the list first.
+                                              Dim ok As Button = CType(form.Controls.Find("okButton", True)(0), Button)
+                                              ok.Focus()
+                                              ok.PerformClick()
+                                              Return True
+                                          End Function)
+            Assert.True(opened)
+            Assert.Equal({"ルーム@1F"}, rooms)
         End Sub
     End Class
 

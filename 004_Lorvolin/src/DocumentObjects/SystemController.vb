@@ -146,7 +146,7 @@ Namespace DocumentObjects
       ' The floor is looked up by key in this item's own TubingSystem, so the result is this
       ' system's Floor object and not the source's. If the key is absent, Floor keeps its previous
       ' value.
-      If item.Floor IsNot Nothing AndAlso _ownerCollection IsNot Nothing Then
+      If item.Floor IsNot Nothing AndAlso _ownerCollection IsNot Nothing AndAlso _ownerCollection.TubingSystem IsNot Nothing Then
         If _ownerCollection.TubingSystem.FloorList.ContainsKey(item.Floor.Key) Then
           Me.Floor = _ownerCollection.TubingSystem.FloorList(item.Floor.Key)
         End If
