@@ -125,6 +125,8 @@ Namespace PlanModeTests
         Public Sub AutomaticTubingJoinsUnitsOnTwoFloorsThroughAPairOfRisers()
             Dim risers As New List(Of String), fed As New List(Of Boolean), linked As New List(Of Boolean)
             Dim errors As Integer = -1, branches As Integer = -1, heightDifference As Double = -1
+            Dim filePath As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N") & ".ppg40jp")
+            Dim states As New List(Of String)
             PlanSession.Run(2, Sub(s)
                                    ' Two indoor units beside the outdoor unit: the trunk to the riser must keep its branch apart from the first unit's.
                                    PlanSession.PlaceUnits(s, 2)
@@ -143,6 +145,13 @@ Namespace PlanModeTests
                                    errors = s.System.ErrorLists.Count
                                    branches = s.System.Branches.Count
                                    heightDifference = s.System.LengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).Value
+                                   ' Saved and opened again, the project comes back the same.
+                                   states.Add(Describe(s.System))
+                                   s.Root.ActiveDocument.FilePath = filePath
+                                   s.Menu("fileSaveMenuItem")
+                                   s.Menu("fileCloseMenuItem")
+                                   CType(s.Find(Of MenuStrip)("mainMenuStrip").Items("fileMenuItem"), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)().First(Function(item) filePath.Equals(item.Tag)).PerformClick()
+                                   states.Add(Describe(s.Root.ActiveDocument.TubingSystems.ItemAt(0)))
                                End Sub)
 
             Assert.Equal({"1F", "2F"}, risers.OrderBy(Function(name) name))
@@ -153,7 +162,17 @@ Namespace PlanModeTests
             Assert.Equal(0, errors)
             ' The indoor units of the two floors stand one floor (5 m) apart.
             Assert.Equal(5.0, heightDifference)
+            ' The length label of the short trunk between the two branches of the upper floor stands off its line, so on
+            ' opening it hides no branch point (a text there counts as a joint).
+            Assert.Equal(states(0), states(1))
         End Sub
+
+        ''' <summary>The branch count, error count, each riser's links and each tube's gas and liquid sizes.</summary>
+        Private Shared Function Describe(ByVal ts As TubingSystem) As String
+            Return String.Format("branches {0}, errors {1}; ", ts.Branches.Count, ts.ErrorLists.Count) &
+                String.Join(" ", ts.Risers.Cast(Of Riser)().Select(Function(r) r.InItems.Count & "/" & r.OutItems.Count)) & "; " &
+                String.Join(" ", ts.Tubes.Cast(Of Tube)().Select(Function(t) If(t.BaseMaster Is Nothing, "-", t.BaseMaster.GasPipeSize & "/" & t.BaseMaster.LiquidPipeSize)))
+        End Function
 
         <Fact>
         Public Sub ATubedPlanSystemGeneratesASchematicSystemWithTheSameUnits()

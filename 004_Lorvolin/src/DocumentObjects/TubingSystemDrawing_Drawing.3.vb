@@ -1668,7 +1668,10 @@ SKIP_SSVK_:
                                             lineHalf.X -= 140
                                         End If
                                         text.Pin = New SdoPoint(lineHalf.X, lineHalf.Y + 30)
-                                        text.PinType = SdoShapePinTypes.CenterTop
+                                        ' Y grows upward: a top pin 30 above the line hangs the label across it (over the branch points
+                                        ' of a short tube, which RefreshBranch then takes for joints); it stands on the pin, clear of the
+                                        ' line, as the label of a tube feeding an indoor unit does after its lift below.
+                                        text.PinType = If(tb.OutItems.Count > 0 AndAlso TypeOf tb.OutItems(0) Is IndoorUnit, SdoShapePinTypes.CenterTop, SdoShapePinTypes.CenterBottom)
                                     End If
                                 ElseIf lineDir = LineDirectionKeys.Vertical Then
                                     ' Vertical tube close to the right edge: the label goes 75
