@@ -92,13 +92,7 @@ Namespace MasterDataTests
         Public Sub ANewSystemHasNoElevationErrorUntilTheSystemPropertyGivesOne()
             Dim japanese As New List(Of String)
             DrawingJobsTests.JapaneseSession.Run(Sub(s)
-                                                     s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-112S"))
-                                                     s.Click(New SdoPoint(300, 700))
-                                                     For Each x As Double In {300, 700}
-                                                         s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
-                                                         s.Click(New SdoPoint(x, 300))
-                                                     Next
-                                                     s.Menu("toolAutoTubingMenuItem")
+                                                     RenewalJobsTests.RenewalJobsTests.PlaceTubedSystem(s, "AX-112S")
                                                      japanese.Add(State(s.System, s.Window))
                                                      For Each elevation As String In {"35.0", "0.0"}
                                                          DrawingJobsTests.JapaneseSession.Answer = Entering(elevation)

@@ -154,6 +154,7 @@ Namespace PlanModeTests
                                    states.Add(Describe(s.Root.ActiveDocument.TubingSystems.ItemAt(0)))
                                End Sub)
 
+            File.Delete(filePath)
             Assert.Equal({"1F", "2F"}, risers.OrderBy(Function(name) name))
             Assert.Equal({True, True, True, True, True}, fed)
             Assert.Equal(4, branches)

@@ -17,7 +17,7 @@ Namespace RenewalJobsTests
     Public Class RenewalJobsTests
 
         ''' <summary>The outdoor unit of the given model and three AI-056C placed from their masters, then tubed automatically.</summary>
-        Private Shared Sub PlaceTubedSystem(ByVal s As JapaneseSession, ByVal outdoorModel As String)
+        Friend Shared Sub PlaceTubedSystem(ByVal s As JapaneseSession, ByVal outdoorModel As String)
             s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = outdoorModel))
             s.Click(New SdoPoint(300, 700))
             For Each info As RenewalInfoDialog In Application.OpenForms.OfType(Of RenewalInfoDialog)().ToList()
