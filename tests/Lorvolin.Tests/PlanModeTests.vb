@@ -168,6 +168,32 @@ Namespace PlanModeTests
             Assert.Equal(states(0), states(1))
         End Sub
 
+        <Fact>
+        Public Sub AutomaticTubingOfATripleLayoutOnTwoFloorsTellsItsRefusal()
+            Dim refusal As String = Nothing, told As Integer = 0
+            PlanSession.Run(2, Sub(s)
+                                   ' A single outdoor unit of a division that allows a triple branch, with three indoor units: two on this floor, one above.
+                                   s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-112S"))
+                                   s.Click(PlanSession.OutdoorAt)
+                                   For Each model As String In {"AI-056C", "AI-036C", "AI-022C"}
+                                       If model = "AI-022C" Then s.System.SetActiveFloorTab(s.System.FloorList.Values.Last())
+                                       s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = model))
+                                       s.Click(PlanSession.IndoorAt(s.System.IndoorUnits.Count))
+                                   Next
+                                   refusal = s.Root.TextManager.GetText(5017) & vbCrLf & s.Root.TextManager.GetText(27430)
+                                   s.Menu("toolAutoTubingMenuItem")
+                               End Sub,
+                               Function(form, posted)
+                                   If refusal Is Nothing OrElse PlanSession.BoxText(form) <> refusal Then Return False
+                                   told += 1
+                                   CType(form.Controls.Cast(Of Control)().First(Function(c) TypeOf c Is Button), Button).PerformClick()
+                                   Return True
+                               End Function)
+
+            ' The plan makes no triple or double twin tubing: the user is told so, once.
+            Assert.Equal(1, told)
+        End Sub
+
         ''' <summary>The branch count, error count, each riser's links and each tube's gas and liquid sizes.</summary>
         Private Shared Function Describe(ByVal ts As TubingSystem) As String
             Return String.Format("branches {0}, errors {1}; ", ts.Branches.Count, ts.ErrorLists.Count) &

@@ -39,7 +39,8 @@ Partial Public Class AutoTubing_Drawing
         If ((Me._ts.OutdoorUnitDivision.AllowTriple And Me._ts.OutdoorUnits.Count = 1 And Me._ts.IndoorUnits.Count = 3) _
                 OrElse (Me._ts.OutdoorUnitDivision.AllowTriple And Me._ts.OutdoorUnits.Count = 1 And Me._ts.IndoorUnits.Count = 4)) Then
             Dim specialSystemType As SpecialSystemTypes = Me._ts.SpecialSystemType
-
+            ' The plan draws no triple or double twin layout: the refusal is told, as the other plan layouts that it can't tube.
+            MessageBox.Show(_root.TextManager.GetText(5017) & vbCrLf & _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Message, 30), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
         Else
 
