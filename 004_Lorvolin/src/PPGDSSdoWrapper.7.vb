@@ -240,13 +240,14 @@ Partial Public Class PPGDSSdoWrapper
         End If
         shape.Refresh()
         ' A triple branch takes its inlet (function point 0) on the side its image names and its
-        ' outlets Out1 to Out3 on the other sides, in the order left, top, right, bottom.
+        ' outlets Out1 to Out3 on the other sides, in the order left, bottom, right, top (a top
+        ' inlet's outlets run left to right, as the automatic tubing joins its units).
         If shapeType = ObjectTypeKeys.トリプル Then
             Dim first As Integer = Array.IndexOf({"triple_left", "triple_top", "triple_right", "triple_bottom"}, imageName)
             Dim sides As SdoPoint() = {New SdoPoint(shape.Pin.X - size.Width / 2, shape.Pin.Y), New SdoPoint(shape.Pin.X, shape.Pin.Y + size.Height / 2),
                                        New SdoPoint(shape.Pin.X + size.Width / 2, shape.Pin.Y), New SdoPoint(shape.Pin.X, shape.Pin.Y - size.Height / 2)}
             For i As Integer = 0 To 3
-                shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, sides((Math.Max(first, 0) + i) Mod 4).X, sides((Math.Max(first, 0) + i) Mod 4).Y, 0, False, False, "")
+                shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, sides((Math.Max(first, 0) + 4 - i) Mod 4).X, sides((Math.Max(first, 0) + 4 - i) Mod 4).Y, 0, False, False, "")
             Next
         End If
         Return shape

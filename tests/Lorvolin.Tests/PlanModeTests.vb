@@ -168,20 +168,23 @@ Namespace PlanModeTests
             Assert.Equal(states(0), states(1))
         End Sub
 
-        <Fact>
-        Public Sub AutomaticTubingOfATripleLayoutOnTwoFloorsTellsItsRefusal()
-            Dim refusal As String = Nothing, told As Integer = 0
+        <Theory>
+        <InlineData(False)>
+        <InlineData(True)>
+        Public Sub AutomaticTubingOfATripleLayoutDrawsItsTripleBranchOnOneFloorAndTellsItsRefusalOverTwo(ByVal twoFloors As Boolean)
+            Dim refusal As String = Nothing, told As Integer = 0, system As TubingSystem = Nothing
             PlanSession.Run(2, Sub(s)
-                                   ' A single outdoor unit of a division that allows a triple branch, with three indoor units: two on this floor, one above.
+                                   ' A single outdoor unit of a division that allows a triple branch, with three indoor units.
                                    s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AX-112S"))
                                    s.Click(PlanSession.OutdoorAt)
                                    For Each model As String In {"AI-056C", "AI-036C", "AI-022C"}
-                                       If model = "AI-022C" Then s.System.SetActiveFloorTab(s.System.FloorList.Values.Last())
+                                       If model = "AI-022C" AndAlso twoFloors Then s.System.SetActiveFloorTab(s.System.FloorList.Values.Last())
                                        s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = model))
                                        s.Click(PlanSession.IndoorAt(s.System.IndoorUnits.Count))
                                    Next
                                    refusal = s.Root.TextManager.GetText(5017) & vbCrLf & s.Root.TextManager.GetText(27430)
                                    s.Menu("toolAutoTubingMenuItem")
+                                   system = s.System
                                End Sub,
                                Function(form, posted)
                                    If refusal Is Nothing OrElse PlanSession.BoxText(form) <> refusal Then Return False
@@ -190,8 +193,12 @@ Namespace PlanModeTests
                                    Return True
                                End Function)
 
-            ' The plan makes no triple or double twin tubing: the user is told so, once.
-            Assert.Equal(1, told)
+            ' On one floor the triple branch joins the three units; over two floors the user is told the plan can't, once.
+            Assert.Equal(If(twoFloors, 1, 0), told)
+            Assert.Equal(If(twoFloors, 0, 1), system.TripleBranches.Count)
+            For Each iu As IndoorUnit In system.IndoorUnits
+                Assert.Equal(Not twoFloors, iu.InItems.Count > 0)
+            Next
         End Sub
 
         ''' <summary>The branch count, error count, each riser's links and each tube's gas and liquid sizes.</summary>

@@ -77,6 +77,7 @@ Namespace DocumentObjects
             ' The branch is created only after both checks pass, so an early exit leaves no orphan
             ' branch or tube behind.
             Dim triple As TripleBranch = _ts.TripleBranches.Add
+            triple.Floor = _currentFloor
             Dim tb As SdoImageShape = Nothing
 
             If _iuRangeRect.Top = _ouRangeRect.Bottom Then

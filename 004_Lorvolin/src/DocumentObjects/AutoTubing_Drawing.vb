@@ -39,8 +39,21 @@ Partial Public Class AutoTubing_Drawing
         If ((Me._ts.OutdoorUnitDivision.AllowTriple And Me._ts.OutdoorUnits.Count = 1 And Me._ts.IndoorUnits.Count = 3) _
                 OrElse (Me._ts.OutdoorUnitDivision.AllowTriple And Me._ts.OutdoorUnits.Count = 1 And Me._ts.IndoorUnits.Count = 4)) Then
             Dim specialSystemType As SpecialSystemTypes = Me._ts.SpecialSystemType
-            ' The plan draws no triple or double twin layout: the refusal is told, as the other plan layouts that it can't tube.
-            MessageBox.Show(_root.TextManager.GetText(5017) & vbCrLf & _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Message, 30), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ' The triple or double twin layout is drawn on the outdoor unit's floor page; with an indoor unit on
+            ' another floor the refusal is told, as the other plan layouts that it can't tube.
+            Me._currentFloor = Me._ts.OutdoorUnits.ItemAt(0).Floor
+            Me._currentPage = Me._currentFloor.Page
+            Dim onOtherFloor As Boolean = False
+            For Each iu As IndoorUnit In Me._ts.IndoorUnits
+                If iu.Floor IsNot Me._currentFloor Then onOtherFloor = True
+            Next
+            If onOtherFloor Then
+                MessageBox.Show(_root.TextManager.GetText(5017) & vbCrLf & _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Message, 30), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Else
+                Call SetFloorRanges()
+                If Me._ts.IndoorUnits.Count = 3 Then Call TripleAutoTubing() Else Call DoubleTwinAutoTubing()
+                Me._root.MainWindow.SdoWrapper.CollectPolygonShapes(Me._currentPage.Shapes, ReservedLayerKeys.RefrigerantTubing, Nothing, Me._currentFloor)
+            End If
 
         Else
 
@@ -65,89 +78,7 @@ Partial Public Class AutoTubing_Drawing
                 ' _currentPage refer to the last entry of FloorList.
                 Me._currentFloor = item.Value
                 Me._currentPage = Me._currentFloor.Page
-                ' Reset per floor so a unit found on an earlier floor does not carry over.
-                Me._IsOutdoorUnitOnCurrentFloor = False
-
-                ''現在フロア上に存在する左上の室外機を探し出す
-                Me._ouRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
-                ' Each range starts as an empty box (Left at MaxValue, Bottom at MaxValue, Top and
-                ' Right at 0) and grows to cover every unit on this floor. Y grows upward here, so
-                ' Top keeps the largest value and Bottom the smallest.
-                For Each ou As OutdoorUnit In Me._ts.OutdoorUnits
-                    If ou.Floor Is Me._currentFloor Then
-                        Me._IsOutdoorUnitOnCurrentFloor = True
-
-
-                        ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
-                        Dim ouItemRect As SdoRectangle = GetBlokRect_Capture(Me._currentPage.Shapes.Item(ou.Shape.Key).Pin)
-
-                        If Me._ouRangeRect.Left > ouItemRect.Left Then Me._ouRangeRect.Left = ouItemRect.Left
-                        If Me._ouRangeRect.Top < ouItemRect.Top Then Me._ouRangeRect.Top = ouItemRect.Top
-                        If Me._ouRangeRect.Right < ouItemRect.Right Then Me._ouRangeRect.Right = ouItemRect.Right
-                        If Me._ouRangeRect.Bottom > ouItemRect.Bottom Then Me._ouRangeRect.Bottom = ouItemRect.Bottom
-
-                    End If
-                Next
-
-                ''ライザーの領域を決める
-                Me._riserRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
-                ' A riser counts as a 600 by 600 square centred on its pin. For example, pin
-                ' (1000, 2000) gives Left 700, Top 2300, Right 1300 and Bottom 1700.
-                For Each r As Riser In Me._ts.Risers
-                    If r.Floor Is Me._currentFloor Then
-                        ''ライザーの領域を決める
-
-                        Dim riserItemRect As New SdoRectangle(r.Shape.Pin.X - 300.0#, r.Shape.Pin.Y + 300.0#, r.Shape.Pin.X + 300.0#, r.Shape.Pin.Y - 300.0#)
-                        If (riserItemRect.Left - 500) < Me._riserRangeRect.Left Then Me._riserRangeRect.Left = riserItemRect.Left
-                        If riserItemRect.Top > Me._riserRangeRect.Top Then Me._riserRangeRect.Top = riserItemRect.Top
-                        If riserItemRect.Right > Me._riserRangeRect.Right Then Me._riserRangeRect.Right = riserItemRect.Right
-                        If riserItemRect.Bottom < Me._riserRangeRect.Bottom Then Me._riserRangeRect.Bottom = riserItemRect.Bottom
-                    End If
-
-                Next
-
-                ''現在フロア上に存在する左上の室内機を探し出す
-                Me._iuRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
-                For Each iu As IndoorUnit In Me._ts.IndoorUnits
-                    If iu.Floor Is Me._currentFloor Then
-
-                        ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
-                        Dim iuItemRect As SdoRectangle = GetBlokRect_Capture(iu.Shape.Pin)
-
-                        If Me._iuRangeRect.Left > iuItemRect.Left Then Me._iuRangeRect.Left = iuItemRect.Left
-                        If Me._iuRangeRect.Top < iuItemRect.Top Then Me._iuRangeRect.Top = iuItemRect.Top
-                        If Me._iuRangeRect.Right < iuItemRect.Right Then Me._iuRangeRect.Right = iuItemRect.Right
-                        If Me._iuRangeRect.Bottom > iuItemRect.Bottom Then Me._iuRangeRect.Bottom = iuItemRect.Bottom
-
-                    End If
-                Next
-
-                ''現在フロア上に存在する左上の氷蓄熱を探し出す
-                Me._itsuRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
-                For Each itsu As IceThermalStorageUnit In Me._ts.IceThermalStorageUnits
-                    If itsu.Floor Is Me._currentFloor Then
-
-                        ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
-                        Dim itsuItemRect As SdoRectangle = GetBlokRect_Capture(itsu.Shape.Pin)
-
-                        If Me._itsuRangeRect.Left > itsuItemRect.Left Then Me._itsuRangeRect.Left = itsuItemRect.Left
-                        If Me._itsuRangeRect.Top < itsuItemRect.Top Then Me._itsuRangeRect.Top = itsuItemRect.Top
-                        If Me._itsuRangeRect.Right < itsuItemRect.Right Then Me._itsuRangeRect.Right = itsuItemRect.Right
-                        If Me._itsuRangeRect.Bottom > itsuItemRect.Bottom Then Me._itsuRangeRect.Bottom = itsuItemRect.Bottom
-
-                    End If
-                Next
-
-                ''室外機の配管の開始点は、室内機もしくは氷蓄熱ユニットの左側の開始点とする
-                If Me._ouRangeRect.Left < Me._iuRangeRect.Left Then Me._ouDestX = Me._ouRangeRect.Left Else Me._ouDestX = Me._iuRangeRect.Left
-                ' Outdoor and indoor piping start from the same X, the smaller of the two left
-                ' edges. With no outdoor unit on this floor, its Left stays MaxValue and the
-                ' indoor edge wins. With neither, the X stays MaxValue.
-                Me._iuDestX = Me._ouDestX
-
-                ' With the zero outdoor offset this is the lowest outdoor bottom edge, for example
-                ' 1500 + 0 = 1500. With no outdoor unit on the floor it stays MaxValue.
-                Me._ouDestY = Me._ouRangeRect.Bottom + Me._ouOffsetY
+                Call SetFloorRanges()
 
 
                 ' Runs once per floor, only after this floor's ranges and start points have been
@@ -163,6 +94,94 @@ Partial Public Class AutoTubing_Drawing
         Return True
     End Function
 
+    ''' <summary>
+    ''' Sets the ranges and start points of the units and risers on the current floor.
+    ''' </summary>
+    Private Sub SetFloorRanges()
+            ' Reset per floor so a unit found on an earlier floor does not carry over.
+            Me._IsOutdoorUnitOnCurrentFloor = False
+
+            ''現在フロア上に存在する左上の室外機を探し出す
+            Me._ouRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+            ' Each range starts as an empty box (Left at MaxValue, Bottom at MaxValue, Top and
+            ' Right at 0) and grows to cover every unit on this floor. Y grows upward here, so
+            ' Top keeps the largest value and Bottom the smallest.
+            For Each ou As OutdoorUnit In Me._ts.OutdoorUnits
+                If ou.Floor Is Me._currentFloor Then
+                    Me._IsOutdoorUnitOnCurrentFloor = True
+
+
+                    ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
+                    Dim ouItemRect As SdoRectangle = GetBlokRect_Capture(Me._currentPage.Shapes.Item(ou.Shape.Key).Pin)
+
+                    If Me._ouRangeRect.Left > ouItemRect.Left Then Me._ouRangeRect.Left = ouItemRect.Left
+                    If Me._ouRangeRect.Top < ouItemRect.Top Then Me._ouRangeRect.Top = ouItemRect.Top
+                    If Me._ouRangeRect.Right < ouItemRect.Right Then Me._ouRangeRect.Right = ouItemRect.Right
+                    If Me._ouRangeRect.Bottom > ouItemRect.Bottom Then Me._ouRangeRect.Bottom = ouItemRect.Bottom
+
+                End If
+            Next
+
+            ''ライザーの領域を決める
+            Me._riserRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+            ' A riser counts as a 600 by 600 square centred on its pin. For example, pin
+            ' (1000, 2000) gives Left 700, Top 2300, Right 1300 and Bottom 1700.
+            For Each r As Riser In Me._ts.Risers
+                If r.Floor Is Me._currentFloor Then
+                    ''ライザーの領域を決める
+
+                    Dim riserItemRect As New SdoRectangle(r.Shape.Pin.X - 300.0#, r.Shape.Pin.Y + 300.0#, r.Shape.Pin.X + 300.0#, r.Shape.Pin.Y - 300.0#)
+                    If (riserItemRect.Left - 500) < Me._riserRangeRect.Left Then Me._riserRangeRect.Left = riserItemRect.Left
+                    If riserItemRect.Top > Me._riserRangeRect.Top Then Me._riserRangeRect.Top = riserItemRect.Top
+                    If riserItemRect.Right > Me._riserRangeRect.Right Then Me._riserRangeRect.Right = riserItemRect.Right
+                    If riserItemRect.Bottom < Me._riserRangeRect.Bottom Then Me._riserRangeRect.Bottom = riserItemRect.Bottom
+                End If
+
+            Next
+
+            ''現在フロア上に存在する左上の室内機を探し出す
+            Me._iuRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+            For Each iu As IndoorUnit In Me._ts.IndoorUnits
+                If iu.Floor Is Me._currentFloor Then
+
+                    ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
+                    Dim iuItemRect As SdoRectangle = GetBlokRect_Capture(iu.Shape.Pin)
+
+                    If Me._iuRangeRect.Left > iuItemRect.Left Then Me._iuRangeRect.Left = iuItemRect.Left
+                    If Me._iuRangeRect.Top < iuItemRect.Top Then Me._iuRangeRect.Top = iuItemRect.Top
+                    If Me._iuRangeRect.Right < iuItemRect.Right Then Me._iuRangeRect.Right = iuItemRect.Right
+                    If Me._iuRangeRect.Bottom > iuItemRect.Bottom Then Me._iuRangeRect.Bottom = iuItemRect.Bottom
+
+                End If
+            Next
+
+            ''現在フロア上に存在する左上の氷蓄熱を探し出す
+            Me._itsuRangeRect = New SdoRectangle(Double.MaxValue, 0.0, 0.0, Double.MaxValue)
+            For Each itsu As IceThermalStorageUnit In Me._ts.IceThermalStorageUnits
+                If itsu.Floor Is Me._currentFloor Then
+
+                    ''外形サイズ取得(SdoPin.ToPointではなく、GetBlokRect_Captureを使用するように修正)
+                    Dim itsuItemRect As SdoRectangle = GetBlokRect_Capture(itsu.Shape.Pin)
+
+                    If Me._itsuRangeRect.Left > itsuItemRect.Left Then Me._itsuRangeRect.Left = itsuItemRect.Left
+                    If Me._itsuRangeRect.Top < itsuItemRect.Top Then Me._itsuRangeRect.Top = itsuItemRect.Top
+                    If Me._itsuRangeRect.Right < itsuItemRect.Right Then Me._itsuRangeRect.Right = itsuItemRect.Right
+                    If Me._itsuRangeRect.Bottom > itsuItemRect.Bottom Then Me._itsuRangeRect.Bottom = itsuItemRect.Bottom
+
+                End If
+            Next
+
+            ''室外機の配管の開始点は、室内機もしくは氷蓄熱ユニットの左側の開始点とする
+            If Me._ouRangeRect.Left < Me._iuRangeRect.Left Then Me._ouDestX = Me._ouRangeRect.Left Else Me._ouDestX = Me._iuRangeRect.Left
+            ' Outdoor and indoor piping start from the same X, the smaller of the two left
+            ' edges. With no outdoor unit on this floor, its Left stays MaxValue and the
+            ' indoor edge wins. With neither, the X stays MaxValue.
+            Me._iuDestX = Me._ouDestX
+
+            ' With the zero outdoor offset this is the lowest outdoor bottom edge, for example
+            ' 1500 + 0 = 1500. With no outdoor unit on the floor it stays MaxValue.
+            Me._ouDestY = Me._ouRangeRect.Bottom + Me._ouOffsetY
+    End Sub
     ''' <summary>
     ''' Adds a linked riser pair at the same point on rsFloor and pairRsFloor. Risers are also added
     ''' on every floor that lies strictly between the two.
