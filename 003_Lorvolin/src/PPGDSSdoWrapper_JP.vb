@@ -502,7 +502,7 @@ Public Class PPGDSSdoWrapper_JP
                                                 ' shows gas × discharge × liquid.
                                                 Dim renewal_mg As String = If(tb.RenewalGazPipe = "", "---", tb.RenewalGazPipe)
                                                 Dim renewal_ml As String = If(tb.RenewalLiquidPipe = "", "---", tb.RenewalLiquidPipe)
-                                                If CType(sp.Tag, Tube).Type = TubeTypes.D_FGas Then
+                                                If CType(sp.Tag, Tube).Type = TubeTypes._3Way Then
                                                     Dim renewal_d As String = If(tb.RenewalDischargePipe = "", "---", tb.RenewalDischargePipe)
                                                     Modelname = "Renewal : " & renewal_mg & " x " & renewal_d & " x " & renewal_ml
                                                 Else

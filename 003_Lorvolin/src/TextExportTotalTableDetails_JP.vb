@@ -91,7 +91,7 @@ Friend Class TextExportTotalTableDetails_JP
             ' 9.52 give "15.88", slash_x, "9.52". GHP tubes append slash_x and the discharge size.
             unitsPipingReSize1 = fTube.GasPipeSize.ToString("0.00") & slash_x
             unitsPipingReSize1 = unitsPipingReSize1 & fTube.LiquidPipeSize.ToString("0.00")
-            If fTube.TubeType = TubeTypes.GHP Then
+            If fTube.TubeType = TubeTypes._3Way Then
                 unitsPipingReSize1 = unitsPipingReSize1 & slash_x & fTube.DischargePipeSize.ToString("0.00")
             End If
 

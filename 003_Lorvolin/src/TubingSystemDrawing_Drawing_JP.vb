@@ -107,11 +107,11 @@ Public Class TubingSystemDrawing_Drawing_JP
         ' tube's. Only Liquid and Heat_Recovery tubes are clamped, and only Heat_Recovery compares
         ' the discharge size.
         If needConvert = True AndAlso tb.IsConnectOutdoorUnit = False AndAlso Not tb.Master Is Nothing AndAlso Not Me._tubingSystem.MainTube Is Nothing AndAlso Not Me._tubingSystem.MainTube.Master Is Nothing Then
-          If tb.Type = TubeTypes.Liquid Then
+          If tb.Type = TubeTypes._2Way Then
             If tb.BaseMaster.GasPipeSize > Me._tubingSystem.MainTube.BaseMaster.GasPipeSize Or tb.BaseMaster.LiquidPipeSize > Me._tubingSystem.MainTube.BaseMaster.LiquidPipeSize Then
               tb.BaseMaster = Me._tubingSystem.MainTube.BaseMaster
             End If
-          ElseIf tb.Type = TubeTypes.Heat_Recovery Then
+          ElseIf tb.Type = TubeTypes._3Way Then
             If tb.BaseMaster.GasPipeSize > Me._tubingSystem.MainTube.BaseMaster.GasPipeSize Or tb.BaseMaster.LiquidPipeSize > Me._tubingSystem.MainTube.BaseMaster.LiquidPipeSize Or tb.BaseMaster.DischargePipeSize > Me._tubingSystem.MainTube.BaseMaster.DischargePipeSize Then
               tb.BaseMaster = Me._tubingSystem.MainTube.BaseMaster
             End If

@@ -968,7 +968,7 @@ Partial Public Class TubingSystemDrawing_JP
                             ' Control tubes show gas, discharge and liquid sizes in that
                             ' order; other tubes show gas and liquid. A tube without a master
                             ' shows "?".
-                            If Tube.Type = TubeTypes.ControlTube Then
+                            If Tube.Type = TubeTypes._3Way Then
 
                                 If Tube.Master IsNot Nothing Then
                                     Dim strG As String = CStr(Me._root.TextManager.GetText(27000, 460, 25)) & CStr(Tube.Master.GasPipeSize)
@@ -1030,7 +1030,7 @@ Partial Public Class TubingSystemDrawing_JP
                                 ' A vertical branch label moves 37.5 in Y for control tubes
                                 ' and 25 for other tubes. This leaves room for three or two
                                 ' stacked lines.
-                                renewSizeText.Y += 10 * If(Tube.Type = TubeTypes.ControlTube, 3.75, 2.5)
+                                renewSizeText.Y += 10 * If(Tube.Type = TubeTypes._3Way, 3.75, 2.5)
                             End If
                             renewSizeText.X -= 20
                         Else
@@ -1089,7 +1089,7 @@ Partial Public Class TubingSystemDrawing_JP
                         newGaZSizeText.TextColor = If(Tube.gazNoMach, CommentGLFontColor, CommentFontColor)
                         newGaZSizeText.MoveLocked = True
                         newGaZSizeText.PinType = SdoShapePinTypes.LeftBottom
-                        If Tube.Type = TubeTypes.ControlTube Then
+                        If Tube.Type = TubeTypes._3Way Then
 
                             newPointD = New SdoPoint(newSizeText.Pin.X, newPointG.Y - CommentGLFontHeight)
                             If Tube.DischargeText Is Nothing Then
@@ -1114,7 +1114,7 @@ Partial Public Class TubingSystemDrawing_JP
                             DischargePipSizeText.PinType = SdoShapePinTypes.LeftBottom
 
                         End If
-                        If Tube.Type = TubeTypes.ControlTube Then
+                        If Tube.Type = TubeTypes._3Way Then
                             newPointL = New SdoPoint(newSizeText.Pin.X, newPointD.Y - CommentGLFontHeight)
                         Else
                             newPointL = New SdoPoint(newSizeText.Pin.X, newPointG.Y - CommentGLFontHeight)
@@ -1184,7 +1184,7 @@ Partial Public Class TubingSystemDrawing_JP
                         newGaZSizeText.MoveLocked = True
                         newGaZSizeText.PinType = SdoShapePinTypes.LeftBottom
 
-                        If Tube.Type = TubeTypes.ControlTube Then
+                        If Tube.Type = TubeTypes._3Way Then
 
                             newPointD = New SdoPoint(newSizeText.Pin.X, newPointG.Y - CommentGLFontHeight)
                             If Tube.DischargeText Is Nothing Then
@@ -1221,7 +1221,7 @@ Partial Public Class TubingSystemDrawing_JP
 
                         End If
 
-                        If Tube.Type = TubeTypes.ControlTube Then
+                        If Tube.Type = TubeTypes._3Way Then
                             '接続配管の場合はすぐ横に表示する
                             newPointL = New SdoPoint(newSizeText.Pin.X, newPointD.Y - CommentGLFontHeight)
                         Else

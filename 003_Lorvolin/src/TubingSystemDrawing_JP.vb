@@ -86,11 +86,11 @@ Partial Public Class TubingSystemDrawing_JP
                     ' If any one pipe dimension is larger, the whole base master is replaced by
                     ' the main tube's.
                     If Not tube.IsConnectOutdoorUnit AndAlso tube.Master IsNot Nothing And _tubingSystem.MainTube IsNot Nothing AndAlso _tubingSystem.MainTube.Master IsNot Nothing Then
-                        If tube.Type = PpgGlobalModule.TubeTypes.Gas Then
+                        If tube.Type = PpgGlobalModule.TubeTypes._2Way Then
                             If tube.BaseMaster.GasPipeSize > _tubingSystem.MainTube.BaseMaster.GasPipeSize Or tube.BaseMaster.LiquidPipeSize > _tubingSystem.MainTube.BaseMaster.LiquidPipeSize Then
                                 tube.BaseMaster = _tubingSystem.MainTube.BaseMaster
                             End If
-                        ElseIf tube.Type = PpgGlobalModule.TubeTypes.Discharge Then
+                        ElseIf tube.Type = PpgGlobalModule.TubeTypes._3Way Then
                             If tube.BaseMaster.GasPipeSize > _tubingSystem.MainTube.BaseMaster.GasPipeSize Or tube.BaseMaster.LiquidPipeSize > _tubingSystem.MainTube.BaseMaster.LiquidPipeSize Or tube.BaseMaster.DischargePipeSize > _tubingSystem.MainTube.BaseMaster.DischargePipeSize Then
                                 tube.BaseMaster = _tubingSystem.MainTube.BaseMaster
                             End If

@@ -1247,11 +1247,11 @@ Public Class TubingSystem_JP
         Dim for3WayBranch As Boolean = False
         If br.InItems.Count > 0 Then
             '入りチューブ配管から3way分岐の確認
-            If CType(br.InItems(0), DocumentObjects.Tube).Type = TubeTypes.Discharge Then
+            If CType(br.InItems(0), DocumentObjects.Tube).Type = TubeTypes._3Way Then
                 for3WayBranch = True
             End If
         Else
-            If br.OutItems.Count > 0 AndAlso CType(br.OutItems(0), DocumentObjects.Tube).Type = TubeTypes.Discharge Then
+            If br.OutItems.Count > 0 AndAlso CType(br.OutItems(0), DocumentObjects.Tube).Type = TubeTypes._3Way Then
                 for3WayBranch = True
             End If
         End If

@@ -313,7 +313,7 @@ Public Class PrintSystemDiagram_OS
                         ' A Between tube used by any renewal system gets two rows. The first shows
                         ' the length and the normal charge; the second shows no length and the
                         ' discharge-pipe add value. beginIndex 1 makes the loop below run twice.
-                        If fixedTube.TubeType = TubeTypes.Between Then
+                        If fixedTube.TubeType = TubeTypes._3Way Then
                             For Each tubingSystem In renewalExistsTubingSystems
                                 For Each tube As DocumentObjects.Tube In tubingSystem.Tubes
                                     If Not tube.Master Is Nothing AndAlso tube.Master.Key = fixedTube.Key Then

@@ -168,7 +168,7 @@ Public Class PrintTotalTable_OS
                 For Each cpOu As DocumentObjects.OutdoorUnit In cpTs.OutdoorUnits
                     If cpOu.MasterDivision.GroupKey = OutdoorUnitGroupKeys.Package Then
                         For Each cpTb As DocumentObjects.Tube In cpTs.Tubes
-                            If cpTb.Type = TubeTypes.Discharge Then
+                            If cpTb.Type = TubeTypes._3Way Then
                                 If Not otList.Contains(cpTb.Master) Then
                                     otList.Add(cpTb.Master)
                                 End If
@@ -422,7 +422,7 @@ Public Class PrintTotalTable_OS
                     ' "15.88 x 9.52 x 12.70".
                     str3 = ft.GasPipeSize.ToString("0.00") & separator
                     str3 = str3 & ft.LiquidPipeSize.ToString("0.00")
-                    If ft.TubeType = TubeTypes.Discharge Then
+                    If ft.TubeType = TubeTypes._3Way Then
                         str3 = str3 & separator & ft.DischargePipeSize.ToString("0.00")
                     End If
                     Me._textSize = gr.MeasureString(str3, Me._normalFont)

@@ -188,7 +188,7 @@ Public Class Tube_OS
                         End If
                     Case OutdoorUnitGroupKeys.OC, OutdoorUnitGroupKeys.HRbox, OutdoorUnitGroupKeys.OO, OutdoorUnitGroupKeys.HR
                         ' Discharge tubes also compare the discharge pipe size.
-                        If Me.Type = TubeTypes.Discharge Then
+                        If Me.Type = TubeTypes._3Way Then
                             If Me.Master.GasPipeSize <= Me._baseMaster.GasPipeSize AndAlso _
                                 Me.Master.DischargePipeSize <= Me._baseMaster.DischargePipeSize AndAlso _
                                 Me.Master.LiquidPipeSize <= Me._baseMaster.LiquidPipeSize Then

@@ -113,7 +113,7 @@ Public Class TubingSystemDrawing_Drawing_OS
                 ' Tubes connected to an outdoor unit are never capped. The cap also needs
                 ' masters on both this tube and the main tube.
                 If tubeItem.IsConnectOutdoorUnit = False AndAlso (Nothing IsNot tubeItem.Master And Nothing IsNot _tubingSystem.MainTube) AndAlso Nothing IsNot _tubingSystem.MainTube.Master Then
-                    If tubeItem.Type = PpgGlobalModule.TubeTypes.Liquid Then
+                    If tubeItem.Type = PpgGlobalModule.TubeTypes._2Way Then
                         ' A liquid tube takes the whole main-tube BaseMaster when either its
                         ' gas or liquid size is larger. A single oversized dimension is
                         ' enough.
@@ -122,7 +122,7 @@ Public Class TubingSystemDrawing_Drawing_OS
 
                             tubeItem.BaseMaster = _tubingSystem.MainTube.BaseMaster
                         End If
-                    ElseIf tubeItem.Type = PpgGlobalModule.TubeTypes.ExhaustTube Then
+                    ElseIf tubeItem.Type = PpgGlobalModule.TubeTypes._3Way Then
                         ' Exhaust tubes also compare the discharge size. Any one of the three
                         ' being larger replaces the BaseMaster.
                         If tubeItem.BaseMaster.GasPipeSize > _tubingSystem.MainTube.BaseMaster.GasPipeSize _

@@ -95,11 +95,11 @@ Public Class TubingSystemDrawing_OS
                                 ' main gas 22 / liquid 12 and tube gas 25 / liquid 10 leaves
                                 ' the tube at 22 / 12. Tubes touching an outdoor unit, tubes
                                 ' of other types and HR_Switching systems are not clamped.
-                                If tube.Type = TubeTypes.Gas Then 'メイン管の方が大きい場合には、その大きさに合わせる
+                                If tube.Type = TubeTypes._2Way Then 'メイン管の方が大きい場合には、その大きさに合わせる
                                     If tube.BaseMaster.GasPipeSize > _tubingSystem.MainTube.BaseMaster.GasPipeSize Or tube.BaseMaster.LiquidPipeSize > _tubingSystem.MainTube.BaseMaster.LiquidPipeSize Then
                                         tube.BaseMaster = _tubingSystem.MainTube.BaseMaster
                                     End If
-                                ElseIf tube.Type = TubeTypes.GasAndLiquid Then 'メイン管の方が大きい場合には、その大きさに合わせる
+                                ElseIf tube.Type = TubeTypes._3Way Then 'メイン管の方が大きい場合には、その大きさに合わせる
                                     If tube.BaseMaster.GasPipeSize > _tubingSystem.MainTube.BaseMaster.GasPipeSize Or tube.BaseMaster.LiquidPipeSize > _tubingSystem.MainTube.BaseMaster.LiquidPipeSize Or tube.BaseMaster.DischargePipeSize > _tubingSystem.MainTube.BaseMaster.DischargePipeSize Then
                                         tube.BaseMaster = _tubingSystem.MainTube.BaseMaster
                                     End If
@@ -1272,7 +1272,7 @@ Public Class TubingSystemDrawing_OS
                             '冷暖切替の場合
                             sizeText = lengthText
                         Else
-                            If tube.Type = TubeTypes.GasAndLiquid Then
+                            If tube.Type = TubeTypes._3Way Then
                                 If tube.Master IsNot Nothing Then
                                     Dim gastext As String = _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25) & CStr(tube.Master.GasPipeSize)
                                     Dim disptext As String = _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 26) & CStr(tube.Master.DischargePipeSize)
@@ -1320,7 +1320,7 @@ Public Class TubingSystemDrawing_OS
                             If tube.IsMainTube Then
                                 branchTextPoint.Y += -3
                             Else
-                                branchTextPoint.Y += +10 * If(tube.Type = TubeTypes.GasAndLiquid, 3.75, 2.5)
+                                branchTextPoint.Y += +10 * If(tube.Type = TubeTypes._3Way, 3.75, 2.5)
                             End If
                             branchTextPoint.X += -20
                         Else
@@ -1376,7 +1376,7 @@ Public Class TubingSystemDrawing_OS
                         gasCommentShape.Tag = pinG
                         tube.GazSizeText = pinG
 
-                        If tube.Type = TubeTypes.GasAndLiquid Then
+                        If tube.Type = TubeTypes._3Way Then
                             '吐出管サイズ
                             pinPointD = New SdoPoint(commentShape.Pin.X, pinPoint.Y - renewalFontHeight)
                             dischargeCommentShape = _tubingSystem.SdoPage.Shapes.AddText(pinPointD.X, pinPointD.Y, tube.textD, ReservedLayerKeys.TubingPipeDiameter)
@@ -1399,7 +1399,7 @@ Public Class TubingSystemDrawing_OS
                             tube.DischargeText = pinD
                         End If
 
-                        If tube.Type = TubeTypes.GasAndLiquid Then
+                        If tube.Type = TubeTypes._3Way Then
                             pinPointL = New SdoPoint(commentShape.Pin.X, pinPointD.Y - renewalFontHeight)
                         Else
                             pinPointL = New SdoPoint(commentShape.Pin.X, pinPoint.Y - renewalFontHeight)
@@ -1462,7 +1462,7 @@ Public Class TubingSystemDrawing_OS
                         gasCommentShape.MoveLocked = True
                         gasCommentShape.PinType = SdoShapePinTypes.LeftBottom
 
-                        If tube.Type = TubeTypes.GasAndLiquid Then
+                        If tube.Type = TubeTypes._3Way Then
                             '吐出管サイズ
                             pinPointD = New SdoPoint(commentShape.Pin.X, pinPoint.Y - renewalFontHeight)
                             If tube.DischargeText Is Nothing Then
@@ -1490,7 +1490,7 @@ Public Class TubingSystemDrawing_OS
                             dischargeCommentShape.PinType = SdoShapePinTypes.LeftBottom
                         End If
 
-                        If tube.Type = TubeTypes.GasAndLiquid Then
+                        If tube.Type = TubeTypes._3Way Then
                             pinPointL = New SdoPoint(commentShape.Pin.X, pinPointD.Y - renewalFontHeight)
                         Else
                             pinPointL = New SdoPoint(commentShape.Pin.X, pinPoint.Y - renewalFontHeight)

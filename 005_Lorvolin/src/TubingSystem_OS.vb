@@ -657,7 +657,7 @@ Public Class TubingSystem_OS
                 Case TubingLengthCheckItemKeys.吐出管追加冷媒量
                     itemValue.MaxValue = 9
                     For Each tube As Tube In _tubes
-                        If Not tube.Master Is Nothing AndAlso tube.Master.TubeType = TubeTypes.PipeWithJobsiteWork Then
+                        If Not tube.Master Is Nothing AndAlso tube.Master.TubeType = TubeTypes._3Way Then
                             itemValue.Value += Me.GetRiserTubeLength(tube) * Convert.ToDouble(tube.Master.DischargePipeAddValue)
                         End If
                     Next
@@ -1192,7 +1192,7 @@ Public Class TubingSystem_OS
         ' lengths above.
         If isTypeW Then
             For Each tube As Tube In Me.Tubes
-                If Not tube.Master Is Nothing AndAlso tube.Master.TubeType = TubeTypes.PipeWithJobsiteWork Then
+                If Not tube.Master Is Nothing AndAlso tube.Master.TubeType = TubeTypes._3Way Then
                     additionalCharge += tube.Length * Convert.ToDouble(tube.Master.DischargePipeAddValue)
                 End If
             Next
@@ -1213,9 +1213,9 @@ Public Class TubingSystem_OS
         ' The pipe kind is taken from the first inlet, or the first outlet if there is none.
         ' DirectCast throws if that item is not a Tube.
         If 0 < br.InItems.Count Then
-            If DirectCast(br.InItems(0), Tube).Type = TubeTypes.PipeWithJobsiteWork Then isDischargePipe = True
+            If DirectCast(br.InItems(0), Tube).Type = TubeTypes._3Way Then isDischargePipe = True
         ElseIf 0 < br.OutItems.Count Then
-            If DirectCast(br.OutItems(0), Tube).Type = TubeTypes.PipeWithJobsiteWork Then isDischargePipe = True
+            If DirectCast(br.OutItems(0), Tube).Type = TubeTypes._3Way Then isDischargePipe = True
         End If
         ' Holds the largest gas size over the first inlet and all outlet tubes. Renewal mode
         ' uses the entered renewal size and ignores non-numeric text.

@@ -116,6 +116,21 @@ Namespace OverseasJobsTests
             Assert.Empty(box.OutItems)
         End Sub
 
+        <Fact>
+        Public Sub TheThreePipeTubesOfAHeatRecoverySystemShowTheirDischargeSizeInTheirSizeLabels()
+            Dim labels As String() = Nothing
+            OverseasSession.Run(
+                Sub(s)
+                    PlaceHRBoxAboveTwoUnits(s)
+                    s.Menu("toolAutoTubingMenuItem")
+                    s.Menu("viewShowPipeSizesMenuItem")
+                    labels = s.System.Tubes.Cast(Of Tube)().Select(Function(t) t.Type.ToString() & " " & t.SizeText.Shape.Text).OrderBy(Function(x) x).ToArray()
+                End Sub)
+
+            ' The OX-224R's main tube and the tubes to its solenoid valves are 3-pipe (gas, discharge, liquid); the valves feed the units by 2 pipes.
+            Assert.Equal({"_2Way G:12.7/L:6.35", "_2Way G:12.7/L:6.35", "_3Way G:15.88/D:12.7/L:9.52", "_3Way G:15.88/D:12.7/L:9.52", "_3Way G:19.05/D:15.88/L:9.52"}, labels)
+        End Sub
+
         ''' <summary>An outdoor unit, an HB-4 (facing down) and, 200 below it, two indoor units, all from the toolbox.</summary>
         Private Shared Function PlaceHRBoxAboveTwoUnits(ByVal s As OverseasSession) As HRBox
             PlaceHRBox(s, New SdoPoint(500, 500))

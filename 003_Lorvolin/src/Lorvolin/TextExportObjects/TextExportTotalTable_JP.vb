@@ -35,7 +35,7 @@ Friend Class TextExportTotalTable_JP
             '配管サイズ設定
             cellDataBuff = (tube.GasPipeSize.ToString("0.00") & value)
             cellDataBuff &= tube.LiquidPipeSize.ToString("0.00")
-            If tube.TubeType = PpgGlobalModule.TubeTypes.HimubiTube Then
+            If tube.TubeType = PpgGlobalModule.TubeTypes._3Way Then
                 '暖房管の場合、第3管を追加する。
                 cellDataBuff = (cellDataBuff & value & tube.DischargePipeSize.ToString("0.00"))
             End If
