@@ -176,4 +176,68 @@ Namespace EditFixTests
         End Sub
     End Class
 
+    ''' <summary>Table Edit refuses a summer DB past its range with text 13002 and the range of text 13003.</summary>
+    <Collection("FixedDatas")>
+    Public Class TableEditRangeMessageTests
+
+        <Fact>
+        Public Sub ASummerDbPastItsRangeIsRefusedWithAMessageNamingTheRange()
+            Dim shown As New List(Of String)
+            Dim posted As Boolean = False
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    JapaneseSession.Answer = Function(form)
+                                                                 If Not TypeOf form Is Lorvolin.DialogObjects.TableEditDialog Then Return False
+                                                                 For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) PlanModeTests.PlanSession.BoxText(f) <> "").ToList()
+                                                                     shown.Add(PlanModeTests.PlanSession.BoxText(box))
+                                                                     box.Close()
+                                                                 Next
+                                                                 If posted Then Return True
+                                                                 posted = True
+                                                                 ' Typed into the system's summer DB cell (column 3) and ended with Enter, as the user does.
+                                                                 form.BeginInvoke(New MethodInvoker(Sub()
+                                                                                                        Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, "systemC1FlexGrid")
+                                                                                                        grid.Select(grid.Rows.Fixed, 3)
+                                                                                                        Dim key As MethodInfo = GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                                                                                        key.Invoke(grid, {New KeyEventArgs(Keys.F2)})
+                                                                                                        grid.Editor.Text = "99"
+                                                                                                        key.Invoke(grid.Editor, {New KeyEventArgs(Keys.Return)})
+                                                                                                        form.Close()
+                                                                                                    End Sub))
+                                                                 Return True
+                                                             End Function
+                                    s.Menu("toolTableEditMenuItem")
+                                End Sub)
+            Assert.Equal({"設定値が範囲外です。" & vbCrLf & "-5 から 46 の範囲で入力してください。"}, shown)
+        End Sub
+    End Class
+
+    ''' <summary>The toolbox's comment and ball valve items start their modes and say in the status bar where to click (texts 7002, 7003).</summary>
+    <Collection("FixedDatas")>
+    Public Class ToolboxModeStatusTests
+
+        <Fact>
+        Public Sub TheCommentAndBallValveItemsTellInTheStatusBarWhereToClick()
+            Dim texts As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    Dim tree As TreeView = s.Find(Of TreeView)("equipmentTreeView")
+                                    Dim nodes As New List(Of TreeNode)(tree.Nodes.Cast(Of TreeNode)())
+                                    For i As Integer = 0 To Integer.MaxValue - 1
+                                        If i = nodes.Count Then Exit For
+                                        nodes.AddRange(nodes(i).Nodes.Cast(Of TreeNode)())
+                                    Next
+                                    For Each name As String In {"コメント", "ボールバルブ"}
+                                        Dim node As TreeNode = nodes.First(Function(n) n.Text = name)
+                                        node.EnsureVisible()
+                                        Dim at As Drawing.Point = New Drawing.Point(node.Bounds.X + 2, node.Bounds.Y + node.Bounds.Height \ 2)
+                                        GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tree, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, at.X, at.Y)})
+                                        texts.Add(s.Find(Of StatusStrip)("mainStatusStrip").Items("messageStatusLabel").Text)
+                                        s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                                    Next
+                                End Sub)
+            Assert.Equal({"コメントを配置する位置をクリックしてください。", "ボールバルブを配置する配管をクリックしてください。"}, texts)
+        End Sub
+    End Class
+
 End Namespace
