@@ -276,12 +276,13 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
         page.InitializeMouseEventArgsOnContainerLostFocus = False
 
         page.Tag = ts
-        page.OwnerContainer = container
 
         ' Pass initializeCancel = True to get a bare page with only its tag and container set.
         If initializeCancel = False Then
             InitializeSdoPage(page)
         End If
+        ' Set once the page has its paper, so the container's ZoomAll opens it on the whole paper.
+        page.OwnerContainer = container
 
         Return page
 

@@ -669,6 +669,27 @@ Namespace OverseasJobsTests
             Assert.Equal({700.0, 1100.0}, pins)
         End Sub
 
+        <Fact>
+        Public Sub TheCopyOfAHandMadeSystemOpensOnItsUnits()
+            Dim seen As New List(Of Boolean)
+            OverseasSession.Run(
+                Sub(s)
+                    s.Menu("editSystemAddSchematicMenuItem")
+                    ' The units go where the new system's page opens, as a user places them.
+                    Dim c As SdoPoint = s.Page.ScreenDevice.ViewWorldCenter
+                    s.Place("OX-224R", New SdoPoint(c.X, c.Y - 150))
+                    For Each x As Double In {c.X - 250, c.X, c.X + 250}
+                        s.Place("OI-056C", New SdoPoint(x, c.Y + 150))
+                    Next
+                    s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
+                    s.Menu("editSystemCopyMenuItem")
+                    Dim view As SdoRectRegion = s.Page.ScreenDevice.ViewWorldRectRegion.ToOptimize()
+                    seen.AddRange(s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) view.InPoint(iu.Shape.Pin)))
+                End Sub)
+
+            Assert.Equal({True, True, True}, seen)
+        End Sub
+
     End Class
 
 End Namespace
