@@ -41,6 +41,38 @@ Namespace StartupTests
             End Using
         End Sub
 
+        ''' <summary>
+        ''' Help > Version Information shows the running executable's version in the text master's
+        ''' sentence and its copyright, which each edition's executable takes from the core. Under the
+        ''' test host there is no entry assembly, and My.Application reads the core that calls it.
+        ''' </summary>
+        <Fact>
+        Public Sub VersionInformationShowsTheRunningVersionAndTheCoreCopyright()
+            Dim labels As New Dictionary(Of String, String)
+            DrawingJobsTests.JapaneseSession.Answer =
+                Function(form)
+                    If Not TypeOf form Is AboutDialog Then Return False
+                    For Each name As String In {"versionLabel", "copyrightLabel"}
+                        labels(name) = form.Controls.Find(name, True)(0).Text
+                    Next
+                    form.Close()
+                    Return True
+                End Function
+            DrawingJobsTests.JapaneseSession.Run(Sub(s) s.Menu("helpAboutMenuItem"))
+
+            Dim running As Reflection.Assembly = If(Reflection.Assembly.GetEntryAssembly(), GetType(Root).Assembly)
+            Dim version As Version = running.GetName().Version
+            Assert.Equal(String.Format("{0}.{1}{2} (リリース {3})", version.Major, version.Minor, version.Build, version.Revision), labels("versionLabel"))
+            Assert.Equal(Copyright(running), labels("copyrightLabel"))
+            Assert.Equal("Copyright ©Lorvolin 2019", Copyright(GetType(Root).Assembly))
+            Assert.Equal(Copyright(GetType(Root).Assembly), Copyright(GetType(Root_JP).Assembly))
+            Assert.Equal(Copyright(GetType(Root).Assembly), Copyright(GetType(Root_OS).Assembly))
+        End Sub
+
+        Private Shared Function Copyright(ByVal program As Reflection.Assembly) As String
+            Return CType(Attribute.GetCustomAttribute(program, GetType(Reflection.AssemblyCopyrightAttribute)), Reflection.AssemblyCopyrightAttribute)?.Copyright
+        End Function
+
     End Class
 
     ''' <summary>
