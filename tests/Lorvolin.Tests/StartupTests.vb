@@ -76,6 +76,52 @@ Namespace StartupTests
     End Class
 
     ''' <summary>
+    ''' File > Export Text File, all boxes selected, writes each list of the project to a file of
+    ''' the export folder named by the subject and the text master's name of the list.
+    ''' </summary>
+    <Collection("FixedDatas")>
+    Public Class TextFileJobsTests
+
+        <Fact>
+        Public Sub TheTextExportWritesEachListUnderItsName()
+            Dim folder As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(folder)
+            Dim seen As New List(Of String), files As String() = Nothing
+            ' OK shows its message box while the dialog stays open: the box is answered first.
+            DrawingJobsTests.JapaneseSession.Answer =
+                Function(form)
+                    Dim message As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
+                    If seen.Count = 0 AndAlso TypeOf form Is TextExportDialog Then
+                        seen.Add(form.Text)
+                        CType(form.Controls.Find("selectAllButton", True)(0), Button).PerformClick()
+                        form.BeginInvoke(New MethodInvoker(AddressOf CType(form.Controls.Find("OK_Button", True)(0), Button).PerformClick))
+                    ElseIf seen.Count > 0 AndAlso message IsNot Nothing Then
+                        seen.Add(CStr(message.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(message)))
+                        message.Close()
+                    Else
+                        Return TypeOf form Is TextExportDialog
+                    End If
+                    Return True
+                End Function
+            Try
+                DrawingJobsTests.JapaneseSession.Run(Sub(s)
+                                                         s.PlaceSystem(1)
+                                                         s.Menu("toolAutoTubingMenuItem")
+                                                         s.Root.AppConfig.TextExportFolderPath = folder
+                                                         s.Menu("fileExportTextFileMenuItem")
+                                                     End Sub)
+                files = Directory.GetFiles(folder).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal).ToArray()
+            Finally
+                Directory.Delete(folder, True)
+            End Try
+
+            Assert.Equal({"エクスポート", "テキストファイルのエクスポートが正常に終了しました。"}, seen)
+            Assert.Equal({"_室内機.csv", "_室外機.csv", "_実能力計算表.csv", "_冷媒配管系統図集計表(詳細).csv", "_冷媒配管系統図集計表.csv", "_系統.csv"}.OrderBy(Function(f) f, StringComparer.Ordinal), files)
+        End Sub
+
+    End Class
+
+    ''' <summary>
     ''' Runs an edition's root until its main window is up with its master data and images loaded,
     ''' notes the toolbox and start page texts, and exits from File > Exit. Root.Run reads its data
     ''' next to the running executable (under dotnet test, the test host), so the edition's
