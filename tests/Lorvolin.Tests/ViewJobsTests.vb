@@ -92,7 +92,7 @@ Namespace ViewJobsTests
             Assert.Equal(saved.Height, image.Height, 3)
         End Sub
 
-        Private Shared Function BackgroundOf(ByVal page As SdoPage) As SdoImageShape
+        Friend Shared Function BackgroundOf(ByVal page As SdoPage) As SdoImageShape
             For Each shape As SdoShape In page.Shapes
                 If shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundPicture AndAlso TypeOf shape Is SdoImageShape Then Return CType(shape, SdoImageShape)
             Next
@@ -151,12 +151,7 @@ Namespace ViewJobsTests
                         Dim page As SdoPage = CType(GetType(CommentSettingsDialog).GetProperty("_sdoPage", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(dialog), SdoPage)
                         Dim comment As SdoShape = page.Shapes.Cast(Of SdoShape)().Single(Function(shape) AppConfig.TextOffsetKeys.OutdoorUnit_Comment.Equals(shape.Tag))
                         ' The comment is dragged 60 units left and 100 down, as the mouse does it, then OK.
-                        Dim from As Point = page.ScreenDevice.GetDevicePoint(comment.Pin)
-                        Dim [to] As Point = page.ScreenDevice.GetDevicePoint(New SdoPoint(comment.Pin.X - 60, comment.Pin.Y - 100))
-                        page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, from.X, from.Y, 0))
-                        page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, from.X, from.Y, 0))
-                        page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, [to].X, [to].Y, 0))
-                        page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, [to].X, [to].Y, 0))
+                        Drag(page, comment.Pin, New SdoPoint(comment.Pin.X - 60, comment.Pin.Y - 100))
                         CType(dialog.Controls.Find("okButton", True)(0), Button).PerformClick()
                     End Using
                     offsets.Add(s.Root.AppConfig(AppConfig.TextOffsetKeys.OutdoorUnit_Comment))
@@ -165,6 +160,65 @@ Namespace ViewJobsTests
             ' The offset from the unit moves with the drag, to the nearest 10 units it snaps to.
             Assert.InRange(offsets(1).X, offsets(0).X - 70, offsets(0).X - 50)
             Assert.InRange(offsets(1).Y, offsets(0).Y - 110, offsets(0).Y - 90)
+        End Sub
+
+        ''' <summary>
+        ''' The adjustment of a floor's imported picture: Start Adjustment lays the measure bar of the shipped
+        ''' stencil data on the page; its ends are dragged onto the picture's edges, the real width of 20 m is
+        ''' entered, OK scales the picture by it, and Save and Close hands the picture to the floor.
+        ''' </summary>
+        <Fact>
+        Public Sub APictureMeasuredByTheBarAcrossItIsScaledToTheRealWidthEntered()
+            Dim widths As New List(Of Double)
+            Dim imageFile As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N") & ".png")
+            Using bmp As New Bitmap(400, 300)
+                bmp.Save(imageFile, Imaging.ImageFormat.Png)
+            End Using
+            ' A message over the dialog (the adjustment's "no measure bar") is closed; the test then fails on the bar.
+            DrawingJobsTests.JapaneseSession.Answer = Function(form)
+                                                          Dim last As Form = Application.OpenForms.Cast(Of Form)().Last()
+                                                          If last IsNot form Then last.Close()
+                                                          Return last IsNot form
+                                                      End Function
+            DrawingJobsTests.JapaneseSession.Run(
+                Sub(s)
+                    Dim floor As Floor = s.Root.ActiveDocument.Floors.Add(1)
+                    Using dialog As New BackgroundImportDialogEx("", floor.Page, s.Root, s.Root.ActiveDocument)
+                        dialog.Show()
+                        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                        Assert.True(CBool(GetType(BackgroundImportDialogEx).GetMethod("UpdateBackgroundFile", flags).Invoke(dialog, {imageFile})))
+                        Dim page As SdoPage = CType(GetType(BackgroundImportDialogEx).GetProperty("_sdoActivePage", flags).GetValue(dialog), SdoPage)
+                        Dim picture As SdoRectRegion = FloorBackgroundTests.BackgroundOf(page).RectRegion
+                        Dim button As Func(Of String, Button) = Function(name) CType(dialog.Controls.Find(name, True)(0), Button)
+                        button("backgroundAdjustStartButton").PerformClick()
+                        Dim bar As SdoShape = page.Shapes.Cast(Of SdoShape)().Single(Function(shape) shape.Tag IsNot Nothing AndAlso shape.Tag.GetType().Name = "MeasureShapeTag")
+                        ' A click selects the bar; its ends are then dragged onto the picture's left and right edges.
+                        Dim y As Double = bar.RectRegion.Center.Y
+                        Drag(page, bar.RectRegion.Center, bar.RectRegion.Center)
+                        Drag(page, New SdoPoint(bar.RectRegion.X1, y), New SdoPoint(picture.X1, y))
+                        Drag(page, New SdoPoint(bar.RectRegion.X2, y), New SdoPoint(picture.X2, y))
+                        widths.AddRange({picture.Width, bar.Width})
+                        CType(dialog.Controls.Find("_backgroundAdjustGrid", True)(0), C1.Win.C1FlexGrid.C1FlexGrid).SetData(3, 2, "20000")
+                        button("_backgroundAdjustOkButton").PerformClick()
+                        button("_saveCloseButton").PerformClick()
+                    End Using
+                    widths.Add(FloorBackgroundTests.BackgroundOf(floor.Page).Width)
+                End Sub)
+            File.Delete(imageFile)
+
+            ' The bar measured the picture, and the floor's picture is as wide as the measure is to 20 m.
+            Assert.InRange(widths(1), widths(0) * 0.99, widths(0) * 1.01)
+            Assert.Equal(widths(0) * 20000 / widths(1), widths(2), 3)
+        End Sub
+
+        ''' <summary>A left-button drag on a page from one point to another as the mouse gives it; from a point to itself, a click.</summary>
+        Private Shared Sub Drag(ByVal page As SdoPage, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
+            Dim a As Point = page.ScreenDevice.GetDevicePoint(from)
+            Dim b As Point = page.ScreenDevice.GetDevicePoint([to])
+            page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, a.X, a.Y, 0))
+            page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, a.X, a.Y, 0))
+            page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, b.X, b.Y, 0))
+            page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, b.X, b.Y, 0))
         End Sub
 
         <Fact>
