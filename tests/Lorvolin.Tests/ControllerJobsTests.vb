@@ -175,6 +175,34 @@ Namespace ControllerJobsTests
             Assert.Equal({"- *1", "", "室内機間最大高低差が20mで、上限の15mを超えています。"}, seen.ToArray())
         End Sub
 
+        ''' <summary>
+        ''' The centralized control manager: a P-AIMS dropped into its tree gets its basic software and a line
+        ''' holding the master data's primary communication adaptor with two links; Add Line on it adds a second
+        ''' such line, and OK keeps them all in the project.
+        ''' </summary>
+        <Fact>
+        Public Sub AP_AIMSDroppedIntoTheManagerGetsALineWithItsAdaptorAndAddLineAddsAnother()
+            Dim saved As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    Using manager As New CentralizedControlEquipmentDialog(s.Root, s.Root.ActiveDocument)
+                                        manager.Show()
+                                        Dim classes As TreeView = manager.classC1TreeView, instances As TreeView = manager.instanceC1TreeView
+                                        Dim paims As TreeNode = classes.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "P-AIMS")
+                                        ' The drop as the output tests drive it, then the P-AIMS clicked and Add Line of its menu.
+                                        GetType(OutputTests.WindowOutputTests).GetMethod("Drop", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {paims, instances, Nothing})
+                                        instances.SelectedNode = instances.Nodes(0)
+                                        manager.addNewLineToolStripMenuItem.PerformClick()
+                                        manager._okButton.PerformClick()
+                                    End Using
+                                    For Each node As CentralizedControllerNode In s.Root.ActiveDocument.Controllers
+                                        Dim master As FixedCentralControllerBase = TryCast(node.RelatedObject, FixedCentralControllerBase)
+                                        saved.Add(node.Type.ToString() & If(master Is Nothing, "", " " & master.ModelNumber))
+                                    Next
+                                End Sub)
+
+            Assert.Equal({"PA CC-PA10", "PA_OP", "PA_Line", "CA CC-CA10", "Link", "Link", "PA_Line", "CA CC-CA10", "Link", "Link"}, saved.ToArray())
+        End Sub
+
     End Class
 
 End Namespace
