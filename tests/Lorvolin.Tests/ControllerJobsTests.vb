@@ -189,7 +189,7 @@ Namespace ControllerJobsTests
                                         Dim classes As TreeView = manager.classC1TreeView, instances As TreeView = manager.instanceC1TreeView
                                         Dim paims As TreeNode = classes.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "P-AIMS")
                                         ' The drop as the output tests drive it, then the P-AIMS clicked and Add Line of its menu.
-                                        GetType(OutputTests.WindowOutputTests).GetMethod("Drop", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {paims, instances, Nothing})
+                                        OutputTests.WindowOutputTests.Drop(paims, instances, Nothing)
                                         instances.SelectedNode = instances.Nodes(0)
                                         manager.addNewLineToolStripMenuItem.PerformClick()
                                         manager._okButton.PerformClick()

@@ -422,7 +422,7 @@ Namespace OutputTests
         ''' Drops a node of one of the manager's trees on its instance tree, on a node of it or below
         ''' its nodes: the tree must take it as it is dragged over, then it is dropped.
         ''' </summary>
-        Private Shared Sub Drop(ByVal node As TreeNode, ByVal tree As TreeView, ByVal target As TreeNode)
+        Friend Shared Sub Drop(ByVal node As TreeNode, ByVal tree As TreeView, ByVal target As TreeNode)
             Dim at As Drawing.Point = tree.PointToScreen(If(target Is Nothing, New Drawing.Point(5, tree.ClientSize.Height - 5), New Drawing.Point(target.Bounds.X + 2, target.Bounds.Y + 2)))
             Dim args As New DragEventArgs(New DataObject(node.Tag), 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.None)
             GetType(Control).GetMethod("OnDragOver", Flags).Invoke(tree, {args})
