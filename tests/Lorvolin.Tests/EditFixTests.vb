@@ -221,17 +221,8 @@ Namespace EditFixTests
             Dim texts As New List(Of String)
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(1)
-                                    Dim tree As TreeView = s.Find(Of TreeView)("equipmentTreeView")
-                                    Dim nodes As New List(Of TreeNode)(tree.Nodes.Cast(Of TreeNode)())
-                                    For i As Integer = 0 To Integer.MaxValue - 1
-                                        If i = nodes.Count Then Exit For
-                                        nodes.AddRange(nodes(i).Nodes.Cast(Of TreeNode)())
-                                    Next
-                                    For Each name As String In {"コメント", "ボールバルブ"}
-                                        Dim node As TreeNode = nodes.First(Function(n) n.Text = name)
-                                        node.EnsureVisible()
-                                        Dim at As Drawing.Point = New Drawing.Point(node.Bounds.X + 2, node.Bounds.Y + node.Bounds.Height \ 2)
-                                        GetType(TreeView).GetMethod("OnNodeMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tree, {New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, at.X, at.Y)})
+                                    For Each tool As Func(Of Object, Boolean) In {Function(tag) TypeOf tag Is Lorvolin.PpgGlobalModule.InputModeTypes AndAlso CType(tag, Lorvolin.PpgGlobalModule.InputModeTypes) = Lorvolin.PpgGlobalModule.InputModeTypes.テキスト, ControllerJobsTests.ControllerJobsTests.Device(Lorvolin.PpgGlobalModule.ObjectTypeKeys.ボールバルブ)}
+                                        ControllerJobsTests.ControllerJobsTests.Pick(s.Window, tool)
                                         texts.Add(s.Find(Of StatusStrip)("mainStatusStrip").Items("messageStatusLabel").Text)
                                         s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
                                     Next

@@ -486,7 +486,7 @@ Namespace PlanModeTests
                                    placed = ud.UpDownType.ToString() & " " & ud.UpDownHeight
                                    onTube = Enumerable.Range(0, tube.Shape.Vertexes.Count).Any(Function(k) tube.Shape.Vertexes.Item(k).Identical(ud.Shape.Pin))
                                    ' Its own texts cover the symbol, so it is taken with a selection box, then Edit > Property.
-                                   Drag(s, New SdoPoint(at.X - 120, at.Y + 400), New SdoPoint(at.X + 120, at.Y - 120))
+                                   WindowViewTests.Drag(s.Page, New SdoPoint(at.X - 120, at.Y + 400), New SdoPoint(at.X + 120, at.Y - 120))
                                    s.Menu("editPropertyMenuItem")
                                    edited = ud.UpDownType.ToString() & " " & ud.UpDownHeight & " " & s.Page.Shapes.Contains(ud.Shape)
                                End Sub,
@@ -646,14 +646,6 @@ Namespace PlanModeTests
             Dim nodes As IEnumerable(Of TreeNode) = s.Find(Of TreeView)("equipmentTreeView").Nodes.Cast(Of TreeNode)()
             Return nodes.SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)()).Select(Function(n) TryCast(n.Tag, ShapeTagItem)).First(Function(t) t IsNot Nothing AndAlso t.ItemType = type)
         End Function
-
-        Private Shared Sub Drag(ByVal s As JapaneseSession, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
-            Dim p1 As Point = s.Page.ScreenDevice.GetDevicePoint(from), p2 As Point = s.Page.ScreenDevice.GetDevicePoint([to])
-            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, p1.X, p1.Y, 0))
-            s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p1.X, p1.Y, 0))
-            s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, p2.X, p2.Y, 0))
-            s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, p2.X, p2.Y, 0))
-        End Sub
 
     End Class
 

@@ -96,7 +96,7 @@ Namespace StartupTests
                         CType(form.Controls.Find("selectAllButton", True)(0), Button).PerformClick()
                         form.BeginInvoke(New MethodInvoker(AddressOf CType(form.Controls.Find("OK_Button", True)(0), Button).PerformClick))
                     ElseIf seen.Count > 0 AndAlso message IsNot Nothing Then
-                        seen.Add(CStr(message.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(message)))
+                        seen.Add(PlanModeTests.PlanSession.BoxText(message))
                         message.Close()
                     Else
                         Return TypeOf form Is TextExportDialog

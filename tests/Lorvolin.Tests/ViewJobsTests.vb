@@ -212,7 +212,7 @@ Namespace ViewJobsTests
         End Sub
 
         ''' <summary>A left-button drag on a page from one point to another as the mouse gives it; from a point to itself, a click.</summary>
-        Private Shared Sub Drag(ByVal page As SdoPage, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
+        Friend Shared Sub Drag(ByVal page As SdoPage, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
             Dim a As Point = page.ScreenDevice.GetDevicePoint(from)
             Dim b As Point = page.ScreenDevice.GetDevicePoint([to])
             page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, a.X, a.Y, 0))
