@@ -48,6 +48,8 @@ Public Class RegionSetting
             ' Only reached if no button is checked; Europe is then stored.
             _root.AppConfig.DefaultRegionForNewProjects = DefaultRegionForNewProjectsKeys.Europe
         End If
+        ' The frequency goes with the region, as the Options dialog stores it: 60 Hz only for General area 60Hz.
+        _root.AppConfig.DefaultFrequency = If(settingRegionRadioButton4.Checked, FrequencyKeys.Hz60, FrequencyKeys.Hz50)
 
     End Sub
 

@@ -51,9 +51,9 @@ Partial Public Class IndoorUnitCalcResult
 
 
 	''' <summary>
-	''' The default property allows result(key).
+	''' Not the default: result(key) reads the base class's default, EquivLength.
 	''' </summary>
-	Default Public Property Qi(reiDan As PpgGlobalModule.CoolHeatKeys) As Decimal
+	Public Property Qi(reiDan As PpgGlobalModule.CoolHeatKeys) As Decimal
 		Get
 			Return _qi(reiDan)
 		End Get
