@@ -33,6 +33,30 @@ Namespace OverseasJobsTests
         End Sub
 
         <Fact>
+        Public Sub TheRegionChosenAtFirstStartGivesANewProjectItsFrequencyAndItsUnitsTheirCapacityAtIt()
+            Dim found As New List(Of Object)
+            Dim master As FixedIndoorUnit = Nothing
+            ' General area 60Hz, then Europe.
+            For Each region As String In {"settingRegionRadioButton4", "settingRegionRadioButton1"}
+                OverseasSession.Run(
+                    Sub(s)
+                        s.Place("OX-280M", New SdoPoint(300, 700))
+                        s.Place("OI-056C", New SdoPoint(300, 300))
+                        master = s.System.IndoorUnits.ItemAt(0).Master
+                        found.AddRange({s.Root.ActiveDocument.Properties.Cycle, s.System.IndoorUnits.ItemAt(0).GetCapacity(CoolHeatKeys.冷房)})
+                    End Sub,
+                    answer:=Function(form)
+                                If TypeOf form IsNot RegionSetting Then Return False
+                                OverseasSession.Find(Of RadioButton)(form, region).Checked = True
+                                OverseasSession.Find(Of Button)(form, "ok_Button").PerformClick()
+                                Return True
+                            End Function)
+            Next
+
+            Assert.Equal(New Object() {CycleKeys.Hz60, master.Cool60Hz, CycleKeys.Hz50, master.Cool50Hz}, found.ToArray())
+        End Sub
+
+        <Fact>
         Public Sub ADoubleClickOnAnIndoorUnitOpensItsDialogOnceThePlacingIsLeft()
             Dim placedWhilePlacing As Integer
             Dim refused As String = ""
