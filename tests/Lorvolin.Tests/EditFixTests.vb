@@ -88,7 +88,7 @@ Namespace EditFixTests
         End Sub
     End Class
 
-    ''' <summary>Tool > Calculation Table of Actual Capacity on a tubed system, in both editions: its rows and columns are named.</summary>
+    ''' <summary>Tool > Calculation Table of Actual Capacity on a tubed system, in both editions: its rows and columns are named, and each unit shows its equivalent length.</summary>
     <Collection("FixedDatas")>
     Public Class ActualCapacityTableTests
 
@@ -116,6 +116,11 @@ Namespace EditFixTests
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(2)
                                     s.Menu("toolAutoTubingMenuItem")
+                                    For Each tb As Tube In s.System.Tubes
+                                        tb.Length = 20
+                                    Next
+                                    s.Wrapper.SetRefreshFlg_All(True)
+                                    s.Wrapper.AfterEditProcedure(False, Nothing, Nothing)
                                     JapaneseSession.Answer = Function(form) ReadCells(form, jp)
                                     s.Menu("toolActualCapacityMenuItem")
                                 End Sub)
@@ -130,6 +135,8 @@ Namespace EditFixTests
             Assert.Contains("Outdoor unit", os)
             ' The system's equivalent length is shown as the actual length times its coefficient (70314), and percentages as "%".
             Assert.Contains(jp, Function(t) t IsNot Nothing AndAlso t.StartsWith("実長×"))
+            ' Each unit's equivalent length, its 40 m of tubes times 1.2, fills its merged cooling and heating rows.
+            Assert.Equal(4, jp.Where(Function(t) t = "48.0").Count())
             Assert.DoesNotContain("Percent", String.Join(vbLf, jp.Concat(os)))
             Assert.DoesNotContain(jp.Concat(os), Function(t) t IsNot Nothing AndAlso t.StartsWith("cut off"))
         End Sub
