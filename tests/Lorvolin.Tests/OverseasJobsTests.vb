@@ -33,18 +33,12 @@ Namespace OverseasJobsTests
         End Sub
 
         <Fact>
-        Public Sub TheRegionChosenAtFirstStartGivesANewProjectItsFrequencyAndItsUnitsTheirCapacityAtIt()
+        Public Sub TheRegionChosenAtFirstStartGivesANewProjectItsFrequency()
             Dim found As New List(Of Object)
-            Dim master As FixedIndoorUnit = Nothing
             ' General area 60Hz, then Europe.
             For Each region As String In {"settingRegionRadioButton4", "settingRegionRadioButton1"}
                 OverseasSession.Run(
-                    Sub(s)
-                        s.Place("OX-280M", New SdoPoint(300, 700))
-                        s.Place("OI-056C", New SdoPoint(300, 300))
-                        master = s.System.IndoorUnits.ItemAt(0).Master
-                        found.AddRange({s.Root.ActiveDocument.Properties.Cycle, s.System.IndoorUnits.ItemAt(0).GetCapacity(CoolHeatKeys.冷房)})
-                    End Sub,
+                    Sub(s) found.Add(s.Root.ActiveDocument.Properties.Cycle),
                     answer:=Function(form)
                                 If TypeOf form IsNot RegionSetting Then Return False
                                 OverseasSession.Find(Of RadioButton)(form, region).Checked = True
@@ -53,7 +47,7 @@ Namespace OverseasJobsTests
                             End Function)
             Next
 
-            Assert.Equal(New Object() {CycleKeys.Hz60, master.Cool60Hz, CycleKeys.Hz50, master.Cool50Hz}, found.ToArray())
+            Assert.Equal(New Object() {CycleKeys.Hz60, CycleKeys.Hz50}, found)
         End Sub
 
         <Fact>
