@@ -121,6 +121,34 @@ Namespace OutputTests
             Assert.Equal(document.PrintDocument.DefaultPageSettings.Landscape, previewed(0).Image.Width > previewed(0).Image.Height)
         End Sub
 
+        ''' <summary>
+        ''' A report printed on the printer (to its PostScript file, read back at the preview's 100
+        ''' dpi by Ghostscript, which cups-pdf uses) ends where its preview ends: Mono's printer
+        ''' graphics placed its text 100/72 further out than its lines, past the table's right edge.
+        ''' </summary>
+        <Fact>
+        Public Sub APrintedReportKeepsItsTextInsideItsTable()
+            Dim root As New OverseasRoot()
+            Dim document As PrintDocumentBase = root.ObjectCreator.CreatePrintEquipmentList(root)
+            Dim previewed As Bitmap = WindowOutputTests.Preview(document)
+            Dim file As String = Path.GetTempFileName()
+            document.PrintDocument.PrinterSettings.PrintToFile = True
+            document.PrintDocument.PrinterSettings.PrintFileName = file
+            document.PrintDocument.PrintController = New StandardPrintController()
+            document.OutputMode = PrintDocumentBase.OutputModes.Print
+
+            document.Print()
+
+            Using gs As Diagnostics.Process = Diagnostics.Process.Start("gs", "-q -dNOPAUSE -dBATCH -sDEVICE=pnggray -r100 -sOutputFile=" & file & ".png " & file)
+                gs.WaitForExit()
+            End Using
+            Dim rightEdge As Func(Of Bitmap, Integer) = Function(page) Enumerable.Range(0, page.Width).Reverse().First(
+                Function(x) Enumerable.Range(0, page.Height \ 2).Any(Function(y) page.GetPixel(x, y * 2).GetBrightness() < 0.5F))
+            Using printed As New Bitmap(file & ".png")
+                Assert.InRange(rightEdge(printed), rightEdge(previewed) - 3, rightEdge(previewed) + 3)
+            End Using
+        End Sub
+
     End Class
 
     Public Class TextExportTests
@@ -399,7 +427,7 @@ Namespace OutputTests
             Return texts
         End Function
 
-        Private Shared Function Preview(ByVal document As PrintDocumentBase) As Bitmap
+        Friend Shared Function Preview(ByVal document As PrintDocumentBase) As Bitmap
             Dim controller As New PreviewPrintController()
             document.PrintDocument.PrintController = controller
             document.OutputMode = PrintDocumentBase.OutputModes.Preview

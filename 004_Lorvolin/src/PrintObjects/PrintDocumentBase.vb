@@ -87,7 +87,7 @@ Namespace PrintObjects
             _linePen = New Pen(Color.Black, 1.0F)
             ' Margins are millimetres, as in PrintSetting; 10 mm each until the dialog sets them.
             _margins = New Margins(10, 10, 10, 10)
-            AddHandler _pd.PrintPage, AddressOf Me.PrintPageEventHandler
+            AddHandler _pd.PrintPage, AddressOf Me.PrintPageOnPrinterEventHandler
             AddHandler _pd.QueryPageSettings, AddressOf Me.QueryPageSettingsEventHandler
         End Sub
 
@@ -100,6 +100,28 @@ Namespace PrintObjects
             Dim paper As PaperSize = e.PageSettings.PaperSize
             e.PageSettings.PaperSize = New PaperSize(paper.PaperName, paper.Height, paper.Width)
             e.PageSettings.Landscape = False
+        End Sub
+
+        ''' <summary>
+        ''' Hands each page to PrintPageEventHandler. Mono's printer graphics (libgdiplus) place
+        ''' text in points whatever the page unit, lines in 1/100 inch: there the page is drawn on
+        ''' a bitmap of 1/100 inch pixels, as the preview draws it, and printed as that image.
+        ''' </summary>
+        Private Sub PrintPageOnPrinterEventHandler(ByVal sender As Object, ByVal e As PrintPageEventArgs)
+            If Type.GetType("Mono.Runtime") Is Nothing OrElse _pd.PrintController.IsPreview Then
+                Me.PrintPageEventHandler(sender, e)
+                Return
+            End If
+            Using page As New Bitmap(e.PageBounds.Width, e.PageBounds.Height)
+                Using g As Graphics = Graphics.FromImage(page)
+                    g.Clear(Color.White)
+                    Dim pageArgs As New PrintPageEventArgs(g, e.MarginBounds, e.PageBounds, e.PageSettings)
+                    Me.PrintPageEventHandler(sender, pageArgs)
+                    e.HasMorePages = pageArgs.HasMorePages
+                    e.Cancel = pageArgs.Cancel
+                End Using
+                e.Graphics.DrawImage(page, e.PageBounds)
+            End Using
         End Sub
 
         ''' <summary>Draws one page; e.HasMorePages asks for the next one.</summary>
