@@ -176,24 +176,84 @@ Namespace DrawingJobsTests
             Next
         End Sub
 
-        ''' <summary>Ends a run that did not end itself: the exit asks nothing, every window closes.</summary>
-        Public Sub Leave(ByVal root As Root)
-            If root.MainWindow IsNot Nothing Then GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(root.MainWindow, True)
-            For Each form As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
-                form.Close()
-            Next
-            Application.Exit()
+        ''' <summary>Clicks a menu item of the main window, wherever it sits in the menus.</summary>
+        Public Sub Menu(ByVal window As MainWindow, ByVal name As String)
+            Dim items As New List(Of ToolStripItem)(CType(window.Controls.Find("mainMenuStrip", True)(0), MenuStrip).Items.Cast(Of ToolStripItem)())
+            Do
+                Dim item As ToolStripItem = items.FirstOrDefault(Function(i) i.Name = name)
+                If item IsNot Nothing Then item.PerformClick() : Return
+                items = items.OfType(Of ToolStripMenuItem)().SelectMany(Function(i) i.DropDownItems.Cast(Of ToolStripItem)()).ToList()
+            Loop While items.Count > 0
+            Throw New ArgumentException(name)
         End Sub
     End Module
+
+    ''' <summary>
+    ''' The steps of a session, posted one by one onto the main window from a timer, and File > Exit
+    ''' after them. A step is posted only once the one before has returned and no other window is
+    ''' open, so it runs in the main window's own loop: Mono ends Application.Run only when the main
+    ''' window closes from that loop. (A job posted while File > New still waited in the modal loop
+    ''' of a dialog just answered ran there, and its exit left the loop waiting for good.) Past two
+    ''' minutes the failure is noted, the other windows are closed every ten seconds, and the exit
+    ''' is the next step.
+    ''' </summary>
+    Friend Class SessionSteps
+        Public ReadOnly Failures As New List(Of String)
+        Private _ticks As Integer
+        Private _step As Integer
+        Private _running As Boolean
+
+        ''' <summary>A started timer running the action; a failure is noted, never thrown, as Mono never ticks a timer again whose tick threw.</summary>
+        Public Function Start(ByVal interval As Integer, ByVal action As Action) As Timer
+            Dim timer As New Timer With {.Interval = interval}
+            AddHandler timer.Tick, Sub() Note(action)
+            timer.Start()
+            Return timer
+        End Function
+
+        ''' <summary>Runs on every tick, also inside the modal loops the steps open.</summary>
+        Public Sub Drive(ByVal root As Root, ParamArray ByVal steps As Action())
+            _ticks += 1
+            If _ticks = 480 Then Failures.Add("no exit within two minutes")
+            If _ticks >= 480 AndAlso _ticks Mod 40 = 0 Then
+                For Each form As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
+                    If form IsNot root.MainWindow Then form.Close()
+                Next
+            End If
+            Dim window As MainWindow = root.MainWindow
+            StopTimers(window)
+            If _running OrElse window Is Nothing OrElse Not window.Visible OrElse Application.OpenForms.Count > 1 Then Return
+            If _ticks >= 480 Then _step = steps.Length
+            If _step > steps.Length Then Return
+            ' The new project is never saved, so the exit asks nothing.
+            Dim [step] As Action = If(_step < steps.Length, steps(_step), Sub()
+                                                                               GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(window, True)
+                                                                               Menu(window, "fileExitMenuItem")
+                                                                           End Sub)
+            _step += 1
+            _running = True
+            window.BeginInvoke(New MethodInvoker(Sub()
+                                                     Note([step])
+                                                     _running = False
+                                                 End Sub))
+        End Sub
+
+        Private Sub Note(ByVal action As Action)
+            Try
+                action()
+            Catch ex As Exception
+                Failures.Add(ex.ToString())
+            End Try
+        End Sub
+    End Class
 
     Friend Class JapaneseSession
         Public Root As Root
         Public Window As MainWindow
         ''' <summary>Answers a dialog a job opens (True when it did); other windows go on as below.</summary>
         Public Shared Answer As Func(Of Form, Boolean)
-        Private ReadOnly _failures As New List(Of String)
-        Private _step As Integer
-        Private _ticks As Integer
+        Private ReadOnly _steps As New SessionSteps
+        Private ReadOnly _failures As List(Of String) = _steps.Failures
         ''' <summary>The button texts a confirmation is answered with.</summary>
         Public Answers As String() = {"Yes", "はい"}
 
@@ -212,9 +272,8 @@ Namespace DrawingJobsTests
                 form.Dispose()
             Next
             Dim session As New JapaneseSession With {.Root = New Root_JP({""})}
-            Using timer As New Timer With {.Interval = 250}
-                AddHandler timer.Tick, Sub() session.Drive(job)
-                timer.Start()
+            ' The answers take a timer of their own, as Mono holds a timer while its tick runs.
+            Using timer As Timer = session._steps.Start(250, Sub() session.Drive(job)), answerer As Timer = session._steps.Start(250, AddressOf session.Reply)
                 Try
                     session.Root.Run(rra)
                 Finally
@@ -227,11 +286,13 @@ Namespace DrawingJobsTests
             Assert.Empty(session._failures)
         End Sub
 
-        ' Runs on every tick, also inside the modal loops the steps open; a failure is noted, never thrown.
         Private Sub Drive(ByVal job As Action(Of JapaneseSession))
-            _ticks += 1
-            If _ticks = 480 Then _failures.Add("no exit within two minutes")
-            If _ticks >= 480 AndAlso _ticks Mod 40 = 0 Then Leave(Root)
+            Window = Root.MainWindow
+            _steps.Drive(Root, Sub() Menu("fileNewMenuItem"), Sub() job(Me))
+        End Sub
+
+        ' Answers the first window open besides the main window, one a tick.
+        Private Sub Reply()
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If TypeOf form Is MainWindow OrElse TypeOf form Is SplashScreen Then Continue For
                 Dim buttons As List(Of Button) = Controls(Of Button)(form)
@@ -246,28 +307,6 @@ Namespace DrawingJobsTests
                 End If
                 Return
             Next
-            Window = Root.MainWindow
-            StopTimers(Window)
-            If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
-            ' Each step is posted, so the modal windows it opens leave this timer free to answer them.
-            If _step = 0 Then
-                _step = 1
-                Window.BeginInvoke(New MethodInvoker(Sub() Menu("fileNewMenuItem")))
-            ElseIf _step = 1 AndAlso Root.ActiveDocument IsNot Nothing AndAlso Wrapper IsNot Nothing AndAlso Wrapper.ActivePage IsNot Nothing Then
-                _step = 2
-                Window.BeginInvoke(New MethodInvoker(Sub() RunJob(job)))
-            End If
-        End Sub
-
-        Private Sub RunJob(ByVal job As Action(Of JapaneseSession))
-            Try
-                job(Me)
-            Catch ex As Exception
-                _failures.Add(ex.ToString())
-            End Try
-            ' The new project is never saved, so the exit asks nothing.
-            GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Window, True)
-            Menu("fileExitMenuItem")
         End Sub
 
         Public ReadOnly Property Wrapper As PPGDSSdoWrapper
@@ -294,13 +333,7 @@ Namespace DrawingJobsTests
 
         ''' <summary>Clicks a menu item of the main window, wherever it sits in the menus.</summary>
         Public Sub Menu(ByVal name As String)
-            Dim items As New List(Of ToolStripItem)(Find(Of MenuStrip)("mainMenuStrip").Items.Cast(Of ToolStripItem)())
-            Do
-                Dim item As ToolStripItem = items.FirstOrDefault(Function(i) i.Name = name)
-                If item IsNot Nothing Then item.PerformClick() : Return
-                items = items.OfType(Of ToolStripMenuItem)().SelectMany(Function(i) i.DropDownItems.Cast(Of ToolStripItem)()).ToList()
-            Loop While items.Count > 0
-            Throw New ArgumentException(name)
+            SessionWindows.Menu(Window, name)
         End Sub
 
         ''' <summary>A left click on the page at a world point, with the move before it that the mouse makes.</summary>

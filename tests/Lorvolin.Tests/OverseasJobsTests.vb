@@ -180,11 +180,10 @@ Namespace OverseasJobsTests
         Public Window As MainWindow
         Public ReadOnly Seen As New List(Of String)
         Public ReadOnly Offered As New List(Of String)
-        Private ReadOnly _failures As New List(Of String)
+        Private ReadOnly _steps As New DrawingJobsTests.SessionSteps
+        Private ReadOnly _failures As List(Of String) = _steps.Failures
         Private _useWizard As Boolean
         Private _answer As Func(Of Form, Boolean)
-        Private _step As Integer
-        Private _ticks As Integer
 
         Public Shared Function Run(ByVal job As Action(Of OverseasSession), Optional ByVal useWizard As Boolean = False, Optional ByVal answer As Func(Of Form, Boolean) = Nothing) As OverseasSession
             Dim data As String = Path.Combine(MasterDataTests.ShippedData.RepositoryFolder(), "005_Lorvolin", "src", "Data")
@@ -201,18 +200,8 @@ Namespace OverseasJobsTests
             Next
             Dim session As New OverseasSession With {.Root = New Root_OS({""}), ._useWizard = useWizard, ._answer = answer}
             Dim failed As Threading.ThreadExceptionEventHandler = Sub(sender, e) session._failures.Add(e.Exception.ToString())
-            Using timer As New Timer With {.Interval = 250}, answerer As New Timer With {.Interval = 100}
-                AddHandler timer.Tick, Sub() session.Drive(job)
-                AddHandler answerer.Tick, Sub()
-                                              Try
-                                                  session.Answer()
-                                              Catch ex As Exception
-                                                  session._failures.Add(ex.ToString())
-                                              End Try
-                                          End Sub
+            Using timer As Timer = session._steps.Start(250, Sub() session.Drive(job)), answerer As Timer = session._steps.Start(100, AddressOf session.Answer)
                 AddHandler Application.ThreadException, failed
-                timer.Start()
-                answerer.Start()
                 Try
                     session.Root.Run(rra)
                 Finally
@@ -227,30 +216,8 @@ Namespace OverseasJobsTests
         End Function
 
         Private Sub Drive(ByVal job As Action(Of OverseasSession))
-            _ticks += 1
-            If _ticks = 480 Then _failures.Add("no exit within two minutes")
-            If _ticks >= 480 AndAlso _ticks Mod 40 = 0 Then DrawingJobsTests.Leave(Root)
             Window = Root.MainWindow
-            DrawingJobsTests.StopTimers(Window)
-            If Window Is Nothing OrElse Not Window.Visible OrElse Application.OpenForms.Count > 1 Then Return
-            If _step = 0 Then
-                _step = 1
-                Window.BeginInvoke(New MethodInvoker(Sub() Menu("fileNewMenuItem")))
-            ElseIf _step = 1 AndAlso Root.ActiveDocument IsNot Nothing AndAlso Wrapper IsNot Nothing AndAlso Wrapper.ActivePage IsNot Nothing Then
-                _step = 2
-                Window.BeginInvoke(New MethodInvoker(Sub() RunJob(job)))
-            End If
-        End Sub
-
-        Private Sub RunJob(ByVal job As Action(Of OverseasSession))
-            Try
-                job(Me)
-            Catch ex As Exception
-                _failures.Add(ex.ToString())
-            End Try
-            ' The new project is never saved, so the exit asks nothing.
-            GetType(MainWindow).GetField("_documentCloseValidationCancel", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Window, True)
-            Menu("fileExitMenuItem")
+            _steps.Drive(Root, Sub() Menu("fileNewMenuItem"), Sub() job(Me))
         End Sub
 
         ' Answers the last opened dialog, one a tick; the wizard takes one step a tick.
@@ -338,13 +305,7 @@ Namespace OverseasJobsTests
 
         ''' <summary>Clicks a menu item of the main window, wherever it sits in the menus.</summary>
         Public Sub Menu(ByVal name As String)
-            Dim items As New List(Of ToolStripItem)(Find(Of MenuStrip)(Window, "mainMenuStrip").Items.Cast(Of ToolStripItem)())
-            Do
-                Dim item As ToolStripItem = items.FirstOrDefault(Function(i) i.Name = name)
-                If item IsNot Nothing Then item.PerformClick() : Return
-                items = items.OfType(Of ToolStripMenuItem)().SelectMany(Function(i) i.DropDownItems.Cast(Of ToolStripItem)()).ToList()
-            Loop While items.Count > 0
-            Throw New ArgumentException(name)
+            DrawingJobsTests.Menu(Window, name)
         End Sub
 
         Public Function MouseAt(ByVal at As SdoPoint, ByVal button As MouseButtons, ByVal clicks As Integer) As MouseEventArgs

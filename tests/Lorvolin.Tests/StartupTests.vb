@@ -130,12 +130,11 @@ Namespace StartupTests
     ''' </summary>
     Friend Class EditionStart
         Public ReadOnly Seen As New List(Of String)
-        Public ReadOnly OtherWindows As New List(Of String)
+        Private ReadOnly _steps As New DrawingJobsTests.SessionSteps
+        Public ReadOnly OtherWindows As List(Of String) = _steps.Failures
         Public RegionAsked As Boolean
         Public Loaded As Boolean
         Private ReadOnly _edition As String
-        Private _ticks As Integer
-        Private _exited As Boolean
 
         Public Sub New(ByVal edition As String)
             _edition = edition
@@ -149,9 +148,7 @@ Namespace StartupTests
             Dim settings As String = Environment.GetEnvironmentVariable("XDG_DATA_HOME")
             Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N")))
             Dim root As Root = createRoot()
-            Using timer As New Timer With {.Interval = 250}
-                AddHandler timer.Tick, Sub() Drive(root)
-                timer.Start()
+            Using timer As Timer = _steps.Start(250, Sub() Drive(root))
                 Try
                     root.Run(rra)
                 Finally
@@ -163,9 +160,9 @@ Namespace StartupTests
             Return root
         End Function
 
-        ' Runs on every tick until Run returns; a failure is noted, never thrown, so no error box waits.
+        ' Runs on every tick until Run returns; the texts are noted in a step of their own before the exit.
         Private Sub Drive(ByVal root As Root)
-            _ticks += 1
+            _steps.Drive(root, Sub() Note(root))
             For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 If TypeOf form Is RegionSetting Then
                     RegionAsked = True
@@ -178,22 +175,14 @@ Namespace StartupTests
                     Return
                 End If
             Next
-            If _ticks = 240 Then OtherWindows.Add("no exit within a minute") : Application.Exit()
-            Dim window As MainWindow = root.MainWindow
-            DrawingJobsTests.StopTimers(window)
-            If _exited OrElse window Is Nothing OrElse Not window.Visible OrElse Application.OpenForms.OfType(Of SplashScreen)().Any() Then Return
-            _exited = True
-            Try
-                Loaded = root.ImageManager IsNot Nothing AndAlso FixedDatas.OutdoorUnits.Count > 0
-                Seen.Add(window.Controls.Find("toolBoxLabel", True)(0).Text)
-                Dim startPage As ListView = CType(window.Controls.Find("nonActiveDocumentListView", True)(0), ListView)
-                Seen.Add(startPage.Groups(0).Header)
-                Seen.AddRange(startPage.Items.Cast(Of ListViewItem)().Select(Function(item) item.Text))
-            Catch ex As Exception
-                OtherWindows.Add(ex.ToString())
-            End Try
-            Dim fileMenu As ToolStripMenuItem = CType(CType(window.Controls.Find("mainMenuStrip", True)(0), MenuStrip).Items("fileMenuItem"), ToolStripMenuItem)
-            fileMenu.DropDownItems("fileExitMenuItem").PerformClick()
+        End Sub
+
+        Private Sub Note(ByVal root As Root)
+            Loaded = root.ImageManager IsNot Nothing AndAlso FixedDatas.OutdoorUnits.Count > 0
+            Seen.Add(root.MainWindow.Controls.Find("toolBoxLabel", True)(0).Text)
+            Dim startPage As ListView = CType(root.MainWindow.Controls.Find("nonActiveDocumentListView", True)(0), ListView)
+            Seen.Add(startPage.Groups(0).Header)
+            Seen.AddRange(startPage.Items.Cast(Of ListViewItem)().Select(Function(item) item.Text))
         End Sub
     End Class
 
