@@ -203,13 +203,7 @@ Namespace ProjectFileTests
 
         ''' <summary>Clicks the main menu's item of that name.</summary>
         Public Sub Click(ByVal name As String)
-            Dim menu As MenuStrip = CType(_root.MainWindow.Controls.Find("mainMenuStrip", True)(0), MenuStrip)
-            Dim items As New List(Of ToolStripItem)(menu.Items.Cast(Of ToolStripItem)())
-            Do Until items(0).Name = name
-                If TypeOf items(0) Is ToolStripMenuItem Then items.AddRange(CType(items(0), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)())
-                items.RemoveAt(0)
-            Loop
-            items(0).PerformClick()
+            DrawingJobsTests.Menu(_root.MainWindow, name)
         End Sub
 
         ''' <summary>Clicks the File menu's recent-file entry for the path.</summary>
