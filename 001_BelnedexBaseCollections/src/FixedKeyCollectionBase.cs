@@ -372,6 +372,11 @@ namespace Belnedex.BaseCollections
 			if (afterItem != null)
 			{
 				afterIndex = this.IndexOf(afterItem);
+				int itemIndex = this.IndexOf(item);
+				if (itemIndex >= 0 && itemIndex < afterIndex)
+				{
+					afterIndex--;
+				}
 			}
 			this.SetIndex(item, afterIndex);
 		}
@@ -398,9 +403,14 @@ namespace Belnedex.BaseCollections
 			int beforeIndex = 0;
 			if (beforeItem != null)
 			{
-				// Index of the preceding item plus one; the moved item's own removal can shift
-				// this when it sat earlier.
+				// Index of the preceding item plus one, less one when the moved item sat earlier
+				// since its own removal shifts the preceding item.
 				beforeIndex = this.IndexOf(beforeItem) + 1;
+				int itemIndex = this.IndexOf(item);
+				if (itemIndex >= 0 && itemIndex < beforeIndex)
+				{
+					beforeIndex--;
+				}
 			}
 			this.SetIndex(item, beforeIndex);
 		}

@@ -44,6 +44,19 @@ Namespace BaseCollectionsTests
         End Sub
 
         <Fact>
+        Public Sub AnItemMovedFromEarlierLandsRightBeforeOrAfterItsNeighbour()
+            Dim floors As New Floors()
+            Dim a = floors.Add("A")
+            Dim b = floors.Add("B")
+            Dim c = floors.Add("C")
+            floors.Add("D")
+            floors.MovePositionBefore(a, c)
+            Assert.Equal("BACD", String.Concat(floors.Select(Function(f) f.Text)))
+            floors.MovePositionAfter(b, c)
+            Assert.Equal("ACBD", String.Concat(floors.Select(Function(f) f.Text)))
+        End Sub
+
+        <Fact>
         Public Sub XmlWriteAndReadKeepsKeysTextsAndNumbering()
             Dim floors As New Floors()
             floors.Add("1F").Note = "lobby"
