@@ -214,8 +214,11 @@ namespace Belnedex.BaseCollections
 			}
 			while(directoryInfo==null&&n<=CreateTryCount);
 
-			// After CreateTryCount failed attempts the path is empty or names an existing folder
-			// not created here.
+			// After CreateTryCount failed attempts the path is empty.
+			if(directoryInfo==null)
+			{
+				path="";
+			}
 			return path;
 		}
 
