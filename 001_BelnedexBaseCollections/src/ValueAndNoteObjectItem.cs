@@ -43,8 +43,8 @@ namespace Belnedex.BaseCollections
 			get{return _value;}
 			set
 			{
-				// Equals is called on the current value, so a null reference value here throws.
-				if(!_value.Equals(value))
+				// The static Equals is used so that a null current value is compared safely.
+				if(!object.Equals(_value,value))
 				{
 					_value=value;
 					_saved=false;
