@@ -219,6 +219,10 @@ Public Class TempFile
             End Try
             count += 1
         Loop While (di Is Nothing) AndAlso (count <= _createTryCount)
+        ' Every name tried was taken, so no folder of this object's stands at the last path.
+        If di Is Nothing Then
+            fullPath = ""
+        End If
         Return fullPath
     End Function
 End Class

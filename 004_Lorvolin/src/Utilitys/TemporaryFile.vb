@@ -132,6 +132,10 @@ Namespace Utilitys
                 End Try
                 ii += 1
             Loop While targetInfo Is Nothing AndAlso ii <= createTryCount
+            ' Every name tried was taken, so no folder of this item's stands at the last path.
+            If targetInfo Is Nothing Then
+                result = ""
+            End If
             Return result
         End Function
 
