@@ -23,9 +23,9 @@ Partial Public Class CalculationActualCapacity
 
 		' [***156] 【暫定】冷房専用機の実能力計算式 開始
 
-		' [Issue #150] Escape dropped when calculating estimated actual capacity with same toe when checking the ratio using the length of connecting tube
-		'[Issue #137] Escape dropped when calculating estimated actual capacity at cooling and heating from the total length with same toe.
-		'[Issue #137] Update logic for DRJ200GVMA to estimate actual capacity.
+		' Escape dropped when calculating estimated actual capacity with same toe when checking the ratio using the length of connecting tube
+		' Escape dropped when calculating estimated actual capacity at cooling and heating from the total length with same toe.
+		' Update logic for DRJ200GVMA to estimate actual capacity.
 		'ここだけでいい。
 		Dim length As Double
 		length = 0
@@ -105,13 +105,13 @@ Partial Public Class CalculationActualCapacity
 						' anything above 160.
 						Case 40 To 63
 							stdCapacity = 0.02962962962962963 * (-9 * L - H + 3405)
-							'[Issue #205] To calculate 80,120,160 actual capacity for TUB1.
+							' To calculate 80,120,160 actual capacity for TUB1.
 						Case 80 To 160
 							' This is where the two cooling lines meet, so capacity is continuous.
 							' With H = 0 the switch is at L = 10.83: L = 10 gives 98.3 and L = 20
 							' gives 95.6.
 							Dim judgeLength As Double = -H / 9 + 10.833333333333334
-							'[Issue #205] To calculate 80,120,160 actual capacity for TUB1.
+							' To calculate 80,120,160 actual capacity for TUB1.
 							If L >= judgeLength Then
 								stdCapacity = 0.02962962962962963 * (-9 * L - H + 3405)
 							Else
@@ -128,7 +128,7 @@ Partial Public Class CalculationActualCapacity
 					Select Case tonnage
 						Case 40 To 63
 							stdCapacity = 0.125 * (-L + 805)
-							'[Issue #205] To calculate 80,120,160 actual capacity for TUB1.
+							' To calculate 80,120,160 actual capacity for TUB1.
 						Case 80 To 160
 							' Both heating lines give 99 at L = 13, so the switch causes no jump.
 							If L >= 13.0 Then
@@ -159,7 +159,7 @@ Partial Public Class CalculationActualCapacity
 					Select Case tonnage
 						Case 40 To 63
 							stdCapacity = 0.02962962962962963 * (-9 * L - H + 3405)
-							'[Issue #205] To calculate 80,120,160 actual capacity for TUB1.
+							' To calculate 80,120,160 actual capacity for TUB1.
 						Case 80 To 160
 							Dim use16mmFlag As Boolean = False
 
@@ -198,7 +198,7 @@ Partial Public Class CalculationActualCapacity
 						Select Case tonnage
 							Case 40 To 63
 								stdCapacity = 0.125 * (-L + 805)
-								'[Issue #205] To calculate 80,120,160 actual capacity for TUB1.
+								' To calculate 80,120,160 actual capacity for TUB1.
 							Case 80 To 160
 								Dim use16mmFlag As Boolean = False
 
@@ -287,7 +287,7 @@ Partial Public Class CalculationActualCapacity
 				If ReibouFlag Then
 
 					'[R32]ESP/P1から配管長さによる条件が移動
-					'[Issue #65] Ver.10.1 の計算方法を修正
+					' Ver.10.1 の計算方法を修正
 
 					Select Case tonnage
 						Case 40 To 63

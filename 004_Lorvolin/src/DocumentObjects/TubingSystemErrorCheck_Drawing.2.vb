@@ -1644,7 +1644,6 @@ Partial Public Class TubingSystemErrorCheck_Drawing
                             End If
                         Next
 
-                        'issue576
                         For Each solenoid As CompoundSolenoidValve In Me._tubingSystem.CompoundSolenoidValves
                             ' Every solenoid valve is checked. Each one reports its first indoor
                             ' unit over the port capacity.
