@@ -1,5 +1,5 @@
 ''' <summary>
-''' SdoPage のイベントのデリゲート。e の型は各 On〜 メソッド (SdoPage.8.vb) の引数の型。
+''' SdoPage のイベントのデリゲート。e の型は各 On〜 メソッド (SdoPage.ScrollXmlAndEventRaisers.vb) の引数の型。
 ''' </summary>
 Partial Public NotInheritable Class SdoPage
 
