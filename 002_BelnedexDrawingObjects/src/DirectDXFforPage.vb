@@ -1038,7 +1038,7 @@ Public Class DirectDXFforPage
             Dim pY As Double = 0
 
             Dim shape As SdoTextShape = shapes.AddText(pX, pY, text, layerObj.Key)
-            Dim textSize As Double = CDbl(Val(dxfItem.Values.GetData(40)))
+            Dim textSize As Double = Val(dxfItem.Values.GetData(40))
             shape.TextFontHeight = CSng(textSize)
             shape.LineColor = System.Drawing.Color.Empty
             If (Val(dxfItem.Values.GetData(51)) <> 0) Then
@@ -2590,7 +2590,7 @@ Public Class DirectDXFforPage
                 Dim directoinFlag As Integer = 3
                 item.Values.Add(72, directoinFlag.ToString)
             End If
-            Dim textSize As Double = CDbl(textshapeObj.TextFontHeight)
+            Dim textSize As Double = textshapeObj.TextFontHeight
 
             item.Values.Add(40, textSize.ToString)
 

@@ -155,7 +155,7 @@ Partial Public NotInheritable Class SdoPage
         Dim hmax As Integer
         Dim hper As Integer
 
-        Dim hsm As Integer = CInt(16)
+        Dim hsm As Integer = 16
         Dim hlm As Integer
 
         hmin = totleRect.X
@@ -173,7 +173,7 @@ Partial Public NotInheritable Class SdoPage
         Dim vmin As Integer
         Dim vmax As Integer
         Dim vper As Integer
-        Dim vsm As Integer = CInt(16)
+        Dim vsm As Integer = 16
         Dim vlm As Integer
 
 
