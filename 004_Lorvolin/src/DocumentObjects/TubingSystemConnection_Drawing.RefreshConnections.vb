@@ -38,9 +38,9 @@ Namespace DocumentObjects
             ' With no outdoor units nothing is cleared, so all items keep the links from the last
             ' rebuild.
             If Me._tubingSystem.OutdoorUnits.Count <> 0 Then
-                Dim floorPageLayer10State As New Dictionary(Of Floor, Boolean)
-                Dim floorPageLayer30State As New Dictionary(Of Floor, Boolean)
-                Dim floorPageLayer50State As New Dictionary(Of Floor, Boolean)
+                Dim floorPageTubingLayerState As New Dictionary(Of Floor, Boolean)
+                Dim floorPageBranchLayerState As New Dictionary(Of Floor, Boolean)
+                Dim floorPageAccessoriesLayerState As New Dictionary(Of Floor, Boolean)
 
                 Dim genGroupKeys As List(Of Integer)
                 ' Layers 1, 13 and 11 of every floor page are forced visible for the rebuild. Each
@@ -48,11 +48,11 @@ Namespace DocumentObjects
                 ' only at the end of the division branch below. Dictionary.Add throws
                 ' ArgumentException if the same floor is met twice.
                 For Each floor As Floor In Me._tubingSystem.FloorList.Values
-                    floorPageLayer10State.Add(floor, floor.Page.Layers(1).Visible)
+                    floorPageTubingLayerState.Add(floor, floor.Page.Layers(1).Visible)
                     floor.Page.Layers(1).Visible = True
-                    floorPageLayer30State.Add(floor, floor.Page.Layers(13).Visible)
+                    floorPageBranchLayerState.Add(floor, floor.Page.Layers(13).Visible)
                     floor.Page.Layers(13).Visible = True
-                    floorPageLayer50State.Add(floor, floor.Page.Layers(11).Visible)
+                    floorPageAccessoriesLayerState.Add(floor, floor.Page.Layers(11).Visible)
                     floor.Page.Layers(11).Visible = True
                 Next
 
@@ -2555,9 +2555,9 @@ Namespace DocumentObjects
                         ' This puts back each floor's saved visibility. Dictionary.Item throws
                         ' KeyNotFoundException for a floor added to FloorList after the states
                         ' were saved.
-                        floor2.Page.Layers(1).Visible = floorPageLayer10State.Item(floor2)
-                        floor2.Page.Layers(13).Visible = floorPageLayer30State.Item(floor2)
-                        floor2.Page.Layers(11).Visible = floorPageLayer50State.Item(floor2)
+                        floor2.Page.Layers(1).Visible = floorPageTubingLayerState.Item(floor2)
+                        floor2.Page.Layers(13).Visible = floorPageBranchLayerState.Item(floor2)
+                        floor2.Page.Layers(11).Visible = floorPageAccessoriesLayerState.Item(floor2)
                     Next
 
                 End If

@@ -21,7 +21,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 
         ' Shifted vertices from all floors, each kept once. They are used only to place the size
         ' label.
-        Dim lexical_balancerPipeList As New List(Of SdoPoint)
+        Dim balancerPipeList As New List(Of SdoPoint)
         Dim conditionBalancePipe As Boolean = False
         Dim balaceTubeBaseFloor As Floor = Nothing
         ' Balance pipes are drawn only with more than one outdoor unit. In domestic mode a GHP
@@ -42,18 +42,18 @@ Partial Public Class TubingSystemDrawing_Drawing
                 conditionBalancePipe = If(_tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso _tubingSystem.OutdoorUnitDivision.Type <> EnergyTypes.GHP, True, False) And _tubingSystem.OutdoorUnits.Count > 1
         End Select
         If conditionBalancePipe = True Then
-            Dim lexical_balancer_pipe_tube_list As New List(Of Tube)
+            Dim balancer_pipe_tube_list As New List(Of Tube)
             For Each pipe_element As Tube In _tubingSystem.Tubes
                 If IsBalancePipeTube(pipe_element) = True Then
-                    lexical_balancer_pipe_tube_list.Add(pipe_element)
+                    balancer_pipe_tube_list.Add(pipe_element)
                     ' The size label goes on the floor of the last balance tube found. The list
                     ' tested before the label is filled only from these tubes, so this floor is
                     ' set whenever the label is drawn.
                     balaceTubeBaseFloor = pipe_element.Floor
                 End If
             Next pipe_element
-            Dim lexical_balance_pipe_count_hash As New Dictionary(Of Floor, Dictionary(Of SdoPoint, Integer))
-            For Each pipe_element As Tube In lexical_balancer_pipe_tube_list
+            Dim balance_pipe_count_hash As New Dictionary(Of Floor, Dictionary(Of SdoPoint, Integer))
+            For Each pipe_element As Tube In balancer_pipe_tube_list
                 If pipe_element.Shape IsNot Nothing Then
                     Dim balancer_pipe_shape As SdoPolylineShape = pipe_element.Shape
                     Dim balancer_pipe_vertex_point_list As New List(Of SdoPoint)
@@ -64,8 +64,8 @@ Partial Public Class TubingSystemDrawing_Drawing
                         vertex_point.X += INTERVAL
                         vertex_point.Y += INTERVAL
                         balancer_pipe_vertex_point_list.Add(vertex_point)
-                        If lexical_balancerPipeList.Contains(vertex_point) = False Then
-                            lexical_balancerPipeList.Add(vertex_point)
+                        If balancerPipeList.Contains(vertex_point) = False Then
+                            balancerPipeList.Add(vertex_point)
                         End If
                     Next i
 
@@ -75,25 +75,25 @@ Partial Public Class TubingSystemDrawing_Drawing
                         pipe_line.Refresh()
                     Next counter
 
-                    If lexical_balance_pipe_count_hash.ContainsKey(pipe_element.Floor) = False Then
-                        lexical_balance_pipe_count_hash.Add(pipe_element.Floor, New Dictionary(Of SdoPoint, Integer))
+                    If balance_pipe_count_hash.ContainsKey(pipe_element.Floor) = False Then
+                        balance_pipe_count_hash.Add(pipe_element.Floor, New Dictionary(Of SdoPoint, Integer))
                     End If
 
                     ' Only the first and last shifted vertex of each tube is counted, so a tube
                     ' passing through a point without ending there adds nothing.
-                    If lexical_balance_pipe_count_hash(pipe_element.Floor).ContainsKey(balancer_pipe_vertex_point_list.Item(0)) = False Then
-                        lexical_balance_pipe_count_hash(pipe_element.Floor).Add(balancer_pipe_vertex_point_list.Item(0), 0)
+                    If balance_pipe_count_hash(pipe_element.Floor).ContainsKey(balancer_pipe_vertex_point_list.Item(0)) = False Then
+                        balance_pipe_count_hash(pipe_element.Floor).Add(balancer_pipe_vertex_point_list.Item(0), 0)
                     End If
-                    lexical_balance_pipe_count_hash(pipe_element.Floor)(balancer_pipe_vertex_point_list.Item(0)) += 1
+                    balance_pipe_count_hash(pipe_element.Floor)(balancer_pipe_vertex_point_list.Item(0)) += 1
 
-                    If lexical_balance_pipe_count_hash(pipe_element.Floor).ContainsKey(balancer_pipe_vertex_point_list.Item(balancer_pipe_vertex_point_list.Count - 1)) = False Then
-                        lexical_balance_pipe_count_hash(pipe_element.Floor).Add(balancer_pipe_vertex_point_list.Item(balancer_pipe_vertex_point_list.Count - 1), 0)
+                    If balance_pipe_count_hash(pipe_element.Floor).ContainsKey(balancer_pipe_vertex_point_list.Item(balancer_pipe_vertex_point_list.Count - 1)) = False Then
+                        balance_pipe_count_hash(pipe_element.Floor).Add(balancer_pipe_vertex_point_list.Item(balancer_pipe_vertex_point_list.Count - 1), 0)
                     End If
-                    lexical_balance_pipe_count_hash(pipe_element.Floor)(balancer_pipe_vertex_point_list.Item(balancer_pipe_vertex_point_list.Count - 1)) += 1
+                    balance_pipe_count_hash(pipe_element.Floor)(balancer_pipe_vertex_point_list.Item(balancer_pipe_vertex_point_list.Count - 1)) += 1
                 End If
             Next pipe_element
-            For Each n_flloor As Floor In lexical_balance_pipe_count_hash.Keys
-                For Each point_kvp As KeyValuePair(Of SdoPoint, Integer) In lexical_balance_pipe_count_hash(n_flloor)
+            For Each n_flloor As Floor In balance_pipe_count_hash.Keys
+                For Each point_kvp As KeyValuePair(Of SdoPoint, Integer) In balance_pipe_count_hash(n_flloor)
                     ' A count of 3 means three balance tube ends meet at this point on this floor.
                     ' The junction marker is placed 150 units to its right.
                     If point_kvp.Value = 3 Then
@@ -113,12 +113,12 @@ Partial Public Class TubingSystemDrawing_Drawing
             Next n_flloor
         End If
 
-        If lexical_balancerPipeList.Count > 0 Then
-            Dim left_upper_point As SdoPoint = lexical_balancerPipeList(0)
-            Dim right_under_point As SdoPoint = lexical_balancerPipeList(0)
-            Dim left_upper_center_point As SdoPoint = lexical_balancerPipeList(0)
-            Dim left_under_point As SdoPoint = lexical_balancerPipeList(0)
-            For Each balancer_pipe_point As SdoPoint In lexical_balancerPipeList
+        If balancerPipeList.Count > 0 Then
+            Dim left_upper_point As SdoPoint = balancerPipeList(0)
+            Dim right_under_point As SdoPoint = balancerPipeList(0)
+            Dim left_upper_center_point As SdoPoint = balancerPipeList(0)
+            Dim left_under_point As SdoPoint = balancerPipeList(0)
+            For Each balancer_pipe_point As SdoPoint In balancerPipeList
                 If balancer_pipe_point.X < left_under_point.X Then
                     left_under_point.X = balancer_pipe_point.X
                 End If
@@ -132,7 +132,7 @@ Partial Public Class TubingSystemDrawing_Drawing
             Next balancer_pipe_point
             ' Each anchor becomes the listed vertex nearest its reference point. Ties keep the
             ' earlier vertex.
-            For Each balancer_pipe_point As SdoPoint In lexical_balancerPipeList
+            For Each balancer_pipe_point As SdoPoint In balancerPipeList
                 If SdoTools.GetPointDistance(left_upper_point, left_upper_center_point) > SdoTools.GetPointDistance(balancer_pipe_point, left_upper_center_point) Then
                     left_upper_point = balancer_pipe_point
                 End If

@@ -567,9 +567,9 @@ Partial Public Class TubingSystemErrorCheck_Drawing
                     '下　0.42 エラー
                     '下　0.39 チェック
 
-                    Dim investigations3 As Double = Me._tubingSystem.BottomRoomCapacity
+                    Dim bottomRoomCapacity As Double = Me._tubingSystem.BottomRoomCapacity
                     Dim jo As Double = 0
-                    If investigations3 <> 0 Then
+                    If bottomRoomCapacity <> 0 Then
                         ' This is the same rounding for the bottom floor. Above 0.42 the message
                         ' ends with text 53. Above 0.39 up to 0.42 it ends with text 52. Both
                         ' cases are recorded as Exclamation under the same error type.
@@ -579,7 +579,7 @@ Partial Public Class TubingSystemErrorCheck_Drawing
                     If jo > 0.42 Then
                         Dim str6 As String = Me._root.TextManager.GetText(TextResourceKeys.MSG_エラーチェック関連, 50)
                         Dim str7 As String = "冷媒量(" & m3.ToString("0.000") & "kg)" & " 最小居室容量(" &
-                                             investigations3.ToString("0.0") & "m3)"
+                                             bottomRoomCapacity.ToString("0.0") & "m3)"
                         str6 &= "で基準値を超えています。 " & str7 & "　"
                         str6 &= Me._root.TextManager.GetText(TextResourceKeys.MSG_エラーチェック関連, 53)
                         Dim ei As ErrorListItem = Me._tubingSystem.ErrorLists.Add(ErrorListTypeKeys.限界濃度_最下層階, str6, ErrorLevelKeys.Exclamation, Nothing)
@@ -587,7 +587,7 @@ Partial Public Class TubingSystemErrorCheck_Drawing
                     ElseIf jo > 0.39 Then
                         Dim str6 As String = Me._root.TextManager.GetText(TextResourceKeys.MSG_エラーチェック関連, 50)
                         Dim str7 As String = "冷媒量(" & m3.ToString("0.000") & "kg)" & " 最小居室容量(" &
-                                             investigations3.ToString("0.0") & "m3)"
+                                             bottomRoomCapacity.ToString("0.0") & "m3)"
                         str6 &= "で基準値を超えています。 " & str7 & "　"
                         str6 &= Me._root.TextManager.GetText(TextResourceKeys.MSG_エラーチェック関連, 52)
                         Dim ei As ErrorListItem = Me._tubingSystem.ErrorLists.Add(ErrorListTypeKeys.限界濃度_最下層階, str6, ErrorLevelKeys.Exclamation, Nothing)
