@@ -62,7 +62,7 @@ Namespace DocumentObjects
 
                     controlWire = _controlWires.Add()
 
-                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(2)
+                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.ControlWiring)
                     w.Tag = controlWire
                     controlWire.Shape = w
 
@@ -107,7 +107,7 @@ Namespace DocumentObjects
                     mtContRect = GetBlockRect(mtCont.Shape.Pin)
                     controlWire = _controlWires.Add()
 
-                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(2)
+                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.ControlWiring)
                     w.Tag = controlWire
                     controlWire.Shape = w
 
@@ -139,7 +139,7 @@ Namespace DocumentObjects
                     sysContRect = GetBlockRect(sysCont.Shape.Pin)
                     controlWire = _controlWires.Add()
 
-                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(2)
+                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.ControlWiring)
                     w.Tag = controlWire
                     controlWire.Shape = w
 
@@ -173,7 +173,7 @@ Namespace DocumentObjects
                     sTimerRect = GetBlockRect(sTimer.Shape.Pin)
                     controlWire = _controlWires.Add()
 
-                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(2)
+                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.ControlWiring)
                     w.Tag = controlWire
                     controlWire.Shape = w
 
@@ -209,7 +209,7 @@ Namespace DocumentObjects
 
                     controlWire = _controlWires.Add()
 
-                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(2)
+                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.ControlWiring)
                     w.Tag = controlWire
                     controlWire.Shape = w
 
@@ -243,7 +243,7 @@ Namespace DocumentObjects
                     comAdaRect = GetBlockRect(comAda.Shape.Pin)
                     controlWire = _controlWires.Add()
 
-                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(2)
+                    w = _sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.ControlWiring)
                     w.Tag = controlWire
                     controlWire.Shape = w
 

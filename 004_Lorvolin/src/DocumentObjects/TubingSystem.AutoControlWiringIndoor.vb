@@ -345,7 +345,7 @@ Partial Public Class [TubingSystem]
         ' Shape and wire point at each other through Tag and Shape. Both links must be set before
         ' initialisation.
         Dim controlWire = _controlWires.Add()
-        shape = _sdoPage.Shapes.AddRightAnglePolylineShape(2)
+        shape = _sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.ControlWiring)
 
         shape.Tag = controlWire 'controlWireをセット
         controlWire.Shape = shape

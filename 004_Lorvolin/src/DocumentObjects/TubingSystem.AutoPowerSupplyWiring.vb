@@ -173,7 +173,7 @@ Partial Public Class TubingSystem
                 ' wire in this branch takes its type from PowerSupplyWiringType.
                 powerWire.Type = If(RepOutdoorUnit.Master.PowerSupplyKey = PowerWireTypeKeys.三相, PowerWireTypeKeys.三相, PowerWireTypeKeys.単相)
                 ' 配線形状生成
-                polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                 polyline.Tag = powerWire
                 powerWire.Shape = polyline
 
@@ -302,7 +302,7 @@ Partial Public Class TubingSystem
                     ' 三相 only for 電源配線3線式, otherwise 単相.
                     powerWire.Type = If(Me.PowerSupplyWiringType = PowerSupplyWiringTypeKeys.電源配線3線式, PowerWireTypeKeys.三相, PowerWireTypeKeys.単相)
                     ' 配線形状生成
-                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                     polyline.Tag = powerWire
                     powerWire.Shape = polyline
 
@@ -417,7 +417,7 @@ Partial Public Class TubingSystem
 
                         powerWire.Type = If(Me.PowerSupplyWiringType = PowerSupplyWiringTypeKeys.電源配線3線式, PowerWireTypeKeys.三相, PowerWireTypeKeys.単相)
                         ' 配線形状生成
-                        polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                        polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                         polyline.Tag = powerWire
                         powerWire.Shape = polyline
 
@@ -469,7 +469,7 @@ Partial Public Class TubingSystem
                         powerWire = Me._powerWires.Add
                         powerWire.Type = If(Me.PowerSupplyWiringType = PowerSupplyWiringTypeKeys.電源配線3線式, PowerWireTypeKeys.三相, PowerWireTypeKeys.単相)
                         ' 配線形状生成
-                        polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                        polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                         polyline.Tag = powerWire
                         powerWire.Shape = polyline
 
@@ -519,7 +519,7 @@ Partial Public Class TubingSystem
                         powerWire.Type = PowerWireTypeKeys.三相
                     End If
                     ' 配線形状生成
-                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                     polyline.Tag = powerWire
                     powerWire.Shape = polyline
 
@@ -572,7 +572,7 @@ Partial Public Class TubingSystem
                         powerWire.Type = PowerWireTypeKeys.三相
                     End If
                     ' 配線形状生成
-                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                     polyline.Tag = powerWire
                     powerWire.Shape = polyline
 
@@ -717,7 +717,7 @@ Partial Public Class TubingSystem
                             powerWire = Me._powerWires.Add
                             powerWire.Type = If(ival = 0, PowerWireTypeKeys.単相, PowerWireTypeKeys.三相)
                             ' 配線形状生成
-                            polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                            polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                             polyline.Tag = powerWire
                             powerWire.Shape = polyline
 
@@ -766,7 +766,7 @@ Partial Public Class TubingSystem
                                     powerWire = Me._powerWires.Add
                                     powerWire.Type = If(ival = 0, PowerWireTypeKeys.単相, PowerWireTypeKeys.三相)
                                     ' 配線形状生成
-                                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                                    polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                                     polyline.Tag = powerWire
                                     powerWire.Shape = polyline
 
@@ -803,7 +803,7 @@ Partial Public Class TubingSystem
                                 powerWire = Me._powerWires.Add
                                 powerWire.Type = If(ival = 0, PowerWireTypeKeys.単相, PowerWireTypeKeys.三相)
                                 ' 配線形状生成
-                                polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                                polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                                 polyline.Tag = powerWire
                                 powerWire.Shape = polyline
 
@@ -834,7 +834,7 @@ Partial Public Class TubingSystem
                                 powerWire = Me._powerWires.Add
                                 powerWire.Type = If(ival = 0, PowerWireTypeKeys.単相, PowerWireTypeKeys.三相)
                                 ' 配線形状生成
-                                polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(4)
+                                polyline = Me._sdoPage.Shapes.AddRightAnglePolylineShape(ReservedLayerKeys.PowerSupplyWiring)
                                 polyline.Tag = powerWire
                                 powerWire.Shape = polyline
 

@@ -164,7 +164,7 @@ Namespace DocumentObjects
               ' Both zero-length tubes lie on the active floor: pin to second connector, then
               ' second connector to the riser position.
               zeroLengthTube.IsZeroLength = True
-              zeroLengthTube.Shape = _activeFloor.Page.Shapes.AddPolyline(1)
+              zeroLengthTube.Shape = _activeFloor.Page.Shapes.AddPolyline(ReservedLayerKeys.RefrigerantTubing)
               zeroLengthTube.Shape.Tag = zeroLengthTube
               zeroLengthTube.Shape.Vertexes.Add(mainConnectorPosition)
               zeroLengthTube.Shape.Vertexes.Add(secondConnectorPosition)
@@ -175,7 +175,7 @@ Namespace DocumentObjects
               zeroLengthTube2.Floor = ActiveFloor
               zeroLengthTube2.GenerateGroupKey = genGroupKey
               zeroLengthTube2.IsZeroLength = True
-              zeroLengthTube2.Shape = _activeFloor.Page.Shapes.AddPolyline(1)
+              zeroLengthTube2.Shape = _activeFloor.Page.Shapes.AddPolyline(ReservedLayerKeys.RefrigerantTubing)
               zeroLengthTube2.Shape.Tag = zeroLengthTube2
               zeroLengthTube2.Shape.Vertexes.Add(secondConnectorPosition)
               zeroLengthTube2.Shape.Vertexes.Add(riserPosition)
@@ -188,7 +188,7 @@ Namespace DocumentObjects
               connectTube.GenerateGroupKey = genGroupKey
               ' Only this tube has real length: from the second connector 600 to the side.
               connectTube.IsZeroLength = False
-              connectTube.Shape = _activeFloor.Page.Shapes.AddPolyline(1)
+              connectTube.Shape = _activeFloor.Page.Shapes.AddPolyline(ReservedLayerKeys.RefrigerantTubing)
               connectTube.Shape.Tag = connectTube
               connectTube.Shape.Vertexes.Add(secondConnectorPosition)
               connectTube.Shape.Vertexes.Add(thirdConnectorPosition)

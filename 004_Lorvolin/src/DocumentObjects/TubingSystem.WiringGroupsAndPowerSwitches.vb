@@ -28,7 +28,7 @@ Namespace DocumentObjects
                 ' Shapes on layers 255 and 5 do not count toward the border. Each edge ignores
                 ' coordinates outside the paper, so one stray shape cannot push the border off the
                 ' page.
-                If Not oShape.LayerKey = 255 And Not oShape.LayerKey = 5 Then
+                If Not oShape.LayerKey = ReservedLayerKeys.Grid And Not oShape.LayerKey = ReservedLayerKeys.PowerSupplyWiringDecoration Then
                     If oShape.RectRegion.X1 < borderRect.X1 And oShape.RectRegion.X1 >= 0 Then
                         borderRect.X1 = oShape.RectRegion.X1
                     End If

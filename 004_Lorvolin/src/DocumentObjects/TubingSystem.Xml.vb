@@ -380,10 +380,10 @@ Namespace DocumentObjects
                     Dim drawPaperRectRegion As SdoRectRegion = Nothing
                     Dim baseRectShape As SdoShape = Nothing
                     For Each shape As SdoShape In fl.Page.Shapes
-                        If shape.LayerKey = 257 Then
+                        If shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundCAD Then
                             baseRectShape = shape.TopMost
                             Exit For
-                        ElseIf shape.LayerKey = 256 Then
+                        ElseIf shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundPicture Then
                             baseRectShape = shape
                             Exit For
                         End If
@@ -397,7 +397,7 @@ Namespace DocumentObjects
                     ' the region and placed on layer 259.
                     Dim p1 As New SdoPoint(drawPaperRectRegion.X1, drawPaperRectRegion.Y2)
                     Dim p2 As New SdoPoint(drawPaperRectRegion.X2, drawPaperRectRegion.Y1)
-                    Dim sh As SdoRectangleShape = fl.Page.Shapes.AddRectangle(p1, p2, 259)
+                    Dim sh As SdoRectangleShape = fl.Page.Shapes.AddRectangle(p1, p2, PpgGlobalModule.ReservedLayerKeys.PrintRange)
                     sh.LineStyle = DashStyle.Dot
                     sh.LineColor = Color.DodgerBlue
                     sh.LinePrintWidth.Items.Clear()

@@ -45,12 +45,12 @@ Namespace DocumentObjects
                 GoTo ExitSub
             End If
             ' レイヤーを表示しておく
-            Dim originalVisibility1 As Boolean = _tubingSystem.SdoPage.Layers(1).Visible
-            _tubingSystem.SdoPage.Layers(1).Visible = True
-            Dim originalVisibility2 As Boolean = _tubingSystem.SdoPage.Layers(13).Visible
-            _tubingSystem.SdoPage.Layers(13).Visible = True
-            Dim originalVisibility3 As Boolean = _tubingSystem.SdoPage.Layers(11).Visible
-            _tubingSystem.SdoPage.Layers(11).Visible = True
+            Dim originalVisibility1 As Boolean = _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing).Visible
+            _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing).Visible = True
+            Dim originalVisibility2 As Boolean = _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.Branch).Visible
+            _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.Branch).Visible = True
+            Dim originalVisibility3 As Boolean = _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.Accessories).Visible
+            _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.Accessories).Visible = True
             ' 室外機のクリア
             For Each unit As OutdoorUnit In _tubingSystem.OutdoorUnits
                 ' Every list is cleared before any link is made, because most Add calls below do
@@ -2440,9 +2440,9 @@ Namespace DocumentObjects
             End If
 
             ' レイヤーの表示状態を戻す
-            _tubingSystem.SdoPage.Layers(1).Visible = originalVisibility1
-            _tubingSystem.SdoPage.Layers(13).Visible = originalVisibility2
-            _tubingSystem.SdoPage.Layers(11).Visible = originalVisibility3
+            _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing).Visible = originalVisibility1
+            _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.Branch).Visible = originalVisibility2
+            _tubingSystem.SdoPage.Layers(PpgGlobalModule.ReservedLayerKeys.Accessories).Visible = originalVisibility3
 ExitSub:
         End Sub
 

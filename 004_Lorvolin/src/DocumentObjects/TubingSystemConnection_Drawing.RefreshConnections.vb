@@ -48,12 +48,12 @@ Namespace DocumentObjects
                 ' only at the end of the division branch below. Dictionary.Add throws
                 ' ArgumentException if the same floor is met twice.
                 For Each floor As Floor In Me._tubingSystem.FloorList.Values
-                    floorPageTubingLayerState.Add(floor, floor.Page.Layers(1).Visible)
-                    floor.Page.Layers(1).Visible = True
-                    floorPageBranchLayerState.Add(floor, floor.Page.Layers(13).Visible)
-                    floor.Page.Layers(13).Visible = True
-                    floorPageAccessoriesLayerState.Add(floor, floor.Page.Layers(11).Visible)
-                    floor.Page.Layers(11).Visible = True
+                    floorPageTubingLayerState.Add(floor, floor.Page.Layers(PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing).Visible)
+                    floor.Page.Layers(PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing).Visible = True
+                    floorPageBranchLayerState.Add(floor, floor.Page.Layers(PpgGlobalModule.ReservedLayerKeys.Branch).Visible)
+                    floor.Page.Layers(PpgGlobalModule.ReservedLayerKeys.Branch).Visible = True
+                    floorPageAccessoriesLayerState.Add(floor, floor.Page.Layers(PpgGlobalModule.ReservedLayerKeys.Accessories).Visible)
+                    floor.Page.Layers(PpgGlobalModule.ReservedLayerKeys.Accessories).Visible = True
                 Next
 
                 genGroupKeys = New List(Of Integer)
@@ -2555,9 +2555,9 @@ Namespace DocumentObjects
                         ' This puts back each floor's saved visibility. Dictionary.Item throws
                         ' KeyNotFoundException for a floor added to FloorList after the states
                         ' were saved.
-                        floor2.Page.Layers(1).Visible = floorPageTubingLayerState.Item(floor2)
-                        floor2.Page.Layers(13).Visible = floorPageBranchLayerState.Item(floor2)
-                        floor2.Page.Layers(11).Visible = floorPageAccessoriesLayerState.Item(floor2)
+                        floor2.Page.Layers(PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing).Visible = floorPageTubingLayerState.Item(floor2)
+                        floor2.Page.Layers(PpgGlobalModule.ReservedLayerKeys.Branch).Visible = floorPageBranchLayerState.Item(floor2)
+                        floor2.Page.Layers(PpgGlobalModule.ReservedLayerKeys.Accessories).Visible = floorPageAccessoriesLayerState.Item(floor2)
                     Next
 
                 End If

@@ -757,7 +757,7 @@ Namespace DocumentObjects
 				For Each shp As SdoShape In _tubingSystem.SdoPage.Shapes
 					' Only polylines on layer 1 with at least one vertex take part. Each one is
 					' checked at its first and its last vertex.
-					If (shp.LayerKey = 1 AndAlso shp.ShapeType = SdoShapeTypes.直角ポリライン AndAlso shp.Vertexes.Count > 0) Then
+					If (shp.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso shp.ShapeType = SdoShapeTypes.直角ポリライン AndAlso shp.Vertexes.Count > 0) Then
 						' ポリライン
 						For index As Integer = 0 To 1
 							' The count starts at 1 for shp itself, so 3 means exactly two other
@@ -765,7 +765,7 @@ Namespace DocumentObjects
 							Dim v_count As Integer = 1
 							Dim v_point As SdoPoint = IIf(index = 0, shp.Vertexes.Item(0), shp.Vertexes.Item(shp.Vertexes.Count - 1))
 							For Each s As SdoShape In _tubingSystem.SdoPage.Shapes
-								If (s.LayerKey = 1 AndAlso s.ShapeType = SdoShapeTypes.直角ポリライン AndAlso (Not s Is shp) AndAlso s.Vertexes.Count > 0) Then
+								If (s.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso s.ShapeType = SdoShapeTypes.直角ポリライン AndAlso (Not s Is shp) AndAlso s.Vertexes.Count > 0) Then
 									Dim checkPt As SdoPoint() = New SdoPoint(1) {}
 									If (v_point.Identical(s.Vertexes.Item(0))) Then
 										v_count += 1
@@ -802,7 +802,7 @@ Namespace DocumentObjects
 										br = _tubingSystem.SdoPage.Shapes.AddImage(v_point, imgBr, -1)
 										' Added with layer -1 and then moved to layer 13, fixed at
 										' 15×15 and centred on the junction.
-										br.LayerKey = 13
+										br.LayerKey = ReservedLayerKeys.Branch
 										br.PinType = SdoShapePinTypes.CenterMiddle
 										br.Width = 15
 										br.Height = 15
@@ -1269,7 +1269,7 @@ Namespace DocumentObjects
 				For Each cm As Comment In _tubingSystem.Comments
 					' Only comments on layers 102 and 261 are removed. Every comment shape must be
 					' an SdoShape, or the cast throws.
-					If CType(cm.Shape, SdoShape).LayerKey = 102 OrElse CType(cm.Shape, SdoShape).LayerKey = 261 Then
+					If CType(cm.Shape, SdoShape).LayerKey = ReservedLayerKeys.TubingLength OrElse CType(cm.Shape, SdoShape).LayerKey = ReservedLayerKeys.BranchInfomation Then
 						If _tubingSystem.SdoPage.Shapes.Contains(cm.Shape.Key) Then
 							_tubingSystem.SdoPage.Shapes.Remove(cm.Shape, True)
 						End If
@@ -1526,7 +1526,7 @@ Namespace DocumentObjects
 							' Relay board leader: from pin Y + 10, then 55 left and 40 in -Y, then
 							' 30 further left. Pin (300,200) gives (300,210), (245,170),
 							' (215,170).
-							pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+							pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 							pLine.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
 							pLine.LineWidth = 1
 
@@ -1602,7 +1602,7 @@ Namespace DocumentObjects
 							str.PinType = SdoShapePinTypes.CenterMiddle
 							str.Refresh()
 
-							pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+							pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 							pLine.LineStyle = Drawing2D.DashStyle.Dash
 							pLine.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
 							pLine.LineWidth = 1
@@ -1639,7 +1639,7 @@ Namespace DocumentObjects
 					If otp.RelayBoard Then
 						' Same leader and board as for indoor units, but starting at the pin
 						' itself with a first segment of 40 by 40.
-						pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+						pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 						pLine.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
 						pLine.LineWidth = 1
 
@@ -1726,7 +1726,7 @@ Namespace DocumentObjects
 				For Each gw As GateWay In _tubingSystem.OwnerCollection.Document.GateWays
 					' Only gateways assigned to this system are drawn.
 					If gw.TubingSystem Is _tubingSystem AndAlso gw.Shape IsNot Nothing Then
-						pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+						pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 						pLine.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
 						pLine.LineWidth = 1
 
@@ -2100,7 +2100,7 @@ Namespace DocumentObjects
 						Else
 							racsize = New SdoSize(40 * img_rac.Width / img_rac.Height, 40)
 						End If
-						racshp = _tubingSystem.SdoPage.Shapes.AddImage(rac_pt, racsize, img_rac, 3)
+						racshp = _tubingSystem.SdoPage.Shapes.AddImage(rac_pt, racsize, img_rac, ReservedLayerKeys.ControlWiringDecoration)
 						racshp.PinType = SdoShapePinTypes.CenterMiddle
 						racshp.Refresh()
 
@@ -2134,12 +2134,12 @@ Namespace DocumentObjects
 									optsize = New SdoSize(40 * img_opt.Width / img_opt.Height, 40)
 								End If
 
-								Dim optShp As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pacOptPt, optsize, img_opt, 3)
+								Dim optShp As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pacOptPt, optsize, img_opt, ReservedLayerKeys.ControlWiringDecoration)
 								optShp.PinType = SdoShapePinTypes.CenterMiddle
 								optShp.Refresh()
 
 								Dim optModelPt As New SdoPoint(pacOptPt.X, pacOptPt.Y - 20 - 4)
-								Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(optModelPt.X, optModelPt.Y, cptOpt.ModelNumber, 3)
+								Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(optModelPt.X, optModelPt.Y, cptOpt.ModelNumber, ReservedLayerKeys.ControlWiringDecoration)
 								Txt.TextFontName = _root.RootRunArgs.InformationFontName
 								Txt.TextFontHeight = 8.0!
 								Txt.PinType = SdoShapePinTypes.CenterMiddle
@@ -2164,7 +2164,7 @@ Namespace DocumentObjects
 
 								line_pt1 = New SdoPoint(optShp.Pin.X, optShp.Pin.Y + optShp.Height / 2)
 
-								pline = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+								pline = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 
 								pline.LineStyle = Drawing2D.DashStyle.Dash
 								pline.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
@@ -2240,7 +2240,7 @@ Namespace DocumentObjects
 											AddTerminalTextShape(rectTerm0.Pin.X, rectTerm0.Pin.Y, "CN-CNT", terminalFsize)
 
 											Dim po_mid As New SdoPoint(po.X + 10, po.Y + 10)
-											pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+											pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 											SetWireLineStyle(pLine)
 											pLine.Vertexes.Add(po)
 											pLine.Vertexes.Add(po_mid)
@@ -2253,11 +2253,11 @@ Namespace DocumentObjects
 											Dim sz_Ctrl As New SdoSize(rr * img_Ctr1.Width / img_Ctr1.Height, rr)
 
 											Dim pt_Center As New SdoPoint(po_mid.X, po_mid.Y + rr / 2)
-											Dim imgS As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt_Center, sz_Ctrl, img_Ctr1, 3)
+											Dim imgS As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt_Center, sz_Ctrl, img_Ctr1, ReservedLayerKeys.ControlWiringDecoration)
 											imgS.PinType = SdoShapePinTypes.CenterMiddle
 											imgS.Refresh()
 
-											Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pt_Center.X + rangeVal, pt_Center.Y, "CZ-CAPRA1", 3)
+											Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pt_Center.X + rangeVal, pt_Center.Y, "CZ-CAPRA1", ReservedLayerKeys.ControlWiringDecoration)
 											Txt.TextFontName = _root.RootRunArgs.InformationFontName
 											Txt.TextFontHeight = 6.0!
 											Txt.PinType = SdoShapePinTypes.LeftMiddle
@@ -2290,7 +2290,7 @@ Namespace DocumentObjects
 											' the right with its label anchored at its right end.
 											Dim pt01 As New SdoPoint(pt_uOutdoor.X + 10, pt_uOutdoor.Y + 10)
 											Dim pt02 As New SdoPoint(pt01.X + 50, pt01.Y)
-											pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+											pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 											SetWireLineStyle(pLine)
 											pLine.Vertexes.Add(pt_uOutdoor)
 											pLine.Vertexes.Add(pt01)
@@ -2311,7 +2311,7 @@ Namespace DocumentObjects
 											End If
 
 
-											Dim Txt2 As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pt02.X, pt02.Y + 8, str_Wire, 3)
+											Dim Txt2 As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pt02.X, pt02.Y + 8, str_Wire, ReservedLayerKeys.ControlWiringDecoration)
 											Txt2.TextFontName = _root.RootRunArgs.InformationFontName
 											Txt2.TextFontHeight = 5.0!
 											Txt2.TextColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
@@ -2359,7 +2359,7 @@ Namespace DocumentObjects
 												Dim pt_uOutdoor As SdoPoint = New SdoPoint(topIU.Shape.Pin.X + 40, topIU.Shape.Pin.Y + 30)
 												Dim pt01 As New SdoPoint(pt_uOutdoor.X + 10, pt_uOutdoor.Y + 20)
 												Dim pt02 As New SdoPoint(pt01.X + 50, pt01.Y)
-												pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+												pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 												SetWireLineStyle(pLine)
 												pLine.Vertexes.Add(pt_uOutdoor)
 												pLine.Vertexes.Add(pt01)
@@ -2381,7 +2381,7 @@ Namespace DocumentObjects
 												End If
 
 
-												Dim Txt2 As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pt02.X, pt02.Y + 8, str_Wire, 3)
+												Dim Txt2 As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(pt02.X, pt02.Y + 8, str_Wire, ReservedLayerKeys.ControlWiringDecoration)
 												Txt2.TextFontName = _root.RootRunArgs.InformationFontName
 												Txt2.TextFontHeight = 5.0!
 												Txt2.TextColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
@@ -2416,7 +2416,7 @@ Namespace DocumentObjects
 											Dim out_pt1 As New SdoPoint(out_pt0.X - 20, out_pt0.Y - 40)
 											Dim out_pt2 As New SdoPoint(out_pt1.X - 70, out_pt1.Y)
 
-											pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+											pLine = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 											SetWireLineStyle(pLine)
 											pLine.Vertexes.Add(out_pt0)
 											pLine.Vertexes.Add(out_pt1)
@@ -2438,7 +2438,7 @@ Namespace DocumentObjects
 											End If
 
 
-											Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(center_pt.X, center_pt.Y + 8, str_Wire, 3)
+											Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(center_pt.X, center_pt.Y + 8, str_Wire, ReservedLayerKeys.ControlWiringDecoration)
 											Txt.TextFontName = _root.RootRunArgs.InformationFontName
 											Txt.TextFontHeight = 6.0!
 											Txt.TextColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
@@ -2478,7 +2478,7 @@ Namespace DocumentObjects
 			If offSetFlag Then
 				modelPt.Offset(0, -8)
 			End If
-			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, rm.ModelNumber, 3)
+			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, rm.ModelNumber, ReservedLayerKeys.ControlWiringDecoration)
 			Txt.TextFontName = _root.RootRunArgs.InformationFontName
 			Txt.TextFontHeight = 8.0!
 			Txt.PinType = SdoShapePinTypes.CenterMiddle
@@ -2493,7 +2493,7 @@ Namespace DocumentObjects
 			End If
 			Dim modelNumber As String = rm.ModelNumber
 			modelNumber = "ZoneController"
-			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, modelNumber, 3)
+			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, modelNumber, ReservedLayerKeys.ControlWiringDecoration)
 			Txt.TextFontName = _root.RootRunArgs.InformationFontName
 			Txt.TextFontHeight = 8.0!
 			Txt.PinType = SdoShapePinTypes.CenterMiddle
@@ -2506,7 +2506,7 @@ Namespace DocumentObjects
 
 			' RC　無線設置
 			Dim radioWave As SdoShape
-			radioWave = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+			radioWave = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 			radioWave.LineColor = PpgGlobalModule.SpgDrawingConfig.WirelessRemoteControllerDecorationColor
 			radioWave.LineWidth = 1
 			'線幅固定
@@ -2517,7 +2517,7 @@ Namespace DocumentObjects
 			radioWave.Vertexes.Add(rmPt.X + normalrmSize / 2, rmPt.Y - rangVal * 0.2)
 			radioWave.Refresh()
 
-			radioWave = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+			radioWave = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 			radioWave.LineColor = PpgGlobalModule.SpgDrawingConfig.WirelessRemoteControllerDecorationColor
 			radioWave.LineWidth = 1
 			'線幅固定
@@ -2526,7 +2526,7 @@ Namespace DocumentObjects
 			radioWave.Vertexes.Add(rmPt.X + normalrmSize / 2 + rangVal * 0.3, rmPt.Y - rangVal * 0.4)
 			radioWave.Refresh()
 
-			radioWave = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+			radioWave = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 			radioWave.LineColor = PpgGlobalModule.SpgDrawingConfig.WirelessRemoteControllerDecorationColor
 			radioWave.LineWidth = 1
 			'線幅固定
@@ -2548,7 +2548,7 @@ Namespace DocumentObjects
 
 				Dim p0 As New SdoPoint(iu.Shape.Pin.X + iu.Shape.Width / 2, iu.Shape.Pin.Y)
 				Dim ptLE As New SdoPoint(rmPt.X + 15, rmPt.Y)
-				Dim pLine As SdoShape = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+				Dim pLine As SdoShape = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 
 				pLine.LineStyle = Drawing2D.DashStyle.Dash
 				pLine.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
@@ -2584,7 +2584,7 @@ Namespace DocumentObjects
 				Dim ptHe0 As Double = (riPt0.Y - ptRP0.Y) / 2
 
 
-				Dim pL As SdoPolylineShape = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+				Dim pL As SdoPolylineShape = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 
 				pL.LineStyle = Drawing2D.DashStyle.Dash
 				pL.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
@@ -2627,7 +2627,7 @@ Namespace DocumentObjects
 
 			' 2点間の結線
 			Dim pWire As SdoShape
-			pWire = _tubingSystem.SdoPage.Shapes.AddPolyline(3)
+			pWire = _tubingSystem.SdoPage.Shapes.AddPolyline(ReservedLayerKeys.ControlWiringDecoration)
 
 			pWire.LineStyle = Drawing2D.DashStyle.Dash
 			pWire.LineColor = PpgGlobalModule.SpgDrawingConfig.ControlWire
@@ -2706,7 +2706,7 @@ Namespace DocumentObjects
 			Else
 				sdosize = New SdoSize(30 * image.Width / image.Height, 30)
 			End If
-			Dim img As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt, sdosize, image, 3)
+			Dim img As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt, sdosize, image, ReservedLayerKeys.ControlWiringDecoration)
 			img.PinType = SdoShapePinTypes.CenterMiddle
 			img.Refresh()
 			Return img
@@ -2716,14 +2716,14 @@ Namespace DocumentObjects
 			' Height is 60 minus adjustY, width 60 times the aspect: 120×80 becomes 90×60 when
 			' adjustY is 0.
 			Dim sdosize As New SdoSize(60 * image.Width / image.Height, 60 - adjustY)
-			Dim img As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt, sdosize, image, 3)
+			Dim img As SdoImageShape = _tubingSystem.SdoPage.Shapes.AddImage(pt, sdosize, image, ReservedLayerKeys.ControlWiringDecoration)
 			img.PinType = SdoShapePinTypes.CenterMiddle
 			img.Refresh()
 			Return img
 		End Function
 
 		Private Sub DrawZoneControllerModelNumber(ByVal modelPt As SdoPoint, ByVal rm As FixedRemoteController, Optional ByVal offSetFlag As Boolean = False)
-			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, rm.ModelNumber, 3)
+			Dim Txt As SdoTextShape = _tubingSystem.SdoPage.Shapes.AddText(modelPt.X, modelPt.Y, rm.ModelNumber, ReservedLayerKeys.ControlWiringDecoration)
 			Txt.TextFontName = _root.RootRunArgs.InformationFontName
 			Txt.TextFontHeight = 5.0!
 			Txt.PinType = SdoShapePinTypes.CenterMiddle
@@ -2733,7 +2733,7 @@ Namespace DocumentObjects
 		Private Function AddTerminalRectangleShape(ByVal pt1 As SdoPoint, ByVal pt2 As SdoPoint) As SdoRectangleShape
 
 			' Terminal boxes go on layer 260 with a green outline and a white fill.
-			Dim sdorect As SdoRectangleShape = _tubingSystem.SdoPage.Shapes.AddRectangle(pt1, pt2, 260)
+			Dim sdorect As SdoRectangleShape = _tubingSystem.SdoPage.Shapes.AddRectangle(pt1, pt2, ReservedLayerKeys.TerminalConnection)
 
 			sdorect.LineColor = Drawing.Color.Green
 			sdorect.LinePrintWidth.Items.Clear()
@@ -2749,7 +2749,7 @@ Namespace DocumentObjects
 
 			Dim sdoText As SdoTextShape = Nothing
 
-			sdoText = _tubingSystem.SdoPage.Shapes.AddText(ptX, ptY, tcText, 260)
+			sdoText = _tubingSystem.SdoPage.Shapes.AddText(ptX, ptY, tcText, ReservedLayerKeys.TerminalConnection)
 			sdoText.TextFontName = _root.RootRunArgs.InformationFontName
 			' 8 points by default. Labels of five or more characters drop to 6, and sizeDiff
 			' shifts both: "CN-CNT" with -2 gives 4.

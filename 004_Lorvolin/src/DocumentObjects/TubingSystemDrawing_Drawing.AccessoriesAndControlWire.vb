@@ -100,7 +100,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                         Dim vertex_point As New SdoPoint(point_kvp.Key.X + Bt_interval, point_kvp.Key.Y)
                         Dim info_value As String = "[0]"
 
-                        Dim info_text As SdoTextShape = n_flloor.Page.Shapes.AddText(vertex_point, info_value, 258)
+                        Dim info_text As SdoTextShape = n_flloor.Page.Shapes.AddText(vertex_point, info_value, ReservedLayerKeys.DrawingCaptureBalanceTube)
                         info_text.PinType = SdoShapePinTypes.CenterMiddle
                         info_text.TextFontName = _root.RootRunArgs.InformationFontName
                         ' The base height times 10 is converted to Short before the capture-mode
@@ -156,7 +156,7 @@ Partial Public Class TubingSystemDrawing_Drawing
             ' The label joins a printed-diagram text with the balance pipe size of the typical
             ' outdoor unit's master division.
             Dim info_value As String = _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, 23) & " " & _root.TextManager.GetFormattedText(50324, {_tubingSystem.OutdoorUnits.Typical.MasterDivision.BalancePipeSize})
-            Dim info_text As SdoTextShape = balaceTubeBaseFloor.Page.Shapes.AddText(right_under_point.X, right_under_point.Y, info_value, 258)
+            Dim info_text As SdoTextShape = balaceTubeBaseFloor.Page.Shapes.AddText(right_under_point.X, right_under_point.Y, info_value, ReservedLayerKeys.DrawingCaptureBalanceTube)
             info_text.TextFontName = _root.RootRunArgs.InformationFontName
             info_text.TextFontHeight = CShort(_root.RootRunArgs.Drawing_InformationTextBaseHeight) * _root.ActiveDocument.Properties.CaptureModeTextZoomRatio
             info_text.PinType = SdoShapePinTypes.LeftTop

@@ -146,7 +146,7 @@ Namespace DocumentObjects
                 retryFlag = False
                 For Each cmt As Comment In _tubingSystem.Comments
 
-                    If cmt.Shape.LayerKey = 102 OrElse cmt.Shape.LayerKey = 261 Then
+                    If cmt.Shape.LayerKey = ReservedLayerKeys.TubingLength OrElse cmt.Shape.LayerKey = ReservedLayerKeys.BranchInfomation Then
                         If cmt.Floor.Page.Shapes.Contains(cmt.Shape.Key) Then cmt.Floor.Page.Shapes.Remove(cmt.Shape, True)
                         _tubingSystem.Comments.Remove(cmt)
                         retryFlag = True

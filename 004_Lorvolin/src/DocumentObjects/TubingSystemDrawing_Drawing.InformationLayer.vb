@@ -517,7 +517,7 @@ Namespace DocumentObjects
                         'スラブ高さ
                         Dim data1 As String = "[" & inUnit.Elevation.ToString("0.0") & "]"
                         '高さ(天高）を表示する図面サイズ拡張処理
-                        Dim elevationText As SdoTextShape = oPage.Shapes.AddText(inUnit.Shape.Pin.X, inUnit.Shape.Pin.Y - 30, data1, 103)
+                        Dim elevationText As SdoTextShape = oPage.Shapes.AddText(inUnit.Shape.Pin.X, inUnit.Shape.Pin.Y - 30, data1, ReservedLayerKeys.Elevation)
                         ' The elevation label just added shows one decimal, so 3.14 becomes
                         ' "[3.1]". It goes on layer 103, is added on every call and has no
                         ' Comment.
@@ -602,7 +602,7 @@ Namespace DocumentObjects
                         If inUnit.Extension Then
                             If Not inUnit.Shape Is Nothing Then
                                 Dim ext1 As SdoRectangleShape = oPage.Shapes.AddRectangle(inUnit.Shape.RectRegion.X1, inUnit.Shape.RectRegion.Y1, inUnit.Shape.RectRegion.X2, inUnit.Shape.RectRegion.Y2, -1)
-                                ext1.LayerKey = 100
+                                ext1.LayerKey = ReservedLayerKeys.Information
                                 ext1.LineStyle = Drawing.Drawing2D.DashStyle.Dash
                                 ext1.LineColor = Color.Black
                                 ext1.Refresh()
@@ -632,7 +632,7 @@ Namespace DocumentObjects
                         centerPlace.X = inUnit.Shape.Pin.X + inUnit.Shape.Width / 2
                         centerPlace.Y = inUnit.Shape.Pin.Y + inUnit.Shape.Height / 2
                         Dim image As SdoImageShape
-                        image = inUnit.Floor.Page.Shapes.AddImage(centerPlace, New SdoSize(200, 200), Global.Lorvolin.Properties.Resources.exclamation, 14)
+                        image = inUnit.Floor.Page.Shapes.AddImage(centerPlace, New SdoSize(200, 200), Global.Lorvolin.Properties.Resources.exclamation, ReservedLayerKeys.RefrigerantInformation)
                         Dim tag As String
                         ' The tag holds a title and a body joined by "|", then optional detail
                         ' lines.
@@ -697,7 +697,7 @@ Namespace DocumentObjects
 
                             ' &H105 is one of the two layers the owner-less label sweep at the end
                             ' checks.
-                            branch_coment = oPage.Shapes.AddText(sdo.X, sdo.Y, NodeString, &H105)
+                            branch_coment = oPage.Shapes.AddText(sdo.X, sdo.Y, NodeString, ReservedLayerKeys.BranchInfomation)
                             brComment = _tubingSystem.Comments.Add()
                             brComment.Shape = branch_coment
                             brComment.Status = CommentStatusKeys.Br_Information
@@ -736,7 +736,7 @@ Namespace DocumentObjects
                             centerPlace.X = brItem.Shape.Pin.X + brItem.Shape.Width / 3
                             centerPlace.Y = brItem.Shape.Pin.Y + brItem.Shape.Height / 3
                             Dim image As SdoImageShape
-                            image = brItem.Floor.Page.Shapes.AddImage(centerPlace, New SdoSize(200, 200), Global.Lorvolin.Properties.Resources.exclamation, 14)
+                            image = brItem.Floor.Page.Shapes.AddImage(centerPlace, New SdoSize(200, 200), Global.Lorvolin.Properties.Resources.exclamation, ReservedLayerKeys.RefrigerantInformation)
                             Dim tag As String
                             tag = _root.TextManager.GetText(TextResourceKeys.全般, 39) & "|"
                             tag += _root.TextManager.GetText(TextResourceKeys.全般, 30)
@@ -794,7 +794,7 @@ Namespace DocumentObjects
                         str = "[" & Convert.ToString(joint.Master.IndexOf + 1) & "]"
 
                         Dim coment As SdoTextShape
-                        coment = oPage.Shapes.AddText(sdoCenter.X, sdoCenter.Y, str, 14)
+                        coment = oPage.Shapes.AddText(sdoCenter.X, sdoCenter.Y, str, ReservedLayerKeys.RefrigerantInformation)
                         coment.PinType = SdoShapePinTypes.LeftMiddle
                         coment.TextFontName = _root.RootRunArgs.InformationFontName
                         ' DebugTextBaseHeight × 10 × ZoomRatio: base 12 at ratio 1 gives 120.
@@ -825,7 +825,7 @@ Namespace DocumentObjects
                             str = "<" & Convert.ToString(hrBoxItem.Master.IndexOf + 1) & ">"
 
                             Dim coment As SdoTextShape
-                            coment = oPage.Shapes.AddText(sdoCenter.X, sdoCenter.Y, str, 14)
+                            coment = oPage.Shapes.AddText(sdoCenter.X, sdoCenter.Y, str, ReservedLayerKeys.RefrigerantInformation)
                             coment.PinType = SdoShapePinTypes.LeftMiddle
                             coment.TextFontName = _root.RootRunArgs.InformationFontName
                             coment.TextFontHeight = _root.RootRunArgs.DebugTextBaseHeight * 10 * ZoomRatio
@@ -941,7 +941,7 @@ Namespace DocumentObjects
                                 Dim basePoint2 As SdoPoint = hrBoxItem.Shape.Pin
 
                                 Dim hrbox_coment As SdoTextShape
-                                hrbox_coment = oPage.Shapes.AddText(hrBoxItem.Shape.Pin.X, hrBoxItem.Shape.Pin.Y + 50, TubeString, 14)
+                                hrbox_coment = oPage.Shapes.AddText(hrBoxItem.Shape.Pin.X, hrBoxItem.Shape.Pin.Y + 50, TubeString, ReservedLayerKeys.RefrigerantInformation)
                                 hrbox_coment.PinType = SdoShapePinTypes.CenterTop
                                 hrbox_coment.TextFontName = _root.RootRunArgs.InformationFontName
                                 hrbox_coment.TextFontHeight = _root.RootRunArgs.DebugTextBaseHeight * 10 * ZoomRatio
@@ -1017,7 +1017,7 @@ Namespace DocumentObjects
 
 SKIP_SV_:
                         Dim solenoidvalve_comment As SdoTextShape
-                        solenoidvalve_comment = oPage.Shapes.AddText(sdo.X, sdo.Y, str, 14)
+                        solenoidvalve_comment = oPage.Shapes.AddText(sdo.X, sdo.Y, str, ReservedLayerKeys.RefrigerantInformation)
                         solenoidvalve_comment.PinType = SdoShapePinTypes.RightMiddle
                         solenoidvalve_comment.TextFontName = _root.RootRunArgs.InformationFontName
                         solenoidvalve_comment.TextFontHeight = _root.RootRunArgs.DebugTextBaseHeight * 10 * ZoomRatio
@@ -1090,7 +1090,7 @@ SKIP_SV_:
 
 SKIP_SSVK_:
                             Dim safetyshutoffvalvekit_comment As SdoTextShape
-                            safetyshutoffvalvekit_comment = oPage.Shapes.AddText(sdo.X, sdo.Y, str, 14)
+                            safetyshutoffvalvekit_comment = oPage.Shapes.AddText(sdo.X, sdo.Y, str, ReservedLayerKeys.RefrigerantInformation)
                             safetyshutoffvalvekit_comment.PinType = SdoShapePinTypes.RightMiddle
                             safetyshutoffvalvekit_comment.TextFontName = _root.RootRunArgs.InformationFontName
                             safetyshutoffvalvekit_comment.TextFontHeight = _root.RootRunArgs.DebugTextBaseHeight * 10 * ZoomRatio
@@ -1114,7 +1114,7 @@ SKIP_SSVK_:
                             str = "[" & Convert.ToString(pipingKit.Master.IndexOf + 1) & "]"
 
                             Dim cleanlesspipingkit_coment As SdoTextShape
-                            cleanlesspipingkit_coment = oPage.Shapes.AddText(sdo.X, sdo.Y, str, 14)
+                            cleanlesspipingkit_coment = oPage.Shapes.AddText(sdo.X, sdo.Y, str, ReservedLayerKeys.RefrigerantInformation)
 
                             ' The text is created on the pin, then moved 250 left and 200 toward
                             ' -Y, pinned LeftTop.
@@ -1337,7 +1337,7 @@ SKIP_SSVK_:
                                     _PINTYPEcheck = True
                                 End If
 
-                                text = oPage.Shapes.AddText(lengthPos.X, lengthPos.Y, tubeText, 102)
+                                text = oPage.Shapes.AddText(lengthPos.X, lengthPos.Y, tubeText, ReservedLayerKeys.TubingLength)
                                 text.PinType = Tubepintype
                                 text.TextFontName = normalFontName
                                 text.FillColor = SpgDrawingConfig.PaperColor
@@ -1392,7 +1392,7 @@ SKIP_SSVK_:
                                 ' label's pin. At ratio 1 with pin Y 1000: gas 850, discharge 700,
                                 ' liquid 550 for 3-way. For 2-way the liquid label sits at 700.
                                 gazPos = New SdoPoint(text.Pin.X, text.Pin.Y - renewalFontHeight)
-                                gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, 102)
+                                gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, ReservedLayerKeys.TubingLength)
                                 gazText.PinType = SdoShapePinTypes.LeftTop
                                 gazText.Width = text.Width
                                 gazText.TextFontName = renewalFontName
@@ -1413,7 +1413,7 @@ SKIP_SSVK_:
                                 '3WAY管の場合、ガスの下の点から discharge tubeの点数分さげる
                                 If tb.Type = TubeTypes._3Way Then
                                     dischargePos = New SdoPoint(text.Pin.X, gazPos.Y - renewalFontHeight)
-                                    dischargeText = oPage.Shapes.AddText(dischargePos.X, dischargePos.Y, tb.textD, 102)
+                                    dischargeText = oPage.Shapes.AddText(dischargePos.X, dischargePos.Y, tb.textD, ReservedLayerKeys.TubingLength)
                                     dischargeText.PinType = SdoShapePinTypes.LeftTop
                                     dischargeText.Width = text.Width
                                     dischargeText.TextFontName = renewalFontName
@@ -1437,7 +1437,7 @@ SKIP_SSVK_:
                                     'gazの下の点から liquidの点数分さげる
                                     liquidPos = New SdoPoint(text.Pin.X, gazPos.Y - renewalFontHeight)
                                 End If
-                                liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, 102)
+                                liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, ReservedLayerKeys.TubingLength)
                                 liquidText.PinType = SdoShapePinTypes.LeftTop
                                 liquidText.Width = text.Width
                                 liquidText.TextFontName = renewalFontName
@@ -1470,7 +1470,7 @@ SKIP_SSVK_:
 
                                 gazPos = New SdoPoint(text.Pin.X, text.Pin.Y - renewalFontHeight)
                                 If tb.GazSizeText Is Nothing OrElse tb.GazSizeText.Shape Is Nothing Then
-                                    gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, 102)
+                                    gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, ReservedLayerKeys.TubingLength)
                                     comment2 = _tubingSystem.Comments.Add()
                                     comment2.Floor = tb.Floor
                                     comment2.Shape = gazText
@@ -1494,7 +1494,7 @@ SKIP_SSVK_:
                                 If tb.Type = TubeTypes._3Way Then
                                     dischargePos = New SdoPoint(text.Pin.X, gazPos.Y - renewalFontHeight)
                                     If tb.DischargeText Is Nothing OrElse tb.DischargeText.Shape Is Nothing Then
-                                        dischargeText = oPage.Shapes.AddText(dischargePos.X, dischargePos.Y, tb.textD, 102)
+                                        dischargeText = oPage.Shapes.AddText(dischargePos.X, dischargePos.Y, tb.textD, ReservedLayerKeys.TubingLength)
                                         comment3 = _tubingSystem.Comments.Add()
                                         comment3.Floor = tb.Floor
                                         comment3.Shape = dischargeText
@@ -1530,7 +1530,7 @@ SKIP_SSVK_:
                                     liquidPos = New SdoPoint(text.Pin.X, gazPos.Y - renewalFontHeight)
                                 End If
                                 If tb.LiquidSizeText Is Nothing OrElse tb.LiquidSizeText.Shape Is Nothing Then
-                                    liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, 102)
+                                    liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, ReservedLayerKeys.TubingLength)
                                     comment4 = _tubingSystem.Comments.Add()
                                     comment4.Floor = tb.Floor
                                     comment4.Shape = liquidText
@@ -1599,7 +1599,7 @@ SKIP_SSVK_:
                             End If
 
                             If tb.SizeText Is Nothing Then
-                                text = oPage.Shapes.AddText(lineHalf.X, lineHalf.Y, tubeText, 102)
+                                text = oPage.Shapes.AddText(lineHalf.X, lineHalf.Y, tubeText, ReservedLayerKeys.TubingLength)
                                 text.TextFontName = If(_tubingSystem.OperationMode = OperationModeKeys.リニューアル, renewalFontName, normalFontName)
                                 text.FillColor = SpgDrawingConfig.PaperColor
                                 text.TextFontHeight = If(_tubingSystem.OperationMode = OperationModeKeys.リニューアル, renewalFontHeight, normalFontHeight)
@@ -1767,7 +1767,7 @@ SKIP_SSVK_:
                                     End If
 
                                     If tb.GazSizeText Is Nothing Then
-                                        gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, 102)
+                                        gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, ReservedLayerKeys.TubingLength)
                                         comment2 = _tubingSystem.Comments.Add()
                                         comment2.Floor = tb.Floor
                                         comment2.Shape = gazText
@@ -1813,7 +1813,7 @@ SKIP_SSVK_:
                                     End If
 
                                     If tb.LiquidSizeText Is Nothing Then
-                                        liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, 102)
+                                        liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, ReservedLayerKeys.TubingLength)
                                         comment4 = _tubingSystem.Comments.Add()
                                         comment4.Floor = tb.Floor
                                         comment4.Shape = liquidText
@@ -1897,7 +1897,7 @@ SKIP_SSVK_:
                                     End If
 
                                     If tb.GazSizeText Is Nothing Then
-                                        gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, 102)
+                                        gazText = oPage.Shapes.AddText(gazPos.X, gazPos.Y, tb.textG, ReservedLayerKeys.TubingLength)
                                         comment2 = _tubingSystem.Comments.Add()
                                         comment2.Floor = tb.Floor
                                         comment2.Shape = gazText
@@ -1941,7 +1941,7 @@ SKIP_SSVK_:
                                     End If
 
                                     If tb.LiquidSizeText Is Nothing Then
-                                        liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, 102)
+                                        liquidText = oPage.Shapes.AddText(liquidPos.X, liquidPos.Y, tb.textL, ReservedLayerKeys.TubingLength)
                                         comment4 = _tubingSystem.Comments.Add()
                                         comment4.Floor = tb.Floor
                                         comment4.Shape = liquidText
@@ -2022,7 +2022,7 @@ SKIP_SSVK_:
                                 lineHalf.X = lineHalf.X + 250
                                 lineHalf.Y = lineHalf.Y - 150
                             End If
-                            text = oPage.Shapes.AddText(lineHalf.X, lineHalf.Y, tubeText, 14)
+                            text = oPage.Shapes.AddText(lineHalf.X, lineHalf.Y, tubeText, ReservedLayerKeys.RefrigerantInformation)
 
                             text.PinType = SdoShapePinTypes.RightMiddle
                             text.TextFontName = _root.RootRunArgs.InformationFontName
@@ -2111,7 +2111,7 @@ SKIP_SSVK_:
                             Dim updownComment As SdoTextShape = Nothing
 
                             If com Is Nothing Then
-                                updownComment = oPage.Shapes.AddText(sdo.X, sdo.Y, updownText, 102)
+                                updownComment = oPage.Shapes.AddText(sdo.X, sdo.Y, updownText, ReservedLayerKeys.TubingLength)
                                 updownComment.PinType = SdoShapePinTypes.CenterTop
                                 updownComment.TextFontName = _root.RootRunArgs.InformationFontName
                                 updownComment.TextFontBold = True
@@ -2142,7 +2142,7 @@ SKIP_SSVK_:
                             Dim image As SdoImageShape
                             ' The reducer image is added on every call at pin + (75, -75), on
                             ' layer 100, sized 300 × 300.
-                            image = oPage.Shapes.AddImage(pos, _root.ImageManager.GetImage("reducer_left"), 100)
+                            image = oPage.Shapes.AddImage(pos, _root.ImageManager.GetImage("reducer_left"), ReservedLayerKeys.Information)
                             image.PinType = SdoShapePinTypes.LeftBottom
                             image.Width = 300
                             image.Height = 300
@@ -2158,7 +2158,7 @@ SKIP_SSVK_:
 
                             Dim updownComment As SdoTextShape = Nothing
                             If com Is Nothing Then
-                                updownComment = oPage.Shapes.AddText(sdo.X, sdo.Y, updownText, 102)
+                                updownComment = oPage.Shapes.AddText(sdo.X, sdo.Y, updownText, ReservedLayerKeys.TubingLength)
                                 updownComment.PinType = SdoShapePinTypes.CenterTop
                                 updownComment.TextFontName = _root.RootRunArgs.InformationFontName
                                 updownComment.TextFontBold = True
@@ -2259,7 +2259,7 @@ SKIP_SSVK_:
 
                             Dim reducerInfotext As SdoTextShape = Nothing
                             If com Is Nothing Then
-                                reducerInfotext = oPage.Shapes.AddText(sdo.X, sdo.Y, keepText, 102)
+                                reducerInfotext = oPage.Shapes.AddText(sdo.X, sdo.Y, keepText, ReservedLayerKeys.TubingLength)
                                 reducerInfotext.PinType = SdoShapePinTypes.RightTop
                                 reducerInfotext.TextFontName = _root.RootRunArgs.InformationFontName
                                 reducerInfotext.TextFontBold = True
@@ -2288,7 +2288,7 @@ SKIP_SSVK_:
                             Pon.Offset(75, -75)
 
                             Dim image As SdoImageShape
-                            image = oPage.Shapes.AddImage(Pon, _root.ImageManager.GetImage("reducer_left"), 100)
+                            image = oPage.Shapes.AddImage(Pon, _root.ImageManager.GetImage("reducer_left"), ReservedLayerKeys.Information)
                             image.PinType = SdoShapePinTypes.LeftBottom
                             image.Width = 300
                             image.Height = 300
@@ -2314,7 +2314,7 @@ SKIP_SSVK_:
 
                             Dim commont As SdoTextShape = Nothing
                             If com Is Nothing Then
-                                commont = oPage.Shapes.AddText(sdo.X, sdo.Y, keepText, 102)
+                                commont = oPage.Shapes.AddText(sdo.X, sdo.Y, keepText, ReservedLayerKeys.TubingLength)
                                 commont.PinType = SdoShapePinTypes.RightTop
                                 commont.TextFontName = _root.RootRunArgs.InformationFontName
                                 commont.TextFontBold = True
@@ -2346,7 +2346,7 @@ SKIP_SSVK_:
                             centerPlace.X = Riser.Shape.Pin.X + Riser.Shape.Width / 3
                             centerPlace.Y = Riser.Shape.Pin.Y + Riser.Shape.Height / 3
                             Dim image As SdoImageShape
-                            image = Riser.Floor.Page.Shapes.AddImage(centerPlace, New SdoSize(200, 200), Global.Lorvolin.Properties.Resources.exclamation, 14)
+                            image = Riser.Floor.Page.Shapes.AddImage(centerPlace, New SdoSize(200, 200), Global.Lorvolin.Properties.Resources.exclamation, ReservedLayerKeys.RefrigerantInformation)
                             Dim tag As String
                             tag = _root.TextManager.GetText(TextResourceKeys.全般, 40) & "|"
                             tag += _root.TextManager.GetText(TextResourceKeys.全般, 30)
@@ -2475,8 +2475,8 @@ SKIP_SSVK_:
                             If sdoDrawOBJ.ShapeType = SdoShapeTypes.テキスト Then
                                 ' 102 and &H105 are the layers used for the tube, up/down, riser
                                 ' and branch labels above.
-                                If sdoDrawOBJ.LayerKey = 102 _
-                               OrElse sdoDrawOBJ.LayerKey = &H105 Then
+                                If sdoDrawOBJ.LayerKey = ReservedLayerKeys.TubingLength _
+                               OrElse sdoDrawOBJ.LayerKey = ReservedLayerKeys.BranchInfomation Then
                                     ' Only the shape is removed; a Comment with no owner stays in
                                     ' Comments.
                                     If TypeOf sdoDrawOBJ.Tag Is Comment Then

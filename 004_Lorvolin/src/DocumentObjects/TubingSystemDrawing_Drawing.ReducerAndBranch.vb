@@ -148,7 +148,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 			Dim FindPoints = New List(Of SdoPoint)
 			Dim TargetTubeShapes = New List(Of SdoShape)
 			For Each s As SdoShape In f.Page.Shapes
-				If s.LayerKey = 1 AndAlso s.ShapeType = SdoShapeTypes.ポリライン AndAlso s.Vertexes.Count > 0 AndAlso PpgGlobalModule.GetTubeInstalledFloor(s) Is f Then
+				If s.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso s.ShapeType = SdoShapeTypes.ポリライン AndAlso s.Vertexes.Count > 0 AndAlso PpgGlobalModule.GetTubeInstalledFloor(s) Is f Then
 					TargetTubeShapes.Add(s)
 				End If
 			Next
@@ -218,7 +218,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 									Dim br As Branch
 									FindPoints.Add(Pin)
 									Dim b2 As SdoImageShape = f.Page.Shapes.AddImage(Pin, BranchTopImage, -1)
-									b2.LayerKey = 13
+									b2.LayerKey = ReservedLayerKeys.Branch
 									b2.PinType = SdoShapePinTypes.CenterMiddle
 									b2.Width = 350
 									b2.Height = 350
@@ -277,7 +277,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 		' Balance pipes get a fixed style: layer 258, solid orange, width 20, with the per-scale
 		' print width list emptied.
 		CType(bs.LinePrintWidth.Items, List(Of SdoScalePrintValuePair)).Clear()
-		bs.LayerKey = 258
+		bs.LayerKey = ReservedLayerKeys.DrawingCaptureBalanceTube
 		bs.LineStyle = DashStyle.Solid
 		bs.LineWidth = 20
 		bs.LineColor = Color.Orange

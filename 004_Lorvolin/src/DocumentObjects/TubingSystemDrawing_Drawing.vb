@@ -346,7 +346,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                     ' The built-in kit image is centred on the unit's pin X and offset by 5 from
                     ' the unit's bottom edge.
                     Dim p As New SdoPoint(outdoor.Shape.Pin.X, outdoor.Shape.GetLeftBottomPoint.Y + 5)
-                    Dim newShape As SdoImageShape = ck.Floor.Page.Shapes.AddImage(p, Me._root.ImageManager.GetImage("cleanless_pipingkit"), 13)
+                    Dim newShape As SdoImageShape = ck.Floor.Page.Shapes.AddImage(p, Me._root.ImageManager.GetImage("cleanless_pipingkit"), ReservedLayerKeys.Branch)
                     newShape.PinType = SdoShapePinTypes.CenterMiddle
                     newShape.Width = 200
                     newShape.Height = 200
