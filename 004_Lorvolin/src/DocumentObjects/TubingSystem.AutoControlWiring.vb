@@ -293,8 +293,8 @@ Namespace DocumentObjects
                 For Each controlWire In _controlWires
                     ' Wires without a shape are skipped.
                     If controlWire.Shape IsNot Nothing Then
-                        CType(controlWire.Shape, SdoShape).LineStyle = System.Drawing.Drawing2D.DashStyle.DashDot
-                        CType(controlWire.Shape, SdoShape).Refresh()
+                        controlWire.Shape.LineStyle = System.Drawing.Drawing2D.DashStyle.DashDot
+                        controlWire.Shape.Refresh()
                     End If
                 Next
             End If

@@ -208,7 +208,7 @@ Namespace DocumentObjects
                     If tb.Shape Is Nothing Then
                         deleteflag = True
                     Else
-                        If CType(tb.Shape, SdoShape).Vertexes.Count = 0 Then
+                        If tb.Shape.Vertexes.Count = 0 Then
                             deleteflag = True
                         End If
                     End If
@@ -427,9 +427,9 @@ Namespace DocumentObjects
             Dim recreateUpDownList As New List(Of CreateCustomShape)
             For Each obj As UpDown In _upDowns
                 If obj.Shape IsNot Nothing Then
-                    obj.Floor.Page.Shapes.Remove(CType(obj.Shape, SdoShape), True)
+                    obj.Floor.Page.Shapes.Remove(obj.Shape, True)
                     '復元用パラメータを保持する(pinだけ)
-                    Dim customShape As New CreateCustomShape With {.pin = CType(obj.Shape, SdoShape).Pin, .obj = obj}
+                    Dim customShape As New CreateCustomShape With {.pin = obj.Shape.Pin, .obj = obj}
                     recreateUpDownList.Add(customShape)
                 Else
                     removeUpDownList.Add(obj)
@@ -447,8 +447,8 @@ Namespace DocumentObjects
                 ' DrawingModeKeys.平面図 mode.
                 upDownObj.Shape = CType(_root.MainWindow.SdoWrapper, PPGDSSdoWrapper_Drawing).CreateSimbolShapes(upDownObj.Floor.Page, PpgGlobalModule.ObjectTypeKeys.立上り立下がり, _
                     obj.pin, upDownObj.UpDownType, PpgGlobalModule.ReservedLayerKeys.Accessories)
-                CType(upDownObj.Shape, SdoShape).Tag = upDownObj
-                CType(upDownObj.Shape, SdoShape).Refresh()
+                upDownObj.Shape.Tag = upDownObj
+                upDownObj.Shape.Refresh()
             Next
 
             'Riser
@@ -458,7 +458,7 @@ Namespace DocumentObjects
                 If obj.Shape IsNot Nothing Then
                     obj.Floor.Page.Shapes.Remove(obj.Shape, True)
                     '復元用パラメータを保持する(pinだけ)
-                    Dim customShape As New CreateCustomShape With {.pin = CType(obj.Shape, SdoShape).Pin, .obj = obj}
+                    Dim customShape As New CreateCustomShape With {.pin = obj.Shape.Pin, .obj = obj}
                     recreateRiserList.Add(customShape)
                 Else
                     removeRiserList.Add(obj)
@@ -473,8 +473,8 @@ Namespace DocumentObjects
                 Dim obj As Riser = CType(paramObj.obj, Riser)
                 obj.Shape = CType(_root.MainWindow.SdoWrapper, PPGDSSdoWrapper_Drawing).CreateSimbolShapes(obj.Floor.Page, PpgGlobalModule.ObjectTypeKeys.ライザー, _
                             paramObj.pin, obj.State, PpgGlobalModule.ReservedLayerKeys.Accessories)
-                CType(obj.Shape, SdoShape).Tag = obj
-                CType(obj.Shape, SdoShape).Refresh()
+                obj.Shape.Tag = obj
+                obj.Shape.Refresh()
             Next
 
         End Sub
@@ -572,7 +572,7 @@ Namespace DocumentObjects
             Do
                 removed = False
                 For Each obj As ControlWire In _controlWires
-                    If obj.Shape IsNot Nothing AndAlso CType(obj.Shape, SdoShape).Vertexes.Count <= 1 Then
+                    If obj.Shape IsNot Nothing AndAlso obj.Shape.Vertexes.Count <= 1 Then
                         _sdoPage.Shapes.Remove(obj.Shape, True)
                         _controlWires.Remove(obj)
 

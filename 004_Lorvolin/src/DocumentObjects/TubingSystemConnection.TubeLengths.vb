@@ -108,7 +108,7 @@ Namespace DocumentObjects
 
                     Case ObjectTypeKeys.配管
                         Dim currTube As Tube = CType(startObj, Tube)
-                        Dim length As Double = CType(currTube.Length, Double)
+                        Dim length As Double = currTube.Length
                         If validSizeUp And currTube.SizeUpped = True Then
                             ' The factor comes from Master, keyed by whether the group is
                             ' PAC_2WAY_MS3 and by the compulsory size-up flag. For example, 10.0
@@ -144,10 +144,10 @@ Namespace DocumentObjects
                             For index As Integer = 0 To currBranch.InItems.Count - 1
                                 Dim tubeSize As Double = GetTopConnectedTubeLength(currBranch.InItems(index), endObjType, validSizeUp)
                                 If tubeSize > changeTubeSize Then
-                                    changeTubeSize = CType(tubeSize, Double)
+                                    changeTubeSize = tubeSize
                                 End If
                             Next
-                            returnValue += CType(changeTubeSize, Double)
+                            returnValue += changeTubeSize
                         ElseIf currBranch.InItems.Count > 0 Then
                             returnValue += GetTopConnectedTubeLength(currBranch.InItems(0), endObjType, validSizeUp)
                         End If
@@ -285,7 +285,7 @@ Namespace DocumentObjects
 
                     Case ObjectTypeKeys.配管
                         Dim currTube As Tube = CType(startObj, Tube)
-                        Dim length As Double = CType(currTube.Length, Double)
+                        Dim length As Double = currTube.Length
                         If validSizeUp And currTube.SizeUpped = True Then
                             length = length * Convert.ToDouble(currTube.Master(Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_2WAY_MS3, currTube.IsCompulsionSizeUp2))
                         End If
@@ -453,7 +453,7 @@ Namespace DocumentObjects
 
                     Case ObjectTypeKeys.配管
                         Dim currTube As Tube = CType(startObj, Tube)
-                        Dim length As Double = CType(currTube.Length, Double)
+                        Dim length As Double = currTube.Length
                         If validSizeUp And currTube.SizeUpped = True Then
                             length = length * Convert.ToDouble(currTube.Master(Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_2WAY_MS3, currTube.IsCompulsionSizeUp2))
                         End If

@@ -484,9 +484,9 @@ Namespace DocumentObjects
             End If
 
             If targetObject Is Nothing Then
-                _tubingSystem.MainTube = CType(tube, Tube)
+                _tubingSystem.MainTube = tube
             Else
-                _tubingSystem.MainTube = CType(tube, Tube)
+                _tubingSystem.MainTube = tube
                 Do
                     loop_flg = False
                     If TypeOf targetObject Is Riser Then
@@ -498,7 +498,7 @@ Namespace DocumentObjects
                         If nextRiser_shape IsNot Nothing Then
                             If TypeOf nextRiser_shape.Tag Is Tube Then
                                 tube = CType(nextRiser_shape.Tag, Tube)
-                                _tubingSystem.MainTube = CType(tube, Tube)
+                                _tubingSystem.MainTube = tube
                                 Dim nextTube_pt As SdoPoint
                                 If nextRiser_shape.Vertexes.Item(0).Identical(nextRiser.Shape.Pin) Then
                                     nextTube_pt = nextRiser_shape.Vertexes.Item(nextRiser_shape.Vertexes.Count - 1)
@@ -529,7 +529,7 @@ Namespace DocumentObjects
                         If nextUpDown_shape IsNot Nothing Then
                             If TypeOf nextUpDown_shape.Tag Is Tube Then
                                 tube = CType(nextUpDown_shape.Tag, Tube)
-                                _tubingSystem.MainTube = CType(tube, Tube)
+                                _tubingSystem.MainTube = tube
                                 Dim nextTube_pt As SdoPoint
                                 If nextUpDown_shape.Vertexes.Item(0).Identical(connectedUpDown.Shape.Pin) Then
                                     nextTube_pt = nextUpDown_shape.Vertexes.Item(nextUpDown_shape.Vertexes.Count - 1)

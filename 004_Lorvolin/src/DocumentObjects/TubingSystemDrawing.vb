@@ -1267,9 +1267,8 @@ Namespace DocumentObjects
 			Do
 				rMoved = False
 				For Each cm As Comment In _tubingSystem.Comments
-					' Only comments on layers 102 and 261 are removed. Every comment shape must be
-					' an SdoShape, or the cast throws.
-					If CType(cm.Shape, SdoShape).LayerKey = ReservedLayerKeys.TubingLength OrElse CType(cm.Shape, SdoShape).LayerKey = ReservedLayerKeys.BranchInfomation Then
+					' Only comments on layers 102 and 261 are removed.
+					If cm.Shape.LayerKey = ReservedLayerKeys.TubingLength OrElse cm.Shape.LayerKey = ReservedLayerKeys.BranchInfomation Then
 						If _tubingSystem.SdoPage.Shapes.Contains(cm.Shape.Key) Then
 							_tubingSystem.SdoPage.Shapes.Remove(cm.Shape, True)
 						End If

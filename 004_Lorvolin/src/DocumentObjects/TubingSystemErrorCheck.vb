@@ -160,7 +160,7 @@ Namespace DocumentObjects
         Protected Function GetPipingLength(ByVal iu As IndoorUnit) As Double
             Dim length As Double = 0
             For Each tb As Tube In _tubingSystem.Connection.GetTopConnectedTubes(iu, Nothing)
-                length += CDbl(tb.Length)
+                length += tb.Length
             Next
             Return length
         End Function
@@ -184,12 +184,12 @@ Namespace DocumentObjects
                     Return False
             End Select
             Dim tb As Tube = ts.MainTube
-            Dim length As Double = CDbl(tb.Length)
+            Dim length As Double = tb.Length
             If tb.OutItems.Count > 0 AndAlso TypeOf tb.OutItems(0) Is Reducer Then
                 Dim rd As Reducer = CType(tb.OutItems(0), Reducer)
                 If rd.OutItems.Count > 0 AndAlso TypeOf rd.OutItems(0) Is Tube Then
                     tb = CType(rd.OutItems(0), Tube)
-                    length += CDbl(tb.Length)
+                    length += tb.Length
                 End If
             End If
             If length > 50 Then Return True
@@ -199,7 +199,7 @@ Namespace DocumentObjects
                 Dim sum As Double = 0
                 For Each t As Tube In ts.Connection.GetTopConnectedTubes(iu, br)
                     If t Is ts.MainTube OrElse t Is tb OrElse t.BaseMaster Is Nothing OrElse t.BaseMaster IsNot ts.MainTube.BaseMaster Then Continue For
-                    If t.OutItems.Count > 0 AndAlso Not TypeOf t.OutItems(0) Is IndoorUnit AndAlso Not TypeOf t.OutItems(0) Is SolenoidValve Then sum += CDbl(t.Length)
+                    If t.OutItems.Count > 0 AndAlso Not TypeOf t.OutItems(0) Is IndoorUnit AndAlso Not TypeOf t.OutItems(0) Is SolenoidValve Then sum += t.Length
                 Next
                 If length + sum > 50 Then Return True
             Next
