@@ -12,7 +12,7 @@ Partial Public Class MainWindow
 
 #Region "変数宣言"
 
-    '#54199 能力エラーの中身を確認したい　①
+    '能力エラーの中身を確認したい　①
     'コンテキストメニュー
 
 #End Region
@@ -81,7 +81,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    '#54199 能力エラーの中身を確認したい　②
+    '能力エラーの中身を確認したい　②
     Private Sub _sdoWSrapper_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs, ByVal obj As Object)
 
         If TypeOf (obj) Is IndoorUnit Then

@@ -137,7 +137,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
         ' before the removal loop below leaves the system model unchanged for a refused
         ' delete.
         Select Case _root.ApplicationMode
-            '' 2017/4/25 タスク #508 GHPの切替分岐接続部を修正 (*8) ----------begin
+            '' 2017/4/25 GHPの切替分岐接続部を修正 (*8) ----------begin
             Case Root.ApplicationModeKeys.国内
                 If _activeSystem IsNot Nothing AndAlso _activeSystem.OutdoorUnitDivision IsNot Nothing Then
                     If _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッドシステム OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッド_リニューアル Then '' 2018/4/18 タスク #984 GHPセットにEP追加
@@ -171,9 +171,9 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         End If
                     End If
                 End If
-                '' 2017/4/25 タスク #508 GHPの切替分岐接続部を修正 (*8) ----------end
+                '' 2017/4/25 GHPの切替分岐接続部を修正 (*8) ----------end
 
-                '' 2018/5/31 タスク #1058 PAC分岐のDケースについて(*3) ----------begin
+                '' 2018/5/31 PAC分岐のDケースについて(*3) ----------begin
                 If _activeSystem IsNot Nothing AndAlso _activeSystem.OutdoorUnitDivision IsNot Nothing Then
                     If _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_BN1形W3WAY OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_UXE3_3WAY_リニューアル Then ' 2018/11/16 タスク #1271 PACのUXE3_3WAY_リニューアル追加
                         ' Only the pin of the first shape in the list is used to find the
@@ -209,7 +209,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         End If
                     End If
                 End If
-                '' 2018/5/31 タスク #1058 PAC分岐のDケースについて(*3) ----------end
+                '' 2018/5/31 PAC分岐のDケースについて(*3) ----------end
             Case Root.ApplicationModeKeys.海外版
                 'ハイブリッド空調システムは、組合せを変更できない
                 If _activeSystem IsNot Nothing AndAlso _activeSystem.OutdoorUnitDivision IsNot Nothing AndAlso _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_ハイブリッド AndAlso _activeSystem.SetOutdoorUnit IsNot Nothing Then

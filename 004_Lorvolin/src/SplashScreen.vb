@@ -38,7 +38,7 @@ Public Class SplashScreen
             Me.creditPictureBox.Image = Image.FromFile(imagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
         End If
         Me.versionLavel.Text = "Version " + My.Application.Info.Version.Major.ToString + "." + My.Application.Info.Version.Minor.ToString + My.Application.Info.Version.Build.ToString + " Release" + My.Application.Info.Version.Revision.ToString
-        '@Reason テスト返却リスト No.694 2016.06.23
+        '@Reason 2016.06.23
         Me.copyrightLabel.Text = My.Application.Info.Copyright
         Me.copyrightLabel.Text = root.TextManager.GetText(TextResourceKeys.バージョン情報_著作権)
     End Sub
