@@ -150,7 +150,7 @@ Partial Public Class MainWindow
                     For Each wShape As Belnedex.DrawingObjects.SdoShape In _sdoActivePage.Shapes
                         ' Only image shapes of type 61 are checked, and their tag decides whether
                         ' the shape must stay on the canvas.
-                        If wShape.ShapeType = 61 Then
+                        If wShape.ShapeType = SdoShapeTypes.イメージ Then
                             Dim wImage As SdoImageShape = CType(wShape, Global.Belnedex.DrawingObjects.SdoImageShape)
                             Dim checkFlg As Boolean = False
                             If TypeOf wImage.Tag Is Lorvolin.PpgGlobalModule.ShapeTagItem Then

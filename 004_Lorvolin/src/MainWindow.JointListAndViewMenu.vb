@@ -702,7 +702,7 @@ Partial Public Class MainWindow
         If Not Me._activeSystem Is Nothing Then
             ' Only layer visibility changes here. Nothing is rebuilt and no document property
             ' is stored.
-            Me._activeSystem.SdoPage.Layers(102).Visible = Me.viewTubingLengthMenuItem.Checked
+            Me._activeSystem.SdoPage.Layers(ReservedLayerKeys.TubingLength).Visible = Me.viewTubingLengthMenuItem.Checked
             Me._activeSystem.SdoPage.Draw()
         End If
     End Sub
@@ -711,7 +711,7 @@ Partial Public Class MainWindow
         ' Same toggle pattern as tubing length, on a different layer of the active page.
         Me.viewJointInformationMenuItem.Checked = Not Me.viewJointInformationMenuItem.Checked
         If Not Me._activeSystem Is Nothing Then
-            Me._activeSystem.SdoPage.Layers(261).Visible = Me.viewJointInformationMenuItem.Checked
+            Me._activeSystem.SdoPage.Layers(ReservedLayerKeys.BranchInfomation).Visible = Me.viewJointInformationMenuItem.Checked
             Me._activeSystem.SdoPage.Draw()
         End If
     End Sub

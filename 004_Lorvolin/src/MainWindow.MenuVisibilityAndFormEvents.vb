@@ -251,14 +251,14 @@ Partial Public Class MainWindow
                                 ' In a system diagram, layer 263 follows the balance-pipe setting
                                 ' only while layer 1 is visible; with layer 1 hidden, layer 263
                                 ' keeps its current state.
-                                If sys.SdoPage.Layers(1).Visible = True Then
-                                    sys.SdoPage.Layers(263).Visible = False
+                                If sys.SdoPage.Layers(ReservedLayerKeys.RefrigerantTubing).Visible = True Then
+                                    sys.SdoPage.Layers(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = False
                                 End If
                             Case DrawingModeKeys.平面図
                                 For Each floorItem As Floor In sys.FloorList.Values
                                     ' In a floor plan, layer 258 is set on every floor of the
                                     ' system, with no condition on another layer.
-                                    floorItem.Page.Layers(258).Visible = False
+                                    floorItem.Page.Layers(ReservedLayerKeys.DrawingCaptureBalanceTube).Visible = False
                                 Next
                         End Select
 
@@ -287,12 +287,12 @@ Partial Public Class MainWindow
 
                         Select Case sys.DrawingMode
                             Case DrawingModeKeys.系統図
-                                If sys.SdoPage.Layers(1).Visible = True Then
-                                    sys.SdoPage.Layers(263).Visible = True
+                                If sys.SdoPage.Layers(ReservedLayerKeys.RefrigerantTubing).Visible = True Then
+                                    sys.SdoPage.Layers(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = True
                                 End If
                             Case DrawingModeKeys.平面図
                                 For Each floorItem As Floor In sys.FloorList.Values
-                                    floorItem.Page.Layers(258).Visible = True
+                                    floorItem.Page.Layers(ReservedLayerKeys.DrawingCaptureBalanceTube).Visible = True
                                 Next
                         End Select
 
@@ -341,8 +341,8 @@ Partial Public Class MainWindow
                                         ' Layer 260 follows the setting only while layer 2 is
                                         ' visible. Floor-plan systems are not touched and only a
                                         ' system-diagram page is redrawn.
-                                        If sys.SdoPage.Layers(2).Visible = True Then
-                                            sys.SdoPage.Layers(260).Visible = False
+                                        If sys.SdoPage.Layers(ReservedLayerKeys.ControlWiring).Visible = True Then
+                                            sys.SdoPage.Layers(ReservedLayerKeys.TerminalConnection).Visible = False
                                         End If
                                 End Select
                         End Select
@@ -363,8 +363,8 @@ Partial Public Class MainWindow
                             Case DrawingModeKeys.系統図
                                 Select Case sys.DrawingMode
                                     Case DrawingModeKeys.系統図
-                                        If sys.SdoPage.Layers(2).Visible = True Then
-                                            sys.SdoPage.Layers(260).Visible = True
+                                        If sys.SdoPage.Layers(ReservedLayerKeys.ControlWiring).Visible = True Then
+                                            sys.SdoPage.Layers(ReservedLayerKeys.TerminalConnection).Visible = True
                                         End If
                                 End Select
                         End Select
@@ -390,8 +390,8 @@ Partial Public Class MainWindow
                                 Case DrawingModeKeys.系統図
                                     ' Layer 262 is gated on layer 2, the same layer that gates
                                     ' layer 260.
-                                    If sys.SdoPage.Layers(2).Visible = True Then
-                                        sys.SdoPage.Layers(262).Visible = False
+                                    If sys.SdoPage.Layers(ReservedLayerKeys.ControlWiring).Visible = True Then
+                                        sys.SdoPage.Layers(ReservedLayerKeys.PowerInformation).Visible = False
                                     End If
                             End Select
                         Next
@@ -409,8 +409,8 @@ Partial Public Class MainWindow
                         For Each sys As TubingSystem In _root.ActiveDocument.TubingSystems
                             Select Case sys.DrawingMode
                                 Case DrawingModeKeys.系統図
-                                    If sys.SdoPage.Layers(2).Visible = True Then
-                                        sys.SdoPage.Layers(262).Visible = True
+                                    If sys.SdoPage.Layers(ReservedLayerKeys.ControlWiring).Visible = True Then
+                                        sys.SdoPage.Layers(ReservedLayerKeys.PowerInformation).Visible = True
                                     End If
                             End Select
                         Next

@@ -512,7 +512,7 @@ Partial Public Class MainWindow
         ' The action needs exactly one selected shape, with ShapeType 91 and a Riser tag. Anything
         ' else shows the error message instead.
         If Me._sdoActivePage.Selection.Count = 1 _
-            AndAlso Me._sdoActivePage.Selection.ItemAt(0).ShapeType = 91 _
+            AndAlso Me._sdoActivePage.Selection.ItemAt(0).ShapeType = SdoShapeTypes.グループ _
             AndAlso Not Me._sdoActivePage.Selection.ItemAt(0).Tag Is Nothing _
             AndAlso TypeOf Me._sdoActivePage.Selection.ItemAt(0).Tag Is Riser Then
             '枝管の自動配管開始 add start 20140507

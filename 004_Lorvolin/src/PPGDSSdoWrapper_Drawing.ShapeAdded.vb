@@ -23,7 +23,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         Dim objectType As PpgGlobalModule.ObjectTypeKeys = PpgGlobalModule.ObjectTypeKeys.None
 
         For Each shape As Belnedex.DrawingObjects.SdoShape In e.ShapeList
-            If shape.LayerKey = 10 AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.イメージ Then
+            If shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.Unit AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.イメージ Then
                 accessoryAdded = True
             ElseIf shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.PipeLine Then
                 If shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.ポリライン OrElse shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.直角ポリライン Then
@@ -43,7 +43,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         If e.ActionType = Belnedex.DrawingObjects.ShapeEventActionTypes.Paste Then
             _sdoActivePage.Selection.Clear()
             For Each shape As Belnedex.DrawingObjects.SdoShape In e.ShapeList
-                If (shape.LayerKey = 10 Or shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.IndoorUnit) AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.イメージ Then
+                If (shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.Unit Or shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.IndoorUnit) AndAlso shape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.イメージ Then
                     ' Only the first matching text shape sets objectType, so a mixed add is
                     ' treated by the type of that first shape.
                     If objectType = PpgGlobalModule.ObjectTypeKeys.None Then objectType = PpgGlobalModule.GetObjectType(shape.Tag)

@@ -41,7 +41,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         Dim flg_msg As Boolean
 
         For Each shp As SdoShape In e.ShapeList
-            If shp.ShapeType = SdoShapeTypes.ポリライン AndAlso shp.LayerKey = 1 Then
+            If shp.ShapeType = SdoShapeTypes.ポリライン AndAlso shp.LayerKey = PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing Then
                 ' The first polyline on layer 1 triggers one tube and riser connection check, made
                 ' on the first shape of the list. True ends the scan, and False cancels the whole
                 ' batch before any other check.
@@ -1108,11 +1108,11 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             ' Comments placed in refrigerant, control wiring or power wiring mode
                             ' go to layer 110, 111 or 112; other modes keep the shape's layer.
                             Case InputModeTypes.冷媒配管, InputModeTypes.冷媒配管_フリー
-                                shape.LayerKey = 110
+                                shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.FreeText_RefrigerantTubing
                             Case InputModeTypes.操作配線
-                                shape.LayerKey = 111
+                                shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.FreeText_ControlWiring
                             Case InputModeTypes.電源配線
-                                shape.LayerKey = 112
+                                shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.FreeText_PowerSupplyWiring
                         End Select
 
                         ' A freshly pushed text opens the editor. A cancelled dialog or an empty

@@ -282,7 +282,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
         For Each _shape As SdoShape In e.ShapeList
             ' Only layer 10 outdoor-unit shapes trigger a toolbox refresh.
-            If _shape.LayerKey = 10 AndAlso _shape.ShapeType = SdoShapeTypes.イメージ Then
+            If _shape.LayerKey = ReservedLayerKeys.Unit AndAlso _shape.ShapeType = SdoShapeTypes.イメージ Then
                 refreshToolbox = True
                 If TypeOf _shape.Tag Is DocumentObjects.OutdoorUnit Then
                     ' Deleting any outdoor unit drops the hybrid set, not only when a set member
@@ -297,7 +297,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ElseIf TypeOf _shape.Tag Is DocumentObjects.IndoorUnit Then
                     refIndUnit = True
                 End If
-            ElseIf _shape.LayerKey = 1 AndAlso (_shape.ShapeType = SdoShapeTypes.ポリライン OrElse _shape.ShapeType = SdoShapeTypes.直角ポリライン) Then
+            ElseIf _shape.LayerKey = ReservedLayerKeys.RefrigerantTubing AndAlso (_shape.ShapeType = SdoShapeTypes.ポリライン OrElse _shape.ShapeType = SdoShapeTypes.直角ポリライン) Then
                 refreshBranch = True
             ElseIf TypeOf _shape.Tag Is DocumentObjects.Reducer Then
                 'REDUCER接続配管削除後
@@ -310,7 +310,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         refreshReducerTube = True
                     End If
                 End If
-            ElseIf _shape.LayerKey = 11 AndAlso _shape.ShapeType = SdoShapeTypes.グループ AndAlso _shape.Tag IsNot Nothing AndAlso TypeOf _shape.Tag Is DocumentObjects.UpDown Then
+            ElseIf _shape.LayerKey = ReservedLayerKeys.Accessories AndAlso _shape.ShapeType = SdoShapeTypes.グループ AndAlso _shape.Tag IsNot Nothing AndAlso TypeOf _shape.Tag Is DocumentObjects.UpDown Then
 
                 Dim up As DocumentObjects.UpDown = DirectCast(_shape.Tag, DocumentObjects.UpDown)
                 ' When an up/down is deleted, the attachments of the incoming (down) tube carry

@@ -80,7 +80,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
         ' shape only has its print widths cleared.
         Select Case inputMode
             Case PpgGlobalModule.InputModeTypes.冷媒配管, PpgGlobalModule.InputModeTypes.冷媒配管_フリー
-                shape.LayerKey = 1
+                shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing
                 shape.LineStyle = Drawing2D.DashStyle.Solid
                 shape.LineWidth = 100.0
                 ' An optionData of 0 gives the two-way tube colour. Any other value gives the
@@ -108,7 +108,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
 
         Select Case inputMode
             Case PpgGlobalModule.InputModeTypes.冷媒配管, PpgGlobalModule.InputModeTypes.冷媒配管_フリー
-                shape.LayerKey = 1
+                shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing
                 shape.LineStyle = Drawing2D.DashStyle.Solid
                 shape.LineWidth = 100.0
                 If optionData = 0 Then
@@ -130,7 +130,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
     Public Sub CleanGarbageTubeLengthComment()
         Dim shapeList As New List(Of Belnedex.DrawingObjects.SdoShape)
         For Each sdoShape As Belnedex.DrawingObjects.SdoShape In _sdoActivePage.Shapes
-            If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.テキスト AndAlso sdoShape.LayerKey = 102 AndAlso TypeOf sdoShape.Tag Is Comment Then
+            If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.テキスト AndAlso sdoShape.LayerKey = PpgGlobalModule.ReservedLayerKeys.TubingLength AndAlso TypeOf sdoShape.Tag Is Comment Then
                 If CType(sdoShape.Tag, Comment).OwnerObject Is Nothing Then
                     shapeList.Add(sdoShape)
                 End If
@@ -212,14 +212,14 @@ Partial Public Class PPGDSSdoWrapper_Drawing : Inherits PPGDSSdoWrapper
                 For Each sdoShape As Belnedex.DrawingObjects.SdoShape In shapes
                     ' Valves are link shapes on layer 11 tagged as a solenoid valve or a safety
                     ' shutoff valve kit.
-                    If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.グループ AndAlso sdoShape.LayerKey = 11 Then
+                    If sdoShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.グループ AndAlso sdoShape.LayerKey = PpgGlobalModule.ReservedLayerKeys.Accessories Then
                         Dim valveType As PpgGlobalModule.ObjectTypeKeys = PpgGlobalModule.GetObjectType(sdoShape.Tag)
                         If valveType = PpgGlobalModule.ObjectTypeKeys.電磁弁 OrElse valveType = PpgGlobalModule.ObjectTypeKeys.安全しゃ断弁キット Then
                             Dim valvePin As Belnedex.DrawingObjects.SdoPoint = sdoShape.Pin
                             For Each targetShape As Belnedex.DrawingObjects.SdoShape In shapes
                                 ' Layer 1 is the refrigerant tube layer assigned in
                                 ' InitializeSpgSdoPolylineShape.
-                                If targetShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.ポリライン AndAlso targetShape.LayerKey = 1 Then
+                                If targetShape.ShapeType = Belnedex.DrawingObjects.SdoShapeTypes.ポリライン AndAlso targetShape.LayerKey = PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing Then
                                     Dim flg As Boolean = False
                                     ' Tubes with fewer than two vertices are only collected here.
                                     ' They are removed from Tubes and the page after the scan.

@@ -1250,11 +1250,11 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             ' left as it is.
                             Select Case _inputMode
                                 Case InputModeTypes.冷媒配管
-                                    child_shape.LayerKey = 110
+                                    child_shape.LayerKey = ReservedLayerKeys.FreeText_RefrigerantTubing
                                 Case InputModeTypes.操作配線
-                                    child_shape.LayerKey = 111
+                                    child_shape.LayerKey = ReservedLayerKeys.FreeText_ControlWiring
                                 Case InputModeTypes.電源配線
-                                    child_shape.LayerKey = 112
+                                    child_shape.LayerKey = ReservedLayerKeys.FreeText_PowerSupplyWiring
                             End Select
 
                             ' Newly drawn text opens the editor. Closing it without
