@@ -416,19 +416,19 @@ Partial Public Class MainWindow
                     ' Links need at least two piping systems in the document. Otherwise a warning
                     ' is shown and the action mode is left unchanged.
                     If _root.ActiveDocument.TubingSystems.Count >= 2 Then
-                        Me._sdoWrapper.ActivePage.ActionMode = CType(0, SdoActionModes)
+                        Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.None
                         _sdoWrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.リンク入力
                     Else
                         MessageBox.Show(_root.TextManager.GetText(TextResourceKeys.モード_リンク配線, TestResourceOffsetKeys.Message, 2), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     End If
                 ElseIf CType(e.Node.Tag, PpgGlobalModule.InputModeTypes) = PpgGlobalModule.InputModeTypes.ライザー Then
-                    Me._sdoWrapper.ActivePage.ActionMode = CType(0, SdoActionModes)
+                    Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.None
                     _sdoWrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.ライザー
                 ElseIf CType(e.Node.Tag, PpgGlobalModule.InputModeTypes) = PpgGlobalModule.InputModeTypes.立上り Then
-                    Me._sdoWrapper.ActivePage.ActionMode = CType(0, SdoActionModes)
+                    Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.None
                     _sdoWrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.配管立上り立下がり
                 ElseIf CType(e.Node.Tag, PpgGlobalModule.InputModeTypes) = PpgGlobalModule.InputModeTypes.印刷範囲 Then
-                    Me._sdoWrapper.ActivePage.ActionMode = CType(0, SdoActionModes)
+                    Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.None
                     _sdoWrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.印刷範囲
                     ' Only the PRINT_TABLE layer stays enabled and searchable, and its existing
                     ' print ranges are preselected.
@@ -463,7 +463,7 @@ Partial Public Class MainWindow
                 Dim tagItem As PpgGlobalModule.ShapeTagItem = CType(e.Node.Tag, PpgGlobalModule.ShapeTagItem)
                 ' Valves get their own action modes. Any other shape tag starts placing a user
                 ' shape with that tag.
-                Me._sdoWrapper.ActivePage.ActionMode = CType(0, SdoActionModes)
+                Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.None
                 If tagItem.ItemType = PpgGlobalModule.ObjectTypeKeys.ボールバルブ Then
                     _sdoWrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.ボールバルブ入力
                 ElseIf tagItem.ItemType = PpgGlobalModule.ObjectTypeKeys.ガス管弁キット Then
@@ -553,7 +553,7 @@ Partial Public Class MainWindow
 
         _sdoActivePage.Draw()
 
-        If _sdoActivePage.ActionMode = CType(0, SdoActionModes) Then
+        If _sdoActivePage.ActionMode = SdoActionModes.None Then
             Me.equipmentTreeView.SelectedNode = Nothing
         End If
 

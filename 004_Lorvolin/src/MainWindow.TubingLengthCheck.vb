@@ -393,11 +393,11 @@ Partial Public Class MainWindow
                 '太線描画
                 gra.DrawLine(penForMeasureCurve, gra.VisibleClipBounds.Left, lineY, gra.VisibleClipBounds.Right, lineY)
 
-                ' The list is moved here only when there are no check rows and DrawingMode is 0.
+                ' The list is moved here only when there are no check rows and DrawingMode is 系統図.
                 ' It goes half a line below the rule; for example, currentY 200 with lineHeight 15
                 ' gives 200 + 7 = 207.
                 If _activeSystem IsNot Nothing AndAlso
-                    _activeSystem.LengthCheckItems.Count = 0 AndAlso _activeSystem.DrawingMode = 0 Then
+                    _activeSystem.LengthCheckItems.Count = 0 AndAlso _activeSystem.DrawingMode = DrawingModeKeys.系統図 Then
                     ''冷媒配管長さチェック表示なし＝冷媒配管長さチェックエラーなし
                     tubeListView.Location = New Point(tubeListView.Left, CType(currentY + CType(lineHeight, Integer) \ 2, Integer))
                 End If
