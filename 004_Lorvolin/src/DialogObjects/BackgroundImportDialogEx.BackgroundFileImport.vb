@@ -118,7 +118,7 @@ Partial Public Class BackgroundImportDialogEx
             ' Shapes on these layers survive the clear-out below. Only the reference point layer
             ' is listed, and every other shape on the page is removed before the new image goes
             ' in.
-            Dim king As New List(Of Integer) From {
+            Dim keepLayerKeys As New List(Of Integer) From {
                 _referensePointLayerKey
             }
 
@@ -127,7 +127,7 @@ Partial Public Class BackgroundImportDialogEx
                     ' The successor is read before the current shape may be removed, so the walk
                     ' carries on from a shape that is still in the collection.
                     Dim nextSdo As SdoShape = _sdoActivePage.Shapes.Next(sdoS)
-                    If Not king.Contains(sdoS.LayerKey) Then
+                    If Not keepLayerKeys.Contains(sdoS.LayerKey) Then
                         _sdoActivePage.Shapes.Remove(sdoS, True)
                     End If
                     sdoS = nextSdo
@@ -217,14 +217,14 @@ Partial Public Class BackgroundImportDialogEx
         Me.DeleteBackgroundLayerAndShape(_sdoActivePage, undoBuffer, LayerOwnerDatas.BackgroundCAD)
         Me.DeleteBackgroundLayerAndShape(_sdoActivePage, undoBuffer, LayerOwnerDatas.BackgroundPicture)
         Dim sdoS As SdoShape = _sdoActivePage.Shapes.First()
-        Dim king As New List(Of Integer) From {
+        Dim keepLayerKeys As New List(Of Integer) From {
             _referensePointLayerKey
         }
 
         While sdoS IsNot Nothing
             If _sdoActivePage.Shapes.Contains(sdoS) Then
                 Dim nextSdo As SdoShape = _sdoActivePage.Shapes.Next(sdoS)
-                If Not king.Contains(sdoS.LayerKey) Then
+                If Not keepLayerKeys.Contains(sdoS.LayerKey) Then
                     _sdoActivePage.Shapes.Remove(sdoS, True)
                 End If
                 sdoS = nextSdo

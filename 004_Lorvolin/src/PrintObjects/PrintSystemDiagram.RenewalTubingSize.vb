@@ -16,7 +16,7 @@ Namespace PrintObjects
             Dim ghp_A1マルチ_リニューアル_Rein As Boolean = False
 
             '使用冷媒配管系統データのカウント
-            Dim reinKjidctr As Integer = 0
+            Dim renewalSystemCount As Integer = 0
 
             ' Returns 0 when no system is in renewal mode. Otherwise it returns the bottom line of
             ' the last block. With getBlockSize the same layout is measured without drawing.
@@ -33,11 +33,11 @@ Namespace PrintObjects
                         ghpRein = True
                     End If
 
-                    reinKjidctr += 1
+                    renewalSystemCount += 1
                 End If
             Next
             ' With no renewal system nothing is drawn and the cursor fields are left untouched.
-            If reinKjidctr = 0 Then
+            If renewalSystemCount = 0 Then
                 Return 0 ' 冷媒配管系統データがない
             End If
 
@@ -179,17 +179,17 @@ Namespace PrintObjects
                 Dim tubingSystemCounter_prev1 = tubingSystemCounter
                 Dim ux1600bln_prev As Boolean = ux1600bln
 
-                Dim kn2gzct As Integer = 0
-                Dim kn As Boolean = False
+                Dim nextBlockCounter As Integer = 0
+                Dim nextBlockUx1600bln As Boolean = False
 
                 ' Keyed by column slot 0 to 3. A missing key leaves that column empty in the pipe
                 ' rows.
-                Dim reinDictSvdct As New Dictionary(Of Integer, List(Of _RenTube))
+                Dim renewalTubesBySlot As New Dictionary(Of Integer, List(Of _RenTube))
 
                 ' Slot k takes whichever system the counter reaches. A system not in renewal mode
                 ' still uses a slot but adds no list, so its column stays blank.
                 For k As Integer = 0 To 3
-                    Dim kn2gz As New List(Of _RenTube)
+                    Dim slotTubes As New List(Of _RenTube)
 
                     If tubingSystemCounter > _usedTubingSystems.Count - 1 Then
                         Exit For
@@ -304,9 +304,9 @@ Namespace PrintObjects
                             'Add TotalAddGaz
                             newData.TotalAddGaz = newData.AddGaz * newData.Length
                             ' Each entry is added at the same index as tubeSizes(i), so
-                            ' reinDictSvdct(k)(i) later reads the row being printed. Its subtotal
+                            ' renewalTubesBySlot(k)(i) later reads the row being printed. Its subtotal
                             ' is rate times summed length, e.g. 0.128 kg/m × 10.5 m = 1.344 kg.
-                            kn2gz.Add(newData)
+                            slotTubes.Add(newData)
                         Next
                     ElseIf _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso ts.IsUXEquipment1600 Then
 
@@ -327,9 +327,9 @@ Namespace PrintObjects
                         Case Root.ApplicationModeKeys.海外版
                             tubingSystemCounter += 1
                     End Select
-                    If kn2gz.Count > 0 Then
-                        If Not reinDictSvdct.ContainsKey(k) Then
-                            reinDictSvdct.Add(k, kn2gz)
+                    If slotTubes.Count > 0 Then
+                        If Not renewalTubesBySlot.ContainsKey(k) Then
+                            renewalTubesBySlot.Add(k, slotTubes)
                         End If
                     End If
                 Next
@@ -423,8 +423,8 @@ Namespace PrintObjects
                         If ux1600 Then
                             ' Records where this block's columns end, including a UX1600 system
                             ' cut after its first half, for the step to the next block.
-                            kn2gzct = tubingSystemCounter
-                            kn = ux1600bln
+                            nextBlockCounter = tubingSystemCounter
+                            nextBlockUx1600bln = ux1600bln
                         End If
                         ux1600bln = ux1600bln_prev
                     End If
@@ -438,27 +438,27 @@ Namespace PrintObjects
                 _currentY = _currentTableTopLine + _normalFontHeight * 2.0!
 
                 If getBlockSize = False Then
-                    Dim YYY As Single = _currentY
+                    Dim sizeRowY As Single = _currentY
                     For i As Integer = 0 To tubeSizes.Length - 1
                         caption = tubeSizes(i).ToString("0.00")
                         _textSize = g.MeasureString(caption, Me._normalFont)
-                        g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(RenewalTubeColumnsHeader.液管サイズ).Center - _textSize.Width / 2.0!, YYY + _normalFontMarginTop)
+                        g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(RenewalTubeColumnsHeader.液管サイズ).Center - _textSize.Width / 2.0!, sizeRowY + _normalFontMarginTop)
 
                         caption = addGaz(i).ToString("0.000")
                         _textSize = g.MeasureString(caption, Me._normalFont)
-                        g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(RenewalTubeColumnsHeader.追加冷媒量).Center - _textSize.Width / 2.0!, YYY + _normalFontMarginTop)
-                        YYY += _normalFontHeight
+                        g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(RenewalTubeColumnsHeader.追加冷媒量).Center - _textSize.Width / 2.0!, sizeRowY + _normalFontMarginTop)
+                        sizeRowY += _normalFontHeight
                     Next
                 End If
 
                 For i As Integer = 0 To tubeSizes.Length - 1
                     If getBlockSize = False Then
-                        Dim kn1rz As Integer = 0
+                        Dim slot As Integer = 0
                         Do
-                            If reinDictSvdct.ContainsKey(kn1rz) Then
+                            If renewalTubesBySlot.ContainsKey(slot) Then
                                 ' Index i matches the row being drawn because every renewal list
                                 ' holds one entry per tubeSizes row.
-                                Dim newDataSet As _RenTube = reinDictSvdct(kn1rz)(i)
+                                Dim newDataSet As _RenTube = renewalTubesBySlot(slot)(i)
 
                                 If tubingSystemCounter > _usedTubingSystems.Count - 1 Then
                                     Exit Do
@@ -470,25 +470,25 @@ Namespace PrintObjects
                                     ' The length is right-aligned to the column centre and the
                                     ' subtotal to the right edge, each a third of a character in.
                                     ' A "-" sits in the middle of its half.
-                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + kn1rz, RenewalTubeColumnsHeader)).Center - _textSize.Width - _normalFontWidth / 3.0!, _currentY + _normalFontMarginTop)
+                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + slot, RenewalTubeColumnsHeader)).Center - _textSize.Width - _normalFontWidth / 3.0!, _currentY + _normalFontMarginTop)
                                 Else
                                     caption = "-"
                                     _textSize = g.MeasureString(caption, Me._normalFont)
-                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + kn1rz, RenewalTubeColumnsHeader)).Center - columnsInfo(RenewalTubeColumnsHeader._1).Width / 4.0! - _normalFontWidth / 2.0!, _currentY + _normalFontMarginTop)
+                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + slot, RenewalTubeColumnsHeader)).Center - columnsInfo(RenewalTubeColumnsHeader._1).Width / 4.0! - _normalFontWidth / 2.0!, _currentY + _normalFontMarginTop)
                                 End If
 
                                 If newDataSet.TotalAddGaz > 0 Then
                                     caption = newDataSet.TotalAddGaz.ToString("0.000")
                                     _textSize = g.MeasureString(caption, Me._normalFont)
-                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + kn1rz, RenewalTubeColumnsHeader)).Right - _textSize.Width - _normalFontWidth / 3.0!, _currentY + _normalFontMarginTop)
+                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + slot, RenewalTubeColumnsHeader)).Right - _textSize.Width - _normalFontWidth / 3.0!, _currentY + _normalFontMarginTop)
                                 Else
                                     caption = "-"
                                     _textSize = g.MeasureString(caption, Me._normalFont)
-                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + kn1rz, RenewalTubeColumnsHeader)).Center + columnsInfo(RenewalTubeColumnsHeader._1).Width / 4.0! - _textSize.Width / 2.0!, _currentY + _normalFontMarginTop)
+                                    g.DrawString(caption, _normalFont, Brushes.Black, columnsInfo(CType(2 + slot, RenewalTubeColumnsHeader)).Center + columnsInfo(RenewalTubeColumnsHeader._1).Width / 4.0! - _textSize.Width / 2.0!, _currentY + _normalFontMarginTop)
                                 End If
                             End If
-                            kn1rz += 1
-                        Loop While kn1rz <= 3
+                            slot += 1
+                        Loop While slot <= 3
                         tubingSystemCounter = tubingSystemCounter_prev1
                         If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                             ux1600bln = ux1600bln_prev
@@ -865,8 +865,8 @@ Namespace PrintObjects
                 tubingSystemCounter += 4
                 If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                     If ux1600 Then
-                        tubingSystemCounter = kn2gzct
-                        ux1600bln = kn
+                        tubingSystemCounter = nextBlockCounter
+                        ux1600bln = nextBlockUx1600bln
                     End If
                 End If
 
