@@ -1,3 +1,5 @@
+Imports Lorvolin.DocumentObjects
+
 Partial Public Class TubingSystemDrawing_JP
     Inherits DocumentObjects.TubingSystemDrawing
 

@@ -1,1 +1,0 @@
-Imports Lorvolin.DocumentObjects
