@@ -41,13 +41,13 @@ Namespace DrawingJobsTests
                 If TypeOf upstream Is OutdoorUnit Then
                     ' The main tube takes the outdoor unit's own sizes (AX-224M: 19.05 / 9.52).
                     Dim master As FixedOutdoorUnit = CType(upstream, OutdoorUnit).Master
-                    Assert.Equal(CDec(master.GasPipeSize), tb.Master.GasPipeSize)
-                    Assert.Equal(CDec(master.LiquidPipeSize), tb.Master.LiquidPipeSize)
+                    Assert.Equal(master.GasPipeSize, tb.Master.GasPipeSize)
+                    Assert.Equal(master.LiquidPipeSize, tb.Master.LiquidPipeSize)
                 ElseIf TypeOf downstream Is IndoorUnit Then
                     ' A tube to an indoor unit takes that unit's sizes (AI-056C: 12.7 / 6.35).
                     Dim master As FixedIndoorUnit = CType(downstream, IndoorUnit).Master
-                    Assert.Equal(CDec(master.GasPipeSize), tb.Master.GasPipeSize)
-                    Assert.Equal(CDec(master.LiquidPipeSize), tb.Master.LiquidPipeSize)
+                    Assert.Equal(master.GasPipeSize, tb.Master.GasPipeSize)
+                    Assert.Equal(master.LiquidPipeSize, tb.Master.LiquidPipeSize)
                 Else
                     ' Between the branches: 2 x 5.6 kW downstream, the 7.1 kW row of Size Branch to Branch.
                     Assert.Equal(15.88D, tb.Master.GasPipeSize)

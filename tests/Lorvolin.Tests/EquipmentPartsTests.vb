@@ -104,7 +104,7 @@ Namespace EquipmentPartsTests
             Dim ice As IceThermalStorageUnit = system.IceThermalStorageUnits.ItemAt(0)
             Dim master As FixedOutdoorUnit = system.OutdoorUnits.ItemAt(0).Master
             For Each tb As Tube In {CType(ice.InItems(0), Tube), CType(ice.OutItems(0), Tube)}
-                Assert.Equal({CDec(master.GasPipeSize), CDec(master.LiquidPipeSize)}, {tb.Master.GasPipeSize, tb.Master.LiquidPipeSize})
+                Assert.Equal({master.GasPipeSize, master.LiquidPipeSize}, {tb.Master.GasPipeSize, tb.Master.LiquidPipeSize})
             Next
             Assert.True(CType(ice.OutItems(0), Tube).IsMainTube)
         End Sub

@@ -189,7 +189,7 @@ Namespace JapaneseEditingTests
                                               Sub()
                                                   ' What the toolbox's comment node sets, then a click on the page.
                                                   s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
-                                                  s.Page.ActionMode = CType(51, SdoActionModes)
+                                                  s.Page.ActionMode = SdoActionModes.テキスト
                                                   s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.テキスト入力
                                                   s.Click(New SdoPoint(1300, 1300))
                                                   Dim comment As SdoTextShape = s.Page.Shapes.OfType(Of SdoTextShape)().Single(Function(t) t.Text = typed)

@@ -400,7 +400,7 @@ Namespace OverseasJobsTests
         End Sub
 
         Private Shared Function TubeSizes(ByVal system As TubingSystem) As String()
-            Return system.Tubes.Cast(Of Tube)().Select(Function(t) t.InItems(0).GetType().Name & ">" & CType(t.OutItems(0), Object).GetType().Name & ":" & t.Master.GasPipeSize & "/" & t.Master.LiquidPipeSize).OrderBy(Function(x) x).ToArray()
+            Return system.Tubes.Cast(Of Tube)().Select(Function(t) t.InItems(0).GetType().Name & ">" & t.OutItems(0).GetType().Name & ":" & t.Master.GasPipeSize & "/" & t.Master.LiquidPipeSize).OrderBy(Function(x) x).ToArray()
         End Function
 
         <Fact>
