@@ -3,7 +3,7 @@ Imports Lorvolin
 Imports Lorvolin.DocumentObjects
 Imports DrawingJobsTests
 
-Namespace ViewFixTests
+Namespace DisplayModeTests
 
     ''' <summary>The display modes of the Japanese edition on a tubed system, from its start.</summary>
     Public Class DisplayModeTests

@@ -4,7 +4,7 @@ Imports Belnedex.DrawingObjects
 Imports Lorvolin.DocumentObjects
 Imports DrawingJobsTests
 
-Namespace EditFixTests
+Namespace EditingMenuTests
 
     ''' <summary>The canvas menu's tube size-up, as the Japanese edition runs it on a drawn system.</summary>
     <Collection("FixedDatas")>
