@@ -643,7 +643,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                                 End If
 
                                 Dim fillupValue As Double = 0.0
-                                '[PRODUCT FUNCTION]追加冷媒量を最大冷媒量に変更する #003
+                                '[PRODUCT FUNCTION]追加冷媒量を最大冷媒量に変更する
                                 If ts1.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.TypeP125 And value <> 0.0 Then
                                     Dim newValue As Decimal = 0
 
