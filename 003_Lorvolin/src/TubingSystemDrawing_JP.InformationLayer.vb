@@ -80,7 +80,7 @@ Partial Public Class TubingSystemDrawing_JP
                 nameText.TextFontHeight = CShort(Me._root.RootRunArgs.NormalTextBaseHeight)
                 nameText.TextColor = Color.Black
                 nameText.FillColor = SpgDrawingConfig.PaperColor
-                nameText.LayerKey = 150
+                nameText.LayerKey = ReservedLayerKeys.TubingSystemName
                 nameText.Refresh()
                 ' The label is linked both ways: Comment.Shape points to the shape and the
                 ' shape's Tag holds the Comment. Cleanup code finds labels through either

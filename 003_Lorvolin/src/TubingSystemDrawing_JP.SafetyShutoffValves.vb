@@ -12,7 +12,7 @@ Partial Public Class TubingSystemDrawing_JP
         Dim ssv = _tubingSystem.PowerWires.Add
         ssv.Type = pw.Type
 
-        Dim shape = _tubingSystem.SdoPage.Shapes.AddRightAnglePolylineShape(4)
+        Dim shape = _tubingSystem.SdoPage.Shapes.AddRightAnglePolylineShape(PpgGlobalModule.ReservedLayerKeys.PowerSupplyWiring)
         shape.Tag = ssv
         ssv.Shape = shape
 
@@ -34,7 +34,7 @@ Partial Public Class TubingSystemDrawing_JP
         ' pts must hold at least one point. The valve symbol is placed at the last vertex,
         ' which is the wire's end.
         Dim sdoImage = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_tubingSystem.SdoPage.Shapes, shape.Vertexes.Item(shape.Vertexes.Count - 1), imageName, PpgGlobalModule.ObjectTypeKeys.DevicesCommission, PpgGlobalModule.ReservedLayerKeys.SSV)
-        sdoImage.PinType = 4
+        sdoImage.PinType = SdoShapePinTypes.CenterMiddle
         sdoImage.Pin = shape.Vertexes.Item(shape.Vertexes.Count - 1)
         sdoImage.Tag = iu.TargetSSV
         sdoImage.Refresh()
@@ -47,7 +47,7 @@ Partial Public Class TubingSystemDrawing_JP
         tshape.TextFontName = _root.RootRunArgs.InformationFontName
         tshape.TextFontHeight = 8
         tshape.TextColor = System.Drawing.Color.Red
-        tshape.PinType = 4
+        tshape.PinType = SdoShapePinTypes.CenterMiddle
         tshape.Refresh()
     End Sub
 

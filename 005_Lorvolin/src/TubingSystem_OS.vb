@@ -1410,7 +1410,7 @@ Public Class TubingSystem_OS
     Public Overrides Function GetTseriesMultitType() As TseriesGHPType
         ' 0 is returned for groups outside the fresh-air set and when there are no indoor
         ' units.
-        Dim retType As TseriesGHPType = 0
+        Dim retType As TseriesGHPType = TseriesGHPType.none
         Dim hasFreshDivision As Boolean = False
 
         Select Case Me.OutdoorUnitDivision.GroupKey
