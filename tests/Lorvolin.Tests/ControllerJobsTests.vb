@@ -157,12 +157,12 @@ Namespace ControllerJobsTests
                                     Dim units As List(Of SdoShape) = s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) CType(iu.Shape, SdoShape)).ToList()
                                     Dim group As Func(Of String) = Function() String.Join(" ", s.Page.Shapes.Cast(Of SdoShape)().Where(Function(sh) sh.LayerKey = ReservedLayerKeys.GroupControlWire).
                                                                                           Select(Function(sh) If(TypeOf sh Is SdoTextShape, CType(sh, SdoTextShape).Text, "-")).Distinct())
-                                    JapaneseEditingTests.SchematicEditingJobsTests.Select1(s, units(0), units(1))
+                                    JapaneseEditingTests.SchematicEditingJobsTests.SelectShapes(s, units(0), units(1))
                                     s.Window.popupGroupingMenuItem.PerformClick()
                                     seen.Add(group())
                                     s.Window.popupUnGroupingMenuItem.PerformClick()
                                     seen.Add(group())
-                                    JapaneseEditingTests.SchematicEditingJobsTests.Select1(s, units(0))
+                                    JapaneseEditingTests.SchematicEditingJobsTests.SelectShapes(s, units(0))
                                     s.Window.popupInputHeightMenuItem.PerformClick()
                                     For Each key As Keys In {Keys.Return, Keys.Escape}
                                         Dim box As TextBox = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()

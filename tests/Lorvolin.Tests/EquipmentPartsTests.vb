@@ -29,7 +29,7 @@ Namespace EquipmentPartsTests
             s.Click(at)
         End Sub
 
-        Private Shared Sub Select1(ByVal s As JapaneseSession, ByVal shape As SdoShape)
+        Private Shared Sub SelectShapes(ByVal s As JapaneseSession, ByVal shape As SdoShape)
             s.Page.Selection.Clear()
             s.Page.Selection.Add(shape)
             s.Window.RefreshEditMenuEnabled()
@@ -48,7 +48,7 @@ Namespace EquipmentPartsTests
                                                                  dialog.okButton.PerformClick()
                                                                  Return True
                                                              End Function
-                                    Select1(s, s.System.IceThermalStorageUnits.ItemAt(0).Shape)
+                                    SelectShapes(s, s.System.IceThermalStorageUnits.ItemAt(0).Shape)
                                     s.Menu("editPropertyMenuItem")
                                     JapaneseSession.Answer = Nothing
                                     system = s.System
@@ -67,7 +67,7 @@ Namespace EquipmentPartsTests
                                     Place(s, Node(s, Function(t) TypeOf t Is ShapeTagItem AndAlso CType(t, ShapeTagItem).ItemType = ObjectTypeKeys.トリプル AndAlso CType(t, ShapeTagItem).Count = 2).Tag, New SdoPoint(500, 500))
                                     Dim triple As TripleBranch = s.System.TripleBranches.ItemAt(0)
                                     directions.Add(triple.Direction)
-                                    Select1(s, triple.Shape)
+                                    SelectShapes(s, triple.Shape)
                                     s.Window.popupRotateTripleRightMenuItem.PerformClick()
                                     directions.Add(triple.Direction)
                                     image = triple.GetImageKey()
@@ -178,7 +178,7 @@ Namespace EquipmentPartsTests
                                     s.Click(New SdoPoint(700, 340))
                                     Dim kit As SafetyShutoffValveKit = s.System.SafetyShutoffValveKits.ItemAt(0)
                                     seen.Add(kit.Master.ModelName & " " & s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
-                                    Select1(s, kit.Shape)
+                                    SelectShapes(s, kit.Shape)
                                     s.Menu("editDeleteMenuItem")
                                     seen.Add(s.System.SafetyShutoffValveKits.Count & " " & s.System.Tubes.Count)
                                     s.Menu("editUndoMenuItem")

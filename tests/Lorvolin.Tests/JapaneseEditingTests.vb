@@ -42,11 +42,11 @@ Namespace JapaneseEditingTests
             Return CType(owner.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(owner), T)
         End Function
 
-        Friend Shared Sub Select1(ByVal s As JapaneseSession, ParamArray ByVal shapes As SdoShape())
-            Select1(s.Page, s.Window, shapes)
+        Friend Shared Sub SelectShapes(ByVal s As JapaneseSession, ParamArray ByVal shapes As SdoShape())
+            SelectShapes(s.Page, s.Window, shapes)
         End Sub
 
-        Friend Shared Sub Select1(ByVal page As SdoPage, ByVal window As MainWindow, ParamArray ByVal shapes As SdoShape())
+        Friend Shared Sub SelectShapes(ByVal page As SdoPage, ByVal window As MainWindow, ParamArray ByVal shapes As SdoShape())
             page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Escape))
             page.Selection.Clear()
             For Each shape As SdoShape In shapes
@@ -121,9 +121,9 @@ Namespace JapaneseEditingTests
                                                   Member(Of Button)(dialog, If(dialog.GetType().Name = "IndoorUnitProperty" AndAlso opened.Count = 3, "cancel_Button", "okButton")).PerformClick()
                                               End Sub,
                                               Sub()
-                                                  Select1(s, s.System.OutdoorUnits.ItemAt(0).Shape)
+                                                  SelectShapes(s, s.System.OutdoorUnits.ItemAt(0).Shape)
                                                   s.Menu("editPropertyMenuItem")
-                                                  Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                                                  SelectShapes(s, s.System.IndoorUnits.ItemAt(0).Shape)
                                                   s.Menu("editPropertyMenuItem")
                                                   ' A division node of the toolbox has no model: its dialog opens on placing.
                                                   Dim division As FixedIndoorUnitDivision = s.System.IndoorUnits.ItemAt(0).MasterDivision
@@ -147,7 +147,7 @@ Namespace JapaneseEditingTests
                                     s.Menu("viewControlWiringMenuItem")
                                     s.Menu("toolAutoTubingMenuItem")
                                     counts.Add(s.System.ControlWires.Count)
-                                    Select1(s, s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.Shape).ToArray())
+                                    SelectShapes(s, s.System.IndoorUnits.Cast(Of IndoorUnit)().Select(Function(iu) iu.Shape).ToArray())
                                     s.Window.popupGroupingMenuItem.PerformClick()
                                     counts.Add(s.System.IndoorUnits.Cast(Of IndoorUnit)().Count(Function(iu) iu.ControlWiringGroupKey > 0))
                                     s.Window.RefreshEditMenuEnabled()
@@ -196,7 +196,7 @@ Namespace JapaneseEditingTests
                                                   texts.Add(comment.Text & "@" & comment.LayerKey)
                                                   s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
                                                   typed = "天井内"
-                                                  Select1(s, comment)
+                                                  SelectShapes(s, comment)
                                                   s.Menu("editPropertyMenuItem")
                                                   texts.Add(comment.Text)
                                               End Sub)
@@ -228,7 +228,7 @@ Namespace JapaneseEditingTests
             Dim units As New List(Of String)
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(2)
-                                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                                    SelectShapes(s, s.System.IndoorUnits.ItemAt(0).Shape)
                                     s.Menu("editCutMenuItem")
                                     units.Add(s.System.IndoorUnits.Count.ToString())
                                     s.Menu("editPasteMenuItem")
@@ -245,7 +245,7 @@ Namespace JapaneseEditingTests
             JapaneseSession.Run(Sub(s)
                                     s.PlaceSystem(2)
                                     s.Menu("toolAutoTubingMenuItem")
-                                    Select1(s, s.Page.Shapes.Cast(Of SdoShape)().Where(Function(shape) TypeOf shape.Tag Is IndoorUnit OrElse TypeOf shape.Tag Is Tube).ToArray())
+                                    SelectShapes(s, s.Page.Shapes.Cast(Of SdoShape)().Where(Function(shape) TypeOf shape.Tag Is IndoorUnit OrElse TypeOf shape.Tag Is Tube).ToArray())
                                     s.Menu("editCopyMenuItem")
                                     s.Menu("editPasteMenuItem")
                                     s.Click(New SdoPoint(1300, 900))
@@ -269,7 +269,7 @@ Namespace JapaneseEditingTests
                                     found.Add(box.Tag Is s.System.Tubes.ItemAt(0).Shape)
                                     box.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.Escape)})
                                     ' Elevation input on the first indoor unit, ended with Enter.
-                                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                                    SelectShapes(s, s.System.IndoorUnits.ItemAt(0).Shape)
                                     s.Window.popupInputHeightMenuItem.PerformClick()
                                     box = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()
                                     box.Text = "3.5"
@@ -280,7 +280,7 @@ Namespace JapaneseEditingTests
                                     ' The length label of a tube, selected, deletes that tube.
                                     Dim label As Comment = s.System.Comments.Cast(Of Comment)().First(Function(c) TypeOf c.OwnerObject Is Tube)
                                     Dim tubes As Integer = s.System.Tubes.Count
-                                    Select1(s, label.Shape)
+                                    SelectShapes(s, label.Shape)
                                     s.Window.popupDeleteTheCorrespondingPipeMenuItem.PerformClick()
                                     found.Add(tubes - s.System.Tubes.Count)
                                     found.Add(s.System.Tubes.Contains(CType(label.OwnerObject, Tube).Key))
@@ -331,7 +331,7 @@ Namespace JapaneseEditingTests
                                     s.PlaceSystem(1)
                                     s.DrawLine(OutdoorAt, IndoorAt)
                                     Dim tube As Tube = s.System.Tubes.ItemAt(0)
-                                    SchematicEditingJobsTests.Select1(s, tube.Shape)
+                                    SchematicEditingJobsTests.SelectShapes(s, tube.Shape)
                                     s.Window.popupInputLengthMenuItem.PerformClick()
                                     Dim box As TextBox = s.Page.WindowClient.Controls.OfType(Of TextBox)().Single()
                                     box.Text = "200"
@@ -342,7 +342,7 @@ Namespace JapaneseEditingTests
                                     found.Add(tube.Length)
                                     found.Add(Errors(s).Contains("最大配管長が200mで、上限の150mを超えています。"))
                                     ' Size-up: AX-224M's 19.05 / 9.52 takes the next gas size of the master's size-up row.
-                                    SchematicEditingJobsTests.Select1(s, tube.Shape)
+                                    SchematicEditingJobsTests.SelectShapes(s, tube.Shape)
                                     s.Window.popupTubeSizeUpMenuItem.PerformClick()
                                     found.Add(tube.SizeUpIndex)
                                     found.Add(tube.Master.GasPipeSize)
@@ -384,13 +384,13 @@ Namespace JapaneseEditingTests
                                     s.DrawLine(OutdoorAt, IndoorAt)
                                     Dim tube As Tube = s.System.Tubes.ItemAt(0)
                                     Dim unit As IndoorUnit = s.System.IndoorUnits.ItemAt(0)
-                                    SchematicEditingJobsTests.Select1(s)
+                                    SchematicEditingJobsTests.SelectShapes(s)
                                     Drag(s, IndoorAt, New SdoPoint(700, 300))
                                     found.Add(unit.Shape.Pin.X)
                                     found.Add(unit.InItems.Count)
                                     found.Add(Errors(s).Contains("冷媒配管が接続されていない室内機があります。"))
                                     ' The tube's end handle dragged onto the unit: the tube bends to it and connects.
-                                    SchematicEditingJobsTests.Select1(s, tube.Shape)
+                                    SchematicEditingJobsTests.SelectShapes(s, tube.Shape)
                                     Drag(s, IndoorAt, New SdoPoint(700, 300))
                                     Dim last As SdoPoint = tube.Shape.Vertexes.Item(tube.Shape.Vertexes.Count - 1)
                                     found.Add(last.X & "," & last.Y)
@@ -412,7 +412,7 @@ Namespace JapaneseEditingTests
                                                                        Return unit.Shape.Pin.X & ":" & (model.Pin.X - unit.Shape.Pin.X) & "," & (model.Pin.Y - unit.Shape.Pin.Y)
                                                                    End Function
                                     found.Add(label())
-                                    SchematicEditingJobsTests.Select1(s)
+                                    SchematicEditingJobsTests.SelectShapes(s)
                                     s.Page.MoveShapes(New SdoShapeList(unit.Shape), New SdoPoint(400, 0))
                                     found.Add(label())
                                     s.Menu("editUndoMenuItem")
@@ -443,11 +443,11 @@ Namespace JapaneseEditingTests
                                     Dim state As Func(Of String) = Function() String.Join(" ", s.System.Branches.Cast(Of Branch)().Select(Function(b) b.Shape.Pin.X & "," & b.Shape.Pin.Y).OrderBy(Function(p) p)) & "|" & s.System.Tubes.Cast(Of Tube)().Count(Function(t) t.InItems.Count = 1 AndAlso t.OutItems.Count = 1 AndAlso t.Master IsNot Nothing) & "|" & Errors(s).Count & "|" & s.Page.Shapes.Cast(Of SdoShape)().Count(Function(shape) shape.LayerKey = ReservedLayerKeys.SystemBorder)
                                     ' The second unit's tube, moved one cell to the right: its branch goes with it and the unit is left.
                                     Dim branchLine As Tube = CType(s.System.IndoorUnits.ItemAt(1).InItems(0), Tube)
-                                    SchematicEditingJobsTests.Select1(s)
+                                    SchematicEditingJobsTests.SelectShapes(s)
                                     s.Page.MoveShapes(New SdoShapeList(branchLine.Shape), New SdoPoint(100, 0))
                                     found.Add(state())
                                     ' Its end handle dropped a little off the unit: it snaps onto it and the tube bends to it.
-                                    SchematicEditingJobsTests.Select1(s, branchLine.Shape)
+                                    SchematicEditingJobsTests.SelectShapes(s, branchLine.Shape)
                                     Drag(s, New SdoPoint(800, 300), New SdoPoint(704, 303))
                                     found.Add(state())
                                     found.Add(String.Join(";", Enumerable.Range(0, branchLine.Shape.Vertexes.Count).Select(Function(k) branchLine.Shape.Vertexes.Item(k).X & "," & branchLine.Shape.Vertexes.Item(k).Y)))

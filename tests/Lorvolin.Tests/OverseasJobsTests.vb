@@ -363,8 +363,8 @@ Namespace OverseasJobsTests
             Return JapaneseEditingTests.SchematicEditingJobsTests.Member(Of T)(owner, name)
         End Function
 
-        Private Shared Sub Select1(ByVal s As OverseasSession, ParamArray ByVal shapes As SdoShape())
-            JapaneseEditingTests.SchematicEditingJobsTests.Select1(s.Page, s.Window, shapes)
+        Private Shared Sub SelectShapes(ByVal s As OverseasSession, ParamArray ByVal shapes As SdoShape())
+            JapaneseEditingTests.SchematicEditingJobsTests.SelectShapes(s.Page, s.Window, shapes)
         End Sub
 
         ''' <summary>A line through the points in the input mode of the current view, ended with Enter.</summary>
@@ -419,7 +419,7 @@ Namespace OverseasJobsTests
                     found.Add(s.System.Tubes.ItemAt(0).Length)
                     ' The canvas menu's length input on the main tube: 160 m is past the OX-224M's 150 m.
                     Dim main As Tube = s.System.Tubes.Cast(Of Tube)().Single(Function(t) TypeOf t.InItems(0) Is OutdoorUnit)
-                    Select1(s, main.Shape)
+                    SelectShapes(s, main.Shape)
                     s.Window.popupInputLengthMenuItem.PerformClick()
                     Inline(s, "160", Keys.Return)
                     Inline(s, Nothing, Keys.Escape)
@@ -427,12 +427,12 @@ Namespace OverseasJobsTests
                     found.Add(item.ErrorTypeKey)
                     ' A double-click on its row selects the object it names.
                     Dim list As ListView = OverseasSession.Find(Of ListView)(s.Window, "errorListView")
-                    Select1(s)
+                    SelectShapes(s)
                     list.Items(0).Selected = True
                     GetType(MainWindow).GetMethod("errorListView_MouseDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s.Window, {list, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)})
                     found.Add(s.Page.Selection.Item(0).Tag Is item.RelatedObject)
                     ' Elevation input on an indoor unit, then every length entered: the check has nothing left to open.
-                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                    SelectShapes(s, s.System.IndoorUnits.ItemAt(0).Shape)
                     s.Window.popupInputHeightMenuItem.PerformClick()
                     Inline(s, "20.5", Keys.Return)
                     Inline(s, Nothing, Keys.Escape)
@@ -491,11 +491,11 @@ Namespace OverseasJobsTests
                     DrawLine(s, New SdoPoint(300, 700), New SdoPoint(300, 600))
                     DrawLine(s, New SdoPoint(300, 600), New SdoPoint(500, 600), New SdoPoint(500, 300))
                     DrawLine(s, New SdoPoint(300, 600), New SdoPoint(300, 500), New SdoPoint(660, 500))
-                    Select1(s, s.System.HRBoxes.Cast(Of HRBox)().Single().Shape, s.System.IndoorUnits.ItemAt(1).Shape)
+                    SelectShapes(s, s.System.HRBoxes.Cast(Of HRBox)().Single().Shape, s.System.IndoorUnits.ItemAt(1).Shape)
                     GetType(MainWindow).GetMethod("popupAutoHRBoxTubingMenuItem_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(s.Window, {Nothing, EventArgs.Empty})
                     Dim far As Tube = CType(s.System.IndoorUnits.ItemAt(1).InItems(0), Tube)
                     sizes.Add(far.Master.GasPipeSize)
-                    Select1(s, far.Shape)
+                    SelectShapes(s, far.Shape)
                     s.Window.popupInputLengthMenuItem.PerformClick()
                     Inline(s, "40", Keys.Return)
                     Inline(s, Nothing, Keys.Escape)
@@ -512,9 +512,9 @@ Namespace OverseasJobsTests
             OverseasSession.Run(
                 Sub(s)
                     DrawSystem(s)
-                    Select1(s, s.System.OutdoorUnits.ItemAt(0).Shape)
+                    SelectShapes(s, s.System.OutdoorUnits.ItemAt(0).Shape)
                     s.Menu("editPropertyMenuItem")
-                    Select1(s, s.System.IndoorUnits.ItemAt(0).Shape)
+                    SelectShapes(s, s.System.IndoorUnits.ItemAt(0).Shape)
                     s.Menu("editPropertyMenuItem")
                     found.Add(s.System.OutdoorUnits.ItemAt(0).Master.ModelName)
                     found.Add(s.System.IndoorUnits.ItemAt(0).Master.ModelName & " " & s.System.IndoorUnits.ItemAt(0).DrawingNumber & " " & s.System.IndoorUnits.ItemAt(0).Elevation)
@@ -601,7 +601,7 @@ Namespace OverseasJobsTests
                     s.Place("OX-224M", New SdoPoint(5000, 9000))
                     s.Place("OI-022C", New SdoPoint(3000, 4000))
                     Dim unit As SdoShape = s.System.IndoorUnits.ItemAt(0).Shape
-                    Select1(s, unit)
+                    SelectShapes(s, unit)
                     s.Window.rotateLeftToolStripButton.PerformClick()
                     angles.Add(unit.Angle)
                     s.Window.rotateRightToolStripButton.PerformClick()

@@ -86,7 +86,7 @@ Namespace OverseasPlanTests
                        s.Click(New SdoPoint(10000, 9000))
                        Dim riser As Riser = s.System.Risers.Cast(Of Riser)().First(Function(r) r.Floor Is s.System.ActiveFloor)
                        For Each item As String In {"addRiserBranchSetToolStripMenuItem", "editPropertyMenuItem"}
-                           JapaneseEditingTests.SchematicEditingJobsTests.Select1(s.Page, s.Window, riser.Shape)
+                           JapaneseEditingTests.SchematicEditingJobsTests.SelectShapes(s.Page, s.Window, riser.Shape)
                            If item.StartsWith("edit") Then s.Menu(item) Else s.Window.addRiserBranchSetToolStripMenuItem.PerformClick()
                        Next
                        risers.AddRange(s.System.Risers.Cast(Of Riser)().Select(Function(r) r.Floor.FloorName & " " & r.State.ToString()))
@@ -105,7 +105,7 @@ Namespace OverseasPlanTests
                        longer = s.System.LengthCheckItems(TubingLengthCheckItemKeys.最大配管長).Value - before
                        ' The canvas menu's tube length on a branch tube, then a bend point where the cursor stands on it.
                        Dim branchTube As Tube = CType(s.System.IndoorUnits.ItemAt(0).InItems(0), Tube)
-                       JapaneseEditingTests.SchematicEditingJobsTests.Select1(s.Page, s.Window, branchTube.Shape)
+                       JapaneseEditingTests.SchematicEditingJobsTests.SelectShapes(s.Page, s.Window, branchTube.Shape)
                        s.Window.popupInputLengthMenuItem.PerformClick()
                        length = branchTube.Length
                        Dim line As SdoShape = branchTube.Shape
