@@ -263,7 +263,7 @@ Namespace DocumentObjects
                     ' Tube ends are matched to the pin with Identical. A third match stops the
                     ' search, and then no merge is done.
                     For Each tb As Tube In ts.Tubes
-                        If CType(tb.Shape, SdoShape).Vertexes.Item(0).Identical(rd.Shape.Pin) OrElse CType(tb.Shape, SdoShape).Vertexes.Item(CType(tb.Shape, SdoShape).Vertexes.Count - 1).Identical(rd.Shape.Pin) Then
+                        If tb.Shape.Vertexes.Item(0).Identical(rd.Shape.Pin) OrElse tb.Shape.Vertexes.Item(tb.Shape.Vertexes.Count - 1).Identical(rd.Shape.Pin) Then
                             t.Add(tb)
                             If t.Count > 2 Then
                                 Exit For
@@ -1163,12 +1163,12 @@ Namespace DocumentObjects
                     Case PpgGlobalModule.ObjectTypeKeys.室外機
                         Dim obj As OutdoorUnit = stObj
                         If obj.Shape IsNot Nothing Then
-                            stPt = CType(obj.Shape, SdoShape).Pin
+                            stPt = obj.Shape.Pin
                         End If
                     Case PpgGlobalModule.ObjectTypeKeys.分岐菅
                         Dim obj As Branch = stObj
                         If obj.Shape IsNot Nothing Then
-                            stPt = CType(obj.Shape, SdoShape).Pin
+                            stPt = obj.Shape.Pin
                         End If
                     Case PpgGlobalModule.ObjectTypeKeys.レデューサー
                         Dim obj As Reducer = stObj
@@ -1183,12 +1183,12 @@ Namespace DocumentObjects
                     Case PpgGlobalModule.ObjectTypeKeys.ライザー
                         Dim obj As Riser = stObj
                         If obj.Shape IsNot Nothing Then
-                            stPt = CType(obj.Shape, SdoShape).Pin
+                            stPt = obj.Shape.Pin
                         End If
                     Case PpgGlobalModule.ObjectTypeKeys.立上り立下がり
                         Dim obj As UpDown = stObj
                         If obj.Shape IsNot Nothing Then
-                            stPt = CType(obj.Shape, SdoShape).Pin
+                            stPt = obj.Shape.Pin
                         End If
                     Case PpgGlobalModule.ObjectTypeKeys.安全しゃ断弁キット
                         Dim obj As SafetyShutoffValveKit = stObj
@@ -1234,8 +1234,8 @@ Namespace DocumentObjects
                 Dim totalLength As Double = 0
                 Dim pts As New List(Of SdoPoint)
 
-                For i As Integer = 1 To CType(tb.Shape, SdoShape).Vertexes.Count - 1
-                    totalLength += SdoTools.GetPointDistance(CType(tb.Shape, SdoShape).Vertexes.Item(i - 1), CType(tb.Shape, SdoShape).Vertexes.Item(i))
+                For i As Integer = 1 To tb.Shape.Vertexes.Count - 1
+                    totalLength += SdoTools.GetPointDistance(tb.Shape.Vertexes.Item(i - 1), tb.Shape.Vertexes.Item(i))
                 Next
 
                 Dim perLen As Double = Math.Round(totalLength / cnt, 2)
@@ -1299,12 +1299,12 @@ Namespace DocumentObjects
 
                     ' The reducer sits at the first vertex of the downstream piece, which is also
                     ' where tb1 now ends.
-                    newRdShape.Pin = CType(tb2.Shape, SdoShape).Vertexes.Item(0)
+                    newRdShape.Pin = tb2.Shape.Vertexes.Item(0)
 
                     newRd.Shape = newRdShape
 
                     '角度修正
-                    Dim stPt2 As SdoPoint = If(CType(tb1.Shape, SdoShape).Vertexes.Item(CType(tb1.Shape, SdoShape).Vertexes.Count - 1).Equals(newRdShape.Pin), CType(tb1.Shape, SdoShape).Vertexes.Item(CType(tb1.Shape, SdoShape).Vertexes.Count - 2), CType(tb1.Shape, SdoShape).Vertexes.Item(1))
+                    Dim stPt2 As SdoPoint = If(tb1.Shape.Vertexes.Item(tb1.Shape.Vertexes.Count - 1).Equals(newRdShape.Pin), tb1.Shape.Vertexes.Item(tb1.Shape.Vertexes.Count - 2), tb1.Shape.Vertexes.Item(1))
                     ' The reducer is rotated only in the plan view. The angle is that of tb1's end
                     ' segment, converted from radians to degrees, plus 90. The reference vertex is
                     ' tb1's second-to-last when tb1 ends at the pin, otherwise its second vertex.
@@ -2531,8 +2531,8 @@ Namespace DocumentObjects
 
             Dim tbLen As Double = 0
 
-            For i As Integer = 1 To CType(tb.Shape, SdoShape).Vertexes.Count - 1
-                tbLen += SdoTools.GetPointDistance(CType(tb.Shape, SdoShape).Vertexes.Item(i - 1), CType(tb.Shape, SdoShape).Vertexes.Item(i))
+            For i As Integer = 1 To tb.Shape.Vertexes.Count - 1
+                tbLen += SdoTools.GetPointDistance(tb.Shape.Vertexes.Item(i - 1), tb.Shape.Vertexes.Item(i))
             Next
 
             ' The drawn length must reach the planned total divided by 1000, rounded to 2 places;
@@ -2541,28 +2541,28 @@ Namespace DocumentObjects
                 Return splitTbList
             End If
 
-            If CType(pline, SdoShape).Vertexes.Count < 2 Then
+            If pline.Vertexes.Count < 2 Then
                 Return splitTbList
             End If
 
             ' stPt must equal one of the two ends exactly; otherwise nothing is cut.
-            If Not CType(pline, SdoShape).Vertexes.Item(0).Equals(stPt) AndAlso Not CType(pline, SdoShape).Vertexes.Item(CType(pline, SdoShape).Vertexes.Count - 1).Equals(stPt) Then
+            If Not pline.Vertexes.Item(0).Equals(stPt) AndAlso Not pline.Vertexes.Item(pline.Vertexes.Count - 1).Equals(stPt) Then
                 Return splitTbList
             End If
 
             Dim pts As New List(Of SdoPoint)
             Dim startIndex As Integer = 0
-            Dim endIndex As Integer = CType(pline, SdoShape).Vertexes.Count - 1
+            Dim endIndex As Integer = pline.Vertexes.Count - 1
             Dim stepNo As Integer = 1
             ' Points are gathered from the stPt end outward, so distances run from the upstream
             ' object.
-            If CType(pline, SdoShape).Vertexes.Item(CType(pline, SdoShape).Vertexes.Count - 1).Equals(stPt) Then
-                startIndex = CType(pline, SdoShape).Vertexes.Count - 1
+            If pline.Vertexes.Item(pline.Vertexes.Count - 1).Equals(stPt) Then
+                startIndex = pline.Vertexes.Count - 1
                 endIndex = 0
                 stepNo = -1
             End If
             For i As Integer = startIndex To endIndex Step stepNo
-                pts.Add(CType(pline, SdoShape).Vertexes.Item(i))
+                pts.Add(pline.Vertexes.Item(i))
             Next
 
             Dim splitIndex1 As Integer = 0
@@ -2601,7 +2601,7 @@ Namespace DocumentObjects
                             Case DrawingModeKeys.平面図
                                 tb2.Shape = tb1.Floor.Page.Shapes.AddPolyline(-1)
                         End Select
-                        CType(tb2.Shape, SdoShape).Import(tb.Shape)
+                        tb2.Shape.Import(tb.Shape)
                         tb2.Floor = tb1.Floor
                         tb2.IsMainTube = False
                         tb2.IsConnectOutdoorUnit = False
@@ -2612,24 +2612,24 @@ Namespace DocumentObjects
                         ' Cut on a vertex: tb1 ends at that vertex and the new piece starts there,
                         ' with no point inserted.
                         If Math.Round(totalLen + len, 2, MidpointRounding.AwayFromZero) = Math.Round(splitLen, 2, MidpointRounding.AwayFromZero) Then
-                            CType(tb1.Shape, SdoShape).Vertexes.Clear()
+                            tb1.Shape.Vertexes.Clear()
                             For i1 As Integer = splitIndex2 To splitIndex1 + 1
-                                CType(tb1.Shape, SdoShape).Vertexes.Add(pts(i1))
+                                tb1.Shape.Vertexes.Add(pts(i1))
                             Next
-                            CType(tb1.Shape, SdoShape).Refresh()
+                            tb1.Shape.Refresh()
 
-                            CType(pline2, SdoShape).Vertexes.Clear()
+                            pline2.Vertexes.Clear()
                             For i1 As Integer = splitIndex1 + 1 To pts.Count - 1
                                 If ts.DrawingMode = DrawingModeKeys.平面図 Then
-                                    CType(pline2, SdoShape).Vertexes.Add(pts(i1))
+                                    pline2.Vertexes.Add(pts(i1))
                                 Else
                                     ' The system diagram uses right-angle polylines, so copied
                                     ' points are rounded to whole coordinates there; plan-view
                                     ' points stay exact.
-                                    CType(pline2, SdoShape).Vertexes.Add(New SdoPoint(Math.Round(pts(i1).X), Math.Round(pts(i1).Y)))
+                                    pline2.Vertexes.Add(New SdoPoint(Math.Round(pts(i1).X), Math.Round(pts(i1).Y)))
                                 End If
                             Next
-                            CType(pline2, SdoShape).Refresh()
+                            pline2.Refresh()
                             totalLen = 0
                             splitIndex1 = splitIndex1 + 1
                             splitIndex2 = splitIndex1
@@ -2646,19 +2646,19 @@ Namespace DocumentObjects
                             If ts.DrawingMode = DrawingModeKeys.系統図 Then
                                 newPt = New SdoPoint(Math.Round(newPt.X), Math.Round(newPt.Y))
                             End If
-                            CType(tb1.Shape, SdoShape).Vertexes.Clear()
+                            tb1.Shape.Vertexes.Clear()
                             For i1 As Integer = splitIndex2 To splitIndex1
-                                CType(tb1.Shape, SdoShape).Vertexes.Add(pts(i1))
+                                tb1.Shape.Vertexes.Add(pts(i1))
                             Next
-                            CType(tb1.Shape, SdoShape).Vertexes.Add(newPt)
-                            CType(tb1.Shape, SdoShape).Refresh()
+                            tb1.Shape.Vertexes.Add(newPt)
+                            tb1.Shape.Refresh()
 
-                            CType(pline2, SdoShape).Vertexes.Clear()
-                            CType(pline2, SdoShape).Vertexes.Add(newPt)
+                            pline2.Vertexes.Clear()
+                            pline2.Vertexes.Add(newPt)
                             For i1 As Integer = splitIndex1 + 1 To pts.Count - 1
-                                CType(pline2, SdoShape).Vertexes.Add(pts(i1))
+                                pline2.Vertexes.Add(pts(i1))
                             Next
-                            CType(pline2, SdoShape).Refresh()
+                            pline2.Refresh()
 
                             ' The cut point replaces the segment start, so the next length is
                             ' measured from the cut and the same segment is examined again.
@@ -2718,15 +2718,15 @@ Namespace DocumentObjects
             Dim lineAngle As Double = Double.MaxValue
             Dim isDeleted As Boolean = False
 
-            While i < CType(tb.Shape, SdoShape).Vertexes.Count - 1
+            While i < tb.Shape.Vertexes.Count - 1
 
-                Dim p As SdoPoint = CType(tb.Shape, SdoShape).Vertexes.Item(i)
-                Dim p2 As SdoPoint = CType(tb.Shape, SdoShape).Vertexes.Item(i + 1)
+                Dim p As SdoPoint = tb.Shape.Vertexes.Item(i)
+                Dim p2 As SdoPoint = tb.Shape.Vertexes.Item(i + 1)
                 Dim la As Double = SdoTools.GetLineAngle(p, p2)
 
                 If lineAngle <> Double.MaxValue Then
                     If la = lineAngle Then
-                        CType(tb.Shape, SdoShape).Vertexes.Remove(i)
+                        tb.Shape.Vertexes.Remove(i)
                         isDeleted = True
                     Else
                         i += 1
@@ -2740,7 +2740,7 @@ Namespace DocumentObjects
             End While
 
             If isDeleted Then
-                CType(tb.Shape, SdoShape).Refresh()
+                tb.Shape.Refresh()
             End If
 
         End Sub

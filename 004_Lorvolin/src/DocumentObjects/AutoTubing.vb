@@ -207,7 +207,7 @@ Namespace DocumentObjects
                     ' Each tube and its polyline point at each other through Tag and Shape.
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -243,7 +243,7 @@ Namespace DocumentObjects
 
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -280,7 +280,7 @@ Namespace DocumentObjects
                         ' the indoor pin.
                         Dim sdoImageShape As SdoImageShape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_ts.SdoPage.Shapes, New SdoPoint(sdoPoint.X, sdoPoint.Y - 40), "solenoid_valve", ObjectTypeKeys.電磁弁, ReservedLayerKeys.Accessories)
                         solenoidValve.Shape = sdoImageShape
-                        CType(sdoImageShape, SdoShape).Tag = solenoidValve
+                        sdoImageShape.Tag = solenoidValve
                     End If
                 Next
 
@@ -288,7 +288,7 @@ Namespace DocumentObjects
                 For i = 0 To YList.Count - 1
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -301,7 +301,7 @@ Namespace DocumentObjects
                 ' The vertical tube start from here
                 tube = _ts.Tubes.Add
                 plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                CType(plShape, SdoShape).Tag = tube
+                plShape.Tag = tube
                 tube.Shape = plShape
                 _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -317,7 +317,7 @@ Namespace DocumentObjects
 
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -347,7 +347,7 @@ Namespace DocumentObjects
                     'horizontal tube from the outdoor unit tubes
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -365,7 +365,7 @@ Namespace DocumentObjects
 
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -389,7 +389,7 @@ Namespace DocumentObjects
                         Dim solenoidValve As SolenoidValve = _ts.SolenoidValves.Add
                         Dim sdoImageShape As SdoImageShape = _root.MainWindow.SdoWrapper.SpgAddSdoImageShape(_ts.SdoPage.Shapes, New SdoPoint(sdoPoint.X, sdoPoint.Y - 40), "solenoid_valve", ObjectTypeKeys.電磁弁, ReservedLayerKeys.Accessories)
                         solenoidValve.Shape = sdoImageShape
-                        CType(sdoImageShape, SdoShape).Tag = solenoidValve
+                        sdoImageShape.Tag = solenoidValve
                     End If
                 Next
 
@@ -398,7 +398,7 @@ Namespace DocumentObjects
                 For i = 0 To YList.Count - 1
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -418,7 +418,7 @@ Namespace DocumentObjects
 
                         tube = _ts.Tubes.Add
                         plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                        CType(plShape, SdoShape).Tag = tube
+                        plShape.Tag = tube
                         tube.Shape = plShape
                         _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -441,7 +441,7 @@ Namespace DocumentObjects
                     If _ouRangeRect.Bottom < YList.Keys(j) Then j = YList.Count - 1
                     tube = _ts.Tubes.Add
                     plShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
-                    CType(plShape, SdoShape).Tag = tube
+                    plShape.Tag = tube
                     tube.Shape = plShape
                     _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(plShape, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
@@ -477,7 +477,7 @@ Namespace DocumentObjects
                                                                                                              Lorvolin.PpgGlobalModule.ReservedLayerKeys.Accessories, _
                                                                                                              "")
                         smReducer.Shape = sdoImageShape
-                        CType(sdoImageShape, SdoShape).Tag = smReducer
+                        sdoImageShape.Tag = smReducer
                         sdoImageShape.Refresh()
                     End If
                 Next

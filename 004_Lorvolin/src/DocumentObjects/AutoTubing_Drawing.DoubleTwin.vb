@@ -63,7 +63,7 @@ Namespace DocumentObjects
             ' midpoint: an indoor top of 8000 and an outdoor bottom of 4000 give 6000.
             If _iuRangeRect.Top = _ouRangeRect.Bottom Then
                 'ouOffsetの値には画面値が格納されている
-                dou = CType(ou.Shape, SdoShape).Pin.Y - 1000.0# + _ouOffsetY
+                dou = ou.Shape.Pin.Y - 1000.0# + _ouOffsetY
             Else
                 dou = (_iuRangeRect.Top + _ouRangeRect.Bottom) / 2
             End If
@@ -76,16 +76,16 @@ Namespace DocumentObjects
             poly = _currentPage.Shapes.AddPolyline(1)
             ' Tag ties the shape back to its Tube. The same create, tag, initialise, add vertices,
             ' set Shape and refresh sequence repeats for every tube below.
-            DirectCast(poly, SdoShape).Tag = tube
+            poly.Tag = tube
             _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(poly, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
-            DirectCast(poly, SdoShape).Vertexes.Add(CType(ou.Shape, SdoShape).Pin)
+            poly.Vertexes.Add(ou.Shape.Pin)
             ' The riser ends at the outdoor X on the header level, and that X becomes the first
             ' entry in listIU.
-            pts = New SdoPoint(CType(ou.Shape, SdoShape).Pin.X, dou)
-            DirectCast(poly, SdoShape).Vertexes.Add(pts)
+            pts = New SdoPoint(ou.Shape.Pin.X, dou)
+            poly.Vertexes.Add(pts)
             tube.Shape = poly
             tube.RefreshLength()
-            DirectCast(poly, SdoShape).Refresh()
+            poly.Refresh()
 
             'BaseLineを取得するために室内機の最西端と最東を取得するマップの作成
             Dim listIU As New SortedList(Of Double, Double)
@@ -117,7 +117,7 @@ Namespace DocumentObjects
             len_tmp = 0
             intIUBlock(0, 1) = intIUBlock(0, 0)
             For Each iu_tmp In _ts.IndoorUnits
-                len_tmp = SdoTools.GetPointDistance(DirectCast(iu_sve.Shape, SdoShape).Pin, DirectCast(iu_tmp.Shape, SdoShape).Pin)
+                len_tmp = SdoTools.GetPointDistance(iu_sve.Shape.Pin, iu_tmp.Shape.Pin)
                 ' A zero distance skips the base unit itself, and also any unit on exactly the
                 ' same point. If every other unit coincides with the base, block 0 ends up holding
                 ' the base index twice.
@@ -128,7 +128,7 @@ Namespace DocumentObjects
                         intIUBlock(0, 1) = iu_tmp.IndexOf
                     ElseIf len_tmp = len_min Then
                         '距離が変わらない場合は北に近い方を採用
-                        If DirectCast(iu_tmp.Shape, SdoShape).Pin.Y > DirectCast(_ts.IndoorUnits.ItemAt(intIUBlock(0, 1)).Shape, SdoShape).Pin.Y Then
+                        If iu_tmp.Shape.Pin.Y > _ts.IndoorUnits.ItemAt(intIUBlock(0, 1)).Shape.Pin.Y Then
                             intIUBlock(0, 1) = iu_tmp.IndexOf
                         End If
                     End If
@@ -182,13 +182,13 @@ Namespace DocumentObjects
                 tube = _ts.Tubes.Add()
                 tube.Floor = _currentFloor
                 poly = _currentPage.Shapes.AddPolyline(1)
-                DirectCast(poly, SdoShape).Tag = tube
+                poly.Tag = tube
                 _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(poly, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
-                DirectCast(poly, SdoShape).Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin)
+                poly.Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin)
 
                 ' A unit's connection level is its pin Y + 1000 - _iuOffsetY. Every pair tube,
                 ' joint and stub here runs on that level.
-                DirectCast(poly, SdoShape).Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.X, _
+                poly.Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.X, _
                                                         _ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
                 ' The default joint lies midway between the pair, on the first unit's level. Units
                 ' at X 2000 and 6000 give X 4000.
@@ -201,8 +201,8 @@ Namespace DocumentObjects
                     If i = 0 Then
                         pts = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.X + 1000.0#, _
                                             _ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
-                        DirectCast(poly, SdoShape).Vertexes.Add(pts)
-                        DirectCast(poly, SdoShape).Vertexes.Add(pts.X, _
+                        poly.Vertexes.Add(pts)
+                        poly.Vertexes.Add(pts.X, _
                                                 _ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
                     Else
                         pte = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.X + 1000.0#, _
@@ -213,24 +213,24 @@ Namespace DocumentObjects
                             ' second unit instead of east of block 0.
                             If rctRect.X2 - rctRect.X1 = 2000.0# Then
                                 '里側隣接 （先にブロックへかかる）
-                                DirectCast(poly, SdoShape).Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(1, 1)).Shape.Pin.X + 1000.0#, _
+                                poly.Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(1, 1)).Shape.Pin.X + 1000.0#, _
                                     _ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
                                 pts = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(1, 1)).Shape.Pin.X + 1000.0#, _
                                                   _ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
-                                DirectCast(poly, SdoShape).Vertexes.Add(pts)
+                                poly.Vertexes.Add(pts)
                             Else
                                 pts = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(0, 1)).Shape.Pin.X + 1000.0#, _
                                                     _ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
-                                DirectCast(poly, SdoShape).Vertexes.Add(pts)
-                                DirectCast(poly, SdoShape).Vertexes.Add(pts.X, _
+                                poly.Vertexes.Add(pts)
+                                poly.Vertexes.Add(pts.X, _
                                                       _ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
                             End If
                         Else
                             'その他隣接 (親からの通常配管)
                             pts = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.X + 1000.0#, _
                                               _ts.IndoorUnits.ItemAt(intIUBlock(i, 0)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
-                            DirectCast(poly, SdoShape).Vertexes.Add(pts)
-                            DirectCast(poly, SdoShape).Vertexes.Add(pts.X, _
+                            poly.Vertexes.Add(pts)
+                            poly.Vertexes.Add(pts.X, _
                                                   _ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
                         End If
                     End If
@@ -251,13 +251,13 @@ Namespace DocumentObjects
                         End If
                     End If
                 End If
-                DirectCast(poly, SdoShape).Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin.X, _
+                poly.Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin.X, _
                                         _ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
-                DirectCast(poly, SdoShape).Vertexes.Add(DirectCast(_ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape, SdoShape).Pin)
+                poly.Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(i, 1)).Shape.Pin)
 
                 tube.Shape = poly
                 tube.RefreshLength()
-                DirectCast(poly, SdoShape).Refresh()
+                poly.Refresh()
             Next
 
             '配管部品用配列に格納されている配管部品座標で最も足もとのポイント
@@ -271,17 +271,17 @@ Namespace DocumentObjects
                 tube = _ts.Tubes.Add()
                 tube.Floor = _currentFloor
                 poly = _currentPage.Shapes.AddPolyline(1)
-                DirectCast(poly, SdoShape).Tag = tube
+                poly.Tag = tube
                 _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(poly, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
                 IUSecondaryPartsJoint(1) = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(1, 0)).Shape.Pin.X - 1000.0#, _
                                                         _ts.IndoorUnits.ItemAt(intIUBlock(1, 0)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
-                DirectCast(poly, SdoShape).Vertexes.Add(IUSecondaryPartsJoint(1))
-                DirectCast(poly, SdoShape).Vertexes.Add(IUSecondaryPartsJoint(1).X + 1000.0#, _
+                poly.Vertexes.Add(IUSecondaryPartsJoint(1))
+                poly.Vertexes.Add(IUSecondaryPartsJoint(1).X + 1000.0#, _
                                                         IUSecondaryPartsJoint(1).Y)
                 tube.Shape = poly
                 tube.RefreshLength()
-                DirectCast(poly, SdoShape).Refresh()
+                poly.Refresh()
                 '親機器と同じ列もしくは座標が外にあった場合
             ElseIf pte.X > rctRect.X1 And pte.X < rctRect.X2 Or pte.X = IUSecondaryPartsJoint(0).X Then
                 '------------
@@ -290,12 +290,12 @@ Namespace DocumentObjects
                 tube = _ts.Tubes.Add()
                 tube.Floor = _currentFloor
                 poly = _currentPage.Shapes.AddPolyline(1)
-                DirectCast(poly, SdoShape).Tag = tube
+                poly.Tag = tube
                 _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(poly, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
 
                 ' If the outdoor unit lies west of joint 1, the stub and the new joint go on block
                 ' 1's west side; otherwise they go on its east side.
-                If CType(ou.Shape, SdoShape).Pin.X < pte.X Then
+                If ou.Shape.Pin.X < pte.X Then
                     '西側配管で3Wayの場合
                     If _ts.IndoorUnits.ItemAt(intIUBlock(1, 0)).Shape.Pin.X - 1000.0# > _iuRangeRect.Left Then    'コンセントに重なるか
                         IUSecondaryPartsJoint(1) = New SdoPoint(_iuRangeRect.Left, _
@@ -304,8 +304,8 @@ Namespace DocumentObjects
                         IUSecondaryPartsJoint(1) = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(1, 0)).Shape.Pin.X - 1000.0#, _
                                                     _ts.IndoorUnits.ItemAt(intIUBlock(1, 0)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
                     End If
-                    DirectCast(poly, SdoShape).Vertexes.Add(IUSecondaryPartsJoint(1))
-                    DirectCast(poly, SdoShape).Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(1, 0)).Shape.Pin.X, _
+                    poly.Vertexes.Add(IUSecondaryPartsJoint(1))
+                    poly.Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(1, 0)).Shape.Pin.X, _
                                                             IUSecondaryPartsJoint(1).Y)
                 Else
                     '東側配管で3Wayの場合
@@ -316,13 +316,13 @@ Namespace DocumentObjects
                         IUSecondaryPartsJoint(1) = New SdoPoint(_ts.IndoorUnits.ItemAt(intIUBlock(1, 1)).Shape.Pin.X + 1000.0#, _
                                                     _ts.IndoorUnits.ItemAt(intIUBlock(1, 1)).Shape.Pin.Y + 1000.0# - _iuOffsetY)
                     End If
-                    DirectCast(poly, SdoShape).Vertexes.Add(IUSecondaryPartsJoint(1))
-                    DirectCast(poly, SdoShape).Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(1, 1)).Shape.Pin.X, _
+                    poly.Vertexes.Add(IUSecondaryPartsJoint(1))
+                    poly.Vertexes.Add(_ts.IndoorUnits.ItemAt(intIUBlock(1, 1)).Shape.Pin.X, _
                                                             IUSecondaryPartsJoint(1).Y)
                 End If
                 tube.Shape = poly
                 tube.RefreshLength()
-                DirectCast(poly, SdoShape).Refresh()
+                poly.Refresh()
             End If
 
             'Header管への三方枝管作成
@@ -333,16 +333,16 @@ Namespace DocumentObjects
                 tube = _ts.Tubes.Add()
                 tube.Floor = _currentFloor
                 poly = _currentPage.Shapes.AddPolyline(1)
-                DirectCast(poly, SdoShape).Tag = tube
+                poly.Tag = tube
                 _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(poly, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
                 ' Each joint runs vertically to the header at Y dou. Its X is recorded so that the
                 ' header spans it.
-                DirectCast(poly, SdoShape).Vertexes.Add(IUSecondaryPartsJoint(i))
+                poly.Vertexes.Add(IUSecondaryPartsJoint(i))
                 pts = New SdoPoint(IUSecondaryPartsJoint(i).X, dou)
-                DirectCast(poly, SdoShape).Vertexes.Add(pts)
+                poly.Vertexes.Add(pts)
                 tube.Shape = poly
                 tube.RefreshLength()
-                DirectCast(poly, SdoShape).Refresh()
+                poly.Refresh()
                 If Not listIU.ContainsKey(pts.X) Then
                     listIU.Add(pts.X, pts.Y)
                 End If
@@ -352,15 +352,15 @@ Namespace DocumentObjects
             tube = _ts.Tubes.Add()
             tube.Floor = _currentFloor
             poly = _currentPage.Shapes.AddPolyline(1)
-            DirectCast(poly, SdoShape).Tag = tube
+            poly.Tag = tube
             _root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(poly, PpgGlobalModule.InputModeTypes.冷媒配管, 0)
             ' Every value in listIU is dou, so Values(0) gives the right Y for both ends. With a
             ' single key the header has zero length.
-            DirectCast(poly, SdoShape).Vertexes.Add(listIU.Keys(0), listIU.Values(0))
-            DirectCast(poly, SdoShape).Vertexes.Add(listIU.Keys(listIU.Count - 1), listIU.Values(0))
+            poly.Vertexes.Add(listIU.Keys(0), listIU.Values(0))
+            poly.Vertexes.Add(listIU.Keys(listIU.Count - 1), listIU.Values(0))
             tube.Shape = poly
             tube.RefreshLength()
-            DirectCast(poly, SdoShape).Refresh()
+            poly.Refresh()
 
         End Sub
 #End Region

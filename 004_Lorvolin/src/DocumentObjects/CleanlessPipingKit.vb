@@ -44,9 +44,9 @@ Namespace DocumentObjects
                     _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.AddImage(item.Shape.Pin, item.Shape.Image, item.Shape.LayerKey)
                 End If
                 _shape.Import(item.Shape)
-                CType(_shape, Belnedex.DrawingObjects.SdoShape).Refresh()
+                _shape.Refresh()
                 ' Tag ties the shape back to this item.
-                CType(_shape, Belnedex.DrawingObjects.SdoShape).Tag = Me
+                _shape.Tag = Me
             End If
 
         End Sub
@@ -101,7 +101,7 @@ Namespace DocumentObjects
             If _shape IsNot Nothing Then
                 ' The image is never read from the file; it is always set from the image manager.
                 _shape.Image = _ownerCollection.Root.ImageManager.GetImage("cleanless_pipingkit")
-                CType(_shape, Belnedex.DrawingObjects.SdoShape).Tag = Me
+                _shape.Tag = Me
             End If
 
         End Sub

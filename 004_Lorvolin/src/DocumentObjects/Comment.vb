@@ -41,8 +41,8 @@ Namespace DocumentObjects
                     End If
                 End If
                 _shape.Import(item.Shape)
-                CType(_shape, Belnedex.DrawingObjects.SdoShape).Refresh()
-                CType(_shape, Belnedex.DrawingObjects.SdoShape).Tag = Me
+                _shape.Refresh()
+                _shape.Tag = Me
             End If
             _floor = item.Floor
         End Sub
@@ -159,7 +159,7 @@ Namespace DocumentObjects
                 If (Me._ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.系統図) Then
 
                     _shape = _ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing)
-                    CType(_shape, Belnedex.DrawingObjects.SdoShape).Tag = Me
+                    _shape.Tag = Me
 
                 Else
 
@@ -167,7 +167,7 @@ Namespace DocumentObjects
                     ' the Shape element is ignored and _shape is left unchanged.
                     If (Not Me._floor Is Nothing AndAlso (Not Me._floor.Page Is Nothing)) Then
                         _shape = Me._floor.Page.Shapes.Add(parent("Shape"), Nothing)
-                        CType(_shape, Belnedex.DrawingObjects.SdoShape).Tag = Me
+                        _shape.Tag = Me
                     End If
 
                 End If

@@ -127,12 +127,12 @@ Partial Public Class IndoorUnit
 		If shapeImport AndAlso _ownerCollection IsNot Nothing Then
 			' An existing shape is reused and only overwritten from the source shape.
 			If _shape Is Nothing Then
-				_shape = _ownerCollection.TubingSystem.SdoPage.Shapes.AddImage(CType(item.Shape, SdoShape).Pin, item.Shape.Image, CType(item.Shape, SdoShape).LayerKey)
+				_shape = _ownerCollection.TubingSystem.SdoPage.Shapes.AddImage(item.Shape.Pin, item.Shape.Image, item.Shape.LayerKey)
 			End If
 
 			Call _shape.Import(item.Shape)
-			Call CType(_shape, SdoShape).Refresh()
-			CType(_shape, SdoShape).Tag = Me
+			Call _shape.Refresh()
+			_shape.Tag = Me
 		End If
 
 		_master = item.Master
@@ -601,14 +601,14 @@ Partial Public Class IndoorUnit
 				End If
 
 				' Tag links the shape back to this unit.
-				CType(_shape, SdoShape).Tag = Me
+				_shape.Tag = Me
 				Call ResetImageShapeSize(_shape)
 			Else
 				If _floor IsNot Nothing Then
 					_shape = CType(_floor.Page.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
 					_shape.Image = GetImageFromDxfFile(_master.CadImageName, _shape.Layer)
 					_shape.SizeLocked = True
-					CType(_shape, SdoShape).Tag = Me
+					_shape.Tag = Me
 					CType(_ownerCollection.Root.MainWindow.SdoWrapper, PPGDSSdoWrapper_Drawing).RefreshIndoorUnitFunctionPoints(Me)
 					_shape.Refresh()
 				End If

@@ -68,8 +68,8 @@ Namespace DocumentObjects
                 If Me._shape Is Nothing Then
                     ' The copy is placed on this collection's tubing-system page at the source
                     ' pin, image and layer, then Import copies the rest.
-                    Me._shape = Me._ownerCollection.TubingSystem.SdoPage.Shapes.AddImage(CType(item.Shape, Belnedex.DrawingObjects.SdoShape).Pin, _
-                                                                                     item.Shape.Image, CType(item.Shape, Belnedex.DrawingObjects.SdoShape).LayerKey)
+                    Me._shape = Me._ownerCollection.TubingSystem.SdoPage.Shapes.AddImage(item.Shape.Pin, _
+                                                                                     item.Shape.Image, item.Shape.LayerKey)
                 End If
                 Me._shape.Import(item.Shape)
                 Me._shape.Refresh()
