@@ -1835,7 +1835,7 @@ Namespace DocumentObjects
             ts.ErrorCheck(ErrorCheckRangeKeys.All)
 
             For Each err As ErrorListItem In ts.ErrorLists
-                Select Case DirectCast(err.ErrorTypeKey, ErrorListTypeKeys)
+                Select Case err.ErrorTypeKey
                     Case ErrorListTypeKeys.室内機接続台数, ErrorListTypeKeys._2分岐管_1分岐管, ErrorListTypeKeys._2分岐管_2分岐管以上, ErrorListTypeKeys._2分岐管_設定器, ErrorListTypeKeys.トリプル, ErrorListTypeKeys.メイン枝別室内機容量オーバー
                         errorFlg = True
                         Exit For

@@ -298,7 +298,7 @@ Namespace DocumentObjects
                 _systemResult.OutdoorTemporaryCapacity(CInt(rt)) = CType(Math.Round(sSumSystem2, 2, MidpointRounding.AwayFromZero), Decimal)
 
 
-                Dim A1 As Decimal = CType(0, Decimal), A3 As Double
+                Dim A1 As Decimal = 0, A3 As Double
                 For Each rname In _indoorResults.Values
                     ' A3 holds this unit's elevation until it is passed as PIPE_LEN_H. The second
                     ' loop reuses it for the shared capacity.

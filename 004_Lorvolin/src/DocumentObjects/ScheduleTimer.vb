@@ -54,7 +54,7 @@ Namespace DocumentObjects
                 If _shape Is Nothing Then
                     ' The shape is added to this timer's own tubing system page, so TubingSystem
                     ' must be set before importing with shapeImport True.
-                    _shape = DirectCast(_tubingSystem.SdoPage.Shapes.Add(CType(61, SdoShapeTypes), -1, -1), SdoImageShape)
+                    _shape = DirectCast(_tubingSystem.SdoPage.Shapes.Add(SdoShapeTypes.イメージ, -1, -1), SdoImageShape)
                 End If
                 _shape.Import(item.Shape)
                 _shape.Refresh()
