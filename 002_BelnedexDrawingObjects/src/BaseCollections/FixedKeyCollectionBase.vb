@@ -143,8 +143,8 @@ Namespace BaseCollections
         ''' Keys must be unique: Dictionary.Add throws on a duplicate key.
         ''' </summary>
         Protected Overridable Sub Add(ByVal item As TItem)
-            _items.Add(item)
             _keyItems.Add(item.Key, item)
+            _items.Add(item)
             _saved = False
             OnChanged(New EventArgs)
         End Sub
@@ -166,12 +166,12 @@ Namespace BaseCollections
         ''' An index at or past Count appends. A negative index makes Collection.Insert throw.
         ''' </summary>
         Protected Overridable Sub Insert(ByVal index As Integer, ByVal item As TItem)
+            _keyItems.Add(item.Key, item)
             If index < _items.Count Then
                 _items.Insert(index, item)
             Else
                 _items.Add(item)
             End If
-            _keyItems.Add(item.Key, item)
             _saved = False
             OnChanged(New EventArgs)
         End Sub
