@@ -125,6 +125,7 @@ Public Class DirectDXFStream
 				If acadver >= "AC1021" Then
 					ActiveEncoding = _utf8Encoding
 					result = False
+					fs.Position = 0
 				End If
 			Else
 				ActiveEncoding = _utf8Encoding
@@ -203,7 +204,7 @@ Public Class DirectDXFStream
 			Dim PreGage As Integer = 0
 			RaiseEvent Progress(Me, New SdoProgressEventArgs(PreGage))
 
-			sr = New StreamReader(fs, ActiveEncoding)
+			sr = New StreamReader(fs, ActiveEncoding, True, 1024, True)
 
 			Dim MaxSize As Long = 0
 			MaxSize = fs.Length
