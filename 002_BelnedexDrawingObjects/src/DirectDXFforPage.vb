@@ -50,7 +50,7 @@ Public Class DirectDXFforPage
                         End If
                     Case 4
                         _loadDataLineTypes.Add(nameValue, Drawing2D.DashStyle.DashDot)
-                    Case Is > 6
+                    Case Is >= 6
                         _loadDataLineTypes.Add(nameValue, Drawing2D.DashStyle.DashDotDot)
                     Case Else
                         _loadDataLineTypes.Add(nameValue, Drawing2D.DashStyle.Solid)
@@ -262,6 +262,12 @@ Public Class DirectDXFforPage
             If shapes.Count Then
                 '基準点の取得
                 Dim basePoint As New SdoPoint(Val(blockItem.Values.GetData(10)), Val(blockItem.Values.GetData(20)))
+                For Each s As SdoShape In shapes
+                    If s.ParentShape Is Nothing Then
+                        s.MoveOffset(-basePoint.X, -basePoint.Y)
+                        s.Refresh()
+                    End If
+                Next
                 blockShapesDic.Add(blockName, shapes)
             End If
         Next
@@ -1027,7 +1033,7 @@ Public Class DirectDXFforPage
                     Try
                         text = Left(text, pos1 - 1) & ChrW(CInt("&H" & Mid(text, pos1 + 3, 4))) & Mid(text, pos1 + 7)
                     Catch ex As Exception
-                        text = ""
+                        text = Left(text, pos1 - 1) & Mid(text, pos1 + 3)
                     End Try
                 End If
             Loop
@@ -1168,7 +1174,7 @@ Public Class DirectDXFforPage
         Next
         textValue += dxfItem.Values.GetData(1)
         '文字スタイル
-        If textValue.Substring(0, 1) = "\" Then
+        If textValue.StartsWith("\") Then
             Dim pos As Integer = textValue.IndexOf(";")
             If pos > 0 Then
                 textValue = textValue.Substring(pos + 1)
@@ -1201,7 +1207,7 @@ Public Class DirectDXFforPage
             '方向ベクトル
             If (directionPointX <> 0 OrElse directionPointY <> 0) AndAlso
                (directionPointX <> pX AndAlso directionPointY <> pY) Then
-                angle = Math.Atan2(directionPointY, directionPointX) + (Math.PI / 2)
+                angle = Math.Atan2(directionPointY, directionPointX)
             End If
             shape.Angle = SdoMath.Degrees(angle)
             shape.TextColor = color
@@ -1217,7 +1223,7 @@ Public Class DirectDXFforPage
                 If _loadDataTextStyles.ContainsKey(textStyleName) Then
                     Dim textStyle As DirectDXFTextStyle = _loadDataTextStyles(textStyleName)
                     pinTypeValue = 1
-                    shape.Angle = SdoMath.Degrees(textStyle.Angle)
+                    shape.Angle = textStyle.Angle
 
                 Else
                     pinTypeValue = 1
@@ -1345,11 +1351,11 @@ Public Class DirectDXFforPage
         Return retVlaue
     End Function
 
-    Protected Function CheckSpecialCharacter(ByVal multiTexts As String, ByVal position As Integer) As String
+    Protected Function CheckSpecialCharacter(ByVal multiTexts As String, ByRef position As Integer) As String
 
         Dim specialFlag As Boolean = False
         Dim plusValue As String = ""
-        If multiTexts.Substring(position, 1) = "\" Then
+        If multiTexts.Substring(position, 1) = "\" AndAlso position + 1 < multiTexts.Length Then
             specialFlag = True
             Select Case multiTexts.Substring(position + 1, 1)
                 Case "O", "o", "~", "S", "s"
@@ -1368,7 +1374,7 @@ Public Class DirectDXFforPage
 
                     Dim pos1 As Integer = multiTexts.IndexOf(";", position)
                     Dim pos2 As Integer = multiTexts.IndexOf("\", position + 1)
-                    If (pos2 >= 0) AndAlso (pos1 > pos2) Then
+                    If (pos1 < 0) OrElse ((pos2 >= 0) AndAlso (pos1 > pos2)) Then
                         specialFlag = False
                     Else
                         position = pos1
@@ -2604,7 +2610,7 @@ Public Class DirectDXFforPage
             Loop
             item.Values.Add(1, multiTexts)
 
-            item.Values.Add(7, dirextDXFStyleType.VerticalName)
+            item.Values.Add(7, If(textshapeObj.TextOrientation = SdoTextOrientationTypes.Horizontal, dirextDXFStyleType.HorizontalName, dirextDXFStyleType.VerticalName))
             item.Values.Add(50, shape.Angle)
 
             item.Values.Add(44, "0.9")
@@ -3250,6 +3256,7 @@ Public Class DirectDXFforPage
                 Try
                     imageShape.Image.Save(fullPath, System.Drawing.Imaging.ImageFormat.Png)
                 Catch ex As Exception
+                    Throw
                 End Try
 
             ElseIf imageShape.DivideImage IsNot Nothing Then
@@ -3262,6 +3269,7 @@ Public Class DirectDXFforPage
                 Try
                     System.IO.File.WriteAllBytes(fullPath, imageShape.DivideImage.ToOneImageBytes)
                 Catch ex As Exception
+                    Throw
                 End Try
 
             End If
