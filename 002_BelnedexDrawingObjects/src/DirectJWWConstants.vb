@@ -338,7 +338,7 @@ Public Class DirectJWWConstants
             UDColorName(14) = "lavender"
             UDColorName(15) = "lightgray"
             UDColorName(16) = "darkgray"
-            For i = 0 To 256
+            For i = 17 To 256
                 UDColorName(i) = ""
             Next i
             For i = 100 To 356
@@ -993,14 +993,14 @@ Public Class DirectJWWConstants
         Dim blockCount As Integer = UBound(dataSet1.BlockData)
         Dim drawOrderCount As Integer = UBound(dataSet1.DrawOrder)
 
-        ReDim Preserve dataSet.LineData(lineCount + UBound(dataSet2.LineData) + 1)
-        ReDim Preserve dataSet.CircleArcData(circleArcCount + UBound(dataSet2.CircleArcData) + 1)
-        ReDim Preserve dataSet.PointData(pointCount + UBound(dataSet2.PointData) + 1)
-        ReDim Preserve dataSet.TextData(textCount + UBound(dataSet2.TextData) + 1)
-        ReDim Preserve dataSet.SolidData(solidCount + UBound(dataSet2.SolidData) + 1)
-        ReDim Preserve dataSet.SunpouData(sunpouCount + UBound(dataSet2.SunpouData) + 1)
-        ReDim Preserve dataSet.BlockData(blockCount + UBound(dataSet2.BlockData) + 1)
-        ReDim Preserve dataSet.DrawOrder(drawOrderCount + UBound(dataSet2.DrawOrder) + 1)
+        ReDim Preserve dataSet.LineData(lineCount + UBound(dataSet2.LineData))
+        ReDim Preserve dataSet.CircleArcData(circleArcCount + UBound(dataSet2.CircleArcData))
+        ReDim Preserve dataSet.PointData(pointCount + UBound(dataSet2.PointData))
+        ReDim Preserve dataSet.TextData(textCount + UBound(dataSet2.TextData))
+        ReDim Preserve dataSet.SolidData(solidCount + UBound(dataSet2.SolidData))
+        ReDim Preserve dataSet.SunpouData(sunpouCount + UBound(dataSet2.SunpouData))
+        ReDim Preserve dataSet.BlockData(blockCount + UBound(dataSet2.BlockData))
+        ReDim Preserve dataSet.DrawOrder(drawOrderCount + UBound(dataSet2.DrawOrder))
 
         ' Set 2's entries are walked from index 1. Each per-type index is shifted past set 1's
         ' elements of that type, and the element is copied to the shifted slot. Example: with 3
