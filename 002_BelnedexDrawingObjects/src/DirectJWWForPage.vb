@@ -281,7 +281,7 @@ Public Class DirectJWWforPage
             shapeObj.Vertexes.Add(ellipsePoints(loopCount).X, ellipsePoints(loopCount).Y)
         Next
 
-        shapeObj.Angle = circleArcData.KatamukiKaku
+        shapeObj.Angle = 0
         shapeObj.PinType = SdoShapePinTypes.CenterMiddle
         shapeObj.Closed = True
         shapeObj.Refresh()
@@ -524,14 +524,17 @@ Public Class DirectJWWforPage
         Catch ex As Exception
         End Try
         If imageInfo IsNot Nothing Then
-            Dim divideImage As SdoDivideImage = SdoDivideImage.FromImageInfo(imageInfo)
-            If divideImage IsNot Nothing Then
-                Dim shapeObj As SdoShape = page.Shapes.AddImage(basePoint, imageSize, divideImage, layerObj.Key)
+            Try
+                Dim divideImage As SdoDivideImage = SdoDivideImage.FromImageInfo(imageInfo)
+                If divideImage IsNot Nothing Then
+                    Dim shapeObj As SdoShape = page.Shapes.AddImage(basePoint, imageSize, divideImage, layerObj.Key)
+                    shapeObj.Refresh()
+                    addedShapeList.Add(shapeObj)
+                    _loadJWWDataRangeRect.AddMaxMin(shapeObj.RectRegion)
+                End If
+            Finally
                 imageInfo.Dispose()
-                shapeObj.Refresh()
-                addedShapeList.Add(shapeObj)
-                _loadJWWDataRangeRect.AddMaxMin(shapeObj.RectRegion)
-            End If
+            End Try
         End If
     End Sub
 
@@ -599,7 +602,7 @@ Public Class DirectJWWforPage
             For loopCount As Integer = 0 To ellipsePoints.Length - 1
                 shapeObj.Vertexes.Add(ellipsePoints(loopCount).X, ellipsePoints(loopCount).Y)
             Next
-            shapeObj.Angle = circleArcData.KatamukiKaku
+            shapeObj.Angle = 0
         End If
         shapeObj.LineColor = _drawingObject.PenStyle(circleArcData.PenColor).Color
         shapeObj.LineStyle = GetDrawStyle(circleArcData.PenStyle)
@@ -977,6 +980,7 @@ Public Class DirectJWWforPage
     ''' </summary>
     Protected Function RemoveControlCharacter(ByVal textData As DirectJWWConstants.TextData) As String
         Dim result As String = ""
+        _controlCharacter = True
         For position As Integer = 0 To textData.Text.Length - 1
             result &= CheckControlCharacter(textData, position)
         Next
@@ -989,7 +993,7 @@ Public Class DirectJWWforPage
     Protected Function CheckControlCharacter(ByVal textData As DirectJWWConstants.TextData, ByRef position As Integer) As String
         Dim isControl As Boolean = False
         Dim result As String
-        If textData.Text.Substring(position, 1) = "^" Then
+        If textData.Text.Substring(position, 1) = "^" AndAlso position + 1 < textData.Text.Length Then
             If _controlCharacter OrElse textData.Text.Substring(position + 1, 1) = "^" Then
                 Select Case textData.Text.Substring(position + 1, 1)
                     Case "*"
@@ -1001,7 +1005,7 @@ Public Class DirectJWWforPage
                     Case "!", "/", "_", "-", "#", "%", "\", "&", "u", "d", "c", "o", "b", "B", "n", "w"
                         isControl = True
                     Case "$"
-                        Dim digit As Integer = CInt(Val(textData.Text.Substring(position + 2, 1)))
+                        Dim digit As Integer = CInt(Val(Mid(textData.Text, position + 3, 1)))
                         Select Case digit
                             Case 1 To 9
                                 isControl = True
@@ -1633,6 +1637,15 @@ Public Class DirectJWWforPage
         ''' </summary>
         Public Sub Initialize(ByRef header As DirectJWWConstants.DirectJWWHeader, ByRef objControl As Control)
             DrawObject = objControl
+            If DrawGraphics IsNot Nothing Then
+                DrawGraphics.Dispose()
+                DrawGraphics = Nothing
+            End If
+            If PenStyle IsNot Nothing Then
+                For Each oldPen As Pen In PenStyle
+                    If oldPen IsNot Nothing Then oldPen.Dispose()
+                Next
+            End If
             If TypeName(objControl) <> "PrintDocument" Then
                 DrawGraphics = objControl.CreateGraphics()
                 DpiX = DrawGraphics.DpiX
