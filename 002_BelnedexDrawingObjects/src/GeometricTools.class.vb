@@ -492,7 +492,7 @@ Public Class SdoPointCollection
 		Next
 		' With close, the segment from the last point back to the first is appended, so n
 		' points give n segments.
-		If close Then
+		If close AndAlso _count > 0 Then
 			ToLineList.Add(
 				New SdoLine(Item(_count - 1), Item(0)))
 		End If
