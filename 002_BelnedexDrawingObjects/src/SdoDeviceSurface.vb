@@ -60,11 +60,12 @@ Public NotInheritable Class SdoDeviceSurface
     Private Function CreateGraphics(ByVal bmp As System.Drawing.Bitmap) As System.Drawing.Graphics
         ' Graphics.FromImage rejects indexed pixel formats; SdoDevice always supplies
         ' Format24bppRgb.
-        Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp)
+        Dim g As System.Drawing.Graphics = Nothing
         If bmp IsNot Nothing Then
+            g = System.Drawing.Graphics.FromImage(bmp)
             _surfaceSize = bmp.Size
+            InitializeGraphics(g)
         End If
-        InitializeGraphics(g)
         Return g
     End Function
 
