@@ -251,6 +251,7 @@ Public Class SdoDivideImage
                 trp.X = CInt(p.X) : trp.Y = CInt(p.Y)
                 p = SdoTools.GetRotationPoint(New SdoPoint(blp), New SdoPoint(tlDestP), rotationAngle)
                 blp.X = CInt(p.X) : blp.Y = CInt(p.Y)
+                dimRect1 = tlp : dimRect2 = tlp
 
                 If brp.X < dimRect1.X Then : dimRect1.X = brp.X : End If
                 If trp.X < dimRect1.X Then : dimRect1.X = trp.X : End If
