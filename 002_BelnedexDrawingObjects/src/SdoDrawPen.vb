@@ -24,7 +24,7 @@ Public Class SdoDrawPen
 #Region " カスタムキャップ "
 
 	''' <summary>
-	''' Dispose only drops these references and does not dispose the caps.
+	''' Dispose disposes the caps and then drops these references.
 	''' </summary>
 	Private _newCustomStartCap As Drawing2D.CustomLineCap = Nothing
 	Private _newCustomEndCap As Drawing2D.CustomLineCap = Nothing
@@ -44,6 +44,9 @@ Public Class SdoDrawPen
 
 			If disposing Then
 				'Release managed Objects
+				If Me.Pen IsNot Nothing Then Me.Pen.Dispose()
+				If Me._newCustomStartCap IsNot Nothing Then Me._newCustomStartCap.Dispose()
+				If Me._newCustomEndCap IsNot Nothing Then Me._newCustomEndCap.Dispose()
 			End If
 
 			Me.Pen = Nothing
@@ -205,7 +208,7 @@ Public Class SdoDrawPen
 			End If
 		End If
 
-		' Disposing the returned SdoDrawPen does not dispose the pen or its caps.
+		' Disposing the returned SdoDrawPen also disposes the pen and its caps.
 		Return New SdoDrawPen(outputPen, newCustomStartCap, newCustomEndCap)
 	End Function
 End Class
@@ -232,6 +235,7 @@ Public Class SdoEnvironmentColors
 		Me.PaperBorder = environmentColors.PaperBorder
 		Me.PaperHeader = environmentColors.PaperHeader
 		Me.PaperHardMargin = environmentColors.PaperHardMargin
+		Me.PageOrigin = environmentColors.PageOrigin
 	End Sub
 
 	''' <summary>
