@@ -100,8 +100,10 @@ Public Class SdoHatching
 
     Public Sub New(ByVal parent As System.Xml.XmlElement, ByVal args As SdoReadXmlIOArgs)
         ' If the LinePrintWidth or LinePrintInterval child element is absent, that scaling is
-        ' left without the default pair.
+        ' given the default pair.
         Me.LoadXml(parent, args)
+        If _linePrintWidth.Items.Count = 0 Then _linePrintWidth.Items.Add(New SdoScalePrintValuePair(1, 0.1))
+        If _linePrintInterval.Items.Count = 0 Then _linePrintInterval.Items.Add(New SdoScalePrintValuePair(1, 2))
     End Sub
 
     Public Sub New(ByVal bytes As Byte(), ByRef startIndex As Integer)
@@ -247,6 +249,7 @@ Public Class SdoHatching
         Dim dv As SdoDevice = d.Device
         Dim rgn As SdoRectRegion = parentShape.RectRegion
         Dim patternInterval As Double = Me.LineInterval
+        If patternInterval <= 0 Then Return
         Dim hatchLineWidth As Single = Me.LineWidth
 
         Dim drawPen As SdoDrawPen = parentShape.CreateDrawPen(d, _lineColor, _lineStyle, hatchLineWidth)
@@ -275,8 +278,8 @@ Public Class SdoHatching
 
                     Dim i As Integer = 1
                     Dim j As Integer = 0
-                    ' LineInterval must be positive. At zero or below, offset1 never exceeds
-                    ' the distance and the loop never ends.
+                    ' LineInterval is positive here. At zero or below, Draw returns before
+                    ' reaching this loop.
                     Do
                         ' Rectangles cover every other interval (i = 1, 3, 5, ...), so their
                         ' long edges give one line per interval. For example, interval 2 and
@@ -299,6 +302,7 @@ Public Class SdoHatching
                     ' the same point used as the layout origin.
                     mx.RotateAt(-45, dv.GetDevicePoint(center))
                     patternPath.Transform(mx)
+                    mx.Dispose()
 
                     g.DrawPath(drawPen.Pen, patternPath)
 
@@ -337,6 +341,7 @@ Public Class SdoHatching
                     Dim mx as new Drawing2D.Matrix()
                     mx.RotateAt(45, dv.GetDevicePoint(center))
                     patternLinePath.Transform(mx)
+                    mx.Dispose()
 
                     g.DrawPath(drawPen.Pen, patternLinePath)
 
