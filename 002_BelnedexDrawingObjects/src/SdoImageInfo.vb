@@ -193,7 +193,7 @@ Public Class SdoImageInfo
             Catch ex As Exception
                 exc = ex
             End Try
-            If ms IsNot Nothing Then
+            If ms IsNot Nothing AndAlso exc IsNot Nothing Then
                 ms.Close()
                 ms.Dispose()
             End If
@@ -211,6 +211,7 @@ Public Class SdoImageInfo
             buffer.AddRange(BitConverter.GetBytes(0))
         Else
             Dim imageBytes As Byte() = source.ToImageBytes()
+            If imageBytes Is Nothing Then imageBytes = New Byte() {}
             ' A 4-byte BitConverter length prefix is followed by the raw image bytes.
             ' Deserialize must read this same layout.
             buffer.AddRange(BitConverter.GetBytes(imageBytes.Length))
