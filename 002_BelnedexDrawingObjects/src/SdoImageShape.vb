@@ -405,6 +405,15 @@ Public Class SdoImageShape
             End If
         End If
 
+        Dim horizonBytes As Byte() = TryCast(datas("IsReverseHorizon"), Byte())
+        If horizonBytes Is Nothing = False Then
+            Me._isReverseHorizon = Utilities.SerializeTools.ToBoolean(horizonBytes, 0)
+        End If
+        Dim verticalBytes As Byte() = TryCast(datas("IsReverseVertical"), Byte())
+        If verticalBytes Is Nothing = False Then
+            Me._isReverseVertical = Utilities.SerializeTools.ToBoolean(verticalBytes, 0)
+        End If
+
         ' A missing AlphaRatio entry leaves the current ratio in place.
         Dim bytes As Byte() = TryCast(datas("AlphaRatio"), Byte())
         If bytes Is Nothing = False Then
@@ -919,11 +928,10 @@ Public Class SdoImageShape
                         End If
 
                         Dim filePath As String = Path.Combine(args.DataSubFolderPath, filename)
-                        ' Write errors are swallowed, and the element below still names the
-                        ' file.
+                        ' Write errors are passed on to the caller.
                         File.WriteAllBytes(filePath, SdoImageInfo.ToPngImageBytes(Me._image))
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 End If
                 writer.WriteStartElement("Image")
