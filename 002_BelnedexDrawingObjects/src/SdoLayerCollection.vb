@@ -168,6 +168,7 @@ Public Class SdoLayerCollection
                     _propertyAllMatch = True
                 Else
                     If l.Visible <> retBool Then
+                        retBool = False
                         _propertyAllMatch = False
                         Exit For
                     End If
