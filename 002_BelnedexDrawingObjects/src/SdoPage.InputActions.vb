@@ -636,6 +636,7 @@ Partial Public NotInheritable Class SdoPage
 				' The dotted box is a placeholder 10 font heights wide and 1 font height tall.
 				' With a font height of 3, it spans 30 by 3 from the click.
 				_frontDevice.DrawRectangle(linePen, _actionMouseMoveLocation.X, _actionMouseMoveLocation.Y, _actionMouseMoveLocation.X + textShape.TextFontHeight * 10, _actionMouseMoveLocation.Y + textShape.TextFontHeight)
+				linePen.Dispose()
 				Me.RefreshWindowSurface()
 
 				'入力する図形をUndoBufferに登録
@@ -739,17 +740,17 @@ Partial Public NotInheritable Class SdoPage
 				_mouseDownShape = shape
 				_mouseDownShapeFunctionPointIndex = functionPointIndex
 			Else
+				'入力する図形をUndoBufferに登録
+				Dim undoBuffer As SdoUndoBuffer = _undoBuffers.Create
+				undoBuffer.AddShape(SdoUndoActionTypes.Edit, shape.Key, True, False)
+				_undoBuffers.Add(undoBuffer)
+
 				' A shape keeps at most one location point, so any existing one is removed
 				' before the new one is added.
 				Dim oldFunctionPointIndex As Int32 = shape.FunctionPointFirstIndex(SdoFunctionPointTypes.LocationPoint)
 				If 0 <= oldFunctionPointIndex Then
 					shape.FunctionPoints.Remove(oldFunctionPointIndex)
 				End If
-
-				'入力する図形をUndoBufferに登録
-				Dim undoBuffer As SdoUndoBuffer = _undoBuffers.Create
-				undoBuffer.AddShape(SdoUndoActionTypes.Edit, shape.Key, True, False)
-				_undoBuffers.Add(undoBuffer)
 
 				shape.FunctionPoints.Add(SdoFunctionPointTypes.LocationPoint, _actionMouseMoveLocation.X, _actionMouseMoveLocation.Y, 0, False, False, "")
 				shape.Refresh()
