@@ -322,9 +322,9 @@ Partial Public NotInheritable Class SdoPage
                     If foundOnPointFlag = False Then
                         折れ線右角 = False
                         If .SearchPrevPointFlag AndAlso .RightAngleActionMode Then
-                            ' A grid hit already overwrites FoundPoint and SnapType here.
-                            ' foundOnPointFlag is set below only if AllowSnaps permits that grid
-                            ' snap type.
+                            ' A grid hit overwrites FoundPoint and SnapType here. Both are kept,
+                            ' and foundOnPointFlag is set, below only if AllowSnaps permits that
+                            ' grid snap type.
                             If SearchRightAngleLineOnGrid(.SearchPrevPoint, .SearchPoint, searchFoundPointDatas.FoundPoint, searchFoundPointDatas.SnapType) Then
                                 折れ線右角 = True
                             End If
@@ -343,6 +343,10 @@ Partial Public NotInheritable Class SdoPage
                                 If allowSnaps.GridOnLinePoint Then
                                     foundOnPointFlag = True
                                 End If
+                            End If
+                            If Not foundOnPointFlag Then
+                                searchFoundPointDatas.FoundPoint = .SearchPoint
+                                searchFoundPointDatas.SnapType = SdoSnapTypes.None
                             End If
                         End If
                     Else
@@ -391,6 +395,8 @@ Partial Public NotInheritable Class SdoPage
     End Function
 
     Private Sub DrawSearchPointSnapMark(ByVal searchPointDatas As SdoSearchPointDatas, ByVal searchFoundPointDatas As SdoSearchFoundPointDatas)
+        Dim allowSnaps As SdoAllowSnaps = searchPointDatas.AllowSnaps
+        If allowSnaps Is Nothing Then allowSnaps = New SdoAllowSnaps
         With searchPointDatas
             If .RightAngleActionMode Then
                 If searchFoundPointDatas.SnapType <> SdoSnapTypes.None Then
@@ -398,7 +404,7 @@ Partial Public NotInheritable Class SdoPage
                     If .SearchPrevPointFlag Then
                         ' The pole flag is passed to DrawSnapMark only when there is a previous
                         ' point and the line to the found point is a pole line.
-                        If searchPointDatas.AllowSnaps.PolePoint AndAlso IsPoleLine(.SearchPrevPoint, searchFoundPointDatas.FoundPoint) Then
+                        If allowSnaps.PolePoint AndAlso IsPoleLine(.SearchPrevPoint, searchFoundPointDatas.FoundPoint) Then
                             DrawSnapMark(_mouseActionDrawArgs, searchFoundPointDatas, True)
                         Else
                             DrawSnapMark(_mouseActionDrawArgs, searchFoundPointDatas, False)
@@ -410,7 +416,7 @@ Partial Public NotInheritable Class SdoPage
             Else
                 If .SearchPrevPointFlag Then
                     If searchFoundPointDatas.SnapType <> SdoSnapTypes.None Then
-                        If searchPointDatas.AllowSnaps.PolePoint AndAlso IsPoleLine(.SearchPrevPoint, searchFoundPointDatas.FoundPoint) Then
+                        If allowSnaps.PolePoint AndAlso IsPoleLine(.SearchPrevPoint, searchFoundPointDatas.FoundPoint) Then
                             DrawPoleLine(_mouseActionDrawArgs, .SearchPrevPoint, searchFoundPointDatas.FoundPoint)
                             DrawConnectPointGuideLine(_mouseActionDrawArgs, searchFoundPointDatas.RightAngleNearConnectPoint, searchFoundPointDatas.RightAngleNearConnectPoints)
                             DrawSnapMark(_mouseActionDrawArgs, searchFoundPointDatas, True)
@@ -420,7 +426,7 @@ Partial Public NotInheritable Class SdoPage
                         End If
                     Else
                         ' With no snap, a pole line is still drawn if the pointer lies on one.
-                        If searchPointDatas.AllowSnaps.PolePoint AndAlso IsPoleLine(.SearchPrevPoint, searchFoundPointDatas.FoundPoint) Then
+                        If allowSnaps.PolePoint AndAlso IsPoleLine(.SearchPrevPoint, searchFoundPointDatas.FoundPoint) Then
                             DrawPoleLine(_mouseActionDrawArgs, .SearchPrevPoint, searchFoundPointDatas.FoundPoint)
                             DrawConnectPointGuideLine(_mouseActionDrawArgs, searchFoundPointDatas.RightAngleNearConnectPoint, searchFoundPointDatas.RightAngleNearConnectPoints)
                             DrawSnapMark(_mouseActionDrawArgs, searchFoundPointDatas, True)
