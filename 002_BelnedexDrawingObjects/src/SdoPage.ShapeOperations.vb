@@ -363,11 +363,15 @@ Partial Public NotInheritable Class SdoPage
         Dim changedDic As New Dictionary(Of SdoShape, SdoLineTipConnectionInfo())
 
         Dim addedShapes As New SdoShapeList
+        Dim addedLayerList As New List(Of SdoLayer)
 
         For i As Integer = 0 To copyCount - 1
 
             Dim addedLayers As List(Of SdoLayer) = Nothing
             Dim pastedList As SdoShapeList = _shapes.AddShapesCopy(sourcShapeList, Nothing, addedLayers)
+            If addedLayers IsNot Nothing Then
+                addedLayerList.AddRange(addedLayers)
+            End If
 
             'オフセット移動
             'ただし、子以外
@@ -403,6 +407,7 @@ Partial Public NotInheritable Class SdoPage
             Dim ca As New SdoOffsetCancelShapesEventArgs(ShapeEventActionTypes.Paste, _
                                                          undoBuffer, _
                                                          offset, _
+                                                         addedLayerList, _
                                                          addedShapes, _
                                                          _activeActionArgument)
 
@@ -445,6 +450,9 @@ Partial Public NotInheritable Class SdoPage
                     If os.ParentShapeKey = -1 Then
                         _shapes.Remove(os, True)
                     End If
+                Next
+                For Each l As SdoLayer In addedLayerList
+                    _layers.Remove(l.Key)
                 Next
             End If
         End If
