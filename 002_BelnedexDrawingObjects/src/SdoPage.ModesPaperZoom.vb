@@ -395,6 +395,10 @@ Partial Public NotInheritable Class SdoPage
                 Draw()
             End If
             _activeActionShape = Nothing
+            If Not _activeActionShapes Is Nothing Then
+                _activeActionShapes.DisposeItems()
+                _activeActionShapes.Dispose()
+            End If
             ' The collection made by SetActionMode is replaced by one belonging to the
             ' source's page, and the shapes are imported into it. The passed collection itself
             ' is not stored.
