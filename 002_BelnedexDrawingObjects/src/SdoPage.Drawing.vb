@@ -414,6 +414,7 @@ Partial Public NotInheritable Class SdoPage
                 Loop
             End If
         End If
+        p.Dispose()
         device.Graph.SmoothingMode = sm
     End Sub
 
