@@ -174,7 +174,7 @@ Partial Public NotInheritable Class SdoPage
                                 End If
 
                             Case SdoShapeTypes.スプライン
-                                If (shp.NonSnapFlags And SdoShapeNonSnapFlags.端点) <> 0 Then
+                                If (shp.NonSnapFlags And SdoShapeNonSnapFlags.端点) <> 0 OrElse shp.WorkDatas.Count < 2 Then
                                 Else
                                     ' The step equals the last index, so only the first and last
                                     ' points are visited. Example: with Count 5, i is 0 and then
@@ -460,7 +460,7 @@ Partial Public NotInheritable Class SdoPage
                         ' In right-angle mode only the correction along the drag axis is kept. Any
                         ' X movement at all counts as a horizontal drag, because the doubles are
                         ' compared exactly.
-                        If _root.RightAngleActionMode Then
+                        If _root IsNot Nothing AndAlso _root.RightAngleActionMode Then
                             If mouseMoveLocation.X <> mouseDownLocation.X Then
                                 adjustPoint.Y = 0
                             Else
