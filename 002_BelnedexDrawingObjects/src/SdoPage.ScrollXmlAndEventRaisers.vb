@@ -98,7 +98,7 @@ Partial Public NotInheritable Class SdoPage
         endAngle = SdoMath.RepairRadians(SdoTools.GetLineAngle(centerPt, searchEndPoint))
 
         '要转动的度数
-        Dim SdoAngleStep As Integer = CInt(Math.Floor(SdoMath.RepairRadians(endAngle - startAngle) / 0.7853981633974483))
+        Dim SdoAngleStep As Integer = CInt(Math.Round(SdoMath.RepairRadians(endAngle - startAngle) / 0.7853981633974483))
         Dim rollAngle As Double
         rollAngle = 0.7853981633974483 * SdoAngleStep
 
