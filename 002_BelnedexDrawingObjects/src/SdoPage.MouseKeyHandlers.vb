@@ -354,7 +354,7 @@ Partial Public NotInheritable Class SdoPage
         Dim b As Boolean = False
         ' This applies only in None or CustomShape operation mode while the 貼り付け action is active.
         If (_operationMode = SdoOperationModes.None OrElse _operationMode = SdoOperationModes.CustomShape) AndAlso ActionMode = SdoActionModes.貼り付け Then
-            If _activeActionShapes IsNot Nothing AndAlso _activeActionShapes.Count <> 1 Then
+            If _activeActionShapes IsNot Nothing AndAlso _activeActionShapes.Count > 0 Then
                 Dim pasteShape As SdoShape = _activeActionShapes.First().TopMost
                 ' Only a group paste shape is pinned, rotated or flipped. Anything else leaves the
                 ' key to the move code.
