@@ -145,7 +145,7 @@ Public Class SdoPaperCollection
         Me.Add(SdoPaperKeys.B2, "B2", SdoPaperOrientations.Landscape, New Size(515, 728))
         Me.Add(SdoPaperKeys.B3, "B3", SdoPaperOrientations.Landscape, New Size(364, 515))
         Me.Add(SdoPaperKeys.B4, "B4", SdoPaperOrientations.Landscape, New Size(257, 364))
-        Me.Add(SdoPaperKeys.B5, "B5", SdoPaperOrientations.Landscape, New Size(176, 250))
+        Me.Add(SdoPaperKeys.B5, "B5", SdoPaperOrientations.Landscape, New Size(182, 257))
         Me.Add(SdoPaperKeys.Letter, "Letter", SdoPaperOrientations.Landscape, New Size(216, 279))
         ' The custom entry starts at 0 × 0.
         Me.Add(SdoPaperKeys.Original, "カスタム", SdoPaperOrientations.Landscape, New Size(0, 0))
