@@ -385,9 +385,14 @@ Public Class SdoRegion
                                 newChildItems.Add(items(subItem))
 
                             ' items(0) lies inside this figure, so the figure becomes the
-                            ' outline.
+                            ' outline when it is the largest so far.
                             Case IntersectionDetail.FullyInside
-                                newChildItems.Insert(0, items(subItem))
+                                If items(subItem).GetArea() > _
+                                   newChildItems(0).GetArea() Then
+                                    newChildItems.Insert(0, items(subItem))
+                                Else
+                                    newChildItems.Add(items(subItem))
+                                End If
 
                             ' A figure with any other result is neither kept nor carried
                             ' forward, so it is dropped.
