@@ -236,7 +236,8 @@ Public NotInheritable Class SdoSerializeData
                 retValue = True
 
                 For Each field As Generic.KeyValuePair(Of String, Object) In a._datas
-                    If Not SdoSerializeData.CompareObject(field.Value, b.Item(field.Key)) Then
+                    If Not b.Contains(field.Key) OrElse
+                        Not SdoSerializeData.CompareObject(field.Value, b.Item(field.Key)) Then
                         retValue = False
                         Exit For
                     End If
