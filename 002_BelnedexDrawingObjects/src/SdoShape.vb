@@ -872,8 +872,8 @@ Public MustInherit Class SdoShape
 
         For Each childKey In ChildShapeKeys
             _ownerCollection(childKey).DrawMoving(d, offsetX, offsetY)
-            DrawFunctionPoints(d, offsetX, offsetY)
         Next
+        DrawFunctionPoints(d, offsetX, offsetY)
     End Sub
 
     ''' <summary>移動時の表示を行う（自身だけ）</summary>
@@ -1211,6 +1211,7 @@ Public MustInherit Class SdoShape
                 Dim grPath As New GraphicsPath
                 grPath.AddPolygon(pointsMe)
                 rgn = New Region(grPath)
+                grPath.Dispose()
 
                 For i = 0 To WorkDataChildCount - 1
                     Dim points = device.GetDevicePoints(WorkDataChilds(i))
@@ -1366,7 +1367,7 @@ Public MustInherit Class SdoShape
                             relativeLocation.X = Width
                     End Select
 
-                    Select Case _pinType
+                    Select Case pinType
                         Case SdoShapePinTypes.LeftTop, SdoShapePinTypes.CenterTop, SdoShapePinTypes.RightTop
                             relativeLocation.Y = Height
                         Case SdoShapePinTypes.LeftMiddle, SdoShapePinTypes.CenterMiddle, SdoShapePinTypes.RightMiddle
@@ -3868,6 +3869,7 @@ Public MustInherit Class SdoShape
                                         foundLinePoint1 = .Item(i1)
                                         foundLinePoint2 = .Item(j)
                                         bFound = True
+                                        i = WorkDataChildCount  '一気に終わる
                                         Exit For
                                     End If
                                 End If
