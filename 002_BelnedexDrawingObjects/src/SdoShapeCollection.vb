@@ -1437,7 +1437,6 @@ Public Class SdoShapeCollection
                                                 flgPlus(psi) = SdoTools.GetPolygonArea(VertexesList.Item(psi))
                                                 If flgPlus(psi) > -0.00000001 AndAlso flgPlus(psi) < 0.00000001 Then '面積が０の場合
                                                     VertexesList.Item(psi).Clear()
-                                                    Exit For
                                                 End If
                                             End If
                                         Next
@@ -2418,6 +2417,7 @@ Public Class SdoShapeCollection
                 End With
             End If
         Next
+        backPen.Dispose()
     End Sub
 
     ''' <summary>シェイプの移動・サイズ変更中に点や領域を描画する</summary>
@@ -2449,9 +2449,9 @@ Public Class SdoShapeCollection
         Next
     End Sub
     Public Sub RefreshSelectionByLayerChanged()
-        For Each shp As SdoShape In Me.Selection
+        For Each shp As SdoShape In Me.Selection.ToArray()
             If Me.Contains(shp) Then
-                If shp.Layer.CanEdit Then
+                If Not shp.Layer.CanEdit Then
                     Me.Selection.Remove(shp)
                 End If
             End If
