@@ -20,6 +20,10 @@ Public Class SdoShapeDrawArgs
 	''' </summary>
 	Public Sub New(ByVal device As SdoDevice, ByVal d As SdoShapeDrawArgs)
 		Me.Device = device
+		Me.ConnectPointDrawPen.Dispose()
+		Me.ConnectPointBackPen.Dispose()
+		Me.LocationPointDrawPen.Dispose()
+		Me.LocationPointFillBrash.Dispose()
 		Me.ConnectPointDrawPen = d.ConnectPointDrawPen
 		Me.ConnectPointBackPen = d.ConnectPointBackPen
 		Me.LocationPointDrawPen = d.LocationPointDrawPen
@@ -36,6 +40,7 @@ Public Class SdoShapeDrawArgs
 		Me.FunctionPointsDraw = d.FunctionPointsDraw
 		Me.PaperColorRightDarkMode = d.PaperColorRightDarkMode
 		Me.Monochrome = d.Monochrome
+		Me.CheckDivideImageInViewClipBounds = d.CheckDivideImageInViewClipBounds
 		' Unlike the pens, the zoom quality gets its own instance built from the one in d.
 		Me.ImageZoomQuality = New ImageZoomQuality(d.ImageZoomQuality)
 	End Sub
