@@ -902,10 +902,11 @@ Rtn:
         Dim addSelectionShape As New SdoShapeList
 
         '最後の図形から確認するため、逆順で確認する
-        For i As Integer = _items.Count - 1 To 0 Step -1
-            ' The loop runs in reverse so that removing the current entry does not shift
-            ' entries still to be visited.
-            Dim item As SdoShape = _items(i)
+        Dim snapshot As SdoShape() = _items.ToArray()
+        For i As Integer = snapshot.Length - 1 To 0 Step -1
+            ' The loop runs over a copy so that removing entries, including descendants,
+            ' does not shift entries still to be visited.
+            Dim item As SdoShape = snapshot(i)
 
             'パン図形の場合はリンク図形をチェック
             If item.ParentShapeKey = -1 Then
