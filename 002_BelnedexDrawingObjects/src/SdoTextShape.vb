@@ -493,10 +493,10 @@ Public Class SdoTextShape
         Me.TextHAligin = CType(XmlTools.GetAttributeValueByte(parent, "TextHAligin"), SdoTextHAlignTypes)
         Me.TextVAligin = CType(XmlTools.GetAttributeValueByte(parent, "TextVAligin"), SdoTextVAlignTypes)
         Me.TextOrientation = CType(XmlTools.GetAttributeValueByte(parent, "TextOrientation"), SdoTextOrientationTypes)
-        Me.TextMarginLeft = XmlTools.GetAttributeValueShort(parent, "TextMarginLeft")
-        Me.TextMarginTop = XmlTools.GetAttributeValueShort(parent, "TextMarginTop")
-        Me.TextMarginRight = XmlTools.GetAttributeValueShort(parent, "TextMarginRight")
-        Me.TextMarginBottom = XmlTools.GetAttributeValueShort(parent, "TextMarginBottom")
+        Me.TextMarginLeft = XmlTools.GetAttributeValueDouble(parent, "TextMarginLeft")
+        Me.TextMarginTop = XmlTools.GetAttributeValueDouble(parent, "TextMarginTop")
+        Me.TextMarginRight = XmlTools.GetAttributeValueDouble(parent, "TextMarginRight")
+        Me.TextMarginBottom = XmlTools.GetAttributeValueDouble(parent, "TextMarginBottom")
         Me.TextNonAutoSize = XmlTools.GetAttributeValueBoolean(parent, "TextNonAutoSize")
         Me.TextShrinkToFit = XmlTools.GetAttributeValueBoolean(parent, "TextShrinkToFit")
         Me.TextDrawerLineColor = XmlTools.GetAttributeValueColor(parent, "TextDrawerLineColor")
@@ -687,9 +687,9 @@ Public Class SdoTextShape
                     ' width or height, shrinkFontHeight stays 0 and the check after the loop
                     ' skips drawing.
                     Dim shrinkFontHeight As Single = 0
+                    Dim tempFont As Font = font
                     If boxSizeD.Width > 0 AndAlso boxSizeD.Height > 0 Then
                         shrinkFontHeight = fontHeight
-                        Dim tempFont As Font = font
                         ' Each pass measures with unlimited width, so nothing wraps, and then
                         ' lowers the height by 0.75. Example: a font of height 12 that first
                         ' fits at 9 is measured at 12, 11.25, 10.5, 9.75 and 9. Once the
@@ -708,7 +708,7 @@ Public Class SdoTextShape
                             ' left alone. Only fonts created by this loop are disposed when
                             ' they are replaced.
                             If font IsNot tempFont Then font.Dispose()
-                            font = New Font(textShape.TextFontName, shrinkFontHeight, textShape.TextFontStyle)
+                            font = New Font(textShape.TextFontName, shrinkFontHeight, textShape.TextFontStyle, GraphicsUnit.Pixel)
                         Loop
                     End If
                     ' In shrink mode, text whose device height is 0.75 or less is not drawn,
@@ -731,6 +731,7 @@ Public Class SdoTextShape
                             d.Device.Graph.Transform = tmix
                         End If
                     End If
+                    If font IsNot tempFont Then font.Dispose()
                 Else
                     ' This needs the four work points built by RefreshBefore; the fifth entry
                     ' closes the polygon.
@@ -777,6 +778,7 @@ Public Class SdoTextShape
                     d.Device.Graph.Transform = tmix
                 End If
             End If
+            textBrush.Dispose()
         Else  '文字列の高さがデバイスで0以下の場合
             ' When there is no outline and the font is too small to show on the device, the
             ' work box is outlined in the text colour at width 0 so the shape stays visible.
@@ -851,6 +853,7 @@ RETURN_BRUSH:
                             ' the base between the wings. Both arrow kinds draw the two sides.
                             d.Device.FillPolygon(tb, targetTips)
                             d.Device.DrawLine(mat.Pen, targetTips.Item(1), targetTips.Item(2))
+                            tb.Dispose()
                         End If
                         d.Device.DrawLine(mat.Pen, targetTips.Item(0), targetTips.Item(1))
                         d.Device.DrawLine(mat.Pen, targetTips.Item(0), targetTips.Item(2))
@@ -1255,7 +1258,7 @@ RETURN_BRUSH:
         Me.ChangeScaleSubForRectType(pin, scaleXValue, scaleYValue)
         ' Font height follows the Y factor only. Example: a height of 200 read here with
         ' scaleY 0.5 stores 100, whatever scaleX is.
-        Me.TextFontHeight = CType((Me.TextFontHeight * scaleYValue), Single)
+        Me._textFontHeight = CType((Me._textFontHeight * scaleYValue), Single)
         With Me.TextDrawerLinePoints
             For index As Integer = 0 To .Count - 1
                 ' Each point scales about the pin. Example: pin X 10, X 20 and factor 2 give
@@ -1285,7 +1288,7 @@ RETURN_BRUSH:
                 '文字列枠が検索領域にかかっているかを判定する
                 If Me.TextDrawerLineDraw Then
                     With Me.TextDrawerLinePoints
-                        If .Count >= 1 Then
+                        If .Count >= 2 Then
                             ' Only the segment from the base to the second point is tested.
                             ' For a Center leader that is the whole line.
                             If SdoTools.LineInRect(searchRectOptimize, .Item(0), .Item(1)) Then result = True
