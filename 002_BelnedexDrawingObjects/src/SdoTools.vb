@@ -316,7 +316,7 @@ Public Class SdoTools
                         c = a * b
 
                         If SdoPoint.IdenticalPointValue(v.X, c) Then
-                            intersectPoint.X = 0
+                            intersectPoint.X = v.X - c / (u.Y - v.Y)
                         Else
                             ' Linear interpolation along segment 2 to the axis. Example: v =
                             ' (2,-1), u = (4,1), axis at Y 0: c = -1 × 2 = -2, so X = 2 - (-2)
