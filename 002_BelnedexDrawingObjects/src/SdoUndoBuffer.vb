@@ -190,7 +190,7 @@ Public Class SdoUndoBuffer
                     ' recorded before the parent item is added. For example, a parent with
                     ' children A and B gives the order B's subtree, A's subtree, parent.
                     For i As Integer = shapes.Item(shapeKey).ChildShapeKeys.Count - 1 To 0 Step -1
-                        AddShape(undoAction, shapes.Item(shapeKey).ChildShapeKeys.Item(i), childAdd)
+                        AddShape(undoAction, shapes.Item(shapeKey).ChildShapeKeys.Item(i), childAdd, isClipboardCopy)
                     Next
                 End If
             End If
