@@ -217,6 +217,7 @@ Namespace Utilities
             Dim max As Integer = 0
             Dim min As Integer = 0
             Dim diff As Integer = 0
+            Dim hue As Double = 0
             max = System.Math.Max(r, g)
             max = System.Math.Max(max, b)
             min = System.Math.Min(r, g)
@@ -228,24 +229,24 @@ Namespace Utilities
             If (diff <> 0) Then
 
                 '彩度計算
-                If (max + min) <= 1 Then
-                    s = diff \ (max + min)
+                If (max + min) <= 255 Then
+                    s = (diff * 255) \ (max + min)
                 Else
-                    s = diff \ (2 - (max + min))
+                    s = (diff * 255) \ (510 - (max + min))
                 End If
                 '色相計算
                 If (r = max) Then
-                    h = (g - b) \ diff
+                    hue = (g - b) / diff
                 ElseIf (g = max) Then
-                    h = 2 + (b - r) \ diff
+                    hue = 2 + (b - r) / diff
                 ElseIf (b = max) Then
-                    h = 4 + (r - g) \ diff
+                    hue = 4 + (r - g) / diff
                 End If
-                h = h * 60
-                If (h < 0) Then
-                    h += 360
+                hue = hue * 60
+                If (hue < 0) Then
+                    hue += 360
                 End If
-                h = (h * 360) \ 256
+                h = CInt(System.Math.Floor((hue * 256) / 360))
 
             End If
             h = &HFF And h
