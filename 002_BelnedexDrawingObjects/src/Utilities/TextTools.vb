@@ -5,7 +5,7 @@ Namespace Utilities
         Public Shared Function GetSubstringCount(ByVal text As String, ByVal find As String) As Integer
             Dim cnt As Integer = 0
             Dim i As Integer = 0
-            While (i < text.Length)
+            While (i < text.Length) AndAlso (find.Length <> 0)
                 Dim k As Integer = text.IndexOf(find, i)
                 If (0 <= k) Then
                     cnt += 1
@@ -105,7 +105,7 @@ Namespace Utilities
                         num = num.Insert(j, "０")
                     Else
                         Dim chars() As Char = num.ToCharArray(j, 1)
-                        chars(0) = Chr(Asc(chars(0)) + 1)
+                        chars(0) = ChrW(AscW(chars(0)) + 1)
                         num = num.Remove(j, 1)
                         num = num.Insert(j, chars(0).ToString)
                         Exit While
