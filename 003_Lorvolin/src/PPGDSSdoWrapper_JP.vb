@@ -78,6 +78,7 @@ Public Class PPGDSSdoWrapper_JP
 
                         If _activeSystem.OperationMode = OperationModeKeys.リニューアル Then
                             Dim custumFlag As Boolean = False
+                            If _activeSystem.OutdoorUnitDivision IsNot Nothing Then
                             Select Case _activeSystem.OutdoorUnitDivision.GroupKey
                                 Case OutdoorUnitGroupKeys.CoolandHeatHideSuper140 _
                                     , OutdoorUnitGroupKeys.CoolandHeatHideSuper280 _
@@ -93,6 +94,7 @@ Public Class PPGDSSdoWrapper_JP
                                     custumFlag = True
 
                             End Select
+                            End If
                             ' In cooling-and-heating mode, _refreshMainTubeSizeUp is set only
                             ' for the listed groups, and for elevation edits as well as tube
                             ' edits. In the other mode it is set for every tube edit and never
