@@ -136,7 +136,7 @@ Public Class TubingSystemDrawing_Drawing_JP
 
       ' Applies only to PACS4CCOOL with exactly four indoor units. The master of the first tube
       ' leaving an ice thermal storage unit drives the service-valve tubes.
-      If Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PACS4CCOOL AndAlso Me._tubingSystem.IndoorUnits.Count = 4 Then
+      If Not Me._tubingSystem.OutdoorUnitDivision Is Nothing AndAlso Me._tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PACS4CCOOL AndAlso Me._tubingSystem.IndoorUnits.Count = 4 Then
 
         'P850形の氷蓄熱槽
         Dim iceTube As FixedTube = Nothing
