@@ -845,10 +845,11 @@ Public Class TubingSystem_JP
 
                             '室内機からの最大長をとる
                             For Each indoorUnit As IndoorUnit In _indoorUnits
-                                For Each tube As Tube In indoorUnit.InItems
+                                For Each inItem As Object In indoorUnit.InItems
+                                    Dim tube As Tube = TryCast(inItem, Tube)
                                     ' Only tubes belonging to the current subsystem are
                                     ' measured.
-                                    If eq1600Tubes.Contains(tube.Key) Then
+                                    If Not tube Is Nothing AndAlso eq1600Tubes.Contains(tube.Key) Then
                                         Dim tubeLen As Double
 
                                         tubeLen = Me.Connection.GetTopConnectedTubeLength(tube, Nothing, False, Nothing)
