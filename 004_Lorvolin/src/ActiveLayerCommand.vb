@@ -188,6 +188,9 @@ Public Class ActiveLayerCommand : Inherits CommandBase
 
 			'描画
 			e.DrawFocusRectangle()
+
+			brush.Dispose()
+			pen.Dispose()
 		End If
 	End Sub
 
