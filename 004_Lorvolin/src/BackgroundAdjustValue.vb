@@ -161,8 +161,8 @@ Public Class BackgroundAdjustValue
     End Property
 
     Public Shared Function FromItem(ByVal item As BackgroundAdjustValue) As BackgroundAdjustValue
-        ' The copy is built with the default mode 両方, so the mode of item is not carried over.
-        Dim ret As New BackgroundAdjustValue
+        ' The copy is built with the mode of item.
+        Dim ret As New BackgroundAdjustValue(item._adjustMode)
         ret.WidthMeasure = item.WidthMeasure
         ret.HeightMeasure = item.HeightMeasure
         ret.WidthReal = item.WidthReal
