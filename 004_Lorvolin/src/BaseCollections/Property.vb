@@ -155,9 +155,9 @@ Namespace BaseCollections
                 Return _note
             End Get
             Set(ByVal Value As String)
-                ' Compares references, not text. An equal string from another instance still
-                ' counts as a change and clears _saved.
-                If _note Is Value Then
+                ' Compares text, not references. An equal string from another instance does not
+                ' count as a change and leaves _saved as it is.
+                If String.Equals(_note, Value) Then
                     Exit Property
                 End If
                 _note = Value
