@@ -453,7 +453,7 @@ Public MustInherit Class CommandBase
 								Dim index As Integer = toolStripItem.Text.LastIndexOf("(&")
 								If index = 0 Then
 									Dim index2 As Integer = toolStripItem.Text.LastIndexOf(")")
-									toolStripItem.Text = toolStripItem.Text.Substring(0, index2) & text
+									toolStripItem.Text = toolStripItem.Text.Substring(0, index2 + 1) & text
 								ElseIf index > 0 Then
 									toolStripItem.Text = text & toolStripItem.Text.Substring(index)
 								Else
