@@ -107,8 +107,8 @@ Public Class Commands
 	''' <remarks></remarks>
 	Public Sub New(ByVal root As Lorvolin.Root)
 		_root = root
-		' ReadOnly fields can be assigned only here. DrawingPaperSize and RotationCommand are
-		' created without an image.
+		' ReadOnly fields can be assigned only here. Commands given Nothing as the second
+		' argument are created without an image.
 		DrawingPaperSize = New DrawingPaperSizeCommand(_root, Nothing)
 		Undo = New UndoCommand(_root, Lorvolin.Properties.Resources.Edit_Undo)
 		Redo = New RedoCommand(_root, Lorvolin.Properties.Resources.Edit_Redo)
@@ -117,6 +117,12 @@ Public Class Commands
 		ZoomAll = New ZoomAllCommand(_root, Lorvolin.Properties.Resources.toolbox_zoomall)
 		ZoomIn = New ZoomInCommand(_root, Lorvolin.Properties.Resources.toolbox_zoomin)
 		ZoomOut = New ZoomOutCommand(_root, Lorvolin.Properties.Resources.toolbox_zoomout)
+		SelectAll = New SelectAllCommand(_root, Nothing)
+		LayersProperty = New LayersPropertyCommand(_root, Nothing)
+		GridlineView = New GridlineViewCommand(_root, Nothing)
+		GridProperty = New GridPropertyCommand(_root, Nothing)
+		ZoomArea = New ZoomAreaCommand(_root, Nothing)
+		GripScroll = New GripScrollCommand(_root, Nothing)
 		RotationCommand = New RotationShapesCommand(root, Nothing)
 	End Sub
 
