@@ -286,7 +286,7 @@ Friend Class AddressSettingsDialog
                                 End If
 
                                 ' 2019/01/08 address値を直接グリッドへ格納
-                                .SetData(row, ColumnKeys.集中制御アドレス, controllerAddressInUnit.Address.ToString)
+                                .SetData(row, ColumnKeys.集中制御アドレス, If(controllerAddressInUnit.ZoneNumber > 0, controllerAddressInUnit.Address.ToString, ""))
 
                                 If controllerAddressInUnit.SystemNumber > 0 Then
                                     .SetData(row, ColumnKeys.系統, controllerAddressInUnit.SystemNumber.ToString)
@@ -447,7 +447,7 @@ Friend Class AddressSettingsDialog
             If .GetData(row, ColumnKeys.グループ) IsNot Nothing Then groupNumber = ConvertValue.ToInt(.GetData(row, ColumnKeys.グループ).ToString)
             ' Zone and group fold into one address as (zone - 1) * 16 + group; zone 7, group 5 is
             ' first folded to zone 3 and gives 2 * 16 + 5 = 37, the same as zone 3, group 5.
-            .SetData(row, ColumnKeys.集中制御アドレス, ((zoneNumber - 1) * 16 + groupNumber).ToString)
+            .SetData(row, ColumnKeys.集中制御アドレス, If(zoneNumber > 0, ((zoneNumber - 1) * 16 + groupNumber).ToString, ""))
         End With
     End Sub
 
@@ -462,7 +462,7 @@ Friend Class AddressSettingsDialog
             cr = .GetCellRange(.Rows.Fixed, ColumnKeys.ゾーン, .Rows.Count - 1, ColumnKeys.集中制御アドレス)
             cr.Clear(C1.Win.C1FlexGrid.ClearFlags.Content)
             Dim no As Integer = 0
-            Dim zoneNumber As Integer = 1
+            Dim zoneNumber As Integer = If(Me._zoneRangeKey = ZoneRangeKeys.Zone5to8, 5, 1)
             Dim groupNumber As Integer = 0
             Dim unitNumber As Integer = 0
             Dim zoneCount As Integer = 1
