@@ -532,6 +532,13 @@ Partial Public Class BackgroundImportDialogEx
                 ' source page.
                 cg.GroupLocked = True
                 cg.Refresh()
+                ' Like the loop below, a shape that existed before gets no addition entry.
+                For Each shape As SdoShape In addedShapes
+                    If shape.ParentShapeKey = cg.Key AndAlso Not updatedShapeKeys.Contains(shape.Key) Then
+                        undoBuffer.AddShape(SdoUndoActionTypes.Add, shape.Key, True, False)
+                    End If
+                Next
+                undoBuffer.AddShape(SdoUndoActionTypes.Add, cg.Key, False, False)
             End If
 
             '-----------------------------------------------------
