@@ -186,7 +186,7 @@ Namespace DialogObjects
                 Dim sdoShape = TryCast(_sdoActivePage.Shapes.Item(measureShapeKey), SdoGroupShape)
                 ' A matching key alone is not enough; only a shape tagged with MeasureShapeTag is
                 ' treated as a measuring bar.
-                If TypeOf sdoShape.Tag Is MeasureShapeTag Then
+                If sdoShape IsNot Nothing AndAlso TypeOf sdoShape.Tag Is MeasureShapeTag Then
                     result = sdoShape
                 End If
             End If
