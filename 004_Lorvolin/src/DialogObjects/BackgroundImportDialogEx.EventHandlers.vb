@@ -588,11 +588,30 @@ Namespace DialogObjects
                         ' This lets the cell and the derived values follow every keystroke in the
                         ' value column (column 2) of the real-size rows.
                         Dim data As String = _backgroundAdjustGrid.Editor.Text & e.KeyChar.ToString()
+                        Dim editBox = TryCast(_backgroundAdjustGrid.Editor, TextBoxBase)
+                        If editBox IsNot Nothing Then data = GetTextAfterKeyPress(editBox, e.KeyChar)
                         _backgroundAdjustGrid.SetData(e.Row, e.Col, data)
                         _backgroundAdjustGrid_CellChanged(_backgroundAdjustGrid, New RowColEventArgs(e.Row, e.Col))
                     End If
             End Select
         End Sub
+
+        Private Shared Function GetTextAfterKeyPress(box As TextBoxBase, keyChar As Char) As String
+            Dim text As String = box.Text
+            Dim start As Integer = Math.Min(Math.Max(box.SelectionStart, 0), text.Length)
+            Dim length As Integer = Math.Min(Math.Max(box.SelectionLength, 0), text.Length - start)
+            If keyChar = ControlChars.Back Then
+                If length = 0 AndAlso start > 0 Then
+                    start -= 1
+                    length = 1
+                End If
+                Return text.Remove(start, length)
+            End If
+            If Char.IsControl(keyChar) Then
+                Return text
+            End If
+            Return text.Remove(start, length).Insert(start, keyChar.ToString())
+        End Function
 
         ''' <summary>
         ''' Does nothing unless the sender is a menu item whose Tag is a BackgroundAdjustValue.
