@@ -209,7 +209,8 @@ Partial Public Class CentralizedControlEquipmentDialog
 				Dim targetType As CentralControllerNodeTypes = Me.GetNodeType(targetNode)
 				Select Case targetType
 				' These targets are rejected explicitly, so the effect stays None.
-				Case CentralControllerNodeTypes.ThirdParty, CentralControllerNodeTypes.EmergencyShutdown, CentralControllerNodeTypes.CloudController, CentralControllerNodeTypes.LonWorkInterface, CentralControllerNodeTypes.PA_Line
+				Case CentralControllerNodeTypes.ThirdParty, CentralControllerNodeTypes.EmergencyShutdown, CentralControllerNodeTypes.CloudController, CentralControllerNodeTypes.LonWorkInterface, CentralControllerNodeTypes.PA_Line _
+					, CentralControllerNodeTypes.系統, CentralControllerNodeTypes.ONOFFController, CentralControllerNodeTypes.ScheduleTimer, CentralControllerNodeTypes.BACnetAdaptor, CentralControllerNodeTypes.RemoteMonitoringAdaptor, CentralControllerNodeTypes.PulseMeter
 					Exit Select
 				Case CentralControllerNodeTypes.Link
 					effect = DragDropEffects.Move
@@ -223,7 +224,7 @@ Partial Public Class CentralizedControlEquipmentDialog
 					effect = DragDropEffects.Move
 					Exit Select
 
-				Case CentralControllerNodeTypes.系統, CentralControllerNodeTypes.SeriparaIO, CentralControllerNodeTypes.ONOFFController, CentralControllerNodeTypes.ScheduleTimer, CentralControllerNodeTypes.BACnetAdaptor, CentralControllerNodeTypes.RemoteMonitoringAdaptor, CentralControllerNodeTypes.PulseMeter
+				Case CentralControllerNodeTypes.SeriparaIO
 					effect = DragDropEffects.Move
 					Exit Select
 				End Select
