@@ -613,8 +613,9 @@ Partial Public Class CentralizedControlEquipmentDialog
         Dim nodes As New CentralizedControllerNodes(Nothing)
         SaveData(nodes)
 
-        Dim dia As New CentralControlDiagramPreviewDiagram(_root, nodes)
-        dia.ShowDialog(Me)
+        Using dia As New CentralControlDiagramPreviewDiagram(_root, nodes)
+            dia.ShowDialog(Me)
+        End Using
     End Sub
 #End Region
 
