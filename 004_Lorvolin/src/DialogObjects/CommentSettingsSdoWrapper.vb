@@ -246,7 +246,7 @@ Namespace DialogObjects
                 ' Rounds each pin to the nearest multiple of 10 while dragging, with halves going
                 ' up. For example, 23 becomes 20, 25 becomes 30 and 27 becomes 30. The offset is
                 ' the distance to that multiple, so subtracting it lands exactly on the grid.
-                Dim offset As New SdoPoint(targetShape.Pin.X - ((targetShape.Pin.X + 5) \ 10) * 10, targetShape.Pin.Y - ((targetShape.Pin.Y + 5) \ 10) * 10)
+                Dim offset As New SdoPoint(targetShape.Pin.X - Math.Floor((targetShape.Pin.X + 5) / 10) * 10, targetShape.Pin.Y - Math.Floor((targetShape.Pin.Y + 5) / 10) * 10)
                 targetShape.Pin = New SdoPoint(targetShape.Pin.X - offset.X, targetShape.Pin.Y - offset.Y)
                 targetShape.Refresh()
             Next
