@@ -114,6 +114,7 @@ Friend Class CustomPrintPreviewDialog
         ' The old combo is unhooked first so it cannot move StartPage after it is replaced.
         RemoveHandler Me.pageToolStripComboBox.SelectedIndexChanged, AddressOf Me.pageToolStripComboBox_SelectedIndexChanged
         Me.ToolStrip1.Items.Remove(Me.pageToolStripComboBox)
+        Me.pageToolStripComboBox.Dispose()
         Me.pageToolStripComboBox = Nothing
 
         Me.pageToolStripComboBox = New Windows.Forms.ToolStripComboBox
