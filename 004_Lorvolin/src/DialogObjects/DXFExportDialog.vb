@@ -644,6 +644,8 @@ Partial Friend Class DXFExportDialog
               filePath = System.IO.Path.Combine(exportFolderTextBox.Text, GetExportFileName(ts, mode))
               dxfPage.Append(page, dxfStream, filePath)
               dxfStream.SaveFile(filePath)
+              dxfStream.Dispose()
+              dxfStream = Nothing
             End If
           Next
         End If
@@ -828,6 +830,8 @@ Partial Friend Class DXFExportDialog
               filePath = System.IO.Path.Combine(exportFolderTextBox.Text, GetExportFileName(ts, targetFloor))
               dxfPage.Append(page, dxfStream, filePath)
               dxfStream.SaveFile(filePath)
+              dxfStream.Dispose()
+              dxfStream = Nothing
             End If
           Next
         End If
@@ -967,6 +971,8 @@ Partial Friend Class DXFExportDialog
           filePath = System.IO.Path.Combine(exportFolderTextBox.Text, GetExportFileName(ccn))
           dxfPage.Append(page, dxfStream, filePath)
           dxfStream.SaveFile(filePath)
+          dxfStream.Dispose()
+          dxfStream = Nothing
         End If
       Next
       result = True
