@@ -43,9 +43,11 @@ Friend Class filePropertyDialog
 
         'rootオブジェクトの参照を取得
         _root = root
-        ' This can be Nothing when no document is open. The floor button and the OK check handle
-        ' that case.
-        _document = root.ActiveDocument
+        ' This stays Nothing for a new file or when no document is open. The floor button and the
+        ' OK check handle that case.
+        If showProperty Then
+            _document = root.ActiveDocument
+        End If
 
         AddHandler Me.Load, AddressOf this_Load
         AddHandler Me.FormClosed, AddressOf this_FormClosed
