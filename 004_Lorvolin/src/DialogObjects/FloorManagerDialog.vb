@@ -246,7 +246,6 @@ Partial Public Class FloorManagerDialog
                     For Each rm As DocumentObjects.Room In _document.Rooms
                         If roomFloorKeyDic(rm.Key) = oldFloor.Key Then
                             rm.Floor = newFloor
-                            Exit For
                         End If
                     Next
                 End If
@@ -400,7 +399,6 @@ Partial Public Class FloorManagerDialog
             For Each rm As DocumentObjects.Room In _document.Rooms
                 If Not rm.Floor Is Nothing AndAlso rm.Floor.Key = flr.Key Then
                     rm.Floor = Nothing
-                    Exit For
                 End If
             Next
         Next
@@ -753,8 +751,9 @@ TypeOf mainGrid.Rows(row).UserData Is Lorvolin.DocumentObjects.Floor Then
                 mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.フロア名, "B" & col.ToString & "F")
                 mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.階高, CStr(CDbl(dialog.FloorHeight).ToString("0.00")))
             Next
-            mainGrid.Redraw = True
         End If
+        mainGrid.Redraw = True
+        dialog.Dispose()
     End Sub
 #End Region
 
