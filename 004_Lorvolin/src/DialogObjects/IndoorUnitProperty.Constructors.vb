@@ -34,7 +34,7 @@ Partial Friend Class IndoorUnitProperty
     Private rmDescriptionWidth As Integer = 300
 
     ''' <summary>
-    ''' Angle of the first selected shape. It is 0 with the single-unit constructor.
+    ''' Angle of the first selected indoor unit shape. It is 0 with the single-unit constructor.
     ''' </summary>
     Private _angleWork As Double = 0
 
@@ -142,6 +142,7 @@ Partial Friend Class IndoorUnitProperty
         ' A new unit from ObjectCreator, not one of the selected units, becomes the unit this
         ' dialog edits. It is filled from the first indoor unit only.
         iuForjudge = Me._root.ObjectCreator.CreateIndoorUnit
+        Dim baselineSet As Boolean = False
 
         ' Empty selection: the loop does nothing, the edited unit keeps the defaults from
         ' CreateIndoorUnit, and the order box stays enabled because the count is not above 1.
@@ -150,18 +151,18 @@ Partial Friend Class IndoorUnitProperty
             Dim _sdoShape As Belnedex.DrawingObjects.SdoShape = CType(sdoShapeSelection.ItemAt(iLoop), Belnedex.DrawingObjects.SdoShape)
 
             ' Shapes whose Tag is not an IndoorUnit are skipped but still count in
-            ' sdoShapeSelection.Count. If the shape at index 0 is one of them, nothing is
-            ' imported, _angleWork stays 0, and later units are compared against default values.
+            ' sdoShapeSelection.Count. The first indoor unit found is imported as the baseline.
             If TypeOf (_sdoShape.Tag) Is DocumentObjects.IndoorUnit Then
 
                 Dim indoorUnit As DocumentObjects.IndoorUnit = CType(_sdoShape.Tag, DocumentObjects.IndoorUnit)
 
 
-                ' The first shape in the selection is the baseline that every later unit is
+                ' The first indoor unit in the selection is the baseline that every later unit is
                 ' compared against.
-                If iLoop = 0 Then
+                If Not baselineSet Then
                     'オリジナル値を設定
                     iuForjudge.Import(indoorUnit, False)
+                    baselineSet = True
 
 
                     _angleWork = _sdoShape.Angle
@@ -191,7 +192,7 @@ Partial Friend Class IndoorUnitProperty
                     End If
 
                     If indoorUnit.Temperature.DB.Winter <> iuForjudge.Temperature.DB.Winter Then
-                        _sDBVarious = True
+                        _wDBVarious = True
                     End If
 
                     If indoorUnit.Temperature.WB.Summer <> iuForjudge.Temperature.WB.Summer Then
@@ -199,14 +200,14 @@ Partial Friend Class IndoorUnitProperty
                     End If
 
                     If indoorUnit.Temperature.WB.Winter <> iuForjudge.Temperature.WB.Winter Then
-                        _sWBVarious = True
+                        _wWBVarious = True
                     End If
 
                     If indoorUnit.Temperature.RH.Summer <> iuForjudge.Temperature.RH.Summer Then
                         _sRHVarious = True
                     End If
                     If indoorUnit.Temperature.RH.Winter <> iuForjudge.Temperature.RH.Winter Then
-                        _sRHVarious = True
+                        _wRHVarious = True
                     End If
                     If indoorUnit.Timer <> iuForjudge.Timer Then
                         _timerVarious = True
@@ -214,7 +215,7 @@ Partial Friend Class IndoorUnitProperty
                     If indoorUnit.RelayBoard <> iuForjudge.RelayBoard Then
                         _relayBoardVarious = True
                     End If
-                    If indoorUnit.MainRemoteController IsNot Nothing Then
+                    If indoorUnit.MainRemoteController IsNot iuForjudge.MainRemoteController Then
                         _remoconVarious = True
                     End If
 
