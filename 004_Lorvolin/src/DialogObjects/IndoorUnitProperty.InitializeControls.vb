@@ -455,7 +455,9 @@ Namespace DialogObjects
                     Dim wkText As String = div.Text
                     ' The prefix is written into the division's own Text, which is what the combo
                     ' shows.
-                    div.Text = "旧機種 - " & wkText
+                    If Not wkText.StartsWith("旧機種 - ", StringComparison.Ordinal) Then
+                        div.Text = "旧機種 - " & wkText
+                    End If
                     Me.divisionComboBox.Items.Add(div)
                 Next
             End If
