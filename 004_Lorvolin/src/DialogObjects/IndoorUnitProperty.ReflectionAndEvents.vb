@@ -497,7 +497,7 @@ Namespace DialogObjects
                 If oldRemote IsNot Nothing AndAlso _mainRmOptionList.ContainsKey(oldRemote.Key) Then
 
                     Dim list As New List(Of Integer)(_mainRmOptionList.Keys)
-                    _mainRmOptionC1Combo.SelectedIndex = list.IndexOf(oldRemote.Key) + 1
+                    _mainRmOptionC1Combo.SelectedIndex = list.IndexOf(oldRemote.Key) + If(isZoneController, 0, 1)
 
                 Else
 
