@@ -87,7 +87,7 @@ Public Class InputTubeLengthDialog
         Me.tubeLengthTextBox.SelectAll()
     End Sub
 
-    Private Sub this_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub this_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Me.DesignMode = False Then
             Me.MinimumSize = _saveSize
             _root.MainWindow.Cursor = Cursors.Default
