@@ -226,10 +226,12 @@ Partial Class LinkSystemListDialog
     Private Sub outdoorUnitAddressSettingsButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles outdoorUnitAddressSettingsButton.Click
         Dim dialog As OutdoorUnitAddressSettings
         ' Reads the link number from column 0 of whichever link grid row is current.
+        If Me.linkFlexGrid.Row < Me.linkFlexGrid.Rows.Fixed Then Exit Sub
         Dim linkSystemNumber As Integer = CInt(Me.linkFlexGrid.Item(Me.linkFlexGrid.Row, linkColumnKeys.リンク番号))
 
         dialog = New OutdoorUnitAddressSettings(Me._root, linkSystemNumber)
         dialog.ShowDialog(Me)
+        dialog.Dispose()
 
     End Sub
 #End Region
