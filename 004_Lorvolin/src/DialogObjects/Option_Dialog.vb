@@ -231,6 +231,8 @@ Partial Friend Class Option_Dialog
         Try
             _imageList.Images.Clear()
             _imageList.ImageSize = New System.Drawing.Size(16, 16)
+            ' The handle is created first so that each Add copies the bitmap into the image list.
+            Dim imageListHandle As IntPtr = _imageList.Handle
             For Each key In _colors.Keys
                 Dim rgb As Drawing.Color = _colors.Item(key)
                 bmp = New System.Drawing.Bitmap(16, 16)
@@ -245,6 +247,7 @@ Partial Friend Class Option_Dialog
                     _imageList.Images.Add(CInt(key).ToString(), bmp)
                 End Using
                 g.Dispose()
+                bmp.Dispose()
             Next
         Catch ex As Exception
             ' On error, the images added so far are kept and the items are still listed.
@@ -438,8 +441,9 @@ Partial Friend Class Option_Dialog
 
     Private Sub positionSetting_Button_Click(sender As Object, e As EventArgs) _
         Handles positionSetting_Button.Click
-        Dim dlg As New CommentSettingsDialog(Me._root)
-        dlg.ShowDialog(Me)
+        Using dlg As New CommentSettingsDialog(Me._root)
+            dlg.ShowDialog(Me)
+        End Using
     End Sub
 
     ''' <summary>
