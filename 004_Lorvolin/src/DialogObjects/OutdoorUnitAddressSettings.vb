@@ -183,11 +183,11 @@ Friend Class OutdoorUnitAddressSettings
 
                     Dim unit As DocumentObjects.OutdoorUnit = DirectCast(.Rows(row).UserData, DocumentObjects.OutdoorUnit)
 
-                    ' A cell never filled since loading holds Nothing, and CInt turns that into 0,
+                    ' A cell that holds Nothing, is empty or is not a whole number becomes 0,
                     ' the same value that loading shows as an empty cell. Locked cells are written
                     ' back too.
-                    unit.SystemAddress = CInt(.Item(row, ColumnKeys.系統アドレス))
-                    unit.OutdoorUnitAddress = CInt(.Item(row, ColumnKeys.室外機アドレス))
+                    unit.SystemAddress = ToAddress(.Item(row, ColumnKeys.系統アドレス))
+                    unit.OutdoorUnitAddress = ToAddress(.Item(row, ColumnKeys.室外機アドレス))
 
                 End If
 
@@ -196,6 +196,14 @@ Friend Class OutdoorUnitAddressSettings
         End With
 
     End Sub
+
+    Private Shared Function ToAddress(ByVal value As Object) As Integer
+        Dim result As Integer = 0
+        If value IsNot Nothing AndAlso Not Integer.TryParse(value.ToString(), result) Then
+            result = 0
+        End If
+        Return result
+    End Function
 
 #Region "イベント"
 
