@@ -75,13 +75,15 @@ Friend Class OutdoorUnitProperty
         '作業用コピーを作成
         Dim outdoorUnit As DocumentObjects.OutdoorUnit = Me._root.ObjectCreator.CreateOutdoorUnit
 
+        Dim isFirst As Boolean = True
         '選択されている要素を処理
         For index As Integer = 0 To sdoShapeSelection.Count - 1
             Dim sdoShape As Belnedex.DrawingObjects.SdoShape = sdoShapeSelection.ItemAt(index)
             If TypeOf sdoShape.Tag Is DocumentObjects.OutdoorUnit Then
                 Dim sdoShapeTag As DocumentObjects.OutdoorUnit = DirectCast(sdoShape.Tag, DocumentObjects.OutdoorUnit)
 
-                If index = 0 Then   '最初の一個だけはコピーを作る
+                If isFirst Then   '最初の一個だけはコピーを作る
+                    isFirst = False
                     Call outdoorUnit.Import(sdoShapeTag, False)
                     '角度は最初に格納しておく
                     _angleWork = sdoShape.Angle
@@ -277,6 +279,8 @@ Friend Class OutdoorUnitProperty
             capacityUnitLabel.Location = New System.Drawing.Point(capacityUnitLabel.Location.X, capacityUnitLabel.Location.Y - 26)
             horsePowerValueLabel.Location = New System.Drawing.Point(horsePowerValueLabel.Location.X, horsePowerValueLabel.Location.Y - 26)
             horsePowerLabel.Location = New System.Drawing.Point(horsePowerLabel.Location.X, horsePowerLabel.Location.Y - 26)
+            angleGroupBox.Location = New System.Drawing.Point(angleGroupBox.Location.X, angleGroupBox.Location.Y - 26)
+            elevationGroupBox.Location = New System.Drawing.Point(elevationGroupBox.Location.X, elevationGroupBox.Location.Y - 26)
             UseBranchGroupBox.Location = New System.Drawing.Point(UseBranchGroupBox.Location.X, UseBranchGroupBox.Location.Y - 26)
 
             unitNumberLabel.Visible = False
@@ -362,9 +366,9 @@ Friend Class OutdoorUnitProperty
             Dim sdoShape As Belnedex.DrawingObjects.SdoShape = selection.ItemAt(index)
             If TypeOf sdoShape.Tag Is Lorvolin.DocumentObjects.OutdoorUnit Then
                 Dim sdoShapeTag As Lorvolin.DocumentObjects.OutdoorUnit = DirectCast(sdoShape.Tag, Lorvolin.DocumentObjects.OutdoorUnit)
-                ' Written when all selected units shared one division, or when the user picked
-                ' one. If they shared one and the combo is empty, Nothing is written.
-                If Not _divisionVarious Or Not Me.divisionComboBox.SelectedItem Is Nothing Then
+                ' Written only when a division is selected in the combo. An empty combo keeps
+                ' each unit's own division.
+                If Not Me.divisionComboBox.SelectedItem Is Nothing Then
                     sdoShapeTag.MasterDivision = DirectCast(Me.divisionComboBox.SelectedItem, Lorvolin.FixedDataObjects.FixedOutdoorUnitDivision)
                 End If
                 ' Same rule as the division. With mixed models left blank, each unit keeps its own
@@ -816,6 +820,7 @@ Friend Class OutdoorUnitProperty
             If Me._document Is Nothing Then Me._document = Me._root.ActiveDocument
 
             'ダイアログサイズを保存しておく
+            Me._saveSize = Me.Size
             Me.MinimumSize = Me.Size
             result = True
 
