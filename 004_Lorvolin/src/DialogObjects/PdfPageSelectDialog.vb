@@ -103,6 +103,8 @@ Public Class PdfPageSelectDialog
             Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
             ' サムネイル画像を作る
             Dim tmpImg As System.Drawing.Image = CreateThumbnailImage(img, _pageImageList.ImageSize.Width, _pageImageList.ImageSize.Height, pageNum.ToString + _root.TextManager.GetText(TextResourceKeys.画面_PDF選択画面, 4))
+            ' The handle is created first so that each Add copies the thumbnail into the image list.
+            Dim imageListHandle As IntPtr = _pageImageList.Handle
             ' 追加するリストの場所によって、場合分け
             If index >= _pageImageList.Images.Count Then
                 Try
@@ -122,6 +124,9 @@ Public Class PdfPageSelectDialog
                 ' thumbnail.
                 _pageImageList.Images.Item(index) = tmpImg
             End If
+            tmpImg.Dispose()
+            img.Dispose()
+            ms.Dispose()
 
             ' ListView にサムネイル画像を表示する
             viewItem = New ListViewItem
@@ -198,7 +203,11 @@ Public Class PdfPageSelectDialog
     End Sub
 
     Private Sub _pagelistView_ItemSelectionChanged(sender As Object, e As ListViewItemSelectionChangedEventArgs) Handles _pagelistView.ItemSelectionChanged
-        _selectedItem = e.Item
+        If e.IsSelected Then
+            _selectedItem = e.Item
+        ElseIf e.Item Is _selectedItem Then
+            _selectedItem = Nothing
+        End If
         _okButton.Enabled = (Not _selectedItem Is Nothing)
     End Sub
 
