@@ -124,6 +124,7 @@ Partial Friend Class PowerSupplyWiringTypeSelectDialog
             End If
 
             ' The size at this point becomes the minimum, so the dialog cannot be shrunk below it.
+            _saveSize = Me.Size
             Me.MinimumSize = Me.Size
 
             result = True
