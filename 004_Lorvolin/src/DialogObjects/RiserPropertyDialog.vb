@@ -140,7 +140,7 @@ Public Class RiserPropertyDialog
 
     End Sub
 
-    Private Sub this_Load(sender As Object, e As EventArgs)
+    Private Sub this_Load(sender As Object, e As EventArgs) Handles Me.Load
         If Not Me.DesignMode Then
             '最小サイズに追加
             Me.MinimumSize = _saveSize
