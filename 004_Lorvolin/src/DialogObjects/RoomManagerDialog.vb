@@ -124,9 +124,9 @@ Public Class RoomManagerDialog
         For rowIndex As Integer = mainGridDataTopRow To mainGrid.Rows.Count - 1
             ' Names are compared with trailing spaces removed, so "A" and "A " count as
             ' duplicates. Leading spaces still matter.
-            Dim name As String = mainGrid.GetData(rowIndex, Columns.ルーム名).ToString.TrimEnd
+            Dim name As String = Convert.ToString(mainGrid.GetData(rowIndex, Columns.ルーム名)).TrimEnd
             For rowIndex2 As Integer = rowIndex + 1 To mainGrid.Rows.Count - 1
-                If name = mainGrid.GetData(rowIndex2, Columns.ルーム名).ToString.TrimEnd Then
+                If name = Convert.ToString(mainGrid.GetData(rowIndex2, Columns.ルーム名)).TrimEnd Then
                     ' Selects the first row of the first duplicate pair found before warning.
                     mainGrid.[Select](rowIndex, Columns.ルーム名)
                     MessageBox.Show(_root.TextManager.GetText(81508), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
