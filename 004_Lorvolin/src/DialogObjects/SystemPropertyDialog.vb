@@ -206,7 +206,7 @@ Public Class systemPropertyDialog
 
     ''' <summary>
     ''' CDbl throws on text it cannot parse. In 海外版 mode ErrorCheck skips elevation, anti-freeze,
-    ''' flow and room sizes, so those reach CDbl as typed.
+    ''' flow and room sizes, so those are read as typed through ConvertValue.ToDouble.
     ''' </summary>
     Public Sub ReflectionInputData(ByVal system As TubingSystem)
         '入力データ反映
@@ -220,14 +220,14 @@ Public Class systemPropertyDialog
         system.Temperature.WB.Winter = CDbl(wbWinterTextBox.Text)
         system.Temperature.RH.Summer = CDbl(rhSummerTextBox.Text)
         system.Temperature.RH.Winter = CDbl(rhWinterTextBox.Text)
-        system.WaterTemp.Summer = CDbl(waterTempSummerTextBox.Text)
-        system.WaterTemp.Winter = CDbl(waterTempWinterTextBox.Text)
-        system.MeasureCoefficient = CDbl(coefForEquivLengthTextBox.Text)
-        system.Elevation = CDbl(elevationTextBox.Text)
-        system.AntiFreezeSolution = CDbl(antiFreezeSolutionTextBox.Text)
-        system.MinRoomDimensionLength = CDbl(roomDimensionLengthTextBox.Text)
-        system.MinRoomDimensionWidth = CDbl(roomDimensionWidthTextBox.Text)
-        system.MinRoomDimensionHeight = CDbl(roomDimensionHeightTextBox.Text)
+        system.WaterTemp.Summer = ConvertValue.ToDouble(waterTempSummerTextBox.Text)
+        system.WaterTemp.Winter = ConvertValue.ToDouble(waterTempWinterTextBox.Text)
+        system.MeasureCoefficient = ConvertValue.ToDouble(coefForEquivLengthTextBox.Text)
+        system.Elevation = ConvertValue.ToDouble(elevationTextBox.Text)
+        system.AntiFreezeSolution = ConvertValue.ToDouble(antiFreezeSolutionTextBox.Text)
+        system.MinRoomDimensionLength = ConvertValue.ToDouble(roomDimensionLengthTextBox.Text)
+        system.MinRoomDimensionWidth = ConvertValue.ToDouble(roomDimensionWidthTextBox.Text)
+        system.MinRoomDimensionHeight = ConvertValue.ToDouble(roomDimensionHeightTextBox.Text)
         ' The bottom-floor boxes are read only in 国内 mode, matching where they are shown and
         ' checked.
         If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
@@ -235,7 +235,7 @@ Public Class systemPropertyDialog
             system.MinBottomFloorRoomDimensionWidth = CDbl(bottomRoomDimensionWidthTextBox.Text)
             system.MinBottomFloorRoomDimensionHeight = CDbl(bottomRoomDimensionHeightTextBox.Text)
         End If
-        system.WaterFlow = CDbl(waterAndFlowTextBox.Text)
+        system.WaterFlow = ConvertValue.ToDouble(waterAndFlowTextBox.Text)
 
         If system.DrawingMode = DrawingModeKeys.平面図 Then
             ' The snapshot is taken before FloorList.Clear, so floors that stay checked keep their
