@@ -482,7 +482,7 @@ Partial Class tableEditDialog
                         .Cols(index).Width = 25
                     Case OutdoorUnitCols.図番
                         _cellData = 32
-                        Me.systemC1FlexGrid.Cols(index).DataType = GetType(String)
+                        .Cols(index).DataType = GetType(String)
                         .Cols(index).Width = 69
                     ' In the domestic mode this case leaves _cellData as set for 図番; the column is
                     ' hidden in Load.
@@ -937,6 +937,7 @@ Partial Class tableEditDialog
                 ou.UnitNumber = DirectCast(Me.outdoorUnitC1FlexGrid.Item(ouIndex, 2), Integer)
             End If
             ou.Ballvalve = CBool(Me.outdoorUnitC1FlexGrid.Item(ouIndex, 5))
+            ou.WaterFlow = CDbl(Me.outdoorUnitC1FlexGrid.Item(ouIndex, 6))
             ouIndex += 1
         Next
 
@@ -1144,9 +1145,12 @@ Partial Class tableEditDialog
         Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = Me.outdoorUnitC1FlexGrid
         grid.Redraw = False
 
-        ' DirectCast accepts only a boxed Integer in the cell, or Nothing, which reads as 0.
+        ' The edited cell holds the text chosen from the combo, so it is read with CInt and stored
+        ' back as an Integer. For the other rows, DirectCast accepts only a boxed Integer in the
+        ' cell, or Nothing, which reads as 0.
         ' Numbers here come from the 1-3 combo list built in ReadOutdoorUnit and are not clamped.
-        Dim newNumber As Integer = DirectCast(grid.Item(changedRow, 2), Integer)
+        Dim newNumber As Integer = CInt(grid.Item(changedRow, 2))
+        grid.Item(changedRow, 2) = newNumber
 
         ' Keyed by grid row so each new number goes back to the right row; the values hold the old
         ' numbers being ordered.
