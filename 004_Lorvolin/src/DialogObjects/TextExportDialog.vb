@@ -187,7 +187,7 @@ Friend Class TextExportDialog
         Dim filePath As String = Me.exportLocationTextBox.Text
         Dim dividecode As String = "\"
         '処理ファイルパスに\を追加
-        If filePath.Substring(filePath.Length) <> dividecode Then
+        If filePath.Length > 0 AndAlso Not filePath.EndsWith(dividecode) Then
             ' Each file name is concatenated straight onto this path, so it has to end in a
             ' separator.
             filePath = filePath + dividecode
