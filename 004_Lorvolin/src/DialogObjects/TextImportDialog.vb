@@ -129,7 +129,7 @@ Friend Class TextImportDialog
 
         Dim nowChecked As Boolean = False
 
-        If targetPath.Substring(targetPath.Length) <> "\" Then
+        If Not targetPath.EndsWith("\") Then
             targetPath += "\"
         End If
 
@@ -202,7 +202,7 @@ Friend Class TextImportDialog
             ElseIf rhChanged Then
                 newWB = calc.GetWB(newDB, newWB, newRH)
             Else
-                newRH = calc.GetRH(newDB, newRH)
+                newRH = calc.GetRH(newDB, newWB)
             End If
         End If
         db = newDB
@@ -220,9 +220,10 @@ Friend Class TextImportDialog
         End If
 
         Try
-            Dim reader As New System.IO.StreamReader(filePath, System.Text.Encoding.Default)
+            Using reader As New System.IO.StreamReader(filePath, System.Text.Encoding.Default)
 
             Dim lineList As New List(Of String)
+            Dim lineIndex As Integer = 1
 
             Dim line As String = reader.ReadLine
 
@@ -254,7 +255,7 @@ Friend Class TextImportDialog
 
                 Dim stringItems() As String = Split(line, ",")
 
-                If stringItems.Length >= SystemIndexes.水量 Then
+                If stringItems.Length > SystemIndexes.水量 Then
 
                     '系統番号の取得
                     Dim index As Integer = Lorvolin.Utilitys.ConvertValue.ToInt(stringItems(SystemIndexes.系統番号).Substring(1, 2))
@@ -282,7 +283,16 @@ Friend Class TextImportDialog
                     End If
                 End If
 
-                line = reader.ReadLine
+                If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
+                    lineIndex += 1
+                    If lineIndex < lineList.Count Then
+                        line = lineList(lineIndex)
+                    Else
+                        line = vbNullString
+                    End If
+                Else
+                    line = reader.ReadLine
+                End If
 
             Loop
 
@@ -297,6 +307,7 @@ Friend Class TextImportDialog
 
 
             ret = True
+            End Using
 
         Catch ex As Exception
 
@@ -318,7 +329,7 @@ Friend Class TextImportDialog
         End If
 
         Try
-            Dim reader As New System.IO.StreamReader(filePath, System.Text.Encoding.Default)
+            Using reader As New System.IO.StreamReader(filePath, System.Text.Encoding.Default)
 
             Dim line As String = reader.ReadLine
 
@@ -340,7 +351,7 @@ Friend Class TextImportDialog
             Do While line <> vbNullString
                 Dim stringItems() As String = Split(line, ",")
 
-                If stringItems.Length >= OutdoorUnitIndexes.水量 Then
+                If stringItems.Length > OutdoorUnitIndexes.水量 Then
 
                     Dim index As Integer = Lorvolin.Utilitys.ConvertValue.ToInt(stringItems(OutdoorUnitIndexes.系統番号).Substring(1, 2))
                     If index >= 1 AndAlso index <= sysTemp.Count Then
@@ -386,6 +397,7 @@ Friend Class TextImportDialog
             Next sys
 
             ret = True
+            End Using
 
         Catch ex As Exception
 
@@ -406,9 +418,10 @@ Friend Class TextImportDialog
         End If
 
         Try
-            Dim reader As New System.IO.StreamReader(filePath, System.Text.Encoding.Default)
+            Using reader As New System.IO.StreamReader(filePath, System.Text.Encoding.Default)
 
             Dim lineList As New List(Of String)
+            Dim lineIndex As Integer = 1
 
             Dim line As String = reader.ReadLine
 
@@ -442,7 +455,7 @@ Friend Class TextImportDialog
 
                 Dim stringItems() As String = Split(line, ",")
 
-                If stringItems.Length >= IndoorUnitIndexes.高低差 Then
+                If stringItems.Length > IndoorUnitIndexes.高低差 Then
 
                     Dim index As Integer = Lorvolin.Utilitys.ConvertValue.ToInt(stringItems(IndoorUnitIndexes.系統番号).Substring(1, 2))
                     If index >= 1 AndAlso index <= sysTemp.Count Then
@@ -481,7 +494,16 @@ Friend Class TextImportDialog
                     End If
                 End If
 
-                line = reader.ReadLine
+                If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
+                    lineIndex += 1
+                    If lineIndex < lineList.Count Then
+                        line = lineList(lineIndex)
+                    Else
+                        line = vbNullString
+                    End If
+                Else
+                    line = reader.ReadLine
+                End If
 
             Loop
 
@@ -493,6 +515,7 @@ Friend Class TextImportDialog
             Next sys
 
             ret = True
+            End Using
 
         Catch ex As Exception
 
@@ -507,7 +530,7 @@ Friend Class TextImportDialog
         Dim targetPath As String = Me.importLocationTextBox.Text
         Dim ret As Boolean = True
 
-        If targetPath.Substring(targetPath.Length) <> "\" Then
+        If Not targetPath.EndsWith("\") Then
             targetPath += "\"
         End If
 
