@@ -468,7 +468,11 @@ Public Class WizardIndoorUnitsPage
         For Each roomName As String In _parentForm.RoomNameList.Values
             roomNameBox.Items.Add(roomName)
         Next
+        Dim oldEditor As Control = UnitInformationC1FlexGrid.Cols(ColumnName.RoomName).Editor
         UnitInformationC1FlexGrid.Cols(ColumnName.RoomName).Editor = roomNameBox
+        If oldEditor IsNot Nothing Then
+            oldEditor.Dispose()
+        End If
 
     End Sub
 
@@ -513,8 +517,9 @@ Public Class WizardIndoorUnitsPage
     ''' <remarks></remarks>
     Private Sub AddButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddButton.Click
         ' The dialog is given a default name that no grid row uses yet.
-        Dim dlg As New CreateIndoorUnitDialog(_parentForm, GetDefaultUnitName, Me)
-        dlg.ShowDialog()
+        Using dlg As New CreateIndoorUnitDialog(_parentForm, GetDefaultUnitName, Me)
+            dlg.ShowDialog()
+        End Using
 
         ' The wizard re-evaluates CanLeave after the row count may have changed.
         RaiseEvent RefreshNavigationButtonEnabled()
@@ -552,12 +557,13 @@ Public Class WizardIndoorUnitsPage
         Dim rowData As EquipmentSelectionIndoorUnit = CType(UnitInformationC1FlexGrid.GetData(topRow, ColumnName.RowData), EquipmentSelectionIndoorUnit)
 
         '編集画面→OK時に戻ってきた行データを反映
-        Dim dlg As New CreateIndoorUnitDialog(_parentForm, rowData)
+        Using dlg As New CreateIndoorUnitDialog(_parentForm, rowData)
 
-        ' The grid and the hidden row data are only updated when the dialog returns OK.
-        If dlg.ShowDialog() = DialogResult.OK Then
-            Me.SetIndoorUnitData(dlg.RowData, topRow)
-        End If
+            ' The grid and the hidden row data are only updated when the dialog returns OK.
+            If dlg.ShowDialog() = DialogResult.OK Then
+                Me.SetIndoorUnitData(dlg.RowData, topRow)
+            End If
+        End Using
 
 
     End Sub
@@ -577,6 +583,9 @@ Public Class WizardIndoorUnitsPage
         If _selChanged Then
             Dim selectedCol As Integer = UnitInformationC1FlexGrid.ColSel
             Dim selectedRow As Integer = UnitInformationC1FlexGrid.RowSel
+            ' Cells written by this handler do not raise a nested round of processing.
+            _selChanged = False
+            Try
             With UnitInformationC1FlexGrid
                 ' Header rows and empty cells are ignored.
                 If selectedRow >= 2 AndAlso Not (.GetData(selectedRow, selectedCol)) Is Nothing Then
@@ -651,6 +660,9 @@ Public Class WizardIndoorUnitsPage
                     End Select
                 End If
             End With
+            Finally
+                _selChanged = True
+            End Try
         End If
 
     End Sub
