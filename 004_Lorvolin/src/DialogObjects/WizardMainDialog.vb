@@ -213,7 +213,7 @@ Public Class WizardMainDialog
         modelList.Add(cnt, "")
         cnt += 1
         For Each o As FixedIndoorUnit In FixedDatas.IndoorUnits
-            If o.FrequencyKey = 0 Or o.FrequencyKey = Me.Root.ActiveDocument.Properties.Cycle Then
+            If o.FrequencyKey = 0 Or o.FrequencyKey = Me.Document.Properties.Cycle Then
                 If o.DivisionKey = iud.Key And o.HideFlg = False Then
                     If o.UnSelectableOutdoorUnitDivisions Is Nothing OrElse (Not o.UnSelectableOutdoorUnitDivisions.ContainsKey(Me.OutdoorUnitDivision.Key)) Then
                         modelList.Add(cnt, o)
