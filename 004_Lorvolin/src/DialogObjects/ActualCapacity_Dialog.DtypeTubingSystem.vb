@@ -67,6 +67,7 @@ Partial Class actualCapacity_Dialog
                     If i = DSystemInformationHeaderColumns.相当長 Then
                         _item = .GetCellRange(3, i, 4, i)
                         _item.StyleNew.BackColor = Color.White
+                        _item.Data = ""
                     Else
                         ' String data type keeps the preformatted text exactly as it is written.
                         CType(.Cols(i), C1.Win.C1FlexGrid.Column).DataType = GetType(System.String)
@@ -74,10 +75,12 @@ Partial Class actualCapacity_Dialog
                         _item = .GetCellRange(3, i)
                         _item.StyleNew.BackColor = Color.LightCyan
                         borderColor()
+                        _item.Data = ""
                         _item2 = .GetCellRange(4, i)
                         _item2.StyleNew.BackColor = Color.LightYellow
                         _item2.StyleNew.Border.Color = Color.LightGray
                         _item2.StyleNew.Border.Direction = BorderDirEnum.Both
+                        _item2.Data = ""
                     End If
                     If CType(i, DSystemInformationHeaderColumns) = DSystemInformationHeaderColumns.冷暖房 Then
                         _item.Data = _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, TestResourceOffsetKeys.Spread, 11)
