@@ -23,10 +23,14 @@ Partial Friend Class actualCapacity_Dialog
             .Cols.Count = 20    'ヘッダ分追加
             ' Four fixed header rows, plus a cooling and a heating row for each outdoor and indoor
             ' unit. For example, 1 outdoor and 3 indoor units give 4 + (1 + 3) * 2 = 12 rows.
-            Dim rowCnt As Integer = 4 + (ts.OutdoorUnits.Count + ts.IndoorUnits.Count) * 2
-            ' The set outdoor unit gets its own row pair, reserved here and drawn first in the
-            ' calculated layout.
-            If Not ts.SetOutdoorUnit Is Nothing Then rowCnt += 2
+            ' With no tubing system, only the header rows and the blank first pair are made.
+            Dim rowCnt As Integer = 4 + 2
+            If Not ts Is Nothing Then
+                rowCnt = 4 + (ts.OutdoorUnits.Count + ts.IndoorUnits.Count) * 2
+                ' The set outdoor unit gets its own row pair, reserved here and drawn first in the
+                ' calculated layout.
+                If Not ts.SetOutdoorUnit Is Nothing Then rowCnt += 2
+            End If
             .Rows.Count = rowCnt
             .Rows.Fixed = 4     'ヘッダの行数
 
@@ -53,7 +57,7 @@ Partial Friend Class actualCapacity_Dialog
                         'セルマージなし
                         _item = .GetCellRange(4, columnsIndex)
                         _item.Data = ""
-                        _item2.StyleNew.BackColor = System.Drawing.Color.LightCyan
+                        _item.StyleNew.BackColor = System.Drawing.Color.LightCyan
                         borderColor()
                         _item2 = .GetCellRange(5, columnsIndex)
                         _item2.Data = ""
