@@ -330,8 +330,6 @@ Partial Friend Class actualCapacity_Dialog
               ' separate cooling and heating cells.
               Case EActualCapacityHeaderColumns.番号_図番, EActualCapacityHeaderColumns.室名_品番, EActualCapacityHeaderColumns.室内外接続容量比, EActualCapacityHeaderColumns.着霜_除霜による補正係数,
                   EActualCapacityHeaderColumns.配管相当長による補正_相当長, EActualCapacityHeaderColumns.配管相当長による補正_高低差
-                _item.StyleNew.BackColor = Color.White
-                Call borderColor()
                 If index = EActualCapacityHeaderColumns.室内外接続容量比 Then
                   If _count = 1 Then
                     ' The connection ratio column is merged once, on the first indoor unit, across
@@ -344,6 +342,8 @@ Partial Friend Class actualCapacity_Dialog
                 Else
                   _item = Me.actualCapacityOfIndoorUnitC1FlexGrid.GetCellRange(ri, index, ri + 1, index)
                 End If
+                _item.StyleNew.BackColor = Color.White
+                Call borderColor()
                 Select Case index
                   Case EActualCapacityHeaderColumns.番号_図番
                     ' The + binds tighter than &, so IndexOf is incremented before joining.
@@ -561,8 +561,8 @@ Partial Friend Class actualCapacity_Dialog
                   ja += c.IndoorUnitCalcResult(ind.Key).ActualCapacity_kw(ii)
                 Next
                 Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + ii, index) = ja.ToString(ConvertFormat("0.00"))
-                _item.StyleNew.TextAlign = TextAlignEnum.RightCenter
                 _item = Me.actualCapacityOfIndoorUnitC1FlexGrid.GetCellRange(ri + ii, index)
+                _item.StyleNew.TextAlign = TextAlignEnum.RightCenter
                 If ii = CoolHeatKeys.冷房 Then
                   _item.StyleNew.BackColor = Color.LightCyan
                 Else
@@ -577,8 +577,8 @@ Partial Friend Class actualCapacity_Dialog
                   ja += c.IndoorUnitCalcResult(ind.Key).ActualCapacity_kw(ii)
                 Next
                 Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + ii, index) = ja.ToString(ConvertFormat("0.00"))
-                _item.StyleNew.TextAlign = TextAlignEnum.RightCenter
                 _item = Me.actualCapacityOfIndoorUnitC1FlexGrid.GetCellRange(ri + ii, index)
+                _item.StyleNew.TextAlign = TextAlignEnum.RightCenter
                 If ii = CoolHeatKeys.冷房 Then
                   _item.StyleNew.BackColor = Color.LightCyan
                 Else
@@ -595,8 +595,8 @@ Partial Friend Class actualCapacity_Dialog
                   ja += c.IndoorUnitCalcResult(ind.Key).ActualCapacity_kw_SH(ii)
                 Next
                 Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + ii, index) = ja.ToString(ConvertFormat("0.00"))
-                _item.StyleNew.TextAlign = TextAlignEnum.RightCenter
                 _item = Me.actualCapacityOfIndoorUnitC1FlexGrid.GetCellRange(ri + ii, index)
+                _item.StyleNew.TextAlign = TextAlignEnum.RightCenter
                 If ii = CoolHeatKeys.冷房 Then
                   _item.StyleNew.BackColor = Color.LightCyan
                 Else
