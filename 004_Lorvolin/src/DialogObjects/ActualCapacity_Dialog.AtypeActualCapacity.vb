@@ -24,8 +24,8 @@ Partial Friend Class actualCapacity_Dialog
             .Cols.Count = 23
             ' Each unit takes two rows. For example, 2 outdoor and 5 indoor units give 4 + (2 + 5)
             ' * 2 = 18 rows.
-            .Rows.Count = 4 + (ts.OutdoorUnits.Count + ts.IndoorUnits.Count) * 2
-            If ts.SetOutdoorUnit IsNot Nothing Then
+            .Rows.Count = 4 + If(ts Is Nothing, 2, (ts.OutdoorUnits.Count + ts.IndoorUnits.Count) * 2)
+            If ts IsNot Nothing AndAlso ts.SetOutdoorUnit IsNot Nothing Then
                 ' The set outdoor unit is drawn as one more pair ahead of the real outdoor units,
                 ' so it needs its own two rows.
                 .Rows.Count += 2
@@ -51,7 +51,7 @@ Partial Friend Class actualCapacity_Dialog
                     Else
                         _item = .GetCellRange(4, lc)
                         _item.Data = ""
-                        _item2.StyleNew.BackColor = Color.LightCyan
+                        _item.StyleNew.BackColor = Color.LightCyan
                         Call borderColor()
 
                         _item2 = .GetCellRange(5, lc)
