@@ -12,14 +12,14 @@ Partial Friend Class actualCapacity_Dialog
             .Cols.Count = 19
             ' Four fixed header rows, then two rows per indoor unit (cooling, then heating). For
             ' example, 3 units give 4 + 3 * 2 = 10 rows, and the second unit uses rows 6 and 7.
-            .Rows.Count = 4 + (ts.IndoorUnits.Count * 2)
+            .Rows.Count = 4 + (If(ts Is Nothing, 1, ts.IndoorUnits.Count) * 2)
             ' Data rows start at index 4, so this must match the starting value of rowCount in
             ' both branches below.
             .Rows.Fixed = 4
             ' Custom merging only joins the ranges added to MergedRanges, so the two-row cells
             ' stay merged only if each is added there.
             .AllowMerging = AllowMergingEnum.Custom
-            Dim calc As CalculationActualCapacity = ts.Calculation(CalculatingExceptionMode.None, EnergyTypes.All, Nothing)
+            Dim calc As CalculationActualCapacity = If(ts Is Nothing, Nothing, ts.Calculation(CalculatingExceptionMode.None, EnergyTypes.All, Nothing))
             Dim rowCount As Integer
             If ts Is Nothing Then
                 For i As Integer = BActualCapacityHeaderColumns.番号_図番 To 18
