@@ -22,7 +22,7 @@ Partial Friend Class actualCapacity_Dialog
 			' Four header rows, two rows per outdoor and indoor unit, and two total rows. For
 			' example, 1 outdoor and 3 indoor units give 4 + 8 + 2 = 14 rows. The set outdoor unit
 			' is not counted here; its pair is added further down.
-			.Rows.Count = 4 + (ts.OutdoorUnits.Count + ts.IndoorUnits.Count) * 2 + 2
+			.Rows.Count = 4 + If(ts Is Nothing, 0, (ts.OutdoorUnits.Count + ts.IndoorUnits.Count) * 2) + 2
 
 			' In SH display mode one more leading column stays fixed.
 			If _root.ActiveDocument.Properties.SHDisplayMode Then
@@ -37,7 +37,8 @@ Partial Friend Class actualCapacity_Dialog
 			.AllowMerging = AllowMergingEnum.Custom
 
 			'計算実行
-			Dim calc As DocumentObjects.CalculationActualCapacity = ts.Calculation(PpgGlobalModule.CalculatingExceptionMode.None, _
+			Dim calc As DocumentObjects.CalculationActualCapacity = Nothing
+			If ts IsNot Nothing Then calc = ts.Calculation(PpgGlobalModule.CalculatingExceptionMode.None, _
 																					PpgGlobalModule.EnergyTypes.All, _
 																					Nothing)
 
@@ -400,9 +401,6 @@ Partial Friend Class actualCapacity_Dialog
 							j >= CActualCapacityHeaderColumns.配管相当長による補正_高低差 AndAlso
 							j <= CActualCapacityHeaderColumns.配管相当長による補正_相当長 Then
 
-							_item.StyleNew.BackColor = Color.White
-							Me.borderColor()
-
 							If j = CActualCapacityHeaderColumns.室内外接続容量比 Then
 
 								' On the first indoor unit, the connection ratio cell is merged
@@ -416,6 +414,9 @@ Partial Friend Class actualCapacity_Dialog
 							Else
 								_item = .GetCellRange(i, j, i + 1, j)
 							End If
+
+							_item.StyleNew.BackColor = Color.White
+							Me.borderColor()
 
 							If j = CActualCapacityHeaderColumns.番号_図番 Then
 								' One-based position in brackets, then the drawing number on a
