@@ -555,7 +555,7 @@ Public Class printDialog
 
         Dim saveFileDialog As New SaveFileDialog()
 
-        Dim defaultPath As String = IO.Path.GetFileNameWithoutExtension(Me._document.GetSaveAsDefaultFilePath) + ".pdf"
+        Dim defaultPath As String = IO.Path.ChangeExtension(Me._document.GetSaveAsDefaultFilePath, ".pdf")
         saveFileDialog.InitialDirectory = IO.Path.GetDirectoryName(defaultPath)
         saveFileDialog.FileName = IO.Path.GetFileName(defaultPath)
         saveFileDialog.DefaultExt = ".pdf"
@@ -702,6 +702,15 @@ Public Class printDialog
             ' is still rebuilt below.
             Me.Cursor = Cursors.Default
             MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Finally
+            If printPreviewDialog IsNot Nothing Then
+                printPreviewDialog.Dispose()
+                printPreviewDialog = Nothing
+            End If
+            If pdfDocument IsNot Nothing Then
+                pdfDocument.Dispose()
+                pdfDocument = Nothing
+            End If
         End Try
         ' Rebuilding gives each node a fresh print object, with the check states carried over by
         ' path.
@@ -752,7 +761,7 @@ Public Class printDialog
                     Dim childNode As TreeNode = Nothing
                     For Each childNode In treeNode.Nodes
                         If childNode.Checked Then
-                            If TypeOf (childNode.Tag) Is PrintSystemDiagram Then
+                            If TypeOf (childNode.Tag) Is SystemDiaglamPrintItem Then
                                 coverSheet.DocumentNames.Add(coverSheet.DocumentNames.Count + 1, Me._root.TextManager.GetText(TextResourceKeys.画面_印刷, TestResourceOffsetKeys.CheckBox, 8))
                                 Exit For
                             ElseIf TypeOf (childNode.Tag) Is CentralizedControllerNode Then
@@ -1225,7 +1234,7 @@ Public Class printDialog
         If selectFlg = False Then Exit Sub
 
         Dim saveFileDialog As New SaveFileDialog()
-        Dim defaultPath As String = IO.Path.GetFileNameWithoutExtension(Me._root.ActiveDocument.GetSaveAsDefaultFilePath) + ".xlsx"
+        Dim defaultPath As String = IO.Path.ChangeExtension(Me._root.ActiveDocument.GetSaveAsDefaultFilePath, ".xlsx")
         saveFileDialog.InitialDirectory = IO.Path.GetDirectoryName(defaultPath)
         saveFileDialog.FileName = IO.Path.GetFileName(defaultPath)
         saveFileDialog.DefaultExt = ".xlsx"
