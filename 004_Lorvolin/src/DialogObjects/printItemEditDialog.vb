@@ -57,6 +57,7 @@ Partial Friend Class printItemEditDialog
 	Private WithEvents _sdoWrapper As PrintItemEditSdoWrapper = Nothing
 	Private workPage As SdoPage = Nothing
 	Private _activePrintItem As SystemDiaglamPrintItem = Nothing
+	Private _pasteSourceNode As TreeNode = Nothing
 	Private _saveDialogTitle As String = ""
 	Private _defaultPrintItemName As String = ""
 
@@ -306,8 +307,12 @@ Partial Friend Class printItemEditDialog
 					' The Key check means the removal is attempted only while the document still
 					' holds the item.
 					If _doc.SystemDiagramPrintItems.Contains(printItem.Key) Then _doc.SystemDiagramPrintItems.Remove(printItem)
+					If printItem Is _activePrintItem Then _activePrintItem = Nothing
+				ElseIf TypeOf printItemTreeView.SelectedNode.Tag Is PrintItemDetail AndAlso printItemTreeView.SelectedNode.Parent IsNot Nothing Then
+					CType(printItemTreeView.SelectedNode.Parent.Tag, SystemDiaglamPrintItem).Details.Remove(CType(printItemTreeView.SelectedNode.Tag, PrintItemDetail))
 				End If
-				printItemTreeView.Nodes.Remove(printItemTreeView.SelectedNode)
+				printItemTreeView.SelectedNode.Remove()
+				OnPrintItemTreeView_NodeClick(printItemTreeView.SelectedNode)
 			End If
 		End If
 	End Sub
@@ -375,6 +380,7 @@ Partial Friend Class printItemEditDialog
 		If e.Node IsNot Nothing AndAlso e.Node.Level <> 0 AndAlso e.Node.Level = 1 Then
 			' ペースト対象となるシステムを取得
 			system = CType(e.Node.Parent.Tag, TubingSystem)
+			_pasteSourceNode = e.Node
 
 			' 選択された入力モードと対応する形状オブジェクトを取得するレイヤー一覧を生成
 			pasteTargetLayers = New List(Of ReservedLayerKeys)
@@ -454,10 +460,10 @@ Partial Friend Class printItemEditDialog
 			Else
 				targetPrintItem = CType(printItemTreeView.SelectedNode.Parent.Tag, SystemDiaglamPrintItem)
 			End If
-			' This expects the system tree's selection to be a mode node whose parent is a system
-			' node, as when the paste was started from systemTreeView_NodeMouseClick.
-			Dim system As TubingSystem = CType(systemTreeView.SelectedNode.Parent.Tag, TubingSystem)
-			Dim inputMode As InputModeTypes = CType(systemTreeView.SelectedNode.Tag, InputModeTypes)
+			' This uses the mode node whose parent is a system node, recorded when the paste was
+			' started from systemTreeView_NodeMouseClick.
+			Dim system As TubingSystem = CType(_pasteSourceNode.Parent.Tag, TubingSystem)
+			Dim inputMode As InputModeTypes = CType(_pasteSourceNode.Tag, InputModeTypes)
 
             ' SDO座標系とモデル座標系はY軸の方向が逆なので注意する
 			point.Y = targetPrintItem.BlockCount * 200 - point.Y
