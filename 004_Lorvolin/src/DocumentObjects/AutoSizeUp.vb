@@ -437,6 +437,7 @@ Namespace DocumentObjects
                 Do
                     ' Stops as soon as the two chains differ in fitting kind, or a fitting is not
                     ' followed by a tube on both sides. Any other object type ends the method.
+                    If backupTb.OutItems.Count = 0 OrElse backupTb2.OutItems.Count = 0 Then Exit Do
                     Select Case GetObjectType(backupTb.OutItems(0))
                         Case ObjectTypeKeys.レデューサー
                             If GetObjectType(backupTb2.OutItems(0)) = ObjectTypeKeys.レデューサー Then
@@ -1349,7 +1350,7 @@ Namespace DocumentObjects
                         ' are removed and a notice is queued.
                         If tb1.IsDirectInput = False AndAlso DeleteSSV(ts, newRd, tb1, tb2) Then
                             Dim msg As String = _root.TextManager.GetText(TextResourceKeys.モード_トリプル配管, TestResourceOffsetKeys.Message, 3).Replace("|", vbNewLine)
-                            _messages.Add(SizeUpTypes.None, msg)
+                            _messages(SizeUpTypes.None) = msg
                         End If
                     End If
 
@@ -1472,7 +1473,8 @@ Namespace DocumentObjects
                         Dim dr As Reducer = d.OutItems(0)
                         dr.InItems.Clear()
                         dr.InItems.Add(c)
-                        c.InItems.Add(dr)
+                        c.OutItems.Clear()
+                        c.OutItems.Add(dr)
                     End If
 
                     'ssv+配管統合
@@ -2046,9 +2048,12 @@ Namespace DocumentObjects
                     Dim b As Branch = obj
                     Dim ao As AbstructionObject = AddObject(ts, b)
                     For Each oo As Object In b.OutItems
-                        Dim ac As AbstructionConnector = AddDownStream(ts, oo)
-                        ao.OutConnectors.Add(ac)
-                        ac.InObject = ao
+                        Dim ab As AbstructionBase = AddDownStream(ts, oo)
+                        If TypeOf (ab) Is AbstructionConnector Then
+                            Dim ac As AbstructionConnector = DirectCast(ab, AbstructionConnector)
+                            ao.OutConnectors.Add(ac)
+                            ac.InObject = ao
+                        End If
                     Next
                     Return ao
 
@@ -3079,7 +3084,9 @@ Namespace DocumentObjects
 
                 Case ObjectTypeKeys.配管
                     Dim ac As AbstructionConnector = DirectCast(startObj, AbstructionConnector)
-                    ret.AddRange(GetBottomConnectedIndoorUnits(ac.OutObject, ts))
+                    If ac.OutObject IsNot Nothing Then
+                        ret.AddRange(GetBottomConnectedIndoorUnits(ac.OutObject, ts))
+                    End If
 
                 Case ObjectTypeKeys.分岐菅
                     Dim ao As AbstructionObject = DirectCast(startObj, AbstructionObject)
