@@ -37,6 +37,10 @@ Partial Public Class AutoTubing
       ' SetOutdoorUnits is read from index 1 while selList.Values is 0-based, so ij trails i by
       ' one. Product keys must match in left-to-right placement order.
       For i As Integer = 1 To _ts.SetOutdoorUnit.SetOutdoorUnits.Count
+        If ij >= selList.Count Then
+          blnMasterError = True
+          Exit For
+        End If
         If CType(_ts.SetOutdoorUnit.SetOutdoorUnits.Item(i), FixedDataObjects.FixedOutdoorUnit).Key <> selList.Values(ij).Key Then
           blnMasterError = True
           Exit For
