@@ -31,8 +31,8 @@ Partial Public Class AutoTubing
         Dim P2_1st_num As Integer = 0
         Dim P3_1st_num As Integer = 0
         Dim P4_1st_num As Integer = 0
-        Dim P2_2nd_num As Integer = 0
-        Dim P4_2nd_num As Integer = 0
+        Dim P2_2nd_num As Integer = -1
+        Dim P4_2nd_num As Integer = -1
         Dim i As Integer = 0
 
         'A10X0-L点（現在地と最も近い室外機）を算定
@@ -158,11 +158,11 @@ Partial Public Class AutoTubing
         '***********************************************************************************************
         '輸送管(P2(2nd)) の作成
         If _ts.OutdoorUnits.Count = 6 Then
-            ' 0 serves as the unset value for these indexes, so the stub is drawn only when a unit
-            ' at a non-zero index matched. The stub is just the pin and its header point. Since
+            ' -1 serves as the unset value for these indexes, so the stub is drawn only when a unit
+            ' matched. The stub is just the pin and its header point. Since
             ' P2_2nd lies between P1 and P2_1st at the same Y, that point falls on the P1-P2
             ' header run.
-            If P2_2nd_num <> 0 Then
+            If P2_2nd_num <> -1 Then
                 OneTube = _ts.Tubes.Add
                 OneShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
                 OneShape.Tag = OneTube
@@ -197,7 +197,7 @@ Partial Public Class AutoTubing
         '輸送管(P4(2nd)) の作成
         If _ts.OutdoorUnits.Count = 6 Then
             ' Same rule as the P2(2nd) stub; here the header point falls on the P3-P4 run.
-            If P4_2nd_num <> 0 Then
+            If P4_2nd_num <> -1 Then
                 OneTube = _ts.Tubes.Add
                 OneShape = _ts.SdoPage.Shapes.AddRightAnglePolylineShape(1)
                 OneShape.Tag = OneTube
