@@ -228,40 +228,8 @@ Partial Public Class AutoTubing
             Return HRBoxHalfUpAutoConnect(hr)
         End If
 
-        '++++++++++++++++++++++++++++++++++++++
-        'Delete TUBE
-        '++++++++++++++++++++++++++++++++++++++
-        Dim ob As Object
-        ' Removes every tube on the box's out side that is some unit's first incoming item. The
-        ' unit's InItems are cleared so the loop below does not touch it again. OutItems is
-        ' cleared even for tubes that matched no unit.
-        If hr.OutItems.Count > 0 Then
-            For Each ob In hr.OutItems
-                If TypeOf ob Is Tube Then
-                    Dim t As Tube = CType(ob, Tube)
-                    For Each iu As IndoorUnit In _ts.IndoorUnits
-                        If iu.InItems.Count > 0 AndAlso TypeOf iu.InItems.Item(0) Is Tube AndAlso CType(iu.InItems.Item(0), Tube) Is t Then
-                            iu.InItems.Clear()
-                            _ts.SdoPage.Shapes.Remove(t.Shape, True)
-                            If t.SizeText IsNot Nothing Then
-                                If t.SizeText.Shape IsNot Nothing AndAlso _
-                                _ts.SdoPage.Shapes.Contains(t.SizeText.Shape) Then
-                                    _ts.SdoPage.Shapes.Remove(t.SizeText.Shape, True)
-                                End If
-                                _ts.Comments.Remove(t.SizeText)
-                            End If
-                            _ts.Tubes.Remove(t)
-
-                            Exit For
-                        End If
-                    Next
-                End If
-            Next
-            hr.OutItems.Clear()
-        End If
-
-        ' This check runs after the box's tubes have been deleted, so a rejection here returns
-        ' with those tubes already gone.
+        ' This check runs before the box's tubes are deleted, so a rejection here leaves
+        ' those tubes in place.
         If iuList.Count <> iuCount Then
             MessageBox.Show(_root.TextManager.GetText(5019) & vbCrLf & _
                              _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Message, 30), _
@@ -330,6 +298,38 @@ Partial Public Class AutoTubing
                 Return result
             End If
         End If
+        '++++++++++++++++++++++++++++++++++++++
+        'Delete TUBE
+        '++++++++++++++++++++++++++++++++++++++
+        Dim ob As Object
+        ' Removes every tube on the box's out side that is some unit's first incoming item. The
+        ' unit's InItems are cleared so the loop below does not touch it again. OutItems is
+        ' cleared even for tubes that matched no unit.
+        If hr.OutItems.Count > 0 Then
+            For Each ob In hr.OutItems
+                If TypeOf ob Is Tube Then
+                    Dim t As Tube = CType(ob, Tube)
+                    For Each iu As IndoorUnit In _ts.IndoorUnits
+                        If iu.InItems.Count > 0 AndAlso TypeOf iu.InItems.Item(0) Is Tube AndAlso CType(iu.InItems.Item(0), Tube) Is t Then
+                            iu.InItems.Clear()
+                            _ts.SdoPage.Shapes.Remove(t.Shape, True)
+                            If t.SizeText IsNot Nothing Then
+                                If t.SizeText.Shape IsNot Nothing AndAlso _
+                                _ts.SdoPage.Shapes.Contains(t.SizeText.Shape) Then
+                                    _ts.SdoPage.Shapes.Remove(t.SizeText.Shape, True)
+                                End If
+                                _ts.Comments.Remove(t.SizeText)
+                            End If
+                            _ts.Tubes.Remove(t)
+
+                            Exit For
+                        End If
+                    Next
+                End If
+            Next
+            hr.OutItems.Clear()
+        End If
+
         '++++++++++++++++++++++++++++++++++++++
         'Delete TUBE
         For Each iu As IndoorUnit In iuList.Values
