@@ -104,11 +104,11 @@ Namespace DocumentObjects
             If iusHRBoxInRight.Count > 0 Then
 
                 ' 右側室内機の高さ
-                Dim maxYiuInRight As Double = 0
+                Dim maxYiuInRight As Double = Double.MaxValue
 
                 ' Builds the bounding box of this side's unit blocks: smallest Left and Bottom,
-                ' largest Top and Right. maxY starts at 0, so negative pin Y values never raise
-                ' it.
+                ' largest Top and Right. It also keeps the smallest pin Y, the unit nearest the
+                ' box.
                 For Each iu In iusHRBoxInRight.Values()
 
                     Dim rect = GetBlockRect(iu.Shape.Pin)
@@ -117,11 +117,11 @@ Namespace DocumentObjects
                     If rect.Top > rectIuInRight.Top Then rectIuInRight.Top = rect.Top
                     If rect.Right > rectIuInRight.Right Then rectIuInRight.Right = rect.Right
                     If rect.Bottom < rectIuInRight.Bottom Then rectIuInRight.Bottom = rect.Bottom
-                    If iu.Shape.Pin.Y > maxYiuInRight Then maxYiuInRight = iu.Shape.Pin.Y
+                    If iu.Shape.Pin.Y < maxYiuInRight Then maxYiuInRight = iu.Shape.Pin.Y
 
                 Next
 
-                ' Clearance from the unit with the largest Y must be at least 10 × (8 + count);
+                ' Clearance from the unit with the smallest Y must be at least 10 × (8 + count);
                 ' for example, three units need 110.
                 If Math.Abs(maxYiuInRight - hrb.Shape.Pin.Y) < 10 * (8 + iusHRBoxInRight.Count) Then
 
