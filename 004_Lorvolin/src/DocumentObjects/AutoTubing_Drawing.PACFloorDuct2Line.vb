@@ -40,8 +40,8 @@ Namespace DocumentObjects
             ouIdx = 0
             comingOuIdx1 = 0
             comingOuIdx2 = 0
-            comingOuIdx3 = 0
-            comingOuIdx4 = 0
+            comingOuIdx3 = -1
+            comingOuIdx4 = -1
 
             '開始点となる外機を探す
             comingOurIdx = 0
@@ -158,7 +158,7 @@ Namespace DocumentObjects
 
             ' With 6 units only, the middle top unit gets a two-point drop to the header level.
             ' That point lies on the top run drawn above, since both units share the row's Y.
-            If _ts.OutdoorUnits.Count = 6 AndAlso comingOuIdx3 <> 0 Then
+            If _ts.OutdoorUnits.Count = 6 AndAlso comingOuIdx3 <> -1 Then
                 newFloorDuct = _ts.Tubes.Add
                 newFloorDuct.Floor = _currentFloor
                 newFloorDuctShape = _currentPage.Shapes.AddPolyline(1)
@@ -190,7 +190,7 @@ Namespace DocumentObjects
 
 
             ' Draws the same drop for the middle bottom unit, ending on the bottom run.
-            If _ts.OutdoorUnits.Count = 6 AndAlso comingOuIdx4 <> 0 Then
+            If _ts.OutdoorUnits.Count = 6 AndAlso comingOuIdx4 <> -1 Then
                 newFloorDuct = _ts.Tubes.Add
                 newFloorDuct.Floor = _currentFloor
                 newFloorDuctShape = _currentPage.Shapes.AddPolyline(1)
