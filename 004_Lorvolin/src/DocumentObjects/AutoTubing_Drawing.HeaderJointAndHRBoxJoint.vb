@@ -247,38 +247,6 @@ Namespace DocumentObjects
 
                 Else
 
-                    '--------------------------------------------------------------------------------------------------------------------
-                    ' HRボックスに接続されている冷媒配管を削除
-                    If hdrjoint.OutItems.Count > 0 Then
-                        For Each o As Object In hdrjoint.OutItems
-                            If TypeOf o Is Tube Then
-                                Dim t As Tube = CType(o, Tube)
-                                For Each iu As IndoorUnit In _ts.IndoorUnits
-                                    ' A tube is removed only when it is the first in-item of some
-                                    ' indoor unit, and Exit For stops at the first such unit.
-                                    ' Other tubes stay in _ts.Tubes, though OutItems is cleared
-                                    ' regardless.
-                                    If iu.InItems.Count > 0 AndAlso TypeOf iu.InItems(0) Is Tube AndAlso CType(iu.InItems(0), Tube) Is t Then
-                                        iu.InItems.Clear()
-                                        _currentPage.Shapes.Remove(t.Shape, True)
-                                        If t.SizeText IsNot Nothing Then
-                                            If t.SizeText.Shape IsNot Nothing AndAlso _currentPage.Shapes.Contains(t.SizeText.Shape) Then
-                                                _currentPage.Shapes.Remove(t.SizeText.Shape)
-                                            End If
-                                            _ts.Comments.Remove(t.SizeText)
-                                        End If
-                                        _ts.Tubes.Remove(t)
-                                        Exit For
-                                    End If
-                                Next
-                            End If
-                        Next
-                        ' Cleared once after the loop, since the loop is still enumerating
-                        ' OutItems.
-                        hdrjoint.OutItems.Clear()
-                    End If
-
-
                     If selIuDic.Count <> iuCount Then
                         MessageBox.Show(_root.TextManager.GetText(5019) + vbCrLf + _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Message, 30),
                                         Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
@@ -353,6 +321,37 @@ Namespace DocumentObjects
 
                     End If
                     '----------------------------------------------------------------------------------------
+
+                    '--------------------------------------------------------------------------------------------------------------------
+                    ' HRボックスに接続されている冷媒配管を削除
+                    If hdrjoint.OutItems.Count > 0 Then
+                        For Each o As Object In hdrjoint.OutItems
+                            If TypeOf o Is Tube Then
+                                Dim t As Tube = CType(o, Tube)
+                                For Each iu As IndoorUnit In _ts.IndoorUnits
+                                    ' A tube is removed only when it is the first in-item of some
+                                    ' indoor unit, and Exit For stops at the first such unit.
+                                    ' Other tubes stay in _ts.Tubes, though OutItems is cleared
+                                    ' regardless.
+                                    If iu.InItems.Count > 0 AndAlso TypeOf iu.InItems(0) Is Tube AndAlso CType(iu.InItems(0), Tube) Is t Then
+                                        iu.InItems.Clear()
+                                        _currentPage.Shapes.Remove(t.Shape, True)
+                                        If t.SizeText IsNot Nothing Then
+                                            If t.SizeText.Shape IsNot Nothing AndAlso _currentPage.Shapes.Contains(t.SizeText.Shape) Then
+                                                _currentPage.Shapes.Remove(t.SizeText.Shape)
+                                            End If
+                                            _ts.Comments.Remove(t.SizeText)
+                                        End If
+                                        _ts.Tubes.Remove(t)
+                                        Exit For
+                                    End If
+                                Next
+                            End If
+                        Next
+                        ' Cleared once after the loop, since the loop is still enumerating
+                        ' OutItems.
+                        hdrjoint.OutItems.Clear()
+                    End If
 
                     For Each iu As IndoorUnit In selIuDic.Values
                         If iu.InItems.Count > 0 AndAlso TypeOf iu.InItems(0) Is Tube Then
