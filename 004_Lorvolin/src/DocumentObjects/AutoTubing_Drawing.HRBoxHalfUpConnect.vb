@@ -72,7 +72,7 @@ Partial Public Class AutoTubing_Drawing
 
 		'室内機の最大座標とHRボックスの座標の関係チェック
 		If iuList.Count > 0 Then
-			boundaryY = 0
+			boundaryY = Double.MaxValue
 			For Each iu In iuList.Values
 				rect = GetBlokRect_Capture(iu.Shape.Pin)
 				' The block rectangles are merged into one: minimum Left and Bottom, maximum Top
@@ -81,11 +81,11 @@ Partial Public Class AutoTubing_Drawing
 				If rect.Top > iuLeft.Top Then iuLeft.Top = rect.Top
 				If rect.Right > iuLeft.Right Then iuLeft.Right = rect.Right
 				If rect.Bottom < iuLeft.Bottom Then iuLeft.Bottom = rect.Bottom
-				If iu.Shape.Pin.Y > boundaryY Then
+				If iu.Shape.Pin.Y < boundaryY Then
 					boundaryY = iu.Shape.Pin.Y
 				End If
 			Next
-			' Required vertical clearance is 100 * (8 + n). For 3 units above, the highest pin
+			' Required vertical clearance is 100 * (8 + n). For 3 units above, the lowest pin
 			' must be at least 1100 from the box pin.
 			If Math.Abs(boundaryY - hrb.Shape.Pin.Y) < (100 * (8 + iuList.Count)) Then
 				MessageBox.Show(_root.TextManager.GetText(5018).Replace("header", "HR Box") & vbCrLf & _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Message, 30), _
