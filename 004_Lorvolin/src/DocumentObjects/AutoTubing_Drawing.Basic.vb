@@ -869,11 +869,11 @@ Namespace DocumentObjects
                     pl.Vertexes.Add(riser.Shape.Pin.X, riser.Shape.Pin.Y)
                     pl.Vertexes.Add(riserX, riser.Shape.Pin.Y)
 
-                    ' With a single row, the link always runs to that row. The first test reads
-                    ' sl.Keys(0) before the Count check, so sl must not be empty here.
-                    If riser.Shape.Pin.Y < sl.Keys(0) OrElse sl.Count = 1 Then
+                    ' With a single row, the link always runs to that row. With no rows, only
+                    ' the horizontal leg is drawn.
+                    If sl.Count = 1 OrElse (sl.Count > 1 AndAlso riser.Shape.Pin.Y < sl.Keys(0)) Then
                         pl.Vertexes.Add(riserX, sl.Keys(0))
-                    ElseIf riser.Shape.Pin.Y > sl.Keys(sl.Count - 1) Then
+                    ElseIf sl.Count > 1 AndAlso riser.Shape.Pin.Y > sl.Keys(sl.Count - 1) Then
                         pl.Vertexes.Add(riserX, sl.Keys(sl.Count - 1))
                     End If
                     If sl.ContainsKey(riser.Shape.Pin.Y) = False Then
@@ -892,10 +892,10 @@ Namespace DocumentObjects
             'レデューサーの自動作成
             If _ts.OutdoorUnitDivision.AutoCreationReducer = True Then
                 For Each ou As OutdoorUnit In _ts.OutdoorUnits
-                    If ou.Master IsNot Nothing AndAlso ou.Master.ReducerGasPipeSize > 0 Then
+                    If ou.Floor Is _currentFloor AndAlso ou.Master IsNot Nothing AndAlso ou.Master.ReducerGasPipeSize > 0 Then
                         Dim rc As Reducer = _ts.Reducers.Add()
-                        ' The reducer takes _ts.ActiveFloor as its floor.
-                        rc.Floor = _ts.ActiveFloor
+                        ' The reducer takes _currentFloor as its floor.
+                        rc.Floor = _currentFloor
                         ' The reducer is placed 300 from the unit pin in negative Y, with a fixed
                         ' 150 by 150 size.
                         Dim rcp As New SdoPoint(ou.Shape.Pin.X, ou.Shape.Pin.Y - 300)
