@@ -38,7 +38,11 @@ Namespace DocumentObjects
                 OUSortedList = New SortedList(Of Double, Lorvolin.FixedDataObjects.FixedOutdoorUnit)
                 For Each oU As OutdoorUnit In _ts.OutdoorUnits
                     ' The key is the pin X, so the list orders units from left to right.
-                    ' SortedList.Add throws if two outdoor units share the same X.
+                    ' Two outdoor units sharing the same X are reported with the order warning.
+                    If OUSortedList.ContainsKey(oU.Shape.Pin.X) Then
+                        blsOuIndexError = True
+                        Exit For
+                    End If
                     OUSortedList.Add(oU.Shape.Pin.X, oU.Master)
                 Next
                 '室外機の並び順（X座標順）と設定上の室外機の順序が一致しているかチェックする
@@ -46,7 +50,7 @@ Namespace DocumentObjects
                 ' SetOutdoorUnits is read from 1 while the sorted values are read from 0, so the
                 ' nth configured unit is compared with the nth unit from the left. The first Key
                 ' mismatch stops with a warning.
-                For i As Integer = 1 To _ts.SetOutdoorUnit.SetOutdoorUnits.Count
+                For i As Integer = 1 To If(blsOuIndexError, 0, _ts.SetOutdoorUnit.SetOutdoorUnits.Count)
                     If CType(_ts.SetOutdoorUnit.SetOutdoorUnits(i), Lorvolin.FixedDataObjects.FixedOutdoorUnit).Key _
                         <> OUSortedList.Values(index).Key Then
                         blsOuIndexError = True
