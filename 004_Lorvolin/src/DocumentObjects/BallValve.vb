@@ -173,6 +173,8 @@ Namespace DocumentObjects
 
             End If
 
+            If Me._shape Is Nothing Then Exit Sub
+
             ' The image is not read from the file. It is rebuilt from the owner tube's orientation
             ' at the valve pin and defaults to horizontal.
             _img = "ballvalve_h"
