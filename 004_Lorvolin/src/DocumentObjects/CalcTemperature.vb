@@ -147,8 +147,8 @@ Friend Class CalcTemperature
         HA = (0.24 + 0.441 * XS) * (_db - _wb)
         '潜熱項　HB=蒸発熱　比エンタルピー
         HB = 597.3 + 0.441 * (_db - _wb)
-        If _wb < 0 Then
-            HB = HB + 79.7 + 0.5 * _wb
+        If (_wb - _absoluteZero) < 0 Then
+            HB = HB + 79.7 + 0.5 * (_wb - _absoluteZero)
         End If
 
         If HB = 0 Then
