@@ -162,19 +162,23 @@ Namespace DocumentObjects
                 Else
                     Call CalcGHP(calcEHP)
                 End If
+                ret = True
             Else
                 If _ts.OutdoorUnitDivision.CalcPatternKey = CalcPatternKeys.能力計算DLL Then
                     Call CalcPAC_NewLayout(CalculatingExceptionMode.None, EnergyTypes.All)
+                    ret = True
                     '室外機が1台の場合、単位系統の最大系統長さより、系統長さが短い場合、新ロジックを使用する
                     'Ver10.0追加分 by 2015/01/27
                 ElseIf _ts.IsActualCapacityNewLayout Then
                     Call CalcPAC_NewLayout(CalculatingExceptionMode.None, EnergyTypes.All)
+                    ret = True
                 Else
                     ' Only domestic and overseas modes run a method here; any other mode leaves
                     ' the rated results as they are.
                     Select Case _ts.Document.Root.ApplicationMode
                         Case Root.ApplicationModeKeys.国内
                             Call CalcPAC_OldLayout()
+                            ret = True
                         Case Root.ApplicationModeKeys.海外版
                             'ビルマル旧ロジック対応
                             Dim is_Bldma = False
@@ -189,6 +193,7 @@ Namespace DocumentObjects
                             Next
                             If is_Bldma = True Then
                                 Call CalcPAC_OldLayout()
+                                ret = True
                             End If
                         Case Else
                     End Select
