@@ -537,7 +537,7 @@ Namespace DocumentObjects
                             End Select
                         End If
 
-                        systemTemp = Me._ts.Temperature.DB.Winter
+                        systemTemp = Localize.GetTemperature(Me._ts.Temperature.DB.Winter)
                         Dim fhc As Double
                         For i = 0 To _frostHeaterRevisions.Count - 1
                             If systemTemp <= _frostHeaterRevisions(i).Temp Then
