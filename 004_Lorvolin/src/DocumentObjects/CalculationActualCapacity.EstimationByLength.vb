@@ -429,7 +429,7 @@ Partial Public Class CalculationActualCapacity
 							stdCapacity = ((-0.15 * H - L + 505)) / 5
 						Else
 							If L > 10.2 Then
-								stdCapacity = L - -101.125
+								stdCapacity = L / -8 + 101.125
 							Else
 								stdCapacity = (L - 525) / -5.2
 							End If
@@ -452,7 +452,7 @@ Partial Public Class CalculationActualCapacity
 							ElseIf L > 10.2 Then
 								stdCapacity = (-L + 485 + 0.4) / 4.8
 							Else
-								stdCapacity = (-L + 425) / 5.2
+								stdCapacity = (-L + 525) / 5.2
 							End If
 						End If
 
