@@ -237,7 +237,7 @@ Namespace DocumentObjects
                     ' In a hybrid system the numerator holds only GHP-calculated units, so it is
                     ' divided by sCoolTotalCapa rather than SYSTEM_CAP. E.g. 26.6 calculated over
                     ' 28 rated gives coeeSum 0.95.
-                    If SYSTEM_CAP > 0 Then
+                    If sCoolTotalCapa > 0 Then
                         coeeSum = TotalGHPUnitCoeeActCapa / sCoolTotalCapa
                     Else
                         coeeSum = 0
@@ -568,6 +568,7 @@ Namespace DocumentObjects
             Next
 
 
+            result = True
             Return result
 
         End Function
