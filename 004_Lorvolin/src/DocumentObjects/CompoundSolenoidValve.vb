@@ -135,13 +135,13 @@ Namespace DocumentObjects
 
             If parent.Item("Shape") IsNot Nothing Then
                 _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), Belnedex.DrawingObjects.SdoImageShape)
+
+                ' The image is not stored in the XML. It is always reattached from the image manager
+                ' after the shape is rebuilt.
+                CType(_shape, Belnedex.DrawingObjects.SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("compound_solenoid_valve")
+
+                _shape.Tag = Me
             End If
-
-            ' The image is not stored in the XML. It is always reattached from the image manager
-            ' after the shape is rebuilt.
-            CType(_shape, Belnedex.DrawingObjects.SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("compound_solenoid_valve")
-
-            _shape.Tag = Me
 
         End Sub
 
