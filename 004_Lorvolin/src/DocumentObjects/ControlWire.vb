@@ -112,12 +112,12 @@ Namespace DocumentObjects
 
         If parent.Item("Shape") IsNot Nothing Then
           _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), Belnedex.DrawingObjects.SdoPolylineShape)
+
+          _shape.Tag = Me
+
+          ' Prepares the loaded polyline for the 操作配線 input mode, as a drawn control wire.
+          _ownerCollection.Root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(_shape, PpgGlobalModule.InputModeTypes.操作配線, 0)
         End If
-
-        _shape.Tag = Me
-
-        ' Prepares the loaded polyline for the 操作配線 input mode, as a drawn control wire.
-        _ownerCollection.Root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(_shape, PpgGlobalModule.InputModeTypes.操作配線, 0)
 
       End Sub
 
