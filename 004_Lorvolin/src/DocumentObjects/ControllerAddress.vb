@@ -35,6 +35,12 @@ Namespace DocumentObjects
 
         Public Overloads Overrides Sub Import(ByVal item As ControllerAddress)
             MyBase.Import(item)
+            _indoorUnit = item.IndoorUnit
+            _zoneNumber = item.ZoneNumber
+            _groupNumber = item.GroupNumber
+            _systemNumber = item.SystemNumber
+            _indoorUnitNumber = item.IndoorUnitNumber
+            _unitName = item.UnitName
         End Sub
 
         ''' <summary>
