@@ -743,9 +743,11 @@ Namespace DocumentObjects
                         For Each fl As Floor In _ts_Drawing.FloorList.Values
                             If fl.Key = _ts_Drawing.OutdoorUnits.ItemAt(0).Floor.Key Then
                                 drawKeyO = placeCount
-                            ElseIf fl.Key = indoorUnitA(0).Floor.Key Then
+                            End If
+                            If fl.Key = indoorUnitA(0).Floor.Key Then
                                 drawKeyA = placeCount
-                            ElseIf fl.Key = indoorUnitB(0).Floor.Key Then
+                            End If
+                            If fl.Key = indoorUnitB(0).Floor.Key Then
                                 drawKeyB = placeCount
                             End If
 
@@ -1108,7 +1110,7 @@ Namespace DocumentObjects
                         If GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.ライザー OrElse
                         GetObjectType(startTb.InItems(0)) = ObjectTypeKeys.立上り立下がり Then
 
-                            Call ObjectNextItem(startTb.InItems(0), tempTb, True)
+                            Call ObjectNextItem(startTb.InItems(0), tempTb, False)
                         End If
 
                         Select Case GetObjectType(startTb.InItems(0))
@@ -1251,7 +1253,7 @@ Namespace DocumentObjects
                         GetObjectType(startTb.OutItems(0)) = ObjectTypeKeys.ライザー OrElse
                         GetObjectType(startTb.OutItems(0)) = ObjectTypeKeys.立上り立下がり Then
 
-                        tempObj = ObjectNextItem(startTb.OutItems(0), tempTb, False)
+                        tempObj = ObjectNextItem(startTb.OutItems(0), tempTb, True)
                     Else
                         tempObj = startTb.OutItems(0)
                     End If
@@ -1671,7 +1673,7 @@ Namespace DocumentObjects
 
                             Case ObjectTypeKeys.ライザー, ObjectTypeKeys.立上り立下がり
 
-                                resultObj = ObjectNextItem(nextTb.InItems(0), tempTb, True, False)
+                                resultObj = ObjectNextItem(nextTb.InItems(0), tempTb, False, False)
                             Case Else
                                 resultObj = nextTb.InItems(0)
                         End Select
@@ -1739,7 +1741,7 @@ Namespace DocumentObjects
                         Select Case GetObjectType(nextTb.InItems(0))
                             Case ObjectTypeKeys.ライザー, ObjectTypeKeys.立上り立下がり
 
-                                resultObj = ObjectNextItem(nextTb.InItems(0), tempTb, True, False)
+                                resultObj = ObjectNextItem(nextTb.InItems(0), tempTb, False, False)
                             Case Else
                                 resultObj = nextTb.InItems(0)
                         End Select
