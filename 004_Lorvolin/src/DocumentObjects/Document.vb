@@ -432,7 +432,12 @@ Public Class Document
 										' Set before LoadDocument so that loading resolves data
 										' against the extracted folder.
 										XmlTools.SdoReadXmlIOArgs = New SdoReadXmlIOArgs(tmpFile.FullPath)
-										LoadDocument(typeInfo.DataVersion, xmlDoc)
+										Try
+											LoadDocument(typeInfo.DataVersion, xmlDoc)
+										Catch ex As Exception
+											MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+											err = OpenErrorType.LoadError
+										End Try
 
 									Else
 										' ファイル種類（拡張子）が違う場合
@@ -481,7 +486,12 @@ Public Class Document
 										End Try
 									End If
 
-									LoadDocument_OldVersion(typeInfo.DataVersion, xmlDoc)  ' 旧形式のDocumentを開く
+									Try
+										LoadDocument_OldVersion(typeInfo.DataVersion, xmlDoc)  ' 旧形式のDocumentを開く
+									Catch ex As Exception
+										MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+										err = OpenErrorType.LoadError
+									End Try
 
 								Else
 									' ファイル種類（拡張子）が違う場合
@@ -522,8 +532,8 @@ Public Class Document
 			Dim errTitle As String = ""
 			Dim errText As String = _root.TextManager.GetText(4021)
 			Dim errDetail1 As String = _root.TextManager.GetFormattedText(4022, filePath)
-			' LoadError has no case here, so errX2001 stays empty and no message is shown. The
-			' caller sees only False.
+			' LoadError has no case here: its message was shown where the load failed (by
+			' XmlTools.LoadXml or by the Catch above). The caller sees only False.
 			Select Case err
 				' ファイルがみつからないエラー
 				Case OpenErrorType.NonFileError
