@@ -142,7 +142,9 @@ Namespace DocumentObjects
                     Exit For
                 End If
             Next i
-            Me.Clear()
+            If Close Then
+                Me.Clear()
+            End If
         End Function
 
         '----------------------------------------------------------------------------------
