@@ -240,7 +240,7 @@ Namespace DocumentObjects
                 If OwnerCollection IsNot Nothing Then
                     rootForNewPPGDSSdoWrapper = OwnerCollection.Root
                 End If
-                Dim wrapper As PPGDSSdoWrapper_Drawing = Me._root.ObjectCreator.CreatePPGDSSdoWrapper_Drawing(rootForNewPPGDSSdoWrapper)
+                Dim wrapper As PPGDSSdoWrapper_Drawing = rootForNewPPGDSSdoWrapper.ObjectCreator.CreatePPGDSSdoWrapper_Drawing(rootForNewPPGDSSdoWrapper)
                 _page = wrapper.AddSdoPage(Nothing, _containerPanel, False, Me)
             End If
             If item.Page IsNot Nothing Then
