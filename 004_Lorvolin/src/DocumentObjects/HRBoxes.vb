@@ -204,7 +204,7 @@ Namespace DocumentObjects
             Me._shape = CType(Me._ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent("Shape"), Nothing), Belnedex.DrawingObjects.SdoImageShape)
             ' The image depends on port count and direction. Any other combination keeps the image
             ' read from the Shape element.
-            Select Case Me._master.IndoorUnits
+            Select Case If(Me._master Is Nothing, 0, Me._master.IndoorUnits)
                 Case 4
                     If Me._direction = PpgGlobalModule.HRBoxDirectionKeys.AllDown Then
                         CType(Me._shape, Belnedex.DrawingObjects.SdoImageShape).Image = Me._ownerCollection.Root.ImageManager.GetImage("hrbox_4port")
