@@ -162,9 +162,11 @@ Namespace DocumentObjects
             MyBase.AppendXml(parent)
 
             '配管系統
-            Call XmlTools.AppendValue(parent, _
-                                      "TubingSystemKey", _
-                                      Me._tubingSystem.Key.ToString)
+            If Me._tubingSystem Is Nothing = False Then
+                Call XmlTools.AppendValue(parent, _
+                                          "TubingSystemKey", _
+                                          Me._tubingSystem.Key.ToString)
+            End If
             'Shape
             If Me._shape Is Nothing = False Then
                 '上段配管
@@ -295,21 +297,23 @@ Namespace DocumentObjects
             '_shape以降のノードで作成
             If parent.Item("Shape") Is Nothing = False Then
                 ' The shape is built on the page of the collection's tubing system, so that
-                ' collection needs a TubingSystem before loading. The width test and Tag below use
-                ' _shape with no null check, so the XML needs a Shape node.
+                ' collection needs a TubingSystem before loading. The width test and Tag below are
+                ' skipped when there is no Shape node.
                 Me._shape = CType(Me._ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoImageShape)
             End If
 
-            ' The image is always chosen from the loaded width: a shape wider than 80 gets
+            ' When a shape exists, the image is chosen from the loaded width: a shape wider than 80 gets
             ' "header_double", one of 80 or less gets "header_single". For example, a width of 120
             ' gives the double image and a width of exactly 80 gives the single one.
-            If _shape.Width > 80 Then
-                CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("header_double")
-            Else
-                CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("header_single")
-            End If
+            If Me._shape Is Nothing = False Then
+                If _shape.Width > 80 Then
+                    CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("header_double")
+                Else
+                    CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("header_single")
+                End If
 
-            _shape.Tag = Me
+                _shape.Tag = Me
+            End If
         End Sub
 
         ''' <summary>
@@ -510,9 +514,10 @@ Namespace DocumentObjects
                 Me._drawingNumber = XmlTools.GetValue(parent, "DrawingNo")
             End If
 
-            ' Unlike the header joint, this reads MasterKey with no length check. CInt throws on
-            ' an empty or non-numeric value, so the node must be present.
-            Dim masterKey As Integer = CInt(XmlTools.GetValue(parent, "MasterKey"))
+            ' An empty MasterKey leaves the master unset. CInt throws on a non-numeric value.
+            Dim masterKeyText As String = XmlTools.GetValue(parent, "MasterKey")
+            Dim masterKey As Integer = 0
+            If masterKeyText.Length > 0 Then masterKey = CInt(masterKeyText)
             If masterKey > 0 AndAlso FixedDatas.IceThermalStorageUnits.Contains(masterKey) = True Then
                 Me._master = FixedDatas.IceThermalStorageUnits.Item(masterKey)
             End If
@@ -521,11 +526,15 @@ Namespace DocumentObjects
                 ' The collection's TubingSystem provides the page the shape is built on.
                 Me._shape = CType(Me._ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoImageShape)
             End If
-            ' The image comes from the master's ImageKey, so the master must have been found by
-            ' the lookup above.
-            CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage(_master.ImageKey)
+            ' The image comes from the master's ImageKey, and is set only when both the shape and
+            ' the master are present.
+            If Me._shape Is Nothing = False Then
+                If Me._master Is Nothing = False Then
+                    CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage(_master.ImageKey)
+                End If
 
-            _shape.Tag = Me
+                _shape.Tag = Me
+            End If
         End Sub
         ''' <summary>
         ''' XML追加
