@@ -144,7 +144,7 @@ Partial Public Class IndoorUnit
 			' Outside plan mode the elevation is left as it is. In plan mode with no outdoor unit
 			' it becomes 0.
 			If _ownerCollection.TubingSystem.DrawingMode = DrawingModeKeys.平面図 Then
-				If _ownerCollection.TubingSystem.OutdoorUnits.Count > 0 Then
+				If _ownerCollection.TubingSystem.OutdoorUnits.Count > 0 AndAlso Me.Floor IsNot Nothing Then
 					Dim ou As OutdoorUnit = _ownerCollection.TubingSystem.OutdoorUnits.ItemAt(0)
 					' Elevation is the level of the first outdoor unit minus the level of this
 					' unit, so positive means this unit is lower. For example, outdoor floor level
@@ -563,7 +563,8 @@ Partial Public Class IndoorUnit
 		' Temperature values are read from this same element, not from a child element.
 		_temperature.LoadXml(parent)
 
-		Dim masterKey As Integer = CInt(XmlTools.GetValue(parent, "MasterKey"))
+		Dim masterKey As Integer = 0
+		Integer.TryParse(XmlTools.GetValue(parent, "MasterKey"), masterKey)
 		' MasterDivision is always taken from the master, so the two cannot disagree after
 		' loading.
 		If masterKey > 0 AndAlso FixedDataObjects.FixedDatas.IndoorUnits.Contains(masterKey) Then
@@ -579,7 +580,7 @@ Partial Public Class IndoorUnit
 		If Integer.TryParse(XmlTools.GetValue(parent, "RemoteController"), remoteKey) Then
 			If remoteKey > 0 Then
 				If _mainRm Is Nothing AndAlso _ownerCollection.Root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
-					If FixedDataObjects.FixedDatas.RemoteControllers.Contains(24) Then
+					If FixedDataObjects.FixedDatas.RemoteControllers.Contains(24) AndAlso MasterDivision IsNot Nothing Then
 						If FixedDataObjects.FixedDatas.RemoteControllers(24).NotCombinedIndoorUnitDivisions.Contains(MasterDivision.Key) = False Then
 							_mainRm = FixedDataObjects.FixedDatas.RemoteControllers(24)
 						End If
@@ -604,7 +605,7 @@ Partial Public Class IndoorUnit
 				_shape.Tag = Me
 				Call ResetImageShapeSize(_shape)
 			Else
-				If _floor IsNot Nothing Then
+				If _floor IsNot Nothing AndAlso _master IsNot Nothing Then
 					_shape = CType(_floor.Page.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
 					_shape.Image = GetImageFromDxfFile(_master.CadImageName, _shape.Layer)
 					_shape.SizeLocked = True
