@@ -213,9 +213,11 @@ Namespace DocumentObjects
 
                 ' The image is always reset to the controller icon rather than taken from the
                 ' saved shape.
-                _shape.Image = _ownerCollection.Root.ImageManager.GetImage("onoff_controller")
-                _shape.Tag = Me
-                _shape.Refresh()
+                If _shape IsNot Nothing Then
+                    _shape.Image = _ownerCollection.Root.ImageManager.GetImage("onoff_controller")
+                    _shape.Tag = Me
+                    _shape.Refresh()
+                End If
             End If
 
             Dim xel As Xml.XmlElement = parent.Item("Addresses")
@@ -236,7 +238,9 @@ Namespace DocumentObjects
             AppendValue(parent, "Number", _number.ToString)
             AppendValue(parent, "ZoneNumber", _zoneNumber.ToString)
             ' The tubing-system key is what lets LoadXml re-attach this controller to its system.
-            AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
+            If _tubingSystem IsNot Nothing Then
+                AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
+            End If
             If _shape IsNot Nothing Then
                 xel = AppendElement(parent, "Shape")
                 _shape.AppendXml(xel)
