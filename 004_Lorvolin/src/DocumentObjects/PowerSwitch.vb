@@ -121,12 +121,12 @@ Namespace DocumentObjects
             MyBase.LoadXml(parent)
             If parent.Item("Shape") IsNot Nothing Then
                 Me._shape = CType(Me._ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), Belnedex.DrawingObjects.SdoImageShape)
+                ' The image is always reset to the power-switch icon rather than taken from the saved
+                ' shape.
+                Me._shape.Image = Me._ownerCollection.Root.ImageManager.GetImage("power_switch")
+                ' Tag links the loaded shape back to this switch.
+                Me._shape.Tag = Me
             End If
-            ' The image is always reset to the power-switch icon rather than taken from the saved
-            ' shape.
-            Me._shape.Image = Me._ownerCollection.Root.ImageManager.GetImage("power_switch")
-            ' Tag links the loaded shape back to this switch.
-            Me._shape.Tag = Me
         End Sub
 
         ''' <summary>
