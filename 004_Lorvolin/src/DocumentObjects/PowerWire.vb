@@ -123,9 +123,11 @@ Namespace DocumentObjects
                 ' With no Shape element, _shape keeps whatever it held before.
                 _shape = DirectCast(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoPolylineShape)
             End If
-            _shape.Tag = Me
-            ' The wire type is passed as an integer, so the shape follows the stored line kind.
-            _ownerCollection.Root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(_shape, InputModeTypes.電源配線, CType(_type, Integer))
+            If _shape IsNot Nothing Then
+                _shape.Tag = Me
+                ' The wire type is passed as an integer, so the shape follows the stored line kind.
+                _ownerCollection.Root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(_shape, InputModeTypes.電源配線, CType(_type, Integer))
+            End If
         End Sub
         ''' <summary>
         ''' ｘｍｌへ格納
