@@ -92,9 +92,11 @@ Namespace DocumentObjects
             If parent.Item("Shape") IsNot Nothing Then
                 _shape = DirectCast(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoImageShape)
             End If
-            ' After load the image is always replaced with "ballvalve_h", whatever the XML held.
-            _shape.Image = _ownerCollection.Root.ImageManager.GetImage("ballvalve_h")
-            _shape.Tag = Me
+            ' After load the image of any shape is replaced with "ballvalve_h", whatever the XML held.
+            If _shape IsNot Nothing Then
+                _shape.Image = _ownerCollection.Root.ImageManager.GetImage("ballvalve_h")
+                _shape.Tag = Me
+            End If
         End Sub
         ''' <summary>
         ''' ファイルへ書込
