@@ -172,7 +172,7 @@ Namespace DocumentObjects
                 End If
 
             End If
-            _shape.Tag = Me
+            If _shape IsNot Nothing Then _shape.Tag = Me
 
 
         End Sub
