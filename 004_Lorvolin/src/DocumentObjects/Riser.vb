@@ -334,9 +334,9 @@ Namespace DocumentObjects
             MyBase.AppendXml(parent)
 
             Utilitys.XmlTools.AppendValue(parent, "RiserName", _riserName)
-            ' The key is taken from the live reference, not from _connectedRiserKey, so
-            ' ConnectedRiser must be set before saving.
-            Utilitys.XmlTools.AppendValue(parent, "ConnectedRiserKey", _connectedRiser.Key.ToString)
+            ' The key is taken from the live reference when it is set, otherwise from
+            ' _connectedRiserKey.
+            Utilitys.XmlTools.AppendValue(parent, "ConnectedRiserKey", If(_connectedRiser IsNot Nothing, _connectedRiser.Key, _connectedRiserKey).ToString)
             Utilitys.XmlTools.AppendValue(parent, "HasReducer", _hasReducer.ToString)
             ' The lengths are written only together with a reducer, matching the condition in
             ' LoadXml.
