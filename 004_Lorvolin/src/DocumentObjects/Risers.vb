@@ -29,19 +29,22 @@ Namespace DocumentObjects
                 Dim d As New Dictionary(Of Integer, Riser)
                 d.Add(l(0).Key, l(0))
                 l.RemoveAt(0)
-                ' Membership is gathered in two sweeps. A riser joins when its ConnectedRiser key
+                ' Membership is gathered in sweeps until a sweep adds no riser. A riser joins when its ConnectedRiser key
                 ' is already in the group, so every riser needs a non-Nothing ConnectedRiser.
-                For i = 0 To 1
+                Dim added As Boolean = True
+                Do While added
+                    added = False
                     Dim c As Integer = 0
                     While c <= l.Count - 1
                         If d.ContainsKey(l(c).ConnectedRiser.Key) Then
                             d.Add(l(c).Key, l(c))
                             l.RemoveAt(c)
+                            added = True
                         Else
                             c += 1
                         End If
                     End While
-                Next
+                Loop
 
                 '上階同士、下階同士
                 Dim minOrderRiser As Riser = Nothing
