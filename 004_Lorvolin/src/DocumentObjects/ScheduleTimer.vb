@@ -129,9 +129,11 @@ Namespace DocumentObjects
         ''' </summary>
         Public Overrides Sub AppendXml(ByVal parent As System.Xml.XmlElement)
             MyBase.AppendXml(parent)
-            ' Requires _tubingSystem to be set. This key is what LoadXml looks up in
+            ' Written only when _tubingSystem is set. This key is what LoadXml looks up in
             ' Document.TubingSystems.
-            AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString())
+            If _tubingSystem IsNot Nothing Then
+                AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString())
+            End If
             If _shape IsNot Nothing Then
                 Dim elm As XmlElement = AppendElement(parent, "Shape")
                 _shape.AppendXml(elm)
