@@ -96,10 +96,12 @@ Namespace DocumentObjects
                     End If
                 End If
             End If
-            ' After load the image is always reset to "solenoid_valve", so every valve draws with
+            ' After load the image of any shape is always reset to "solenoid_valve", so every valve draws with
             ' the same image.
-            DirectCast(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("solenoid_valve")
-            _shape.Tag = Me
+            If _shape IsNot Nothing Then
+                DirectCast(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage("solenoid_valve")
+                _shape.Tag = Me
+            End If
 
         End Sub
         ''' <summary>
