@@ -758,11 +758,13 @@ Namespace DocumentObjects
         Case Else
           keyName = "triple_left"
       End Select
-      ' A saved Shape element is required here, because the image is assigned to _shape without a
-      ' check. Unlike GetImageKey, a direction of None or any unknown direction falls back to
+      ' The image is assigned only when a saved Shape element produced a shape. Unlike
+      ' GetImageKey, a direction of None or any unknown direction falls back to
       ' "triple_left".
-      CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage(keyName)
-      _shape.Tag = Me
+      If _shape IsNot Nothing Then
+        CType(_shape, SdoImageShape).Image = _ownerCollection.Root.ImageManager.GetImage(keyName)
+        _shape.Tag = Me
+      End If
     End Sub
     Public Overrides Sub AppendXml(ByVal parent As System.Xml.XmlElement)
       MyBase.AppendXml(parent)
