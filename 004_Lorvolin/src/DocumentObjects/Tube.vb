@@ -332,6 +332,7 @@ Namespace DocumentObjects
 
             _manualSizeUpIndex = item.ManualSizeUpIndex
 
+            Me.IsZeroLength = item.IsZeroLength
             Me.IsDirectInput = item.IsDirectInput
 
             '1UP対応 140731 追加 Start----------------------------------------------
