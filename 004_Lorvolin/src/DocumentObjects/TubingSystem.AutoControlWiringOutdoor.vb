@@ -137,7 +137,7 @@ Namespace DocumentObjects
                     ' When bbpt.Y is nonzero, bottompt.Y is bbpt.Y + 100 - dek, so hy works back
                     ' to exactly bbpt.Y.
                     Dim hy As Double = bottompt.Y - 100 + dek
-                    Dim lf As Double = 0
+                    Dim lf As Double = br2
                     Dim lpt As New SdoPoint(br2, hy)
                     Dim lbpt As SdoPoint = Me.getUnitRightMostRangeRect(ouRectList, lpt)
                     ' A result counts as found if either coordinate is nonzero.
@@ -348,7 +348,7 @@ Namespace DocumentObjects
                                 ' computed as at the top of the loop.
                                 Dim yy As Integer = Math.Ceiling(Math.Round(lstptshape.Pin.Y + (lstptshape.Height / 2)) * 0.1) * 10 + rng
                                 Me.ConnectVertices(bpt1, New SdoPoint(lstptshape.Pin.X + rng, yy))
-                                Me.ConnectVertices(New SdoPoint(lstpt.X + rng, by + rs), New SdoPoint(lstptshape.Pin.X, lstptshape.Pin.Y + (lstptshape.Height / 2)))
+                                Me.ConnectVertices(New SdoPoint(lstptshape.Pin.X + rng, yy), New SdoPoint(lstptshape.Pin.X, lstptshape.Pin.Y + (lstptshape.Height / 2)))
                             Else
                                 Me.ConnectVertices(bpt1, New SdoPoint(lstpt.X + rng, by + rs))
                                 Me.ConnectVertices(New SdoPoint(lstpt.X + rng, by + rs), New SdoPoint(lstpt.X, lstpt.Y))
