@@ -678,7 +678,7 @@ Partial Public Class TubingSystem
                     max = min
                     ' Wiring starts from the switch's X. If this set has no units, the loop below
                     ' does not run.
-                    maxX = image.Pin.X
+                    If sorted.Count > 0 Then maxX = image.Pin.X
 
                     Do While sorted.Count > 0
                         ' powerIndex 0 picks the smallest X on the row and 1 the largest. It flips
