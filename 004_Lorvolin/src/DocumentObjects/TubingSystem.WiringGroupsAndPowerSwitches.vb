@@ -265,6 +265,7 @@ Namespace DocumentObjects
             If form.ShowDialog = Windows.Forms.DialogResult.OK Then
                 _powerSupplyWiringTypeKey = form.PowerSupplyWiringTypeKey
             End If
+            form.Dispose()
 
         End Sub
 
@@ -507,6 +508,7 @@ Namespace DocumentObjects
                     Exit For
                 End If
             Next
+            If z1 > Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyBreakerCapacity.Count() Then z1 = Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyBreakerCapacity.Count()
 
             ' Column search: the first compressor threshold strictly greater than ElbCapa. With
             ' thresholds {10, 20, 30} and ElbCapa 15 it stops at z2 = 2; if ElbCapa is at or above
