@@ -299,13 +299,13 @@ Namespace DocumentObjects
                 key = Me.OutdoorUnitDivision.IndoorUnitCorrectionRefrigerantAmountPatternKey
             End If
             'title:A.1.1-1.2.3
-            Dim addRecs = From rec In _root.MasterData.Tables.Item(sheet_name).RecordSet Order By rec.Item("CapacityRatio"), rec.Item("UnitSize"), rec.Item("PatternKey") Select rec
+            Dim addRecs = From rec In _root.MasterData.Tables.Item(sheet_name).RecordSet Order By rec.Item("PatternKey"), rec.Item("UnitSize"), rec.Item("CapacityRatio") Select rec
             'title:A.1.1-1.2.3
             Dim valueSet As Boolean = False '同一条件内での値設定済みチェック。=0.0も想定しているため
             Dim maxValue As Decimal = 0
             'title:A.1.1-1.2.3
             For Each rec In addRecs
-                ' Rows are read in CapacityRatio, UnitSize, PatternKey order. Among rows whose
+                ' Rows are read in PatternKey, UnitSize, CapacityRatio order. Among rows whose
                 ' PatternKey and UnitSize both match, the last one read is kept in maxValue. The
                 ' first such row whose CapacityRatio is at least the system's cooling capacity
                 ' ratio is returned. After any row has matched, the first row with a different
