@@ -145,6 +145,7 @@ Namespace DocumentObjects
                     ' Only indoor units with exactly two inlet items take part, one inlet for each
                     ' barrel path.
                     If iu.InItems.Count = 2 Then
+                        ouws.Clear()
                         Me.Connection.GetTopConnectedTubesAndBranches(iu.InItems(0), _eq1600Tubes1, _eq1600branches1, ouws)
                         ' Set 1 always holds the path that reaches the typical outdoor unit. When
                         ' inlet 0 does not reach it, the roles swap: inlet 0 fills set 2 and inlet
@@ -250,6 +251,7 @@ Namespace DocumentObjects
             Dim AddCharge As Decimal
             Select Case _root.ApplicationMode
                 Case Root.ApplicationModeKeys.国内
+                    If Me.OutdoorUnitDivision Is Nothing Then Exit Select
                     Select Case Me.OutdoorUnitDivision.GroupKey
                         Case OutdoorUnitGroupKeys.PAC_UX3_3WAY, _
                              OutdoorUnitGroupKeys.PAC_UXE3_3WAY, _
