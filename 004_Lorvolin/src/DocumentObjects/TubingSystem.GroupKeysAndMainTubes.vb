@@ -99,56 +99,56 @@ Namespace DocumentObjects
             Dim ret As New List(Of Object)
 
             For Each OU As OutdoorUnit In Me.OutdoorUnits
-                If floorKey < 0 OrElse (OU.Floor.Key = floorKey AndAlso OU.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse OU.Floor.Key = floorKey) AndAlso OU.GenerateGroupKey = groupKey Then
                     ret.Add(OU)
                 End If
             Next
 
             For Each IU As IndoorUnit In Me.IndoorUnits
-                If floorKey < 0 OrElse (IU.Floor.Key = floorKey AndAlso IU.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse IU.Floor.Key = floorKey) AndAlso IU.GenerateGroupKey = groupKey Then
                     ret.Add(IU)
                 End If
             Next
 
             For Each ITube As Tube In Me.Tubes
-                If floorKey < 0 OrElse (ITube.Floor.Key = floorKey AndAlso ITube.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse ITube.Floor.Key = floorKey) AndAlso ITube.GenerateGroupKey = groupKey Then
                     ret.Add(ITube)
                 End If
             Next
 
             For Each IBranch As Branch In Me.Branches
-                If floorKey < 0 OrElse (IBranch.Floor.Key = floorKey AndAlso IBranch.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse IBranch.Floor.Key = floorKey) AndAlso IBranch.GenerateGroupKey = groupKey Then
                     ret.Add(IBranch)
                 End If
             Next
 
             For Each SV As SolenoidValve In Me.SolenoidValves
-                If floorKey < 0 OrElse (SV.Floor.Key = floorKey AndAlso SV.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse SV.Floor.Key = floorKey) AndAlso SV.GenerateGroupKey = groupKey Then
                     ret.Add(SV)
                 End If
             Next
 
             If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                 For Each SO As SafetyShutoffValveKit In Me.SafetyShutoffValveKits
-                    If floorKey < 0 OrElse (SO.Floor.Key = floorKey AndAlso SO.GenerateGroupKey = groupKey) Then
+                    If (floorKey < 0 OrElse SO.Floor.Key = floorKey) AndAlso SO.GenerateGroupKey = groupKey Then
                         ret.Add(SO)
                     End If
                 Next
             End If
 
             For Each Ri As Riser In Me.Risers
-                If floorKey < 0 OrElse (Ri.Floor.Key = floorKey AndAlso Ri.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse Ri.Floor.Key = floorKey) AndAlso Ri.GenerateGroupKey = groupKey Then
                     ret.Add(Ri)
                 End If
             Next
 
             For Each Ud As UpDown In Me.UpDowns
-                If floorKey < 0 OrElse (Ud.Floor.Key = floorKey AndAlso Ud.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse Ud.Floor.Key = floorKey) AndAlso Ud.GenerateGroupKey = groupKey Then
                     ret.Add(Ud)
                 End If
             Next
             For Each CM As Comment In Comments
-                If floorKey < 0 OrElse (CM.Floor.Key = floorKey AndAlso CM.GenerateGroupKey = groupKey) Then
+                If (floorKey < 0 OrElse CM.Floor.Key = floorKey) AndAlso CM.GenerateGroupKey = groupKey Then
                     ret.Add(CM)
                 End If
             Next
