@@ -77,6 +77,7 @@ Namespace DocumentObjects
             ' valve fittings. Only reaching a Branch sets the result True, and each recursive call
             ' passes that flag back up.
             Dim isSetting = False
+            If tb.InItems.Count = 0 Then Return isSetting
             Select Case GetObjectType(tb.InItems.Item(0))
                 Case ObjectTypeKeys.分岐菅
                     If tb.InItems.Count > 0 AndAlso TypeOf tb.InItems.Item(0) Is Branch Then
@@ -119,7 +120,7 @@ Namespace DocumentObjects
                         tb.HeightState = HeightStateKeys.Normal
                     End If
                     Exit Select
-                Case ObjectTypeKeys.電動弁
+                Case ObjectTypeKeys.電磁弁
                     Dim sv As SolenoidValve = CType(tb.InItems.Item(0), SolenoidValve)
                     If sv.InItems.Count > 0 AndAlso TypeOf sv.InItems.Item(0) Is Tube Then
                         isSetting = OutdoorUnitPiPeSetting(CType(sv.InItems.Item(0), Tube), height)
