@@ -557,9 +557,12 @@ Partial Public Class TubingSystem
                     End If
                 Next
             End If
-            ' An existing name comment is never replaced. The copied one is used only when this
-            ' system has none yet.
-            If _nameComment Is Nothing And nameCmt IsNot Nothing Then
+            ' After a full copy the comments were cleared, so the copied name comment is always
+            ' used. In attribute-only mode an existing name comment is never replaced, and the
+            ' copied one is used only when this system has none yet.
+            If attributeOnly = False Then
+                Me._nameComment = nameCmt
+            ElseIf _nameComment Is Nothing And nameCmt IsNot Nothing Then
                 Me._nameComment = nameCmt
             End If
 
