@@ -379,7 +379,7 @@ Namespace DocumentObjects
                         ' its partner. Example: a start tube of 2, a riser height of 3 and a next
                         ' tube of 4 give 2 + 4 + 3 = 9.
                         sumLength = sumLength + tb.Length + startRiser.GetBetweenRiserHeight()
-                        If tb.InItems(0) IsNot Nothing AndAlso TypeOf tb.InItems(0) Is Riser Then
+                        If tb.InItems.Count > 0 AndAlso tb.InItems(0) IsNot Nothing AndAlso TypeOf tb.InItems(0) Is Riser Then
                             startRiser = DirectCast(tb.InItems(0), Riser)
                             '立上り配管長さの加算ルーチンが回ること判断するのに使用
                             predicate = True
@@ -402,7 +402,7 @@ Namespace DocumentObjects
                         sumLength = sumLength + tb.Length
                         sumLength = sumLength + startRiser.GetBetweenRiserHeight()
 
-                        If tb.OutItems(0) IsNot Nothing AndAlso TypeOf tb.OutItems(0) Is Riser Then
+                        If tb.OutItems.Count > 0 AndAlso tb.OutItems(0) IsNot Nothing AndAlso TypeOf tb.OutItems(0) Is Riser Then
                             startRiser = DirectCast(tb.OutItems(0), Riser)
                             predicate = True
                         End If
