@@ -254,7 +254,7 @@ Namespace DocumentObjects
             '19.06.13
             '制御配線と同じチェックを半閉鎖系統にも行うため、条件を変更
             If Not OutdoorUnitDivision Is Nothing AndAlso _
-                (OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_BN1形W3WAY AndAlso _
+                (OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_BN1形W3WAY OrElse _
                 OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_UXE3_3WAY_リニューアル) Then
                 '-------------------------------------
                 'セミ
