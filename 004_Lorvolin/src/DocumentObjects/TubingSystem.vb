@@ -123,7 +123,7 @@ Namespace DocumentObjects
             MyBase.New(ownerCollection, key)
             _root = ownerCollection.Root
             _tabPage = New C1DockingTabPage()
-            _tabPage.Text = _text
+            _tabPage.Text = systemName
             _tabPage.Tag = Me
             _tabPage.Size = New Size(255, 255)
             ' DrawingMode is assigned before the 平面図 test below, which picks the connection,
@@ -263,12 +263,15 @@ Namespace DocumentObjects
             ' on Dispose taking the page out of TabPages.
             Do While _floorTabControl.TabPages.Count > 0
                 oldPage = _floorTabControl.TabPages(_floorTabControl.TabPages.Count - 1)
-                ' The floor is detached from the page before both are disposed. Pages without a
+                ' The floor is detached from the page before the page is disposed; a floor no
+                ' longer in FloorList is disposed as well. Pages without a
                 ' Floor tag, such as the placeholder, are only disposed.
                 If oldPage.Tag IsNot Nothing AndAlso TypeOf oldPage.Tag Is Floor Then
                     Dim oldFloor As Floor = CType(oldPage.Tag, Floor)
                     oldFloor.Page.OwnerContainer = Nothing
-                    oldFloor.Dispose()
+                    If Not FloorList.ContainsValue(oldFloor) Then
+                        oldFloor.Dispose()
+                    End If
                 End If
                 oldPage.Dispose()
             Loop
