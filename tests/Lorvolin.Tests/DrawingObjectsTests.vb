@@ -122,7 +122,7 @@ Namespace DrawingObjectsTests
             Dim pipes As SdoLayer = page.Layers.Add("Pipes")
             pipes.Visible = False
             page.Shapes.AddLine(0, 0, 120, 40, pipes.Key)
-            page.Shapes.AddText(10, 20, "OU-1")
+            page.Shapes.AddText(10, 20, "OU-1").TextMarginLeft = 1.5
 
             Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
             Dim sb As New Text.StringBuilder()
@@ -147,6 +147,18 @@ Namespace DrawingObjectsTests
             Assert.Equal(pipes.Key, line.LayerKey)
             Assert.Equal(40.0, line.Vertexes.Item(1).Y)
             Assert.Equal("OU-1", Assert.IsType(Of SdoTextShape)(shapes(1)).Text)
+            Assert.Equal(1.5, CType(shapes(1), SdoTextShape).TextMarginLeft)
+        End Sub
+
+    End Class
+
+    Public Class GeometryTests
+
+        <Fact>
+        Public Sub LineIntersectPointIsInterpolatedAlongTheSecondSegment()
+            Dim found As SdoPoint = Nothing
+            Assert.True(SdoTools.GetLineIntersectPoint(New SdoPoint(0, 0), New SdoPoint(10, 0), New SdoPoint(4, -1), New SdoPoint(0, 1), found))
+            Assert.Equal(2.0, found.X, 6)
         End Sub
 
     End Class
