@@ -90,6 +90,33 @@ Namespace DrawingObjectsTests
         End Sub
 
         <Fact>
+        Public Sub UndoOfADeletedImageKeepsItsFlip()
+            Dim page As New SdoPage(New SdoRoot())
+            Dim image As SdoImageShape = page.Shapes.AddImage(New SdoPoint(0, 0), New SdoSize(20, 10), New Bitmap(4, 2))
+            image.ReverseHorizon(image.Pin.X)
+            image.Select()
+            page.Delete()
+
+            page.Undo()
+            Dim restored As SdoImageShape = Assert.IsType(Of SdoImageShape)(page.Shapes(image.Key))
+            Assert.True(restored.IsReverseHorizon)
+            Assert.False(restored.IsReverseVertical)
+        End Sub
+
+        <Fact>
+        Public Sub UndoOfAPasteRemovesTheLayerThePasteMade()
+            Dim source As New SdoPage(New SdoRoot())
+            Dim line As SdoShape = source.Shapes.AddLine(0, 0, 10, 0, source.Layers.Add("Walls").Key)
+            Dim page As New SdoPage(New SdoRoot())
+            Assert.True(page.CopyShapes(New SdoShapeList(line), New SdoPoint(5, 5), 1, False))
+            Assert.NotNull(page.Layers.ItemOfText("Walls"))
+
+            page.Undo()
+            Assert.Equal(0, page.Shapes.Count)
+            Assert.Null(page.Layers.ItemOfText("Walls"))
+        End Sub
+
+        <Fact>
         Public Sub TheHistoryKeepsTheNewestStepsAndANewStepDropsTheRedo()
             Dim page As New SdoPage(New SdoRoot())
             Dim first As Integer = page.Shapes.AddLine(0, 0, 1, 1).Key
