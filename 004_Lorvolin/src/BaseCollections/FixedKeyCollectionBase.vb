@@ -155,9 +155,9 @@ Namespace BaseCollections
 		''' アイテムを追加します。
 		''' </summary>
 		Protected Overridable Overloads Sub Add(ByVal item As TItem)
-			items.Add(item)
 			' A key already present makes Dictionary.Add throw ArgumentException.
 			keyItems.Add(item.Key, item)
+			items.Add(item)
 			_saved = False
 			OnChanged(New EventArgs)
 		End Sub
