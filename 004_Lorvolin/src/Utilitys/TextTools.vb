@@ -135,7 +135,7 @@ Namespace Utilitys
                         numStr = numStr.Insert(i, "０")
                     Else
                         Dim c() As Char = numStr.ToCharArray(i, 1)
-                        c(0) = Chr(Asc(c(0)) + 1)
+                        c(0) = ChrW(AscW(c(0)) + 1)
                         numStr = numStr.Remove(i, 1)
                         numStr = numStr.Insert(i, c(0).ToString)
                         Exit For
