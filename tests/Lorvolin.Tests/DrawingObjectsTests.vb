@@ -240,6 +240,24 @@ Namespace DrawingObjectsTests
             Assert.DoesNotContain("GENERAL", dxf)
         End Sub
 
+        ''' <summary>
+        ''' A DXF read into a page as the background import reads it: an empty MTEXT is passed over,
+        ''' and a horizontal one keeps its lines and lies flat.
+        ''' </summary>
+        <Fact>
+        Public Sub AnImportedMultiLineTextKeepsItsLinesAndDirection()
+            Dim filePath As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".dxf")
+            File.WriteAllText(filePath, Template.Replace("|2|ENTITIES|", "|2|ENTITIES|0|MTEXT|8|0|10|5|20|5|40|2|1||" &
+                "0|MTEXT|8|0|10|5|20|5|40|2|71|1|72|1|11|1|21|0|1|A\PB|").Replace("|", vbCrLf) & vbCrLf)
+            Dim stream As New DirectDXFStream()
+            Assert.True(stream.LoadFile(filePath))
+            Dim page As New SdoPage(New SdoRoot())
+            Call New DirectDXFforPage().Load(page, Nothing, "", -1, stream)
+            Dim text As SdoTextShape = Assert.IsType(Of SdoTextShape)(page.Shapes.ToArray().Single())
+            Assert.Equal("A" & vbCrLf & "B", text.Text)
+            Assert.Equal(0.0, text.Angle)
+        End Sub
+
     End Class
 
 End Namespace
