@@ -258,6 +258,19 @@ Namespace DrawingObjectsTests
             Assert.Equal(0.0, text.Angle)
         End Sub
 
+        <Fact>
+        Public Sub AnImportedBlockIsInsertedByItsBasePoint()
+            Dim filePath As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".dxf")
+            File.WriteAllText(filePath, Template.Replace("|0|SECTION|2|ENTITIES|", "|0|SECTION|2|BLOCKS|0|BLOCK|8|0|2|B|70|0|10|10|20|10|" &
+                "0|LINE|8|0|10|10|20|10|11|20|21|10|0|ENDBLK|0|ENDSEC|0|SECTION|2|ENTITIES|0|INSERT|8|0|2|B|10|30|20|0|").Replace("|", vbCrLf) & vbCrLf)
+            Dim stream As New DirectDXFStream()
+            Assert.True(stream.LoadFile(filePath))
+            Dim page As New SdoPage(New SdoRoot())
+            Call New DirectDXFforPage().Load(page, Nothing, "", -1, stream)
+            Dim line As SdoShape = page.Shapes.ToArray().Single()
+            Assert.Equal({30.0, 0.0, 40.0, 0.0}, {line.Vertexes.Item(0).X, line.Vertexes.Item(0).Y, line.Vertexes.Item(1).X, line.Vertexes.Item(1).Y})
+        End Sub
+
     End Class
 
 End Namespace
