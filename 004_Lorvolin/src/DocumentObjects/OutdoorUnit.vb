@@ -305,7 +305,7 @@ Namespace DocumentObjects
 
             ' A MasterKey of 0 or less leaves the master and division as they were. Otherwise the
             ' division is always taken from the master, so the two stay consistent.
-            Dim masterKey As Integer = XmlTools.GetValue(parent, "MasterKey")
+            Dim masterKey As Integer = ConvertValue.ToInt(XmlTools.GetValue(parent, "MasterKey"))
             If (masterKey > 0) Then
                 _master = FixedDataObjects.FixedDatas.OutdoorUnits(masterKey)
                 _masterDivision = _master.Division
@@ -323,12 +323,12 @@ Namespace DocumentObjects
 
                     ' #12 エスコン読込対応
                     '配置階への設定がデータに無ければ変る事が多いので存在する型番画像を再設定
-                    _shape.Image = _ownerCollection.Root.ImageManager.GetImage(_master.ImageKey)
+                    If _master IsNot Nothing Then _shape.Image = _ownerCollection.Root.ImageManager.GetImage(_master.ImageKey)
 
                     ' #12 エスコン読込対応 強制リサイズ
                     ResetImageShapeSize(_shape)
 
-                ElseIf _floor IsNot Nothing Then
+                ElseIf _floor IsNot Nothing AndAlso _master IsNot Nothing Then
                     '機器図面作成用はこちら
                     _shape = CType(_floor.Page.Shapes.Add(parent("Shape"), Nothing), SdoImageShape)
                     ' Floor drawings take the master's CAD image for the shape's layer instead of
