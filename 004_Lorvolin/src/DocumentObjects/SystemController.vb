@@ -329,8 +329,8 @@ Namespace DocumentObjects
       MyBase.AppendXml(parent)
       Dim element As XmlElement = Nothing
       XmlTools.AppendValue(parent, "Number", _number.ToString)
-      ' TubingSystem must be set before saving, because its key is always written.
-      XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString())
+      ' The key is written only when TubingSystem is set.
+      If _tubingSystem IsNot Nothing Then XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString())
       If _shape IsNot Nothing Then
         element = XmlTools.AppendElement(parent, "Shape")
         _shape.AppendXml(element)
