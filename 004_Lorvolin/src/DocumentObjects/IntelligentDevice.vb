@@ -154,8 +154,8 @@ Namespace DocumentObjects
             Dim element As Xml.XmlElement = Nothing
 
             XmlTools.AppendValue(parent, "Number", _number.ToString)
-            ' Reads the key from TubingSystem, so it has to be set before saving.
-            XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
+            ' Reads the key from TubingSystem, so it is written only when that is set.
+            If _tubingSystem IsNot Nothing Then XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
             If _shape IsNot Nothing Then
                 element = XmlTools.AppendElement(parent, "Shape")
                 _shape.AppendXml(element)
@@ -367,7 +367,7 @@ Namespace DocumentObjects
             XmlTools.AppendValue(parent, "Number", _number.ToString)
             XmlTools.AppendValue(parent, "ZoneNumber", _zoneNumber.ToString)
             XmlTools.AppendValue(parent, "Type", CInt(_type).ToString)
-            XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
+            If _tubingSystem IsNot Nothing Then XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
             If _shape IsNot Nothing Then
                 element = XmlTools.AppendElement(parent, "Shape")
                 _shape.AppendXml(element)
