@@ -156,14 +156,14 @@ Namespace DocumentObjects
 
         Public Overrides Sub AppendXml(ByVal parent As Xml.XmlElement)
             MyBase.AppendXml(parent)
-            ' TubingSystem must be set before saving, since its key is always written.
+            ' The TubingSystem key is written only when TubingSystem is set.
             Dim elm As Xml.XmlElement = Nothing
 
             '機器表
             Utilitys.XmlTools.AppendValue(parent, "Number", _number.ToString)
 
             'TubingSystem
-            Utilitys.XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
+            If _tubingSystem IsNot Nothing Then Utilitys.XmlTools.AppendValue(parent, "TubingSystemKey", _tubingSystem.Key.ToString)
 
             '図面情報
             If _shape IsNot Nothing Then
