@@ -111,7 +111,7 @@ Namespace DialogObjects
 		''' <summary>
 		''' フォームロード時のイベント
 		''' </summary>
-        Private Sub this_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub this_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 			If Me.DesignMode = False Then
 				' Set on load, after the restored size, so the window cannot be shrunk below the
 				' designed layout.
