@@ -103,7 +103,7 @@ Public Class AngleInputDialog
     ''' <param name="sender">新しいイベントを受信するオブジェクト</param>
     ''' <param name="e">イベントデータを格納しているオブジェクト</param>
     ''' <remarks></remarks>
-    Private Sub this_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub this_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not Me.DesignMode Then
             Me.MinimumSize = _saveSize
 
