@@ -107,7 +107,7 @@ Public Class UpDownPropertyDialog
         End If
     End Sub
 
-    Private Sub this_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub this_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not Me.DesignMode Then
             'フォームサイズ変更を可能にする
             Me.MinimumSize = Me._saveSize
