@@ -161,9 +161,9 @@ Public Class WizardIndoorUnitsPage
                         ' AutoSelection matches on rated cooling only, so the chosen model may
                         ' still fall short on sensible or heating capacity; the unit then keeps
                         ' the flag and the required values.
-                        If rowData.Rated > Convert.ToDouble(If(_parentForm.Root.ActiveDocument.Properties.Cycle = CycleKeys.Hz50, indoorUnit.Master.Cool50Hz, indoorUnit.Master.Cool60Hz)) OrElse
-                           rowData.Sencible > Convert.ToDouble(If(_parentForm.Root.ActiveDocument.Properties.Cycle = CycleKeys.Hz50, indoorUnit.Master.Cool50Hz_SH, indoorUnit.Master.Cool60Hz_SH)) OrElse
-                           rowData.Heating > Convert.ToDouble(If(_parentForm.Root.ActiveDocument.Properties.Cycle = CycleKeys.Hz50, indoorUnit.Master.Hot50Hz, indoorUnit.Master.Hot60Hz)) Then
+                        If rowData.Rated > Convert.ToDouble(If(_parentForm.Document.Properties.Cycle = CycleKeys.Hz50, indoorUnit.Master.Cool50Hz, indoorUnit.Master.Cool60Hz)) OrElse
+                           rowData.Sencible > Convert.ToDouble(If(_parentForm.Document.Properties.Cycle = CycleKeys.Hz50, indoorUnit.Master.Cool50Hz_SH, indoorUnit.Master.Cool60Hz_SH)) OrElse
+                           rowData.Heating > Convert.ToDouble(If(_parentForm.Document.Properties.Cycle = CycleKeys.Hz50, indoorUnit.Master.Hot50Hz, indoorUnit.Master.Hot60Hz)) Then
                             indoorUnit.IsCapacityError = True
                             indoorUnit.RequirementRated = rowData.Rated
                             indoorUnit.RequirementSensible = rowData.Sencible
