@@ -138,7 +138,7 @@ Namespace DialogObjects
             For Each ind As DocumentObjects.IndoorUnit In _parentForm.TubingSystem.IndoorUnits
                 ' The total cooling capacity uses the 50Hz or 60Hz rating to match the document
                 ' cycle. It only fills in the warning messages.
-                GoukeiKW += Convert.ToDouble(If(_parentForm.Root.ActiveDocument.Properties.Cycle = DocumentObjects.CycleKeys.Hz50,
+                GoukeiKW += Convert.ToDouble(If(_parentForm.Document.Properties.Cycle = DocumentObjects.CycleKeys.Hz50,
                                                 ind.Master.Cool50Hz, ind.Master.Cool60Hz))
             Next
 
