@@ -219,6 +219,39 @@ Namespace EditingMenuTests
         End Sub
     End Class
 
+    ''' <summary>Table Edit keeps an outdoor unit's water flow typed into its grid once OK is pressed.</summary>
+    <Collection("FixedDatas")>
+    Public Class TableEditWaterFlowTests
+
+        <Fact>
+        Public Sub AnOutdoorUnitsWaterFlowTypedIntoTheGridIsKeptByOk()
+            Dim flow As Double = -1
+            Dim posted As Boolean = False
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    JapaneseSession.Answer = Function(form)
+                                                                 If Not TypeOf form Is Lorvolin.DialogObjects.TableEditDialog Then Return False
+                                                                 If posted Then Return True
+                                                                 posted = True
+                                                                 ' Typed into the outdoor unit's water flow cell (column 6) and ended with Enter, as the user does.
+                                                                 form.BeginInvoke(New MethodInvoker(Sub()
+                                                                                                        Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, "outdoorUnitC1FlexGrid")
+                                                                                                        grid.Select(grid.Rows.Fixed, 6)
+                                                                                                        Dim key As MethodInfo = GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                                                                                        key.Invoke(grid, {New KeyEventArgs(Keys.F2)})
+                                                                                                        grid.Editor.Text = "12.5"
+                                                                                                        key.Invoke(grid.Editor, {New KeyEventArgs(Keys.Return)})
+                                                                                                        CType(form.Controls.Find("okButton", True)(0), Button).PerformClick()
+                                                                                                    End Sub))
+                                                                 Return True
+                                                             End Function
+                                    s.Menu("toolTableEditMenuItem")
+                                    flow = s.System.OutdoorUnits.ItemAt(0).WaterFlow
+                                End Sub)
+            Assert.Equal(12.5, flow)
+        End Sub
+    End Class
+
     ''' <summary>The toolbox's comment and ball valve items start their modes and say in the status bar where to click (texts 7002, 7003).</summary>
     <Collection("FixedDatas")>
     Public Class ToolboxModeStatusTests
