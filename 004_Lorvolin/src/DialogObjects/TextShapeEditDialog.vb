@@ -157,6 +157,7 @@ Public Class TextShapeEditDialog
                 _document = _root.ActiveDocument
             End If
 
+            _saveSize = Me.Size
             MinimumSize = Me.Size
 
             wResult = True
