@@ -395,6 +395,7 @@ Partial Friend Class IndoorUnitProperty
                 End If
 
                 ' The dialog cannot be shrunk below its size at this point.
+                _saveSize = Me.Size
                 Me.MinimumSize = Me.Size
 
                 isSuccess = True
