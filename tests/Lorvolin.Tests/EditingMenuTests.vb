@@ -252,6 +252,39 @@ Namespace EditingMenuTests
         End Sub
     End Class
 
+    ''' <summary>Overseas Table Edit takes an outdoor unit number picked from its cell's list and keeps it through OK.</summary>
+    <Collection("FixedDatas")>
+    Public Class TableEditUnitNumberTests
+
+        <Fact>
+        Public Sub AnOutdoorUnitNumberPickedFromTheListIsKeptByOk()
+            Dim number As Integer = -1
+            Dim posted As Boolean = False
+            OverseasJobsTests.OverseasSession.Run(Sub(s)
+                                                      s.Menu("toolTableEditMenuItem")
+                                                      number = s.System.OutdoorUnits.ItemAt(0).UnitNumber
+                                                  End Sub, useWizard:=True,
+                                                  answer:=Function(form)
+                                                              If Not TypeOf form Is Lorvolin.DialogObjects.TableEditDialog Then Return False
+                                                              ' Still open after the posted OK: the edit failed.
+                                                              If posted Then form.Close() : Return True
+                                                              posted = True
+                                                              ' The number cell (column 2) of the only outdoor unit, its list's "1" picked and ended with Enter.
+                                                              form.BeginInvoke(New MethodInvoker(Sub()
+                                                                                                     Dim grid As C1.Win.C1FlexGrid.C1FlexGrid = JapaneseEditingTests.SchematicEditingJobsTests.Member(Of C1.Win.C1FlexGrid.C1FlexGrid)(form, "outdoorUnitC1FlexGrid")
+                                                                                                     grid.Select(grid.Rows.Fixed, 2)
+                                                                                                     Dim key As MethodInfo = GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                                                                                     key.Invoke(grid, {New KeyEventArgs(Keys.F2)})
+                                                                                                     CType(grid.Editor, ComboBox).SelectedIndex = 0
+                                                                                                     key.Invoke(grid.Editor, {New KeyEventArgs(Keys.Return)})
+                                                                                                     CType(form.Controls.Find("okButton", True)(0), Button).PerformClick()
+                                                                                                 End Sub))
+                                                              Return True
+                                                          End Function)
+            Assert.Equal(1, number)
+        End Sub
+    End Class
+
     ''' <summary>The toolbox's comment and ball valve items start their modes and say in the status bar where to click (texts 7002, 7003).</summary>
     <Collection("FixedDatas")>
     Public Class ToolboxModeStatusTests
