@@ -268,7 +268,7 @@ Namespace DialogObjects
                             ' Snaps the first vertex to the nearest multiple of 10 and shifts the
                             ' whole shape by the same amount, so its form is kept. For example, X
                             ' 23 gives (23 + 5) \ 10 * 10 = 20, so Pin.X drops by 3.
-                            Dim vertOrg As New SdoPoint(shape.Vertexes.Item(0).X - (((shape.Vertexes.Item(0).X + 5) \ 10) * 10), shape.Vertexes.Item(0).Y - (((shape.Vertexes.Item(0).Y + 5) \ 10) * 10))
+                            Dim vertOrg As New SdoPoint(shape.Vertexes.Item(0).X - (Math.Floor((shape.Vertexes.Item(0).X + 5) / 10) * 10), shape.Vertexes.Item(0).Y - (Math.Floor((shape.Vertexes.Item(0).Y + 5) / 10) * 10))
                             shape.Pin = New SdoPoint(shape.Pin.X - vertOrg.X, shape.Pin.Y - vertOrg.Y)
                             shape.Refresh()
 
