@@ -662,9 +662,8 @@ Partial Friend Class actualCapacity_Dialog
 								v += calc.IndoorUnitCalcResult(io.Key).ActualCapacity_kw(k)
 							Next
 							.Item(i + k, j) = v.ToString(PpgGlobalModule.ConvertFormat("0.00"))
-							_item.StyleNew.TextAlign = TextAlignEnum.RightCenter
-
 							_item = .GetCellRange(i + k, j)
+							_item.StyleNew.TextAlign = TextAlignEnum.RightCenter
 
 							If k = PpgGlobalModule.CoolHeatKeys.冷房 Then
 								_item.StyleNew.BackColor = Color.LightCyan
@@ -683,9 +682,8 @@ Partial Friend Class actualCapacity_Dialog
 								v += calc.IndoorUnitCalcResult(io.Key).ActualCapacity_kw(k)
 							Next
 							.Item(i + k, j) = v.ToString(PpgGlobalModule.ConvertFormat("0.00"))
-							_item.StyleNew.TextAlign = TextAlignEnum.RightCenter
-
 							_item = .GetCellRange(i + k, j)
+							_item.StyleNew.TextAlign = TextAlignEnum.RightCenter
 
 							If k = PpgGlobalModule.CoolHeatKeys.冷房 Then
 								_item.StyleNew.BackColor = Color.LightCyan
@@ -706,9 +704,8 @@ Partial Friend Class actualCapacity_Dialog
 								v += calc.IndoorUnitCalcResult(io.Key).ActualCapacity_kw_SH(k)
 							Next
 							.Item(i + k, j) = v.ToString(PpgGlobalModule.ConvertFormat("0.00"))
-							_item.StyleNew.TextAlign = TextAlignEnum.RightCenter
-
 							_item = .GetCellRange(i + k, j)
+							_item.StyleNew.TextAlign = TextAlignEnum.RightCenter
 
 							If k = PpgGlobalModule.CoolHeatKeys.冷房 Then
 								_item.StyleNew.BackColor = Color.LightCyan
