@@ -139,6 +139,25 @@ Namespace JapaneseEditingTests
         End Sub
 
         <Fact>
+        Public Sub TheIndoorUnitDialogOnSeveralUnitsLeavesOnlyTheDifferingWinterTemperatureBlank()
+            Dim shown As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.System.IndoorUnits.ItemAt(0).Temperature.DB.Winter = 20
+                                    s.System.IndoorUnits.ItemAt(1).Temperature.DB.Winter = 22
+                                    SelectShapes(s, s.System.IndoorUnits.ItemAt(0).Shape, s.System.IndoorUnits.ItemAt(1).Shape)
+                                    Using dialog As New IndoorUnitProperty(s.Root, s.Page.Selection)
+                                        shown.Add(dialog.dbSummerTextBox.Text)
+                                        shown.Add(dialog.dbWinterTextBox.Text)
+                                    End Using
+                                End Sub)
+
+            ' The summer temperatures are alike and shown; only the winter box is left blank.
+            Assert.NotEqual("", shown(0))
+            Assert.Equal("", shown(1))
+        End Sub
+
+        <Fact>
         Public Sub AutomaticWiringByModeGroupControlAndDeleteAllOfEachMode()
             Dim counts As New List(Of Integer)
             JapaneseSession.Run(Sub(s)
