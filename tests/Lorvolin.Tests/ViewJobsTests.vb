@@ -92,6 +92,42 @@ Namespace ViewJobsTests
             Assert.Equal(saved.Height, image.Height, 3)
         End Sub
 
+        ''' <summary>
+        ''' Undo after the dialog writes a CAD drawing to a floor takes it away again, and undo after
+        ''' a second write-back of the same drawing brings back the first.
+        ''' </summary>
+        <Fact>
+        Public Sub UndoOnAFloorTakesAWrittenCadDrawingAwayAgain()
+            Dim root As New WindowTestRoot()
+            Dim document As Document = root.ActiveDocument
+            Dim floor As Floor = document.Floors.Add(1)
+            Dim cad As Integer = PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundCAD
+            Dim writeBack As Action(Of Boolean) =
+                Sub(addLine)
+                    Using dialog As New BackgroundImportDialogEx("", floor.Page, root, document)
+                        dialog.Show()
+                        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                        Dim page As SdoPage = CType(GetType(BackgroundImportDialogEx).GetProperty("_sdoActivePage", flags).GetValue(dialog), SdoPage)
+                        ' What a CAD file leaves on the working page: a drawing on the CAD capture layer.
+                        If Not page.Layers.Contains(cad) Then page.Layers.Add(cad, cad.ToString())
+                        If addLine Then page.Shapes.AddLine(0, 0, 1000, 0, cad)
+                        page.Saved = False
+                        GetType(BackgroundImportDialogEx).GetMethod("UpdatePage", flags).Invoke(dialog, Nothing)
+                    End Using
+                End Sub
+            Dim drawn As Func(Of Integer) = Function() floor.Page.Shapes.Cast(Of SdoShape)().Count(Function(shape) shape.LayerKey = cad)
+
+            writeBack(True)
+            Dim first As Integer = drawn()
+            writeBack(False)
+            floor.Page.Undo()
+            Dim afterSecondUndo As Integer = drawn()
+            floor.Page.Undo()
+
+            Assert.NotEqual(0, first)
+            Assert.Equal({first, 0}, {afterSecondUndo, drawn()})
+        End Sub
+
         Friend Shared Function BackgroundOf(ByVal page As SdoPage) As SdoImageShape
             For Each shape As SdoShape In page.Shapes
                 If shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundPicture AndAlso TypeOf shape Is SdoImageShape Then Return CType(shape, SdoImageShape)
