@@ -486,11 +486,11 @@ Namespace DocumentObjects
 
             If parent.Item("Shape") IsNot Nothing Then
                 _shape = CType(_ownerCollection.TubingSystem.SdoPage.Shapes.Add(parent.Item("Shape"), Nothing), SdoPolylineShape)
+                _shape.Tag = Me
+                ' Every loaded link is set up as a 操作配線 polyline through the main window's SdoWrapper,
+                ' so loading needs the main window to exist.
+                _ownerCollection.Root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(_shape, PpgGlobalModule.InputModeTypes.操作配線, 0)
             End If
-            _shape.Tag = Me
-            ' Every loaded link is set up as a 操作配線 polyline through the main window's SdoWrapper,
-            ' so loading needs the main window to exist.
-            _ownerCollection.Root.MainWindow.SdoWrapper.InitializeSpgSdoPolylineShape(_shape, PpgGlobalModule.InputModeTypes.操作配線, 0)
         End Sub
 
         Public Overrides Sub AppendXml(ByVal parent As Xml.XmlElement)
