@@ -243,6 +243,7 @@ Partial Public Class AutoTubing
             '20100706
             'Checking
             Dim maxIuY As Double = 0
+            Dim minIuY As Double = Double.MaxValue
             Dim sr As SdoRectangle
             For Each iu As IndoorUnit In iuList.Values
                 sr = GetBlockRect(iu.Shape.Pin)
@@ -251,6 +252,7 @@ Partial Public Class AutoTubing
                 If sr.Right > arrangeRect.Right Then arrangeRect.Right = sr.Right
                 If sr.Bottom < arrangeRect.Bottom Then arrangeRect.Bottom = sr.Bottom
                 If iu.Shape.Pin.Y > maxIuY Then maxIuY = iu.Shape.Pin.Y
+                If iu.Shape.Pin.Y < minIuY Then minIuY = iu.Shape.Pin.Y
             Next
             '20100706
             'Checking
@@ -263,7 +265,7 @@ Partial Public Class AutoTubing
             End If
             ' This gap is one lane wider than the header's gap. For 4 units it is 10 * (8 + 4) =
             ' 120.
-            If Math.Abs(maxIuY - hr.Shape.Pin.Y) < 10 * (8 + iuCount) Then
+            If Math.Abs(minIuY - hr.Shape.Pin.Y) < 10 * (8 + iuCount) Then
                 MessageBox.Show(_root.TextManager.GetText(5018).Replace("header", "HR Box") & vbCrLf & _
                                     _root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Message, 30), _
                                 Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
