@@ -255,6 +255,7 @@ Namespace DocumentObjects
 
 
                     Dim max_y As Double = 0
+                    Dim min_y As Double = Double.MaxValue
                     For Each iu As IndoorUnit In selIuDic.Values
                         Dim iuRect As PpgGlobalModule.SdoRectangle = PpgGlobalModule.GetBlokRect_Capture(iu.Shape.Pin)
                         ' どこからヘッダーまで決めたらよいかわからないため、
@@ -274,6 +275,9 @@ Namespace DocumentObjects
                         If iu.Shape.Pin.Y > max_y Then
                             max_y = iu.Shape.Pin.Y
                         End If
+                        If iu.Shape.Pin.Y < min_y Then
+                            min_y = iu.Shape.Pin.Y
+                        End If
                     Next
 
                     '----------------------------------------------------------------------------------------
@@ -291,7 +295,7 @@ Namespace DocumentObjects
                             Return ret
                         End If
                         ' ヘッダーが近すぎるのも嫌だ
-                        If Math.Abs(max_y - hdrjoint.Shape.Pin.Y) < 100 * (8 + iuCount) Then
+                        If Math.Abs(min_y - hdrjoint.Shape.Pin.Y) < 100 * (8 + iuCount) Then
                             ' Only the lowercase "header" is replaced. Other wording shows
                             ' unchanged.
                             MessageBox.Show(_root.TextManager.GetText(5018).Replace("header", "HR Box") + vbCrLf +
