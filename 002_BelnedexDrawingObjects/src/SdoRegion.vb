@@ -372,7 +372,9 @@ Public Class SdoRegion
                                 End If
                                 newOutlineItems.Add(items(subItem))
 
-                            Case IntersectionDetail.Intersects
+                            ' items(0) lies inside this figure, or the two cross: the figure becomes the
+                            ' outline when it is the largest so far.
+                            Case IntersectionDetail.Intersects, IntersectionDetail.FullyInside
                                 If items(subItem).GetArea() > _
                                    newChildItems(0).GetArea() Then
                                     newChildItems.Insert(0, items(subItem))
@@ -383,16 +385,6 @@ Public Class SdoRegion
                             ' A figure fully inside items(0) becomes a hole.
                             Case IntersectionDetail.FullyContains
                                 newChildItems.Add(items(subItem))
-
-                            ' items(0) lies inside this figure, so the figure becomes the
-                            ' outline when it is the largest so far.
-                            Case IntersectionDetail.FullyInside
-                                If items(subItem).GetArea() > _
-                                   newChildItems(0).GetArea() Then
-                                    newChildItems.Insert(0, items(subItem))
-                                Else
-                                    newChildItems.Add(items(subItem))
-                                End If
 
                             ' A figure with any other result is neither kept nor carried
                             ' forward, so it is dropped.
