@@ -42,6 +42,7 @@ Namespace DocumentObjects
                         ' already has an inlet keeps it, but the tubes that touch it below are
                         ' still linked and repaired.
                         br.InItems.Add(tb)
+                        ret = True
                         'チューブのOutItemsに含まれていない場合は追加する
                         If Not tb.OutItems.Contains(br) Then
                             tb.OutItems.Add(br)
@@ -69,6 +70,7 @@ Namespace DocumentObjects
                             If idx <> -1 Then
                                 If Not br.OutItems.Contains(tb2) Then
                                     br.OutItems.Add(tb2)
+                                    ret = True
                                     ' An inlet that tb2 already has is kept, so a tube fed from
                                     ' elsewhere is listed as a branch output without being
                                     ' relinked to the branch.
@@ -79,7 +81,7 @@ Namespace DocumentObjects
                                 ' This runs even when tb2 was already an output, so the repair
                                 ' spreads down every tube that touches this branch. The call does
                                 ' nothing for a tube that already has an output.
-                                CorrectTubeConnectedState(tb2, tb2.Shape.Vertexes.Item(idx))
+                                If CorrectTubeConnectedState(tb2, tb2.Shape.Vertexes.Item(idx)) Then ret = True
                             End If
                         End If
                     Next
@@ -219,9 +221,8 @@ Namespace DocumentObjects
                         ' This is reset to None first, so a riser pair that leads to no tube, or
                         ' to a tube with no inlet, is reported as None and ends the loop.
                         inType = ObjectTypeKeys.None 'その他
-                        ' ConnectedRiser is read here without a Nothing check, so every riser
-                        ' reached on this path needs its pair set.
-                        If rs.ConnectedRiser.InItems.Count > 0 Then
+                        ' A riser without a pair is also reported as None and ends the loop.
+                        If rs.ConnectedRiser IsNot Nothing AndAlso rs.ConnectedRiser.InItems.Count > 0 Then
                             If TypeOf rs.ConnectedRiser.InItems(0) Is Tube Then
 
                                 '接続されているパイプにも同じ処理
@@ -269,7 +270,7 @@ Namespace DocumentObjects
                             End If
                         End If
                     End If
-                Loop While inType = ObjectTypeKeys.ライザー OrElse inType = ObjectTypeKeys.立上り立下がり
+                Loop While inType = ObjectTypeKeys.ライザー OrElse inType = ObjectTypeKeys.立上り立下がり OrElse inType = ObjectTypeKeys.安全しゃ断弁キット
             End If
 
             '出
@@ -284,7 +285,7 @@ Namespace DocumentObjects
                     If outType = ObjectTypeKeys.ライザー Then
                         Dim rs As Riser = DirectCast(t.OutItems(0), Riser)
                         outType = ObjectTypeKeys.None 'その他
-                        If rs.ConnectedRiser.OutItems.Count > 0 Then
+                        If rs.ConnectedRiser IsNot Nothing AndAlso rs.ConnectedRiser.OutItems.Count > 0 Then
                             If TypeOf rs.ConnectedRiser.OutItems(0) Is Tube Then
 
                                 '接続されているパイプにも同じ処理
@@ -326,7 +327,7 @@ Namespace DocumentObjects
                         End If
 
                     End If
-                Loop While outType = ObjectTypeKeys.ライザー OrElse outType = ObjectTypeKeys.立上り立下がり
+                Loop While outType = ObjectTypeKeys.ライザー OrElse outType = ObjectTypeKeys.立上り立下がり OrElse outType = ObjectTypeKeys.安全しゃ断弁キット
             End If
 
         End Sub
@@ -432,7 +433,7 @@ Namespace DocumentObjects
                             ' The riser's own inlet only decides whether to go on. The walk
                             ' continues from the inlet of the paired riser.
                             Dim rs As Riser = startRs.ConnectedRiser
-                            If rs.InItems.Count > 0 Then
+                            If rs IsNot Nothing AndAlso rs.InItems.Count > 0 Then
                                 ret.AddRange(GetTopConnectedTubes(rs.InItems(0), endObj))
                             End If
                         End If
@@ -580,7 +581,7 @@ Namespace DocumentObjects
                         ' The riser's own outlet only decides whether to go on. Units are
                         ' collected from the outlet of the paired riser.
                         Dim rs As Riser = startRs.ConnectedRiser
-                        If rs.OutItems.Count > 0 Then
+                        If rs IsNot Nothing AndAlso rs.OutItems.Count > 0 Then
                             ret.AddRange(GetBottomConnectedIndoorUnits(rs.OutItems(0)))
                         End If
                     End If
@@ -648,7 +649,7 @@ Namespace DocumentObjects
                         ' and the tube is taken from the pair.
                         If rs.InItems.Count = 1 Then
                             Dim crs As Riser = rs.ConnectedRiser
-                            If crs.InItems.Count = 1 AndAlso TypeOf crs.InItems(0) Is Tube Then
+                            If crs IsNot Nothing AndAlso crs.InItems.Count = 1 AndAlso TypeOf crs.InItems(0) Is Tube Then
                                 ret = DirectCast(crs.InItems(0), Tube)
                             End If
                         End If
