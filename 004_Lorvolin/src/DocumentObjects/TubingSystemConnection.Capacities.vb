@@ -322,13 +322,13 @@ Namespace DocumentObjects
                                 End If
                             End If
                         Else ''分岐管の場合
-                            If TypeOf tube.OutItems(0) IsNot IndoorUnit Then
+                            If tube.OutItems.Count > 0 AndAlso TypeOf tube.OutItems(0) IsNot IndoorUnit Then
                                 If _tubingSystem.MainTube IsNot Nothing Then
                                     If _tubingSystem.MainTube.BaseMaster IsNot Nothing AndAlso tube.BaseMaster IsNot Nothing Then
                                         If tube.BaseMaster.GasPipeSize = _tubingSystem.MainTube.BaseMaster.GasPipeSize AndAlso
                                                tube.BaseMaster.DischargePipeSize = _tubingSystem.MainTube.BaseMaster.DischargePipeSize AndAlso
                                                tube.BaseMaster.LiquidPipeSize = _tubingSystem.MainTube.BaseMaster.LiquidPipeSize Then
-                                            If tube.Master.GasPipeSize <= tube.BaseMaster.GasPipeSize Then
+                                            If tube.Master IsNot Nothing AndAlso tube.Master.GasPipeSize <= tube.BaseMaster.GasPipeSize Then
                                                 If tube.Master.DischargePipeSize > tube.BaseMaster.DischargePipeSize Then
                                                 End If
                                             End If
