@@ -52,7 +52,7 @@ Namespace DocumentObjects
                     ' riser's upstream tube.
                     If rs.InItems.Count > 0 Then
                         Dim rsl As Riser = rs.ConnectedRiser
-                        If rsl.InItems.Count > 0 AndAlso TypeOf (rsl.InItems(0)) Is Tube Then
+                        If rsl IsNot Nothing AndAlso rsl.InItems.Count > 0 AndAlso TypeOf (rsl.InItems(0)) Is Tube Then
                             Dim aTube As Tube = CType(rsl.InItems(0), Tube)
                             Return GetTubeInsideConnectedObjectType(aTube, obj)
                         End If
