@@ -72,7 +72,7 @@ Namespace DocumentObjects
                     ' first output. With onefloorOnly set, the walk ends at the riser.
                     If onefloorOnly = False AndAlso rs.InItems.Count > 0 Then
                         Dim ri As Riser = rs.ConnectedRiser 'ベンドライザーの接続先の先端取得
-                        If ri.OutItems.Count > 0 Then
+                        If ri IsNot Nothing AndAlso ri.OutItems.Count > 0 Then
                             EnumBottomConnectedIndoorUnits(ri.OutItems.Item(0), list, overReducer, onefloorOnly)
                         End If
                     End If
@@ -296,6 +296,8 @@ Namespace DocumentObjects
                                 pwc.PWOutItems.Add(pw)
                                 searchedObjectList.Add(pw.Shape.Key)
 
+                                SetPowerSupplyWiringConnection(pw, pw.Shape.Vertexes.Item(vertexINdex), searchedObjectList)
+
                                 '三相接続している室外機があれば三相に変更
                                 Dim isIn3Phase As Boolean = False
                                 If IsBuildingMulti(_tubingSystem.OutdoorUnitDivision) Then
@@ -306,7 +308,6 @@ Namespace DocumentObjects
                                 ' The type is only raised to 三相 here, never set back to 単相.
                                 If isIn3Phase Then pwc.Type = PowerWireTypeKeys.三相
 
-                                SetPowerSupplyWiringConnection(pw, pw.Shape.Vertexes.Item(vertexINdex), searchedObjectList)
                                 connectedFlag = True
                             End If
                         End If
