@@ -356,7 +356,7 @@ Namespace DocumentObjects
                                         Dim sdoShape As SdoShape = sdoWrapper.SearchSdoPolylineShapeByVertex(ri.Floor.Page, ris.Pin, ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing)
                                         If sdoShape IsNot Nothing AndAlso TypeOf sdoShape.Tag Is Tube Then
                                             Dim nextTube As Tube = CType(sdoShape.Tag, Tube)
-                                            If CheckConnectionTubeCount(sdoWrapper, tube, connectedRiser) = False Then
+                                            If CheckConnectionTubeCount(sdoWrapper, nextTube, ri) = False Then
                                                 Return False
                                             End If
                                             Dim nextTube_pt As SdoPoint
@@ -494,7 +494,7 @@ Namespace DocumentObjects
                         ' The next tube is looked up at the paired riser's pin on that riser's
                         ' floor, not at this riser's pin.
                         Dim nextRiser As Riser = connectedRiser.ConnectedRiser
-                        Dim nextRiser_shape As SdoShape = sdoWrapper.SearchSdoPolylineShapeByVertex(nextRiser.Floor.Page, nextRiser.Shape.Pin, ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing)
+                        Dim nextRiser_shape As SdoShape = If(nextRiser Is Nothing, Nothing, sdoWrapper.SearchSdoPolylineShapeByVertex(nextRiser.Floor.Page, nextRiser.Shape.Pin, ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing))
                         If nextRiser_shape IsNot Nothing Then
                             If TypeOf nextRiser_shape.Tag Is Tube Then
                                 tube = CType(nextRiser_shape.Tag, Tube)
