@@ -49,7 +49,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                 If _tubingSystem.MainTube.OutItems.Count > 0 AndAlso TypeOf (_tubingSystem.MainTube.OutItems(0)) Is Reducer Then
 
                     Dim Reducer = CType(_tubingSystem.MainTube.OutItems(0), Reducer)
-                    If Reducer.OutItems.Count > 0 And TypeOf Reducer.OutItems(0) Is Tube Then
+                    If Reducer.OutItems.Count > 0 AndAlso TypeOf Reducer.OutItems(0) Is Tube Then
                         Dim Tube As Tube = CType(Reducer.OutItems(0), Tube)
                         ' The length is summed before the merge. For example, 12.5 + 3.0 gives
                         ' 15.5.
@@ -67,11 +67,12 @@ Partial Public Class TubingSystemDrawing_Drawing
                             [End] = 0
                             [Step] = -1
                         End If
+                        Dim InsertAtFront As Boolean = _tubingSystem.MainTube.Shape.Vertexes(0).Identical(Reducer.Shape.Pin)
                         For TubeVindex As Integer = Start To [End] Step [Step]
                             ' If the main tube starts at the reducer pin, each vertex is inserted
                             ' at the front. Walking away from the pin then leaves the merged line
                             ' in order. Otherwise the vertexes are appended at the end.
-                            If _tubingSystem.MainTube.Shape.Vertexes(0).Identical(Reducer.Shape.Pin) Then
+                            If InsertAtFront Then
                                 _tubingSystem.MainTube.Shape.Vertexes.Insert(0, Tube.Shape.Vertexes(TubeVindex))
                             Else
                                 _tubingSystem.MainTube.Shape.Vertexes.Add(Tube.Shape.Vertexes(TubeVindex))
@@ -91,6 +92,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                             ClearPipeSizeTexts(Tube, False)
                         End If
                         _tubingSystem.Tubes.Remove(Tube)
+                        IsModifid = True
                     End If
                 ElseIf _tubingSystem.MainTube.OutItems.Count > 0 AndAlso TypeOf (_tubingSystem.MainTube.OutItems(0)) Is branch Then
                     ' Pairs are gathered first and merged in a second pass, so any change
@@ -111,6 +113,7 @@ Partial Public Class TubingSystemDrawing_Drawing
                     Next
                     For Each TargetTubes In TargetTubeInReducer
                         RemoveReducer(TargetTubes(0), CType(TargetTubes(1), Tube))
+                        IsModifid = True
                     Next
                 End If
             End If
@@ -163,6 +166,7 @@ Partial Public Class TubingSystemDrawing_Drawing
 						CrNo = DirectCast(s.Tag, Tube).GenerateGroupKey
 					End If
 					For PinNo As Integer = 0 To 1
+						If s.Tag IsNot Nothing AndAlso TypeOf (s.Tag) Is Tube Then CrNo = DirectCast(s.Tag, Tube).GenerateGroupKey
 						' This counts the current tube end itself. A value of 3 means exactly two
 						' other tube ends meet here, and four or more ends make no branch.
 						Dim VertexCnt As Integer = 1
