@@ -757,7 +757,7 @@ Namespace DocumentObjects
                                 tag += _root.TextManager.GetFormattedText(_root.TextManager.GetTextID(TextResourceKeys.MSG_インフォメーション, TestResourceOffsetKeys.Base, 1), ("2 " + value), (liquidTube.HeightAboveFloor.ToString("0.00"))) + vbCrLf
                                 value = If(dischargeTube.SizeText Is Nothing, "", dischargeTube.SizeText.Shape.Text)
                                 tag += _root.TextManager.GetFormattedText(_root.TextManager.GetTextID(TextResourceKeys.MSG_インフォメーション, TestResourceOffsetKeys.Base, 2), ("1 " + value), (dischargeTube.HeightAboveFloor.ToString("0.00")))
-                            ElseIf brItem.OutItems.Count > 0 Then
+                            ElseIf brItem.OutItems.Count > 1 AndAlso brItem.InItems.Count > 0 Then
                                 Dim gasTube As Tube = CType(brItem.OutItems(0), Tube)
                                 Dim liquidTube As Tube = CType(brItem.OutItems(1), Tube)
                                 Dim dischargeTube As Tube = CType(brItem.InItems(0), Tube)
@@ -1520,6 +1520,7 @@ SKIP_SSVK_:
                                     If tb.DischargeText IsNot Nothing Then
                                         tb.DischargeText.Floor.Page.Shapes.Remove(tb.DischargeText.Shape, True)
                                         _tubingSystem.Comments.Remove(tb.DischargeText)
+                                        tb.DischargeText = Nothing
                                     End If
                                 End If
 
@@ -2446,7 +2447,7 @@ SKIP_SSVK_:
                                 Dim Branch As Branch
                                 Branch = DirectCast(cmt.OwnerObject, Branch)
                                 If Not _tubingSystem.Branches.Contains(Branch.Key) Then
-                                    _tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
+                                    oPage.Shapes.Remove(cmt.Shape, True)
                                     _tubingSystem.Comments.Remove(cmt)
                                     flg = True
                                 End If
@@ -2454,7 +2455,7 @@ SKIP_SSVK_:
                                 Dim UpDown As UpDown
                                 UpDown = DirectCast(cmt.OwnerObject, UpDown)
                                 If Not _tubingSystem.UpDowns.Contains(UpDown.Key) Then
-                                    _tubingSystem.SdoPage.Shapes.Remove(cmt.Shape, True)
+                                    oPage.Shapes.Remove(cmt.Shape, True)
                                     _tubingSystem.Comments.Remove(cmt)
                                     flg = True
                                 End If
