@@ -161,7 +161,7 @@ Namespace DocumentObjects
 
                         Case ObjectTypeKeys.室外機
 
-                            Dim outdoor As OutdoorUnit = CType(If(preRisertb Is Nothing, tb.InItems(0), preRisertb.InItems(0)), OutdoorUnit)
+                            Dim outdoor As OutdoorUnit = CType(tb.InItems(0), OutdoorUnit)
                             If outdoor.Master IsNot Nothing Then
                                 If outdoor.ReducerConnected Then
                                     tb.BaseMaster = Lorvolin.FixedDataObjects.FixedDatas.Tubes.Find(outdoor.Master.ReducerGasPipeSize, outdoor.Master.ReducerLiquidPipeSize)
@@ -201,7 +201,7 @@ Namespace DocumentObjects
                                         sizeTable = Lorvolin.FixedDataObjects.FixedDatas.TubeSizeTable_OutdoorToHeader
 
                                     Case ObjectTypeKeys.室内機
-                                        Dim indoor As IndoorUnit = CType(tb.OutItems(0), IndoorUnit)
+                                        Dim indoor As IndoorUnit = CType(If(preRisertb Is Nothing, tb.OutItems(0), preRisertb.OutItems(0)), IndoorUnit)
                                         If indoor.Master IsNot Nothing _
                                     AndAlso (indoor.Master.GasPipeSize > 0 And indoor.Master.LiquidPipeSize > 0) Then
                                             tb.BaseMaster = Lorvolin.FixedDataObjects.FixedDatas.Tubes.Find(indoor.Master.GasPipeSize, indoor.Master.LiquidPipeSize)
@@ -293,7 +293,7 @@ Namespace DocumentObjects
 
                                                 capacity = _tubingSystem.Connection.GetBottomConnectedIndoorUnitsCapacity(targetBranch)
 
-                                                Dim branch2 As Branch = CType(tb.OutItems(0), Branch)
+                                                Dim branch2 As Branch = CType(If(preRisertb Is Nothing, tb.OutItems(0), preRisertb.OutItems(0)), Branch)
                                                 If branch2.OutItems.Count > 0 AndAlso TypeOf branch2.OutItems(0) Is Tube Then
                                                     Dim hit As Boolean = False
                                                     Dim tb2 As Tube = CType(branch2.OutItems(0), Tube)
@@ -388,7 +388,7 @@ NextNoOutdoor:
                                     ' inlet item must be a Branch for this cast.
                                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso _tubingSystem.IceThermalStorageUnits.Count > 0 Then
 
-                                        Dim inBranch As Branch = CType(If(preRisertb Is Nothing, tb.InItems(0), preRisertb.InItems(0)), Branch)
+                                        Dim inBranch As Branch = CType(tb.InItems(0), Branch)
                                         If inBranch.InItems.Count = 2 AndAlso TypeOf inBranch.InItems(0) Is Tube AndAlso TypeOf inBranch.InItems(1) Is Tube Then
                                             Dim tube1 As Tube = CType(inBranch.InItems(0), Tube)
                                             Dim tube2 As Tube = CType(inBranch.InItems(1), Tube)
@@ -462,7 +462,7 @@ NextNoOutdoor:
                                             ' unit the branch-to-solenoid table is used, toward a
                                             ' branch its main variant, and anything else leaves no
                                             ' table.
-                                            Dim valve As SolenoidValve = CType(tb.OutItems(0), SolenoidValve)
+                                            Dim valve As SolenoidValve = CType(If(preRisertb Is Nothing, tb.OutItems(0), preRisertb.OutItems(0)), SolenoidValve)
                                             If valve.OutItems.Count > 0 AndAlso TypeOf valve.OutItems(0) Is Tube Then
                                                 Dim tb2 As Tube = CType(valve.OutItems(0), Tube)
                                                 If tb2.OutItems.Count > 0 AndAlso TypeOf tb2.OutItems(0) Is IndoorUnit Then
@@ -508,7 +508,7 @@ NextNoOutdoor:
 
                 End If
 
-                If tb.Master Is Nothing AndAlso sizeTable IsNot Nothing Then
+                If If(preRisertb Is Nothing, tb, preRisertb).Master Is Nothing AndAlso sizeTable IsNot Nothing Then
 
                     ' With ice thermal storage in domestic mode, a main-tube lookup replaces the
                     ' capacity with the set outdoor unit's cooling capacity, or with the connected
