@@ -297,12 +297,12 @@ Namespace DocumentObjects
                                     '氷蓄熱対応(Icy Source)
                                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 _
                                         AndAlso _tubingSystem.IceThermalStorageUnits.Count > 0 Then
-                                        ' Domestic ice storage: if the object above is fed by two
-                                        ' tubes that both come from ice storage units, or either
+                                        ' Domestic ice storage: if the object above is a branch fed
+                                        ' by two tubes that both come from ice storage units, or either
                                         ' feed is a main tube, the main-tube table overrides the
                                         ' table chosen above.
-                                        Dim ftbBranch = CType(btb.InItems(0), DocumentObjects.Branch)
-                                        If ftbBranch.InItems.Count = 2 AndAlso TypeOf ftbBranch.InItems(0) Is DocumentObjects.Tube AndAlso TypeOf ftbBranch.InItems(1) Is DocumentObjects.Tube Then
+                                        Dim ftbBranch = TryCast(btb.InItems(0), DocumentObjects.Branch)
+                                        If ftbBranch IsNot Nothing AndAlso ftbBranch.InItems.Count = 2 AndAlso TypeOf ftbBranch.InItems(0) Is DocumentObjects.Tube AndAlso TypeOf ftbBranch.InItems(1) Is DocumentObjects.Tube Then
                                             Dim InTube1 = CType(ftbBranch.InItems(0), DocumentObjects.Tube)
                                             Dim InTube2 = CType(ftbBranch.InItems(1), DocumentObjects.Tube)
                                             If InTube1.InItems.Count > 0 AndAlso TypeOf InTube1.InItems(0) Is DocumentObjects.IceThermalStorageUnit AndAlso _
