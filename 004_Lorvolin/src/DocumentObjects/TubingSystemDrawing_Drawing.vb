@@ -421,11 +421,12 @@ Partial Public Class TubingSystemDrawing_Drawing
                             istep = -1
                         End If
 
+                        Dim insertAtStart As Boolean = fTube.Shape.Vertexes.Item(0).Identical(r.Shape.Pin)
                         For i As Integer = istPin To iedPin Step istep
                             ' When fTube starts at the reducer, each vertex is inserted at index
                             ' 0, which keeps the order right. For example, fTube [R,X] and nextT
                             ' [R,A,B] become [B,A,R,X].
-                            If fTube.Shape.Vertexes.Item(0).Identical(r.Shape.Pin) Then
+                            If insertAtStart Then
                                 fTube.Shape.Vertexes.Insert(0, nextT.Shape.Vertexes.Item(i))
                             Else
                                 fTube.Shape.Vertexes.Add(nextT.Shape.Vertexes.Item(i))
