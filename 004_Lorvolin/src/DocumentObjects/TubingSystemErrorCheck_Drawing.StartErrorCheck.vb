@@ -129,7 +129,7 @@ Partial Public Class TubingSystemErrorCheck_Drawing
             '主管に必要な氷蓄熱ユニット
             If Me._tubingSystem.IceThermalStorageUnits.Count > masterOu.NeedIceThermalUnits Then
                 Dim str As String = Me._root.TextManager.GetFormattedText(7203,
-                                                                      Me._tubingSystem.OutdoorUnits.Typical.Master.NeedIceThermalUnits.ToString())
+                                                                      masterOu.NeedIceThermalUnits.ToString())
 
                 '$2を接続できる氷蓄熱ユニットの台数は$1台以下です。
                 Me._tubingSystem.ErrorLists.Add(ErrorListTypeKeys.室内機接続台数, str, ErrorLevelKeys.Exclamation, Nothing)
