@@ -390,9 +390,10 @@ Partial Public Class TubingSystemErrorCheck_Drawing
                 If brain.InItems.Count = 1 AndAlso TypeOf (brain.InItems(0)) Is HRBox AndAlso stmrLeft.OutItems.Count = 1 AndAlso TypeOf (stmrLeft.OutItems(0)) Is IndoorUnit AndAlso stmrRight.OutItems.Count = 1 AndAlso TypeOf (stmrRight.OutItems(0)) Is IndoorUnit Then
                     Dim idu1 As IndoorUnit = DirectCast(stmrLeft.OutItems(0), IndoorUnit)
                     Dim idu2 As IndoorUnit = DirectCast(stmrRight.OutItems(0), IndoorUnit)
-                    ' The pair matches only when both model key and cooling capacity are equal. A
+                    ' A pair with a unit that has no model selected is left as is. Otherwise the
+                    ' pair matches only when both model key and cooling capacity are equal, and a
                     ' mismatch in either one marks the pair.
-                    If idu1.MasterDivision.Key = idu2.MasterDivision.Key AndAlso idu1.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房) = idu2.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房) Then
+                    If idu1.MasterDivision Is Nothing OrElse idu2.MasterDivision Is Nothing OrElse (idu1.MasterDivision.Key = idu2.MasterDivision.Key AndAlso idu1.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房) = idu2.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房)) Then
                     Else
                         If lstListError.Contains(stmrRight) Then
                         Else
