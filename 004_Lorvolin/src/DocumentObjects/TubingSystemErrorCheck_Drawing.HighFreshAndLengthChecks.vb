@@ -336,7 +336,7 @@ Partial Public Class TubingSystemErrorCheck_Drawing
 
                     Dim borderRate As Double = indoorHighFreshCapa / outdoorTotal * 100
 
-                    If borderRate > CDbl(rate) Then
+                    If outdoorTotal > 0 AndAlso borderRate > CDbl(rate) Then
 
                         ' Text 7244 receives the limit as its single placeholder value.
                         Dim errorMsg As String = _root.TextManager.GetFormattedText(7244, New String() {rate.ToString})
