@@ -151,6 +151,7 @@ Public Class UnitListItem
                     End If
                 End If
             Next
+            If v = -1 Then v = 0
             ' Domestic mode shows the Japanese word, any other mode the English one.
             If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                 Return If(v = -2, "複数種類", v.ToString("0.000"))
