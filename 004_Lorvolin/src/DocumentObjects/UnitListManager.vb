@@ -284,6 +284,8 @@ Namespace DocumentObjects
             Dim oiln As New Dictionary(Of Integer, Boolean)
 
             _totalAddCharge = 0
+            _totalAddChargeRenewal = 0
+            _totalOtherChargeRenewal = 0
 
             '' Non Renewal Product
             _totalCharge = 0
@@ -794,13 +796,13 @@ Namespace DocumentObjects
 
                                         '2008 はAdd Branch フラグ。TS見て分岐菅を変えるため。
 
-                                        Dim newFlag As Boolean = (ts.UseNewBranchFlag AndAlso ts.OutdoorUnitDivision.NewBranchFlag)
+                                        Dim newFlag As Boolean = (ts.UseNewBranchFlag AndAlso ts.OutdoorUnitDivision IsNot Nothing AndAlso ts.OutdoorUnitDivision.NewBranchFlag)
 
 
                                         ' Is3way on the outdoor division decides which pair of
                                         ' add-branch keys the indoor master gives. newFlag is
                                         ' passed through to that master.
-                                        If ts.OutdoorUnitDivision.Is3way Then
+                                        If ts.OutdoorUnitDivision IsNot Nothing AndAlso ts.OutdoorUnitDivision.Is3way Then
                                             addCharge1 = indoor.Master.GetAddBranchKey21(newFlag)
                                             addCharge2 = indoor.Master.GetAddBranchKey22(newFlag)
                                         Else
@@ -818,7 +820,7 @@ Namespace DocumentObjects
                                 End If
 
 
-                                If sv.InItems.Count > 0 AndAlso TypeOf sv.OutItems(0) Is Tube Then
+                                If sv.InItems.Count > 0 AndAlso TypeOf sv.InItems(0) Is Tube Then
                                     Dim tb2 As Tube = DirectCast(sv.InItems(0), Tube)
                                     ' When the indoor master yields no branch, one is sized from
                                     ' the capacity below the valve. The Branch built here only
@@ -1151,6 +1153,8 @@ Namespace DocumentObjects
                     _eq1600totalCharge1 = 0
                     _eq1600totalAddCharge2 = 0
                     _eq1600totalCharge2 = 0
+                    _eq1600totalAddChargeRenewal1 = 0
+                    _eq1600totalAddChargeRenewal2 = 0
 
                     ' Must run before Eq1600Tubes1/2 and Eq1600Branches1/2 are read below.
                     ts.RefreshEq1600TubesAndBranches()
