@@ -1102,7 +1102,7 @@ Public Class ExcelOutput
                                 End If
                             End If
                         End If
-                        If sv.InItems.Count > 0 AndAlso TypeOf sv.OutItems(0) Is Lorvolin.DocumentObjects.Tube Then
+                        If sv.InItems.Count > 0 AndAlso TypeOf sv.InItems(0) Is Lorvolin.DocumentObjects.Tube Then
                             Dim distinationTube As Lorvolin.DocumentObjects.Tube = CType(sv.InItems(0), Lorvolin.DocumentObjects.Tube)
                             ' When the fixed data has no branch for a key, a temporary Branch is
                             ' built from the valve's tube as its inlet and both outlets. It is
