@@ -250,8 +250,8 @@ Public Class FixedOutdoorUnitDivision
             s = dr("Max_wRH") : If s <> 0 Then .RH.Winter = s
         End With
         Me.AddChargeIndex = dr("AddChargeIndex") '基本冷媒量インデックス CHANGE 2016/07/28 TFS3377
-        ' After this shift, a sheet value of 1 also ends up as 0, so it is treated the same as an
-        ' empty index and replaced by the default below.
+        ' After this shift, a sheet value of 1 becomes 0, the first list entry. Only a sheet value
+        ' of 0 is treated as an empty index and replaced by the default below.
         If Not Me.AddChargeIndex = 0 Then
             ' DB:1〜 -> List:0〜
             Me.AddChargeIndex -= 1
@@ -283,7 +283,7 @@ Public Class FixedOutdoorUnitDivision
                 '2_③既設対応（初期表示の漏れ対応）
         End Select
         '2020.12.11(248)仕様変更納品 v1.8.0.5　どちらのアプリケーションモードか判定できない場合の処理追加 START
-        If Me.AddChargeIndex = 0 Then
+        If CInt(dr("AddChargeIndex")) = 0 Then
             ' Default basic-charge index when none was given: 4 for GHP, 2 for non-multi, and 4
             ' for multi.
             If Me.Type = EnergyTypes.GHP Then
