@@ -156,6 +156,8 @@ Namespace FixedDataObjects
             Dim blockKey As CSVBlockKeys = CSVBlockKeys.None
             Dim fields As String() = Nothing
             Dim isStartRowOfTable As Boolean = False
+            Dim columnIndexes As New Dictionary(Of String, Integer)
+            Try
             Do While parser.EndOfData = False
                 Select Case blockKey
                     Case CSVBlockKeys.None
@@ -231,6 +233,7 @@ Namespace FixedDataObjects
                                     ' A repeated field name throws here, which aborts the whole
                                     ' load.
                                     table.TableDefs.Add(tableDef.FieldName, tableDef)
+                                    columnIndexes.Add(tableDef.FieldName, i)
 
                                     ' Type names are case-insensitive. Anything containing "text",
                                     ' such as "Text50", becomes Text. An unrecognised name leaves
@@ -269,10 +272,11 @@ Namespace FixedDataObjects
                                     If fields(0).Substring(0, 1) <> ";" Then
                                         Dim record As New Record
                                         Dim ArrayIndex As Integer = 0
-                                        ' Values are matched by position: the n-th defined field
-                                        ' reads the n-th cell. A row with fewer cells than fields
+                                        ' Each defined field reads the cell in its own header
+                                        ' column. A row with fewer cells than fields
                                         ' throws and aborts the load.
                                         For Each tableDef As TableDef In table.TableDefs.Values
+                                            ArrayIndex = columnIndexes(tableDef.FieldName)
                                             ' For a blank cell, numeric fields get Integer 0
                                             ' whatever their declared type, Booleans get False and
                                             ' others get "", with NullState True. For example, a
@@ -320,7 +324,9 @@ Namespace FixedDataObjects
 
                 End Select
             Loop
+            Finally
             parser.Close()
+            End Try
 
             Return table
 
