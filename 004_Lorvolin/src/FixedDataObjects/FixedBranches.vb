@@ -62,6 +62,9 @@ Namespace FixedDataObjects
             MaxGasPipeSize = CDbl(dr.Item("MaxGasPipeSize"))
             MaxGasPipeSize2 = CDbl(dr.Item("MaxGasPipeSize2"))
 
+            _RefID1 = CInt(dr.Item("RefID1"))
+            _RefID2 = CInt(dr.Item("RefID2"))
+
             ' Uses the shared Root's mode, not this collection's Root, which is still Nothing
             ' while records are read. Outside domestic mode these three stay 0 or False.
             Select Case FixedDatas.Root.ApplicationMode
