@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports System.Windows.Forms
 Imports Lorvolin.PpgGlobalModule
 Imports Belnedex.BaseCollections
@@ -113,13 +114,12 @@ Namespace FixedDataObjects
 
                 Try
                     Dim baseNode As System.Xml.XmlElement = xDoc.DocumentElement
-                    ' Each child is cast to XmlElement, so a comment or other non-element node
-                    ' under the root or under Datas fails the cast. The catch below then ends the
-                    ' whole read.
-                    For Each dataNode As System.Xml.XmlElement In baseNode.ChildNodes
+                    ' Only element children are visited, so a comment or other non-element node
+                    ' under the root or under Datas is skipped.
+                    For Each dataNode As System.Xml.XmlElement In baseNode.ChildNodes.OfType(Of System.Xml.XmlElement)()
                         If dataNode.Name = FixedDatas.XmlNodeName.Datas Then
 
-                            For Each node As System.Xml.XmlElement In dataNode.ChildNodes
+                            For Each node As System.Xml.XmlElement In dataNode.ChildNodes.OfType(Of System.Xml.XmlElement)()
                                 ' Element names not listed here are skipped without error.
                                 Select Case node.Name
 
