@@ -48,8 +48,10 @@ Namespace FixedDataObjects
             Me.GroupKey = CInt(dr.Item("GroupKey"))
             Me.DivisionName = dr.Item("DivisionName").ToString()
             Me.ModelName = dr.Item("ModelName").ToString()
-            ' ReferKey1, ReferKey2, SGTypeBitFlg and BranchKey are not read from the sheet and
-            ' keep their default of 0.
+            Me.ReferKey1 = CInt(dr.Item("ReferKey1"))
+            Me.ReferKey2 = CInt(dr.Item("ReferKey2"))
+            Me.SGTypeBitFlg = CInt(dr.Item("SGTypeBitFlg"))
+            Me.BranchKey = CInt(dr.Item("BranchKey"))
             Me.Capacity = CDbl(dr.Item("Capacity"))
         End Sub
 
