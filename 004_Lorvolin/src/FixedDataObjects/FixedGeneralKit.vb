@@ -11,6 +11,7 @@ Namespace FixedDataObjects
 
         Public Sub New(ByVal ownerCollection As FixedGeneralKits, ByVal key As Integer)
             MyBase.New(ownerCollection, key)
+            Me.Key = key
         End Sub
 
         Public Sub ReadField(ByVal dr As ExcelMasterDatabase.Record)
