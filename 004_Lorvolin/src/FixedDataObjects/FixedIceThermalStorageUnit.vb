@@ -69,9 +69,8 @@ Namespace FixedDataObjects
             Me.UnitSize = CInt(dr.Item("UnitSize"))
             Me.InitialRefrigerant = CDbl(dr.Item("InitialRefrigerant"))
             Me.MaxElectricCurrent = CDbl(dr.Item("MaxElectricCurrent"))
-            ' HPBorder is Decimal but passes through CInt, so a fractional cell is rounded half to
-            ' even (2.5 becomes 2, 3.5 becomes 4).
-            Me.HPBorder = CInt(dr.Item("HPBorder"))
+            ' HPBorder is Decimal and is read with CDec, so a fractional cell keeps its fraction.
+            Me.HPBorder = CDec(dr.Item("HPBorder"))
             Me.BranchKey1 = CInt(dr.Item("BranchKey1"))
             Me.BranchKey2 = CInt(dr.Item("BranchKey2"))
             Me.GasPipeSizeMin = CDec(dr.Item("GasPipeSizeMin"))
