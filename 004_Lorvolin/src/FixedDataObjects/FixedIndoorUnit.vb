@@ -552,11 +552,13 @@ Namespace FixedDataObjects
             ImageKey = dr.Item("ImageName").ToString.ToLower
             CadImageName = dr.Item("CadImageName").ToString.ToLower
 
-            ' A blank cell gives one empty piece. Every piece is converted to Integer by the loop,
-            ' so the column must hold only numbers separated by commas.
+            ' A blank cell gives one empty piece. Empty pieces are skipped and every other piece is
+            ' converted to Integer, so the column must hold only numbers separated by commas.
             Dim keys() As String = Split(dr.Item("OutdoorUnitDivisionKeys").ToString, ",")
             _outdoorUnitDivisions = New Dictionary(Of Integer, String)
-            For Each key As Integer In keys
+            For Each kstr As String In keys
+                If kstr.Length = 0 Then Continue For
+                Dim key As Integer = CInt(kstr)
                 ' Keys of zero or less, or keys not among the loaded outdoor unit divisions, are
                 ' dropped. A repeated key makes Add throw.
                 If key > 0 AndAlso FixedDatas.OutdoorUnitDivisions.Contains(key) Then
