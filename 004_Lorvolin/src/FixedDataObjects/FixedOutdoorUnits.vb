@@ -43,9 +43,9 @@ Namespace FixedDataObjects
 
             Dim list = From rec In table.RecordSet Order By rec.Item("Category") Order By rec.Item("Order") Select rec
 
-            ' Items are added in the table's row order, so enumeration and GetBasicModule follow
-            ' the sheet's row order.
-            For Each dr As ExcelMasterDatabase.Record In table.RecordSet
+            ' Items are added in the sorted query's order, so enumeration and GetBasicModule follow
+            ' that order.
+            For Each dr As ExcelMasterDatabase.Record In list
                 Add(CInt(dr.Fields("Key"))).ReadField(dr)
             Next
 
