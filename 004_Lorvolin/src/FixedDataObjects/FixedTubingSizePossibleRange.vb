@@ -416,10 +416,11 @@ Public Class FixedTubingSizePossibleRange
                     cap = TbSys.Connection.GetTopConnectedOutdoorUnitsCapacity(Tb)
                 Case outObType = PpgGlobalModule.ObjectTypeKeys.レデューサー AndAlso inObType = PpgGlobalModule.ObjectTypeKeys.分岐菅
                     Dim preTb As DocumentObjects.Tube
-                    ' Assumes the tube's first InItems is a Reducer whose first InItems is a Tube;
-                    ' CType throws InvalidCastException otherwise. A reducer fed from an
+                    ' Assumes the first InItems of outCon (the tube reached past any riser or
+                    ' up/down) is a Reducer whose first InItems is a Tube; CType throws
+                    ' InvalidCastException otherwise. A reducer fed from an
                     ' outdoor-connected or main tube still counts as the outdoor connection.
-                    preTb = CType(CType(Tb.InItems(0), DocumentObjects.Reducer).InItems(0), DocumentObjects.Tube)
+                    preTb = CType(CType(outCon.InItems(0), DocumentObjects.Reducer).InItems(0), DocumentObjects.Tube)
                     If preTb.IsConnectOutdoorUnit OrElse preTb.IsMainTube Then
                         pos = PositionEnum.PAC3way_室外機接続
                         cap = TbSys.Connection.GetTopConnectedOutdoorUnitsCapacity(Tb)
