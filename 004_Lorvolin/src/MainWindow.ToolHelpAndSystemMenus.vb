@@ -638,6 +638,7 @@ Partial Public Class MainWindow
             ' automatically add tubing.
             AutoTubing()
         End If
+        wizardMainDlg.Dispose()
     End Sub
 
 #End Region
