@@ -172,6 +172,7 @@ Partial Public Class MainWindow
 
                 Me.DiamJudgePanel.Top = Me.RenewalListView.Top + Me.RenewalListView.Height + Me.DiamJudgePanel.Margin.Top
                 Me.DiamJudgePanel.Width = Me.RenewalListView.Width
+                Me.DiamJudgePanel3.Hide()
 
                 ' The second set of controls is only driven in 国内 mode. In other modes it is left
                 ' as it is.
@@ -187,6 +188,7 @@ Partial Public Class MainWindow
                 Me.tubeListView.Show()
                 Me.RenewalListView.Hide()
                 Me.DiamJudgePanel.Hide()
+                Me.DiamJudgePanel3.Hide()
                 If _root IsNot Nothing AndAlso _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                     Me.tubeListView2.Show()
                     Me.RenewalListView2.Hide()
