@@ -619,6 +619,7 @@ Partial Public Class MainWindow
         ' Modal dialog owned by this window. The handler waits until it closes.
         Dim dig As New DialogObjects.LinkSystemListDialog(_root)
         dig.ShowDialog(Me)
+        dig.Dispose()
 
     End Sub
 
@@ -643,6 +644,7 @@ Partial Public Class MainWindow
 
             Dim dig As New DialogObjects.AddressSettingsDialog(_root, tgt)
             dig.ShowDialog(Me)
+            dig.Dispose()
 
         End If
 
