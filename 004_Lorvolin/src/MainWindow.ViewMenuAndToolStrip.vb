@@ -211,6 +211,7 @@ Partial Public Class MainWindow
         If Me._root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso Not Me._activeSystem Is Nothing Then
             Dim d As New DialogObjects.tubingDetailDialog(Me._root)
             d.ShowDialog(Me)
+            d.Dispose()
         End If
     End Sub
 
@@ -235,6 +236,7 @@ Partial Public Class MainWindow
         Dim f = New DialogObjects.PasswordInputDialog(_root)
         f.StartPosition = FormStartPosition.CenterParent
         f.ShowDialog(Me)
+        f.Dispose()
         ' The dialog may turn manager mode on. The tree and menus are refreshed only when it is on
         ' afterwards.
         If Me._root.ActiveDocument.Properties.ManagerMode Then
