@@ -87,7 +87,7 @@ Partial Public Class MainWindow
                 End If
 
                 If outdoorDivision.ActualCapacityLayoutKey <> obj.ActualCapacityLayoutKey Then
-                    masterWriter.WriteLine("[室外機区分]：" & "[ActualCapacityLayoutKey]" & CType(outdoorDivision.Key, String) & "：" & outdoorDivision.Type.ToString & "：" & obj.Type.ToString)
+                    masterWriter.WriteLine("[室外機区分]：" & "[ActualCapacityLayoutKey]" & CType(outdoorDivision.Key, String) & "：" & outdoorDivision.ActualCapacityLayoutKey.ToString & "：" & obj.ActualCapacityLayoutKey.ToString)
                 End If
 
                 If outdoorDivision.CalcPatternKey <> obj.CalcPatternKey Then
@@ -275,7 +275,7 @@ Partial Public Class MainWindow
                 For i As Integer = 0 To outdoor.GHP_PipeCalcPatternID_Over90.Length - 1
 
                     If outdoor.GHP_PipeCalcPatternID_Over90(i) <> obj.GHP_PipeCalcPatternID_Over90(i) Then
-                        masterWriter.WriteLine("[室外機]：" & "[GHP_PipeCalcPatternID_Over90 " & i.ToString & "]" & CType(outdoor.Key, String) & "：" & outdoor.GroupKey.ToString & "：" & obj.GroupKey.ToString)
+                        masterWriter.WriteLine("[室外機]：" & "[GHP_PipeCalcPatternID_Over90 " & i.ToString & "]" & CType(outdoor.Key, String) & "：" & outdoor.GHP_PipeCalcPatternID_Over90(i).ToString & "：" & obj.GHP_PipeCalcPatternID_Over90(i).ToString)
                     End If
 
                 Next
@@ -1164,7 +1164,7 @@ Partial Public Class MainWindow
 
             Next
 
-            For i As Integer = 0 To FixedDatas.GasTypes.Count - 1
+            For i As Integer = 0 To FixedDatas.OldRemoteControllers.Count - 1
 
                 If FixedDatas.OldRemoteControllers(i) <> FixedDatas.OldRemoteControllers(i) Then
                     masterWriter.WriteLine("[リモコン種類]" & i.ToString() & "：" & FixedDatas.OldRemoteControllers(i).ToString() & "：" & FixedDatas.OldRemoteControllers(i).ToString())
