@@ -106,7 +106,7 @@ Partial Public Class MainWindow
                 End If
             End If
 
-            If (Me._root.ApplicationMode = Root.ApplicationModeKeys.海外版) Then
+            If (基本設定ダイアログからの呼び出し = False AndAlso Me._root.ApplicationMode = Root.ApplicationModeKeys.海外版) Then
                 ' Because of AndAlso, the wizard question is asked only when the active system is
                 ' in 系統図 mode.
                 If ((Me._activeSystem.DrawingMode = DrawingModeKeys.系統図) AndAlso (MessageBox.Show(Me._root.TextManager.GetText(TextResourceKeys.画面_系統図作成ウィザード, 44), Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes)) Then
@@ -128,9 +128,11 @@ Partial Public Class MainWindow
                         AutoTubing()
                         'ルート計算
                     End If
+                    wizSetup.Dispose()
                 End If
             End If
         End If
+        dlg.Dispose()
     End Sub
 
     ''' <summary>
