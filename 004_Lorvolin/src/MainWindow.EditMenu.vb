@@ -721,6 +721,7 @@ Partial Public Class MainWindow
                                               ByVal e As System.EventArgs) Handles editRoomManagerMenuItem.Click
         Dim dialog As New RoomManagerDialog(_root, Nothing)
         dialog.ShowDialog(Me)
+        dialog.Dispose()
     End Sub
 
     Private Sub editPropertyMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles editPropertyMenuItem.Click
