@@ -1148,7 +1148,7 @@ Partial Class MainWindow
         'toolErrorCheckMenuItem
         '
         Me.toolErrorCheckMenuItem.Name = "toolErrorCheckMenuItem"
-        Me.toolErrorCheckMenuItem.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.E), System.Windows.Forms.Keys)
+        Me.toolErrorCheckMenuItem.ShortcutKeys = System.Windows.Forms.Keys.None
         Me.toolErrorCheckMenuItem.Size = New System.Drawing.Size(309, 22)
         Me.toolErrorCheckMenuItem.Tag = "4403"
         Me.toolErrorCheckMenuItem.Text = "&Error Check"
