@@ -134,6 +134,8 @@ Public MustInherit Class ModelIntKeySelecter(Of TItem As ModelIntKeyListItem)
 
     <NonSerialized()>
     Private WithEvents _items As ModelIntKeyList(Of TItem) = Nothing
+    <NonSerialized()>
+    Private _hookedItems As New List(Of ModelIntKeyListItem)
     Public ReadOnly Property Items As ModelIntKeyList(Of TItem)
         Get
             Return _items
@@ -185,12 +187,15 @@ Public MustInherit Class ModelIntKeySelecter(Of TItem As ModelIntKeyListItem)
                     ' only once.
                     RemoveHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
                     AddHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
+                    _hookedItems.Remove(item)
+                    _hookedItems.Add(item)
                     If item.IsSelected Then needUpdate = True
                 Next
             Case Specialized.NotifyCollectionChangedAction.Remove
                 For i As Integer = 0 To e.OldItems.Count - 1
                     Dim item As ModelIntKeyListItem = TryCast(e.OldItems(i), ModelIntKeyListItem)
                     RemoveHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
+                    _hookedItems.Remove(item)
                     ' Only removing a selected item changes the selection.
                     If item.IsSelected Then needUpdate = True
                 Next
@@ -198,16 +203,28 @@ Public MustInherit Class ModelIntKeySelecter(Of TItem As ModelIntKeyListItem)
                 For i As Integer = 0 To e.OldItems.Count - 1
                     Dim item As ModelIntKeyListItem = TryCast(e.OldItems(i), ModelIntKeyListItem)
                     RemoveHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
+                    _hookedItems.Remove(item)
                     If item.IsSelected Then needUpdate = True
                 Next
                 For i As Integer = 0 To e.NewItems.Count - 1
                     Dim item As ModelIntKeyListItem = TryCast(e.NewItems(i), ModelIntKeyListItem)
                     RemoveHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
                     AddHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
+                    _hookedItems.Remove(item)
+                    _hookedItems.Add(item)
                     If item.IsSelected Then needUpdate = True
                 Next
             ' For any other action, the selection is recomputed.
             Case Else
+                For Each item As ModelIntKeyListItem In _hookedItems
+                    RemoveHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
+                Next
+                _hookedItems.Clear()
+                For i As Integer = 0 To _items.Count - 1
+                    Dim item As ModelIntKeyListItem = _items(i)
+                    AddHandler item.IsSelectedChanged, AddressOf _item_IsSelectedChanged
+                    _hookedItems.Add(item)
+                Next
                 needUpdate = True
 
         End Select
