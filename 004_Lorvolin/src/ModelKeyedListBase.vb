@@ -173,6 +173,7 @@ Public MustInherit Class ModelKeyedListBase(Of TKey, TItem As ModelKeyedListItem
     End Sub
     Protected Overridable Sub SetItemAction(ByVal index As Integer, ByVal item As TItem)
         Dim itemOld As TItem = Me(index)
+        itemOld.ListRemoving()
 
         ' The new item takes the replaced item's position; other positions do not change.
         item.IndexOf = index
