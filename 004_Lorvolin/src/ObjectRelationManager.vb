@@ -176,7 +176,7 @@ Public Class ObjectRelationManager
             item.Value.LinkRemove(RelationItem.RelationInOutKeys.Both, key)
         Next
         ' Dictionary.Remove returns False without throwing when the key is absent.
-        _items.Remove(key)
+        If _items.Remove(key) Then _bitArray.Item(key) = False
     End Sub
 
     ''' <summary>
@@ -191,6 +191,7 @@ Public Class ObjectRelationManager
 
     ''' <summary>オブジェクトを全て削除します</summary>
     Public Sub Clear()
+        _bitArray.SetAll(False)
         _items.Clear()
     End Sub
 
