@@ -119,9 +119,11 @@ Partial Public Class PPGDSSdoWrapper
             ' 本体配管径入力
             '
             'FloatingWindowのBG用のピクチャーを準備
-            floatingWindowBG = New Bitmap(Lorvolin.Properties.Resources.FloatingWindowBackground,
-                                          If(Me._3wayInput, Me._pipeEditWidth3Way, Me._pipeEditWidth2Way),
-                                          Me._pipeEditHeight)
+            Using bgSource As Image = Lorvolin.Properties.Resources.FloatingWindowBackground
+                floatingWindowBG = New Bitmap(bgSource,
+                                              If(Me._3wayInput, Me._pipeEditWidth3Way, Me._pipeEditWidth2Way),
+                                              Me._pipeEditHeight)
+            End Using
 
             'FloatingWindowBG（ピクチャー）がある場合には、削除
             If Me._pictBox IsNot Nothing Then
@@ -130,7 +132,12 @@ Partial Public Class PPGDSSdoWrapper
                     Me._sdoActivePage.WindowClient.Controls.Remove(Me._pictBox)
                 End If
 
+                Dim oldImage As Image = Me._pictBox.Image
+                Dim oldFont As Font = Nothing
+                If Me._gpLabel IsNot Nothing Then oldFont = Me._gpLabel.Font
                 Me._pictBox.Dispose()
+                If oldImage IsNot Nothing Then oldImage.Dispose()
+                If oldFont IsNot Nothing Then oldFont.Dispose()
 
             End If
 
@@ -334,7 +341,7 @@ Partial Public Class PPGDSSdoWrapper
                         If tubing.Master.LiquidPipeSize > tubing.BaseMaster.LiquidPipeSize Then
                             LiquidMinPipeSize = ranges.LiquidOver90m '液配管径 50m超え
                         End If
-                    Else
+                    ElseIf Not IsHigherRelator Then
                         ''　ガス、液配管径とも最小のサイズまで有効にする
                         GasMinPipeSize = ranges.GasMin
                         LiquidMinPipeSize = ranges.LiquidMin
