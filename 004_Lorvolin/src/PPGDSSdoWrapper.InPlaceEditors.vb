@@ -22,7 +22,9 @@ Partial Public Class PPGDSSdoWrapper
         If Not _comboChg Then
             ' The background image is scaled to the editor size. The 3-way width leaves room for
             ' the discharge combo between the gas and liquid combos.
-            Dim bmp As New Bitmap(Global.Lorvolin.Properties.Resources.FloatingWindowBackground, If(_3wayInput, _pipeEditWidth3Way, _pipeEditWidth2Way), _pipeEditHeight)
+            Dim bgImage As Image = Global.Lorvolin.Properties.Resources.FloatingWindowBackground
+            Dim bmp As New Bitmap(bgImage, If(_3wayInput, _pipeEditWidth3Way, _pipeEditWidth2Way), _pipeEditHeight)
+            bgImage.Dispose()
             Dim g As Graphics = Graphics.FromImage(bmp)
             ' Each combo gets a 1-pixel frame drawn just outside its bounds. The frames are drawn
             ' before any early return, so they appear even when nothing is selected.
@@ -36,12 +38,12 @@ Partial Public Class PPGDSSdoWrapper
                 ' background is shown, and the tube and drawing are left untouched.
                 If _gazCombo.SelectedIndex < 0 AndAlso _liqCombo.SelectedIndex < 0 AndAlso _disCombo.SelectedIndex < 0 Then
                     g.Dispose()
-                    _pictBox.Image = bmp
+                    SetPictBoxImage(bmp)
                     Return
                 End If
             ElseIf _gazCombo.SelectedIndex < 0 AndAlso _liqCombo.SelectedIndex < 0 Then
                 g.Dispose()
-                _pictBox.Image = bmp
+                SetPictBoxImage(bmp)
                 Return
             End If
 
@@ -134,7 +136,7 @@ Partial Public Class PPGDSSdoWrapper
             ' refreshed together with the edited tube.
             ChangeConbinTubeSize(tb)
             g.Dispose()
-            _pictBox.Image = bmp
+            SetPictBoxImage(bmp)
             _activeSystem.Drawing.RefreshModelNumbers()
             _refreshErrorList = True
             _refreshSizeUp = False
@@ -143,6 +145,12 @@ Partial Public Class PPGDSSdoWrapper
             _root.MainWindow.RefreshVisibleTubeInfoTabpage2()
             _sdoActivePage.Draw()
         End If
+    End Sub
+
+    Private Sub SetPictBoxImage(bmp As Bitmap)
+        Dim oldImage As Image = _pictBox.Image
+        _pictBox.Image = bmp
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     ''' <summary>
@@ -522,7 +530,7 @@ Partial Public Class PPGDSSdoWrapper
             SdoWrapperActionMode = SdoWrapperActionModeKeys.テキスト入力
             _sdoActivePage.Draw()
         End If
-        Dim dlg As New DialogObjects.TextProperty(_root, shape)
+        Using dlg As New DialogObjects.TextProperty(_root, shape)
         Dim location As Point
         If shape Is Nothing Then
             location = _sdo.ActivePage.ScreenDevice.GetDevicePoint(pt)
@@ -540,6 +548,7 @@ Partial Public Class PPGDSSdoWrapper
             dlg.RefrectionData(shape)
             result = True
         End If
+        End Using
         Return result
     End Function
 
