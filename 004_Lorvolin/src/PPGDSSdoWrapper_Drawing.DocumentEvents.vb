@@ -36,7 +36,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 ' lookup may return Nothing. With no master, the division image is
                                 ' used instead. If both are missing, the shape keeps its current
                                 ' image.
-                                unit.Master = FixedDatas.OutdoorUnits.Item(unit.Master.Key)
+                                If unit.Master IsNot Nothing Then
+                                    unit.Master = FixedDatas.OutdoorUnits.Item(unit.Master.Key)
+                                End If
                                 If unit.Master IsNot Nothing Then
                                     unit.MasterDivision = unit.Master.Division
                                 End If
@@ -60,7 +62,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             ElseIf TypeOf imgShape.Tag Is IndoorUnit Then
                                 Dim unit As IndoorUnit = DirectCast(imgShape.Tag, IndoorUnit)
-                                unit.Master = FixedDatas.IndoorUnits.Item(unit.Master.Key)
+                                If unit.Master IsNot Nothing Then
+                                    unit.Master = FixedDatas.IndoorUnits.Item(unit.Master.Key)
+                                End If
                                 If unit.Master IsNot Nothing Then
                                     unit.MasterDivision = unit.Master.Division
                                 End If
@@ -96,7 +100,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             Dim imgShape As SdoImageShape = DirectCast(shape, SdoImageShape)
                             If TypeOf imgShape.Tag Is OutdoorUnit Then
                                 Dim unit As OutdoorUnit = DirectCast(imgShape.Tag, OutdoorUnit)
-                                unit.Master = FixedDatas.OutdoorUnits.Item(unit.Master.Key)
+                                If unit.Master IsNot Nothing Then
+                                    unit.Master = FixedDatas.OutdoorUnits.Item(unit.Master.Key)
+                                End If
                                 If unit.Master IsNot Nothing Then
                                     unit.MasterDivision = unit.Master.Division
                                 End If
@@ -117,7 +123,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             ElseIf TypeOf imgShape.Tag Is IndoorUnit Then
                                 Dim unit As IndoorUnit = DirectCast(imgShape.Tag, IndoorUnit)
-                                unit.Master = FixedDatas.IndoorUnits.Item(unit.Master.Key)
+                                If unit.Master IsNot Nothing Then
+                                    unit.Master = FixedDatas.IndoorUnits.Item(unit.Master.Key)
+                                End If
                                 If unit.Master IsNot Nothing Then
                                     unit.MasterDivision = unit.Master.Division
                                 End If
