@@ -328,10 +328,12 @@ Partial Public Class PPGDSSdoWrapper
         Me._sdo.DefaultTextFontHeight = Me._root.RootRunArgs.NormalTextBaseHeight
 
         'サブウィンドウ編集ボックスサイズの保存
-        _pipeEditWidth2Way = My.Resources.FloatingWindowBackground.Width
-        ' Edit box sizes follow the FloatingWindowBackground resource image and are read only
-        ' here, so replacing that image resizes the edit boxes.
-        _pipeEditHeight = My.Resources.FloatingWindowBackground.Height
+        Using bg As Image = My.Resources.FloatingWindowBackground
+            _pipeEditWidth2Way = bg.Width
+            ' Edit box sizes follow the FloatingWindowBackground resource image and are read only
+            ' here, so replacing that image resizes the edit boxes.
+            _pipeEditHeight = bg.Height
+        End Using
         ' The product is a Double that is converted back to Integer by rounding half to even, so a
         ' 200-pixel width gives 260 and a 205-pixel width gives 266.5, stored as 266.
         _pipeEditWidth3Way = _pipeEditWidth2Way * 1.3
