@@ -184,8 +184,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             shp.Height = imgSize.Height
                             shp.Width = imgSize.Width
                         ElseIf ins.MasterDivision IsNot Nothing Then
-                            shp.Image = ins.GetImageFromDxfFile(ins.Master.CadImageName, shp.Layer)
-                            Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.Master.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
+                            shp.Image = ins.GetImageFromDxfFile(ins.MasterDivision.CadImageName, shp.Layer)
+                            Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.MasterDivision.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
                             shp.Height = imgSize.Height
                             shp.Width = imgSize.Width
                         End If
@@ -221,8 +221,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     shp.Height = imgSize.Height
                                     shp.Width = imgSize.Width
                                 ElseIf Not ins.MasterDivision Is Nothing Then
-                                    shp.Image = ins.GetImageFromDxfFile(ins.Master.CadImageName, shp.Layer)
-                                    Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.Master.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
+                                    shp.Image = ins.GetImageFromDxfFile(ins.MasterDivision.CadImageName, shp.Layer)
+                                    Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.MasterDivision.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
                                     shp.Height = imgSize.Height
                                     shp.Width = imgSize.Width
                                 End If
@@ -271,8 +271,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             shp.Height = imgSize.Height
                             shp.Width = imgSize.Width
                         ElseIf ins.MasterDivision IsNot Nothing Then
-                            shp.Image = ins.GetImageFromDxfFile(ins.Master.CadImageName, shp.Layer)
-                            Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.Master.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
+                            shp.Image = ins.GetImageFromDxfFile(ins.MasterDivision.CadImageName, shp.Layer)
+                            Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.MasterDivision.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
                             shp.Height = imgSize.Height
                             shp.Width = imgSize.Width
                         End If
@@ -313,8 +313,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     shp.Height = imgSize.Height
                                     shp.Width = imgSize.Width
                                 ElseIf Not ins.MasterDivision Is Nothing Then
-                                    shp.Image = ins.GetImageFromDxfFile(ins.Master.CadImageName, shp.Layer)
-                                    Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.Master.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
+                                    shp.Image = ins.GetImageFromDxfFile(ins.MasterDivision.CadImageName, shp.Layer)
+                                    Dim imgSize As SdoRectRegion = _root.ActiveDocument.ScreenUnitShapeManager.GetFloorDrawingScreenUnitDxfData(ins.MasterDivision.CadImageName, UnitDxfManager.DataOrientationTypes.平面図).DetailRectRegion
                                     shp.Height = imgSize.Height
                                     shp.Width = imgSize.Width
                                 End If
@@ -388,8 +388,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     If TypeOf editShape.Tag Is DocumentObjects.Riser Then
                         riser = CType(editShape.Tag, DocumentObjects.Riser)
                         dlg = New DialogObjects.RiserPropertyDialog(_root, riser, Nothing)
-                        dgResult = dlg.ShowDialog()
                         dlg.floorListView.Enabled = False
+                        dgResult = dlg.ShowDialog()
                         If dgResult = DialogResult.OK Then
                             '立ち上がりの高さを変更する場合、その直下にも立ち上がりがある可能性があるので
                             '立ち上がり自体がアクティブフロアーに存在しなくても追従処理を行う
