@@ -368,7 +368,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             Dim o As DocumentObjects.HRBox = CType(targetShape.Tag, DocumentObjects.HRBox)
                             _toolTip.ToolTipTitle = "HRBox"
-                            wText = o.Master.ModelName
+                            If Not o.Master Is Nothing Then
+                                wText = o.Master.ModelName
+                            End If
 #End If
                         Case PpgGlobalModule.ObjectTypeKeys.レデューサー
                             Dim o As DocumentObjects.Reducer = CType(targetShape.Tag, DocumentObjects.Reducer)
