@@ -462,7 +462,11 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                         ' The indoor limit comes from the typical outdoor unit's
                                         ' master unless a set outdoor unit is fixed. With a limit
                                         ' of 8, adding the eighth unit ends placement.
-                                        max_indoor = _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits
+                                        If _activeSystem.OutdoorUnits.Typical.Master IsNot Nothing Then
+                                            max_indoor = _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits
+                                        Else
+                                            max_indoor = Integer.MaxValue
+                                        End If
                                         If _activeSystem.SetOutdoorUnit IsNot Nothing Then
                                             max_indoor = _activeSystem.SetOutdoorUnit.MaxIndoorUnits
                                         End If
@@ -738,7 +742,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 tmp_ou.MasterDivision = FixedDatas.OutdoorUnitDivisions(tmp_ou.MasterDivision.Key)
                             End If
                             If Not tmp_ou.MasterDivision.Usable(_activeSystem) Then
-                                If _activeSystem.OutdoorUnits.Count = 0 Then
+                                If _activeSystem.OutdoorUnits.Count = 1 Then
                                     For Each current_iu As IndoorUnit In _activeSystem.IndoorUnits
                                         Dim fiu As FixedIndoorUnit = IndoorUnitChangeCheck(tmp_ou.MasterDivision.Key, current_iu.Master.ModelName)
                                         If Not fiu Is Nothing Then
@@ -797,7 +801,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 iu = _activeSystem.IndoorUnits.Add(tmp_iu.Key)
                             End If
 
-                            tmp_iu.Master = FixedDatas.IndoorUnits(tmp_iu.Master.Key)
+                            If Not tmp_iu.Master Is Nothing Then
+                                tmp_iu.Master = FixedDatas.IndoorUnits(tmp_iu.Master.Key)
+                            End If
                             If tmp_iu.Master IsNot Nothing Then
                                 tmp_iu.MasterDivision = tmp_iu.Master.Division
                             End If
