@@ -71,6 +71,17 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         End Select
 
         For Each _shape As SdoShape In e.ShapeList
+            If _shape.ShapeType = SdoShapeTypes.テキスト AndAlso TypeOf _shape.Tag Is DocumentObjects.Comment Then
+                Dim _comment As DocumentObjects.Comment = DirectCast(_shape.Tag, DocumentObjects.Comment)
+                If _comment.Status = DocumentObjects.CommentStatusKeys.Normal AndAlso _shape.LayerKey = 102 AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube AndAlso _activeSystem.Tubes.Contains(CType(_comment.OwnerObject, DocumentObjects.Tube).Key) AndAlso Not e.ShapeList.Contains(CType(CType(_comment.OwnerObject, DocumentObjects.Tube).Shape, SdoShape)) Then
+                    'for undo redo 
+                    e.Cancel = True
+                    Exit Sub
+                End If
+            End If
+        Next
+
+        For Each _shape As SdoShape In e.ShapeList
             Select Case _shape.ShapeType
                 ' Equipment and controllers all share the OutdoorUnit shape type and are told
                 ' apart only by the type of Tag. A tag type not listed here leaves the data
@@ -203,8 +214,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             Case DocumentObjects.CommentStatusKeys.Normal
                                 ' A size comment on layer 102 can be deleted only together with
                                 ' its tube. If its tube is still in the system and not in this
-                                ' deletion, the whole deletion is cancelled, including shapes
-                                ' whose data the earlier passes of this loop already removed.
+                                ' deletion, the whole deletion is cancelled before any data
+                                ' is removed.
                                 If _shape.LayerKey = 102 AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube AndAlso _activeSystem.Tubes.Contains(CType(_comment.OwnerObject, DocumentObjects.Tube).Key) AndAlso Not e.ShapeList.Contains(CType(CType(_comment.OwnerObject, DocumentObjects.Tube).Shape, SdoShape)) Then
                                     'for undo redo 
                                     e.Cancel = True
