@@ -150,6 +150,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 End If
                 '左クリック
                 If e.Button = System.Windows.Forms.MouseButtons.Left Then
+                    ' If the page has no tube, a left click does nothing and the mode stays
+                    ' active.
+                    If tubeShape Is Nothing Then Exit Sub
                     '配管を選択した時だけ直径の入力を行う
                     Dim selectshape As SdoShape = Me.SearchSdoShapeEx(Me._sdoActivePage, Me._sdo.ActivePage.ScreenDevice.GetWorldPoint(e.Location), CType(tubeShape.LayerKey, ReservedLayerKeys), tubeShape.ShapeType, Nothing)
                     ' Any click off a tube, or any non-left button, ends diameter entry. The tube
@@ -337,7 +340,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         Select Case result
                             Case 1
                                 'ダイアログのインスタンス生成
-                                Dim linkDialog As New LinkSettingDialog(Me._root)
+                                Using linkDialog As New LinkSettingDialog(Me._root)
                                 ' The first link's direction disables the matching radio button.
                                 ' The left button maps to System and the right to Unit, so a
                                 ' second link must take the opposite direction.
@@ -373,6 +376,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     Me.AfterEditProcedure(False, Nothing, Nothing)
                                     Me._sdoActivePage.Draw()
                                 End If
+                                End Using
 
                             Case 2
                                 System.Windows.Forms.MessageBox.Show(
