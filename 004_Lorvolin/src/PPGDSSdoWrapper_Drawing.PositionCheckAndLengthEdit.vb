@@ -137,8 +137,8 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 Dim isRiserUpDown As Boolean = False
                 If TypeOf groupShape.Tag Is Riser Or TypeOf groupShape.Tag Is UpDown Then
                     isRiserUpDown = True
-                ElseIf DirectCast(cancelShape.Tag, PpgGlobalModule.ObjectTypeKeys) = PpgGlobalModule.ObjectTypeKeys.ライザー _
-                    OrElse DirectCast(cancelShape.Tag, PpgGlobalModule.ObjectTypeKeys) = PpgGlobalModule.ObjectTypeKeys.立上り立下がり Then
+                ElseIf PpgGlobalModule.GetObjectType(cancelShape.Tag) = PpgGlobalModule.ObjectTypeKeys.ライザー _
+                    OrElse PpgGlobalModule.GetObjectType(cancelShape.Tag) = PpgGlobalModule.ObjectTypeKeys.立上り立下がり Then
                     isRiserUpDown = True
                 End If
                 ' 対象のライザーでない場合は、次のシェイプへ
@@ -327,6 +327,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                     _sdoActivePage.Draw()
                 End If
             End If
+            dlg.Dispose()
         End If
     End Sub
 
