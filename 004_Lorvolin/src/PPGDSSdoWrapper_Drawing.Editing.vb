@@ -96,6 +96,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 				If _sdoActivePage.WindowClient.Controls.Contains(_pictBox) Then
 					_sdoActivePage.WindowClient.Controls.Remove(_pictBox)
 				End If
+				If _pictBox.Image IsNot Nothing Then _pictBox.Image.Dispose()
 				_pictBox.Dispose()
 			End If
 
