@@ -232,6 +232,23 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                 End If
         End Select
 
+        ' A tube comment whose tube stays on the drawing cancels the whole deletion before any
+        ' model object is removed.
+        For Each shape As SdoShape In e.ShapeList
+            If shape.ShapeType = SdoShapeTypes.テキスト AndAlso TypeOf shape.Tag Is Comment Then
+                Dim tempComment As Comment = DirectCast(shape.Tag, Comment)
+                Select Case tempComment.Status
+                    Case CommentStatusKeys.Normal, CType(400, CommentStatusKeys) To CType(403, CommentStatusKeys)
+                        If shape.LayerKey = ReservedLayerKeys.RefrigerantTubingComment _
+                            AndAlso tempComment.OwnerObject IsNot Nothing AndAlso TypeOf tempComment.OwnerObject Is Tube _
+                            AndAlso _activeSystem.Tubes.Contains(DirectCast(tempComment.OwnerObject, Tube).Key) AndAlso Not e.ShapeList.Contains(DirectCast(DirectCast(tempComment.OwnerObject, Tube).Shape, SdoShape)) Then
+                            e.Cancel = True '操作のキャンセル
+                            Exit Sub
+                        End If
+                End Select
+            End If
+        Next
+
         ' The model objects behind the deleted shapes are removed here, before the page drops
         ' the shapes. The Deleted handler then only sets refresh flags.
         For Each shape As SdoShape In e.ShapeList
@@ -466,8 +483,8 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                     AndAlso _activeSystem.Tubes.Contains(DirectCast(tempComment.OwnerObject, Tube).Key) AndAlso Not e.ShapeList.Contains(DirectCast(DirectCast(tempComment.OwnerObject, Tube).Shape, SdoShape)) Then
                                     '管のコメントがはみ出た場合の縮小管アドオン図面で管を削除したときのコメント処理 2019/10/16
                                     e.Cancel = True '操作のキャンセル
-                                    ' Shapes earlier in the list have already been handled by
-                                    ' this loop when the cancel happens here.
+                                    ' Such a deletion is already cancelled by the check before
+                                    ' this loop, before any shape is handled.
                                     Exit Sub
                                 End If
                         End Select
