@@ -377,7 +377,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     Next
                 End If
 
-                If e.Button = MouseButtons.Left Then
+                If e.Button = MouseButtons.Left AndAlso longerOrShorterSearchDirectionShape IsNot Nothing Then
                     Dim hitShape As SdoShape = Me.SearchSdoShapeEx(_sdoActivePage, _sdo.ActivePage.ScreenDevice.GetWorldPoint(e.Location), longerOrShorterSearchDirectionShape.LayerKey, longerOrShorterSearchDirectionShape.ShapeType, Nothing)
                     If hitShape IsNot Nothing AndAlso TypeOf hitShape.Tag Is Tube = True Then
                         If _sdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.配管径入力 Then
@@ -388,7 +388,8 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                         Me.SdoWrapperActionMode = SdoWrapperActionModeKeys.Normal
                     End If
                 Else
-                    ' Any button other than left also returns to Normal mode.
+                    ' Any button other than left, or a page with no tube, also returns to
+                    ' Normal mode.
                     Me.SdoWrapperActionMode = SdoWrapperActionModeKeys.Normal
                 End If
                 ' Tube judgement and the information layer are refreshed after every click in
