@@ -221,8 +221,14 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                 ' A miss on the tube falls back to the tube's size text, so
                                 ' clicking the length label also edits it. Clicking empty space
                                 ' hides the text box and leaves the mode.
-                                Dim sh3 As SdoShape = CType(baseShape.Tag, Tube).SizeText.Shape
-                                Dim sh4 As SdoShape = SearchSdoShapeEx(_sdoActivePage, _sdo.ActivePage.ScreenDevice.GetWorldPoint(e.Location), sh3.LayerKey, sh3.ShapeType, Nothing)
+                                Dim sh3 As SdoShape = Nothing
+                                If CType(baseShape.Tag, Tube).SizeText IsNot Nothing Then
+                                    sh3 = CType(baseShape.Tag, Tube).SizeText.Shape
+                                End If
+                                Dim sh4 As SdoShape = Nothing
+                                If sh3 IsNot Nothing Then
+                                    sh4 = SearchSdoShapeEx(_sdoActivePage, _sdo.ActivePage.ScreenDevice.GetWorldPoint(e.Location), sh3.LayerKey, sh3.ShapeType, Nothing)
+                                End If
                                 If sh4 Is Nothing Then
                                     If _textBox IsNot Nothing Then
                                         _textBox.Hide()
