@@ -45,6 +45,7 @@ Partial Friend Class PrintCalculationTable
         Dim sf As New StringFormat
         sf.Trimming = StringTrimming.Character
         g.DrawString(str, Me._normalFont, Brushes.Black, r, sf)
+        sf.Dispose()
 
         ' The system summary is drawn only while _OutdoorIndex is still 0, so it is not repeated
         ' on a page that continues this system's outdoor rows.
@@ -356,7 +357,7 @@ Partial Friend Class PrintCalculationTable
                                 Case DColKeys.補正能力
                                     If iui.MasterDivision.AHUkitFlg = False Then
                                         dval = cc.IndoorUnitCalcResult(iui.Key).RevisionCapacity(ch)
-                                        str = dval.ToString(_kw_format)
+                                        str = dval.ToString(ConvertFormat(_kw_format))
                                         align = TextAlignKeys.Right
                                     Else
                                         str = "-"
