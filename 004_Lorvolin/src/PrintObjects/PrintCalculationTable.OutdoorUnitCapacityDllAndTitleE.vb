@@ -40,8 +40,8 @@ Namespace PrintObjects
             Dim _text As String = ""
             Dim _alignment As TextAlignKeys = TextAlignKeys.Center
 
-            ' These stay 0 unless the master's division has SetFlg set. Code that reads them
-            ' relies on that default.
+            ' These stay 0 unless the master's division has SetFlg set. Code reads them only
+            ' when SetFlg is set.
             Dim _smallTermRatedCapacity As Decimal = 0
             Dim _largeTermRatedCapacity As Decimal = 0
 
@@ -158,9 +158,9 @@ Namespace PrintObjects
                                             ' 53.20.
                                             _text = (calc.OutdoorUnitCalcResult(ou.Key).RatedCapacity(_coolheatkey) * calc.TotalOutdoorUnitResult.CapaEstimationByTemp(_coolheatkey) / 100D).ToString(_fw2.ConvertFormat())
                                         Else
-                                            ' Uses the master-based values set above. These are 0
-                                            ' when SetFlg is not set.
-                                            _text = ((If(_coolheatkey = CoolHeatKeys.冷房, _smallTermRatedCapacity, _largeTermRatedCapacity) * calc.TotalOutdoorUnitResult.CapaEstimationByTemp(_coolheatkey)) / 100D).ToString(_fw2.ConvertFormat())
+                                            ' Uses the master-based values set above when SetFlg
+                                            ' is set, otherwise the total outdoor unit result.
+                                            _text = ((If(ou.Master.Division.SetFlg, If(_coolheatkey = CoolHeatKeys.冷房, _smallTermRatedCapacity, _largeTermRatedCapacity), calc.TotalOutdoorUnitResult.RatedCapacity(_coolheatkey)) * calc.TotalOutdoorUnitResult.CapaEstimationByTemp(_coolheatkey)) / 100D).ToString(_fw2.ConvertFormat())
                                         End If
                                         _alignment = TextAlignKeys.Right
                                     End If
