@@ -64,6 +64,7 @@ Partial Class PrintCalculationTable
 
 
         g.DrawString(text, _normalFont, Brushes.Black, ItemAreaF, oStrFormat)
+        oStrFormat.Dispose()
 
         '標準外気条件
         Select Case _root.ApplicationMode 'アプリケーションモード
@@ -491,7 +492,7 @@ Partial Class PrintCalculationTable
                 For Each iIU As IndoorUnit In ts.IndoorUnits
 
                     twp += calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW(iCoolHeat)
-                    twp2 += calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW(iCoolHeat)
+                    twp2 += calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW_SH(iCoolHeat)
 
                 Next
 
@@ -506,7 +507,7 @@ Partial Class PrintCalculationTable
                 Else
                     ' In SH display mode the total is printed right aligned in the latent and
                     ' sensible column pair instead of the actual capacity column.
-                    text = twp2.ToString(PpgGlobalModule.ConvertFormat("0.00"))
+                    text = twp.ToString(PpgGlobalModule.ConvertFormat("0.00"))
                     _textSize = g.MeasureString(text, _normalFont)
                     If iCoolHeat = CoolHeatKeys.冷房 Then
                         g.DrawString(text, _normalFont, Brushes.Black, _colsE(EColKeys.実能力_kW_顕熱表示用_潜熱).Right - _textSize.Width - _normalFontWidth / 2, _currentY + _normalFontTopSpace)
