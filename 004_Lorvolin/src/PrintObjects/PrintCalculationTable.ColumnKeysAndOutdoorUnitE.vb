@@ -356,7 +356,7 @@ Partial Friend Class PrintCalculationTable
             name = _root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 40)
             nameWidth = g.MeasureString(name, _normalFont)
             ' The caption ends where the note block begins.
-            g.DrawString(name, _normalFont, Brushes.Black, _colsE(EColKeys.実能力_kW).Right - maxWidth - nameWidth.Width, _currentY)
+            g.DrawString(name, _normalFont, Brushes.Black, If(_root.ActiveDocument.Properties.SHDisplayMode, _colsE(EColKeys.実能力_kW_顕熱表示用_顕熱).Right, _colsE(EColKeys.実能力_kW).Right) - maxWidth - nameWidth.Width, _currentY)
         End If
 
 
