@@ -48,6 +48,7 @@ Namespace PrintObjects
                 ' touching the current layout key, so they never cause a page break.
                 If tubingSystem.DrawingMode = DrawingModeKeys.平面図 Then Continue For
                 If tubingSystem.OutdoorUnitDivision Is Nothing Then Continue For
+                Dim pageEnergy As PpgGlobalModule.EnergyTypes = energy
                 If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then energy = tubingSystem.OutdoorUnitDivision.Type
 
                 Dim layoutKey As LayoutKeys
@@ -108,7 +109,7 @@ Namespace PrintObjects
                                 Case LayoutKeys.GHPレイアウト_ハイブリッド
                                     SetNotes_E(e)
                                 Case LayoutKeys.旧レイアウト
-                                    If tubingSystem.OutdoorUnitDivision.Type = PpgGlobalModule.EnergyTypes.PAC Then
+                                    If pageEnergy = PpgGlobalModule.EnergyTypes.PAC Then
                                         SetNotes_A(e)
                                     End If
                             End Select
