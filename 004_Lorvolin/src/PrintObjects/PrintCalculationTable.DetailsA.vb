@@ -40,6 +40,7 @@ Namespace PrintObjects
             ' Long system names are cut at a word with an ellipsis so they stay inside the column.
             sf.Trimming = StringTrimming.EllipsisWord
             g.DrawString(s, _normalFont, Brushes.Black, rtf, sf)
+            sf.Dispose()
 
             '室外機
             top += _normalFontHeight * 2
@@ -92,10 +93,9 @@ Namespace PrintObjects
                 ' off at the page end continues with the next unprinted indoor unit. After a full
                 ' pass the index equals IndoorUnits.Count.
                 For _IndoorIndex = _IndoorIndex To ts.IndoorUnits.Count - 1
-                    ' _textSize holds the size of the last string measured, which may come from an
-                    ' earlier row or an earlier call, so this check uses that height as the row
-                    ' estimate.
-                    If (_currentY + _textSize.Height + _normalFontTopSpace) > _drawArea.Height Then
+                    ' This check uses the full two-line row height against the bottom of the
+                    ' drawing area.
+                    If (_currentY + _normalFontHeight * 2 + _normalFontTopSpace * 2) > _drawArea.Bottom Then
                         GoNext = False
                         Exit For
                     End If
