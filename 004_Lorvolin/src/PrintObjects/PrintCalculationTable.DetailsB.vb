@@ -76,6 +76,7 @@ Namespace PrintObjects
          ' cut by character at the column edge.
          format1.Trimming = StringTrimming.Character
          g.DrawString(TitleText, _normalFont, Brushes.Black, rct, format1)
+         format1.Dispose()
 
          '---------------------------------------------
          '屋外機の能力情報を描画する
