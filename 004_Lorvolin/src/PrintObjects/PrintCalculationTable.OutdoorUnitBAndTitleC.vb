@@ -374,8 +374,8 @@ Partial Friend Class PrintCalculationTable
                         values.Add(_root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 29))
                         span = 5
                     Case CColKeys.実能力_kW_顕熱表示用_潜熱
-                        values.Add(_root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 15))
-                        values.Add(_root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 16))
+                        values.Add(_root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 28))
+                        values.Add(_root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 29))
                         values.Add(_root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 41) & _root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 43))
                         span = 2
                     Case CColKeys.実能力_kW_顕熱表示用_顕熱
