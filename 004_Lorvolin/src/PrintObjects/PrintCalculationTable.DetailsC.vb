@@ -193,9 +193,9 @@ Namespace PrintObjects
                             attachrowcount = attachrowcount + 4 '合計能力・値
                         End If
 
-                        ' This test compares against _drawArea.Height, while the other space
-                        ' checks compare against _drawArea.Bottom.
-                        If _currentY + _normalFontHeight * (attachrowcount + 5) > _drawArea.Height Then
+                        ' Like the other space checks, this test compares against
+                        ' _drawArea.Bottom.
+                        If _currentY + _normalFontHeight * (attachrowcount + 5) > _drawArea.Bottom Then
                             complete = False
                             Exit For    '// next table
                         Else
