@@ -239,7 +239,7 @@ Namespace PrintObjects
                 Dim lcntText As String
                 lcntText = _root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 40)
                 lcntSizeF = graphic.MeasureString(lcntText, _normalFont)
-                graphic.DrawString(lcntText, _normalFont, Brushes.Black, _colsC(CColKeys.実能力_kW).Right - lcntMaxLeft - lcntSizeF.Width, _currentY)
+                graphic.DrawString(lcntText, _normalFont, Brushes.Black, _colsC(If(_root.ActiveDocument.Properties.SHDisplayMode, CColKeys.実能力_kW_顕熱表示用_顕熱, CColKeys.実能力_kW)).Right - lcntMaxLeft - lcntSizeF.Width, _currentY)
             End If
             For i = 0 To 4
                 tmpText = _root.TextManager.GetText(TextResourceKeys.印刷_実能力計算表_GHP, TestResourceOffsetKeys.Base, 34 + i)
