@@ -279,6 +279,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                 _textSize = g.MeasureString(text, _normalFont, drawSize, sfmt)
                 Dim drawArea As New RectangleF(columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 2.5F, _currentY + _normalFontMarginTop, sw, _textSize.Height)
                 g.DrawString(text, _normalFont, Brushes.Black, drawArea, sfmt)
+                sfmt.Dispose()
                 _currentY += drawArea.Height + _normalFontMarginTop
 
             ElseIf match = 0 And bmatch = 0 Then
@@ -319,6 +320,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                     _textSize = g.MeasureString(text, _normalFont, drawSize, sfmt)
                     Dim drawArea As New RectangleF(columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 3.5F, _currentY + _normalFontMarginTop, sw, _textSize.Height)
                     g.DrawString(text, _normalFont, Brushes.Black, drawArea, sfmt)
+                    sfmt.Dispose()
                     _currentY += drawArea.Height + _normalFontMarginTop
 
                 End If
@@ -346,6 +348,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                     _textSize = g.MeasureString(text, _normalFont, drawSize, sfmt)
                     Dim drawArea As New RectangleF(columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 3.5F, _currentY + _normalFontMarginTop, sw, _textSize.Height)
                     g.DrawString(text, _normalFont, Brushes.Black, drawArea, sfmt)
+                    sfmt.Dispose()
                     _currentY += drawArea.Height + _normalFontMarginTop
 
                 ElseIf bmatchDensity > 0.39 Then
@@ -371,6 +374,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                     _textSize = g.MeasureString(text, _normalFont, drawSize, sfmt)
                     Dim drawArea As New RectangleF(columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 3.5F, _currentY + _normalFontMarginTop, sw, _textSize.Height)
                     g.DrawString(text, _normalFont, Brushes.Black, drawArea, sfmt)
+                    sfmt.Dispose()
                     _currentY += drawArea.Height + _normalFontMarginTop
 
                 End If
@@ -466,6 +470,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
         _textSize = g.MeasureString(text, _normalFont, drawSize, sfmt)
         Dim drawArea As New RectangleF(_currentX + _normalFontWidth / 2, _currentY + _normalFontMarginTop, sw2, _textSize.Height)
         g.DrawString(text, _normalFont, Brushes.Black, drawArea, sfmt)
+        sfmt.Dispose()
         Dim sc As Single = _currentY
         ' The bottom edge adds one margin above and one below the text.
         _currentTableUnderLine = _currentY + _textSize.Height + _normalFontMarginTop * 2
