@@ -218,13 +218,11 @@ Partial Public Class PrintCaptureModeSystemDiagram
                                     If _ts.IsUXEquipment1600 Then
                                         ' For a UX system the tube set follows the flag:
                                         ' Eq1600Tubes1 when it is False, Eq1600Tubes2 when it is
-                                        ' True. The flag flips each time this line is reached.
+                                        ' True. The flag flips once per system, after all sizes.
                                         If Not isWriteEquipment1600BrunchNumber Then
                                             smallTubes = _ts.Eq1600Tubes1
-                                            isWriteEquipment1600BrunchNumber = True
                                         Else 'isWriteEquipment1600BrunchNumber = True
                                             smallTubes = _ts.Eq1600Tubes2
-                                            isWriteEquipment1600BrunchNumber = False
                                         End If
                                     End If
 
@@ -349,6 +347,9 @@ Partial Public Class PrintCaptureModeSystemDiagram
                             _rTube.TotalAddGaz = _rTube.AddGaz * _rTube.Length
                             _renTubingList.Add(_rTube)
                         Next
+                        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso _ts.IsUXEquipment1600 Then
+                            isWriteEquipment1600BrunchNumber = Not isWriteEquipment1600BrunchNumber
+                        End If
                     Else
                         ' A UX system that is not a renewal still flips the flag, so it also takes
                         ' two column slots. Without this the slots after it would shift.
@@ -621,9 +622,9 @@ Partial Public Class PrintCaptureModeSystemDiagram
                         If ts.OutdoorUnitDivision.SystemAddChargeList IsNot Nothing Then
                             isDrawSystemChargeAddCharge = True
                             ' When any renewal system has a system charge list, the bottom line is
-                            ' set to four summary rows below the data. This replaces the height
-                            ' set above.
-                            _currentTableUnderLine = _currentY + (_normalFontHeight * 4)
+                            ' kept at least four summary rows below the data, without reducing the
+                            ' height set above.
+                            _currentTableUnderLine = Math.Max(_currentTableUnderLine, _currentY + (_normalFontHeight * 4))
                             Exit For
                         End If
                     End If
@@ -803,9 +804,9 @@ Partial Public Class PrintCaptureModeSystemDiagram
                             ' factory and additional charges stay zero.
                             If addCharge1 <> 0 Then
                                 ' The factory charge is reduced only when the chargeless value is
-                                ' valid and there is more than one indoor unit. The master value
+                                ' valid and there is at least one indoor unit. The master value
                                 ' is divided by 1000 and negated, so 1500 becomes -1.500.
-                                If _ts.OutdoorUnits.Typical.Master.IsValidChargelessRerigerant AndAlso _ts.IndoorUnits.Count > 1 Then
+                                If _ts.OutdoorUnits.Typical.Master.IsValidChargelessRerigerant AndAlso _ts.IndoorUnits.Count > 0 Then
                                     addCharge2 = 0
 
                                     Select Case _ts.IndoorUnits.Count
