@@ -273,6 +273,8 @@ Namespace PrintObjects
 
                         i = i_Re
                         isUp1600HpddInBackEqRow = isUp1600HpddInBackEqRow_Re
+                    ElseIf aKey = TubingLengthCheckItemKeys.限界濃度 OrElse aKey = TubingLengthCheckItemKeys.各室外機から第一分岐最大 Then
+                        _currentY += _normalFontHeight
                     End If
                     ' This runs even when only measuring, so the returned bottom still counts
                     ' these lines.
