@@ -307,6 +307,14 @@ Namespace PrintObjects
                         If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                             lastCleanlessPipingKit1600 = sameLineUseCleanlessPipingKit1600
                         End If
+                    Else
+                        ' Measuring reserves the same connection-count row.
+                        For Each uts As TubingSystem In unitListManager.TubingSystems.Values
+                            If uts.IsUXEquipment1600 = False AndAlso uts.OutdoorUnits.Count > 2 Then
+                                _currentY += _normalFontHeight
+                                Exit For
+                            End If
+                        Next
                     End If
 
                     ' Last slot index of the type loop: 12 in domestic mode, 11 overseas. The slot
