@@ -136,6 +136,8 @@ Namespace PrintObjects
       Me._pageNumber = 0
       Me._systemIndex = 0
       Me._lastPrintedBlockKey = PrintBlockKeys.None
+      Me._lastPageBreak = PrintBlockKeys.None
+      Me._lastFloor = Nothing
 
       For Each key As PrintBlockKeys In [Enum].GetValues(GetType(PrintBlockKeys))
         If _outputFlgs.ContainsKey(key) Then
@@ -423,7 +425,7 @@ Namespace PrintObjects
           Else    'setTubingSize(e, True) > Me._infoArea.Bottom
             ' The block already broke the page once and still does not fit on a fresh panel, so
             ' paging again would never end. The print is cancelled instead.
-            If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso _lastPageBreak = PrintBlockKeys.配管サイズ Then
+            If _lastPageBreak = PrintBlockKeys.配管サイズ Then
 
               MessageBox.Show(errorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
               e.Cancel = True
@@ -467,6 +469,11 @@ Namespace PrintObjects
                   Me._lastPrintedBlockKey = PrintBlockKeys.Renewal_配管サイズ判定結果
                   _outputFlgs(PrintBlockKeys.Renewal_配管サイズ判定結果) = True
                 Else
+                  If Me._lastPageBreak = PrintBlockKeys.Renewal_配管サイズ判定結果 Then
+                    MessageBox.Show(errorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    e.Cancel = True
+                    Exit Sub
+                  End If
                   Me._lastPageBreak = PrintBlockKeys.Renewal_配管サイズ判定結果
                   e.HasMorePages = True
                   Exit Sub
@@ -537,7 +544,7 @@ Namespace PrintObjects
 
         Else  'SetRefrigerantTubingLength(e, True) > Me._infoArea.Bottom
 
-          If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso _lastPageBreak = PrintBlockKeys.配管長チェック Then
+          If _lastPageBreak = PrintBlockKeys.配管長チェック Then
 
             MessageBox.Show(errorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             e.Cancel = True
@@ -561,6 +568,11 @@ Namespace PrintObjects
           _outputFlgs(PrintBlockKeys.継手リスト) = True
 
         Else
+          If Me._lastPageBreak = PrintBlockKeys.継手リスト Then
+            MessageBox.Show(errorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            e.Cancel = True
+            Exit Sub
+          End If
           Me._lastPageBreak = PrintBlockKeys.継手リスト
           e.HasMorePages = True
           Exit Sub
@@ -577,6 +589,11 @@ Namespace PrintObjects
           Me._lastPrintedBlockKey = PrintBlockKeys.機器リスト
           _outputFlgs(PrintBlockKeys.機器リスト) = True
         Else
+          If Me._lastPageBreak = PrintBlockKeys.機器リスト Then
+            MessageBox.Show(errorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            e.Cancel = True
+            Exit Sub
+          End If
           Me._lastPageBreak = PrintBlockKeys.機器リスト
           e.HasMorePages = True
           Exit Sub
