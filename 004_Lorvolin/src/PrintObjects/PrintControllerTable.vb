@@ -111,6 +111,7 @@ Namespace PrintObjects
             _multiControllerIndex = 0
             _intelligentControllerIndex = 0
             _communicationAdapterIndex = 0
+            _lastAddressIndex = 0
 
             _printedControllerCount = 0
         End Sub
@@ -138,10 +139,13 @@ Namespace PrintObjects
 
         Protected Overrides Sub PrintPageEventHandler(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
             ' Recomputed on every page and compared with _printedControllerCount to decide whether
-            ' another page follows a finished controller. It counts both multi controller types
-            ' and every other collection.
-            Dim TotalControllerCount As Integer = _root.ActiveDocument.SystemControllers.Count + _root.ActiveDocument.MultiControllers.Count + _
-                                                  _root.ActiveDocument.IntelligentControllers.Count + _root.ActiveDocument.ComunicationAdapters.Count
+            ' another page follows a finished controller. In 国内 mode it counts both multi
+            ' controller types and every other collection; otherwise only system controllers.
+            Dim TotalControllerCount As Integer = _root.ActiveDocument.SystemControllers.Count
+            If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
+                TotalControllerCount += _root.ActiveDocument.MultiControllers.Count + _
+                                        _root.ActiveDocument.IntelligentControllers.Count + _root.ActiveDocument.ComunicationAdapters.Count
+            End If
             _drawArea = Me.GetDrawArea(e)
             _pageNumber += 1
 
