@@ -110,7 +110,7 @@ Namespace PrintObjects
 
                         ' A header row is written when this system's layout kind differs from the
                         ' last one drawn. beforeDenGenn starts at 0, so the first printed system
-                        ' always gets one, and it is only updated while drawing.
+                        ' always gets one, and it is updated in both modes.
                         If denGen <> beforeDenGenn Then
                             If Not getBlockSize Then  'PDF,PPT用 2020/11
 
@@ -224,8 +224,9 @@ Namespace PrintObjects
                                     End If
                                 Next i
 
-                                beforeDenGenn = denGen
                             End If 'PDF,PPT用 2020/11
+                            beforeDenGenn = denGen
+                            mokuromiflag = True
                             ' The header row is counted in both modes.
                             _currentY += _normalFontHeight
                         Else
@@ -747,13 +748,17 @@ Namespace PrintObjects
 
                         .DrawString(str, _normalFont, Brushes.Black, columnInfoList(PowerWireWidthColumns.系統).Left, _currentY + _normalFontMarginTop)
 
-                        _currentY += _normalFontHeight * 3
+                        _currentY += _normalFontHeight * PowerWireNoteRows(KaMokStarflag, KaMokStarflag2, KaMokStarflag3)
                         ' The underline moves below the notes, so the next block starts after
                         ' them.
                         _currentTableUnderLine = _currentY
 
                     End If
 
+                ElseIf mokuromiflag = True Then
+                    ' Measuring reserves the same note rows as printing.
+                    _currentY += _normalFontHeight * PowerWireNoteRows(KaMokStarflag, KaMokStarflag2, KaMokStarflag3)
+                    _currentTableUnderLine = _currentY
                 End If 'PDF,PPT用 2020/11
 
             End With
@@ -770,6 +775,14 @@ Namespace PrintObjects
 
             Return bottom
 
+        End Function
+
+        Private Function PowerWireNoteRows(ByVal flag1 As Boolean, ByVal flag2 As Boolean, ByVal flag3 As Boolean) As Integer
+            Dim rows As Integer = 2
+            If flag1 Then rows += 1
+            If flag2 Then rows += 1
+            If flag3 Then rows += 1
+            Return Math.Max(3, rows)
         End Function
 
     End Class
