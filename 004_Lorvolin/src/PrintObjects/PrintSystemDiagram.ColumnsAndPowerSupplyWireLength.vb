@@ -465,10 +465,11 @@ Partial Public Class PrintSystemDiagram
         If powerSupplyWireData.Count = 0 Then Return _currentTableUnderLine
 
 
-        If Not getBlockSize Then
+        ' Leaves a half-line gap between the previous table and this one.
+        _currentTableTopLine = _currentTableUnderLine + _normalFontHeight / 2.0F
+        _currentY = _currentTableTopLine + _normalFontHeight
 
-            ' Leaves a half-line gap between the previous table and this one.
-            _currentTableTopLine = _currentTableUnderLine + _normalFontHeight / 2.0F
+        If Not getBlockSize Then
 
             ' 電源線太さ・最大こう長
             readWord = "電源線太さによる最大こう長"
@@ -553,6 +554,11 @@ Partial Public Class PrintSystemDiagram
 
                 End If
 
+                If 0 <= pws.MinWidth.IndexOf("※") Then warningRequired = True
+                For K = 0 To 5
+                    If 0 <= pws.Width(K).IndexOf("※") Then warningRequired = True
+                Next
+
                 _currentY += _normalFontHeight
 
                 If Not getBlockSize Then
@@ -583,20 +589,20 @@ Partial Public Class PrintSystemDiagram
             ' 枠
             e.Graphics.DrawRectangle(_linePen, _infoArea.Left, _currentTableTopLine, _infoArea.Width, _currentTableUnderLine - _currentTableTopLine)
 
+        End If
+
             ' ※表記追加
             readWord = "※電源端子板の最大太さを超える接続になるため、ユニット近傍にプルボックス（現地調達）を使用してください。"
             If warningRequired Then
 
-                ' This runs only in the drawing pass, so the height returned by a measuring pass
-                ' leaves out the note line.
-                e.Graphics.DrawString(readWord, _normalFont, Brushes.Black, columns(PowerWireWidthColumns.系統).Left, _currentY + _normalFontMarginTop)
+                ' The note line is counted in the measuring pass too, but drawn only in the
+                ' drawing pass.
+                If Not getBlockSize Then e.Graphics.DrawString(readWord, _normalFont, Brushes.Black, columns(PowerWireWidthColumns.系統).Left, _currentY + _normalFontMarginTop)
 
                 _currentY += _normalFontHeight
                 _currentTableUnderLine = _currentY
 
             End If
-
-        End If
 
         ' In a measuring pass this is the Y where the table would have ended, taken before the
         ' fields are restored.
