@@ -35,8 +35,8 @@ Namespace PrintObjects
                         cntRenewal = cntRenewal + 1
                     End If
                 Next
-                ' With no systems, 0 = Count holds and the all-renewal suffix is still appended.
-                If cntRenewal = _usedTubingSystems.Count Then
+                ' With no systems, no renewal suffix is appended.
+                If _usedTubingSystems.Count > 0 AndAlso cntRenewal = _usedTubingSystems.Count Then
                     text &= "(リニューアル判定)"
                 ElseIf cntRenewal > 0 AndAlso cntRenewal < _usedTubingSystems.Count Then
                     text &= "(リニューアル判定含む)"
@@ -284,6 +284,7 @@ Namespace PrintObjects
 
                     g.DrawString(text, _normalFont, Brushes.Black, rect, format)
                     _currentY += rect.Height + _normalFontMarginTop
+                    format.Dispose()
 
                 ElseIf roomCap = 0 And bottomRoomCap = 0 Then
                     text = _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 8)
@@ -326,6 +327,7 @@ Namespace PrintObjects
 
                         g.DrawString(text, _normalFont, Brushes.Black, rect, format)
                         _currentY += rect.Height + _normalFontMarginTop
+                        format.Dispose()
 
                     End If
 
@@ -354,6 +356,7 @@ Namespace PrintObjects
 
                         g.DrawString(text, _normalFont, Brushes.Black, rect, format)
                         _currentY += rect.Height + _normalFontMarginTop
+                        format.Dispose()
 
                     ElseIf lmtDensityF > 0.39 Then
                         If ppmFlg = False Then
@@ -381,6 +384,7 @@ Namespace PrintObjects
 
                         g.DrawString(text, _normalFont, Brushes.Black, rect, format)
                         _currentY += rect.Height + _normalFontMarginTop
+                        format.Dispose()
 
                     End If
                 End If
@@ -472,10 +476,10 @@ Namespace PrintObjects
                         cntRenewal = cntRenewal + 1
                     End If
                 Next
-                ' With no systems, 0 = 0, so this branch is taken. When every system is renewal,
+                ' With no systems, neither branch is taken. When every system is renewal,
                 ' the renewal note replaces all the diagram notes gathered above rather than
                 ' adding to them.
-                If cntRenewal = _usedTubingSystems.Count Then
+                If _usedTubingSystems.Count > 0 AndAlso cntRenewal = _usedTubingSystems.Count Then
                     text = renewalNote
                 ElseIf cntRenewal > 0 AndAlso cntRenewal < _usedTubingSystems.Count Then
                     text = text & vbCrLf & "※リニューアル判定時" & vbCrLf & renewalNote
@@ -494,6 +498,7 @@ Namespace PrintObjects
             _textSize = g.MeasureString(text, _normalFont, layoutRectangle, format)
             rect = New RectangleF(_currentX + _normalFontWidth / 2, _currentY + _normalFontMarginTop, w, _textSize.Height)
             g.DrawString(text, _normalFont, Brushes.Black, rect, format)
+            format.Dispose()
             top = _currentY
             ' Box height is the text height plus the top margin counted twice, giving equal
             ' padding above and below.
