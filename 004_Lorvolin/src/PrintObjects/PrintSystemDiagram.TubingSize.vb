@@ -125,8 +125,16 @@ Partial Public Class PrintSystemDiagram
                             usedTubingStrList.Add(TubingSys.OutdoorUnitDivision.BalancePipeSize)
                         End If
                     End If
+                    If TubingSys.IsUXEquipment1600 = False OrElse isUxEquipment1600 Then
+                        tubeIdx += 1
+                    End If
+                    If TubingSys.IsUXEquipment1600 Then
+                        isUxEquipment1600 = Not isUxEquipment1600
+                    End If
                 End If
             Next
+            tubeIdx = backuptubeIdx
+            isUxEquipment1600 = backup_isUxEquipment1600
 
             '----------------------------------------------
             '使用冷媒配管全てのサイズ取得（ブロック、エクセル共通）
@@ -178,6 +186,10 @@ Partial Public Class PrintSystemDiagram
             Next
             '----------------------------------------------
 
+            If isExistEq1600 Then
+                joinedOutdoorUnitIdx1600 = tubeIdx
+                joinedIsUxEquipment1600 = isUxEquipment1600
+            End If
             '使用後変数の戻し
             tubeIdx = backuptubeIdx
             isUxEquipment1600 = backup_isUxEquipment1600
@@ -578,7 +590,7 @@ Partial Public Class PrintSystemDiagram
             For Each Eq As TubingSystem In _usedTubingSystems.Values
                 If Not (Eq.OutdoorUnitDivision Is Nothing) AndAlso Eq.OperationMode <> OperationModeKeys.リニューアル AndAlso Not (Eq.OutdoorUnitDivision.SystemAddChargeList Is Nothing) Then
                     existSystemAddchargeList = True
-                    _currentTableUnderLine = _currentY + _normalFontHeight * 4
+                    _currentTableUnderLine = System.Math.Max(_currentTableUnderLine, _currentY + _normalFontHeight * 4)
                     Exit For
                 End If
             Next
