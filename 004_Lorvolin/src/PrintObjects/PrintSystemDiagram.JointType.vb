@@ -132,10 +132,18 @@ Namespace PrintObjects
                                 Case Root.ApplicationModeKeys.海外版
                                     jointIndex = jointIndex + 1
                             End Select
+                        Else
+                            ' Plan-view systems are not collected but still take their column.
+                            If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso ts.IsUXEquipment1600 Then eq1600Flag = Not eq1600Flag
+                            If Not eq1600Flag Then jointIndex = jointIndex + 1
                         End If
                     Next
 
                     jointManager.UpdateUnitList()
+                    If eq1600PipeIncluded Then
+                        settedEq1600Flag = jointIndex
+                        settedEq1600Sign = eq1600Flag
+                    End If
                     ' Every pass over the columns walks from the same starting system and twin
                     ' half. Restoring here keeps the header, extra-unit and count columns aligned
                     ' with the systems collected above.
@@ -221,7 +229,6 @@ Namespace PrintObjects
                     _currentY = _currentTableTopLine + _normalFontHeight * 2
 
                     'タイトルの記号,継手類種類,品番の下の行の表示
-                    If Not getBlockSize Then
                         '記号について
 
                         Dim eq1600_inuse As Boolean = False
@@ -241,7 +248,7 @@ Namespace PrintObjects
                             ' and part number are drawn only once per block.
                             If Not ts1.IsUXEquipment1600 AndAlso ts1.OutdoorUnits.Count > 2 Then
 
-                                If Not eq1600_inuse Then
+                                If Not eq1600_inuse AndAlso Not getBlockSize Then
                                     drawText = "0"
                                     _textSize = .MeasureString(drawText, _normalFont)
                                     .DrawString(drawText, _normalFont, Brushes.Black, selCols(JointTypeColumns.記号).Center - _textSize.Width / 2, _currentY + _normalFontMarginTop)
@@ -251,13 +258,11 @@ Namespace PrintObjects
 
                                     drawText = _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 54)
                                     .DrawString(drawText, _normalFont, Brushes.Black, selCols(JointTypeColumns.品番).Left + _normalFontWidth / 2, _currentY + _normalFontMarginTop)
-                                    eq1600_inuse = True
                                 End If
+                                eq1600_inuse = True
                                 drawText = (ts1.OutdoorUnits.Count - 2).ToString
                                 _textSize = .MeasureString(drawText, _normalFont)
-                                .DrawString(drawText, _normalFont, Brushes.Black, selCols(CType(JointTypeColumns._1 + i, JointTypeColumns)).Right - _textSize.Width - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
-
-                                _currentY += _normalFontHeight
+                                If Not getBlockSize Then .DrawString(drawText, _normalFont, Brushes.Black, selCols(CType(JointTypeColumns._1 + i, JointTypeColumns)).Right - _textSize.Width - _normalFontWidth / 2, _currentY + _normalFontMarginTop)
                             End If
 
                             Select Case _root.ApplicationMode
@@ -269,9 +274,9 @@ Namespace PrintObjects
                             End Select
                         Next
 
+                        If eq1600_inuse Then _currentY += _normalFontHeight
                         jointIndex = beforeJointIndex
                         If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then eq1600Flag = beforeEq1600Flag
-                    End If
 
                     ' Inclusive upper bound of the type loop. Domestic lists 13 kinds (0 to 12),
                     ' overseas 12 (0 to 11). The loop order is the print order of fitting types.
@@ -550,8 +555,8 @@ Namespace PrintObjects
                                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then eq1600Flag = beforeEq1600Flag
                                 End If
                                 ' This advances even when only measuring. The measured height
-                                ' therefore counts the two header lines plus one line per listed
-                                ' fitting.
+                                ' therefore counts the two header lines, any extra-unit line, plus
+                                ' one line per listed fitting.
                                 _currentY += _normalFontHeight
                             End If
                         Next
