@@ -146,6 +146,10 @@ Namespace PrintObjects
                         tubingColumnsIndex += 1
                     End If
                 Next
+                If row AndAlso getBlockSize Then
+                    u30Index = tubingColumnsIndex
+                    u30check = rowCheck
+                End If
                 tubingColumnsIndex = tmpTubeIndex
                 rowCheck = tmpRowCheck
                 For Each keyItem In itemType.Keys
@@ -233,9 +237,11 @@ Namespace PrintObjects
                         Next
                         tubingColumnsIndex = tmpTubeIndex
                         rowCheck = tmpRowCheck
+                    ElseIf keyItem = TubingLengthCheckItemKeys.限界濃度 OrElse keyItem = TubingLengthCheckItemKeys.各室外機から第一分岐最大 Then
+                        _currentY += _normalFontHeight
                     End If
                     ' Each item type takes one row in both modes. The extra label lines above are
-                    ' added only when drawing.
+                    ' counted in both modes.
                     _currentY += _normalFontHeight
                 Next
                 _currentTableUnderLine = _currentY
