@@ -147,9 +147,10 @@ Partial Public Class PrintSystemDiagram
 
                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                         If uxblEq1600 Then
-                            ' Saved only here, in the header pass, and used at the end of the
-                            ' group to set where the next group starts. The collection and count
-                            ' passes below put the index back instead of keeping it.
+                            ' Saved here in the header pass (and in the collection pass when
+                            ' measuring), and used at the end of the group to set where the next
+                            ' group starts. The count passes below put the index back instead of
+                            ' keeping it.
                             _readyEq1600Temp = _equipmentIndex
                             readyEq1600 = _readyEq1600_AB
                         End If
@@ -233,6 +234,13 @@ Partial Public Class PrintSystemDiagram
                     End Select
 
                 Next
+
+                If getBlockSize AndAlso _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
+                    If uxblEq1600 Then
+                        _readyEq1600Temp = _equipmentIndex
+                        readyEq1600 = _readyEq1600_AB
+                    End If
+                End If
 
                 ' Put back again so each unit row's count loop starts at the group's first system
                 ' and half.
@@ -488,13 +496,32 @@ Partial Public Class PrintSystemDiagram
                                         End If
                                     Next
 
+                                    If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
+                                        If .IsUXEquipment1600 Then
+                                            If Not _readyEq1600_AB Then
+                                                _readyEq1600_AB = True
+                                            Else
+                                                specifiedCount = 0
+                                                _readyEq1600_AB = False
+                                            End If
+                                        End If
+                                    End If
+
                                     If 0 < specifiedCount Then
                                         _printText = specifiedCount.ToString
                                         _textSize = e.Graphics.MeasureString(_printText, _normalFont)
                                         e.Graphics.DrawString(_printText, _normalFont, Brushes.Black, _columns(UnitListColumns._1 + _columnIndex).Right - (_textSize.Width + _normalFontWidth / 2), _currentY + _normalFontMarginTop)
                                     End If
 
-                                    _equipmentIndex += 1
+                                    Select Case _root.ApplicationMode
+                                        Case Root.ApplicationModeKeys.国内
+                                            If Not _readyEq1600_AB Then
+                                                _equipmentIndex += 1
+                                            End If
+                                        Case Root.ApplicationModeKeys.海外版
+                                            _equipmentIndex += 1
+
+                                    End Select
 
                                 End With
 
