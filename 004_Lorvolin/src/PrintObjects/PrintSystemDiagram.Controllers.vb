@@ -534,6 +534,7 @@ Partial Public Class PrintSystemDiagram
                 g.DrawString(displayText, _normalFont, Brushes.Black, _
                     columns(ControllerColumns.コントローラ等の名称).Left + _normalFontWidth / 2, _
                     Me._currentY + _normalFontMarginTop)
+            End If
                 '' 品番（１－６参）
                 displayText = rec.Item("ModelName").ToString()
                 _textSize = g.MeasureString(displayText, _normalFont)
@@ -560,9 +561,11 @@ Partial Public Class PrintSystemDiagram
                         ' No comma since the line start. The text is broken before the character
                         ' that overflowed, and the next line starts with that character.
                         If modelText = "" Then
-                            g.DrawString(displayText.Substring(start, splicedTextLength - 1), _normalFont, Brushes.Black,
-                                         columns(ControllerColumns.品番).Left + _normalFontWidth / 2,
-                                         _currentY + _normalFontMarginTop)
+                            If getBlockSize = False Then
+                                g.DrawString(displayText.Substring(start, splicedTextLength - 1), _normalFont, Brushes.Black,
+                                             columns(ControllerColumns.品番).Left + _normalFontWidth / 2,
+                                             _currentY + _normalFontMarginTop)
+                            End If
                             start = tmpCount - 1
                             _currentY += _normalFontHeight
                         Else
@@ -570,8 +573,10 @@ Partial Public Class PrintSystemDiagram
                             ' including the last comma, and the next line starts just after it.
                             ' For "AA-1,AA-2,AA-3" overflowing at "AA-3", this prints "AA-1,AA-2,"
                             ' and resumes at index 10.
-                            g.DrawString(modelText, _normalFont, Brushes.Black, columns(ControllerColumns.品番).Left + _normalFontWidth / 2,
-                                         _currentY + _normalFontMarginTop)
+                            If getBlockSize = False Then
+                                g.DrawString(modelText, _normalFont, Brushes.Black, columns(ControllerColumns.品番).Left + _normalFontWidth / 2,
+                                             _currentY + _normalFontMarginTop)
+                            End If
                             start = lastDelimittedPos
                             modelText = ""
                             _currentY += _normalFontHeight
@@ -581,16 +586,16 @@ Partial Public Class PrintSystemDiagram
 
                 ' Whatever follows the last break is drawn here, so a text that never overflows is
                 ' drawn whole on one line. An empty text draws nothing.
+            If getBlockSize = False Then
                 g.DrawString(displayText.Substring(start), _normalFont, Brushes.Black,
                              columns(ControllerColumns.品番).Left + _normalFontWidth / 2,
                              _currentY + _normalFontMarginTop)
             End If
-            ' Every record adds one line height. Wrapped lines are added inside the loop only
-            ' while drawing, so a measuring pass counts one line per record.
+            ' Every record adds one line height. Wrapped lines are added inside the loop in
+            ' both drawing and measuring passes.
             _currentY += _normalFontHeight
         Next
-        ' The table bottom is taken after the last record line, wrapped lines included when
-        ' drawing.
+        ' The table bottom is taken after the last record line, wrapped lines included.
         Me._currentTableUnderLine = Me._currentY
         If getBlockSize = False Then
             g.DrawLine(_linePen, _
