@@ -567,12 +567,12 @@ Namespace PrintObjects
                 End If
 
                 ' MeverMS3 Oil Add volume
-                If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
-                    ' In 海外版 mode this block has no key check, so it is measured and drawn on
-                    ' every page that reaches it.
+                If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 AndAlso _lastPrintedBlockKey < PrintBlockKeys.Renewal_冷凍機油追加チャージ量 Then
+                    ' In 海外版 mode this block takes the renewal oil key, which that mode never
+                    ' prints, so a continuation page skips it and the blocks before it.
                     If SetMS3OilAddVolumes(e, True) <= _infoArea.Bottom Then
                         SetMS3OilAddVolumes(e, False)
-                        _lastPrintedBlockKey = PrintBlockKeys.配管サイズ
+                        _lastPrintedBlockKey = PrintBlockKeys.Renewal_冷凍機油追加チャージ量
                     Else
                         e.HasMorePages = True
                         Exit Sub
@@ -609,7 +609,14 @@ Namespace PrintObjects
                         If SetJointType(e, True) <= _infoArea.Bottom Then
                             SetJointType(e, False)
                             _lastPrintedBlockKey = PrintBlockKeys.継手リスト
+                            _lastPageBreak = PrintBlockKeys.None
                         Else
+                            If _lastPageBreak = PrintBlockKeys.継手リスト Then
+                                MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                e.Cancel = True
+                                Exit Sub
+                            End If
+                            _lastPageBreak = PrintBlockKeys.継手リスト
                             e.HasMorePages = True
                             Exit Sub
                         End If
@@ -623,6 +630,12 @@ Namespace PrintObjects
                             SetUnitList(e, False)
                             _lastPrintedBlockKey = PrintBlockKeys.機器リスト
                         Else
+                            If _lastPageBreak = PrintBlockKeys.機器リスト Then
+                                MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                e.Cancel = True
+                                Exit Sub
+                            End If
+                            _lastPageBreak = PrintBlockKeys.機器リスト
                             e.HasMorePages = True
                             Exit Sub
                         End If
@@ -637,6 +650,12 @@ Namespace PrintObjects
                             SetControlWireType(e, False)
                             _lastPrintedBlockKey = PrintBlockKeys.操作配線線種
                         Else
+                            If _lastPageBreak = PrintBlockKeys.操作配線線種 Then
+                                MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                e.Cancel = True
+                                Exit Sub
+                            End If
+                            _lastPageBreak = PrintBlockKeys.操作配線線種
                             e.HasMorePages = True
                             Exit Sub
                         End If
@@ -649,6 +668,12 @@ Namespace PrintObjects
                             SetRemoteController(e, False)
                             _lastPrintedBlockKey = PrintBlockKeys.コントローラ一覧
                         Else
+                            If _lastPageBreak = PrintBlockKeys.コントローラ一覧 Then
+                                MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                                e.Cancel = True
+                                Exit Sub
+                            End If
+                            _lastPageBreak = PrintBlockKeys.コントローラ一覧
                             e.HasMorePages = True
                             Exit Sub
                         End If
@@ -663,6 +688,12 @@ Namespace PrintObjects
                         SetPowerSupplyWiringMark(e, False)
                         _lastPrintedBlockKey = PrintBlockKeys.配線部材等の名称
                     Else
+                        If _lastPageBreak = PrintBlockKeys.配線部材等の名称 Then
+                            MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            e.Cancel = True
+                            Exit Sub
+                        End If
+                        _lastPageBreak = PrintBlockKeys.配線部材等の名称
                         e.HasMorePages = True
                         Exit Sub
                     End If
@@ -674,6 +705,12 @@ Namespace PrintObjects
                         SetPowerSupplyWireType(e, False)
                         _lastPrintedBlockKey = PrintBlockKeys.電源配線線種
                     Else
+                        If _lastPageBreak = PrintBlockKeys.電源配線線種 Then
+                            MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            e.Cancel = True
+                            Exit Sub
+                        End If
+                        _lastPageBreak = PrintBlockKeys.電源配線線種
                         e.HasMorePages = True
                         Exit Sub
                     End If
@@ -685,6 +722,12 @@ Namespace PrintObjects
                         SetPowerSupplyWireLength(e, False)
                         _lastPrintedBlockKey = PrintBlockKeys.電源線太さ
                     Else
+                        If _lastPageBreak = PrintBlockKeys.電源線太さ Then
+                            MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            e.Cancel = True
+                            Exit Sub
+                        End If
+                        _lastPageBreak = PrintBlockKeys.電源線太さ
                         e.HasMorePages = True
                         Exit Sub
                     End If
@@ -696,6 +739,12 @@ Namespace PrintObjects
                         SetPowerSupplyWireWidth(e, False)
                         _lastPrintedBlockKey = PrintBlockKeys.電源線こう長
                     Else
+                        If _lastPageBreak = PrintBlockKeys.電源線こう長 Then
+                            MessageBox.Show(printHasMorePageErrorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            e.Cancel = True
+                            Exit Sub
+                        End If
+                        _lastPageBreak = PrintBlockKeys.電源線こう長
                         e.HasMorePages = True
                         Exit Sub
                     End If
