@@ -246,13 +246,11 @@ Public Class PrintTotalTable
 		If Me._outputMode = OutputModes.Preview Then
 			Me.PerformPageCountRefresh()
 		End If
-		' Only in 国内 mode are the list positions rewound, so a later run with this instance starts
-		' each list at its first row.
-		If Me._root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
-			Me._jointListIndex = 0
-			Me._unitListIndex = 0
-			Me._controllerListIndex = 0
-		End If
+		' The list positions are rewound, so a later run with this instance starts each list at
+		' its first row.
+		Me._jointListIndex = 0
+		Me._unitListIndex = 0
+		Me._controllerListIndex = 0
 	End Sub
 
 	''' <summary>
@@ -1136,7 +1134,7 @@ Public Class PrintTotalTable
 
 	''' <summary>
 	''' Draws the joint list one font height below _currentTableUnderLine, on the right half, in
-	''' three equal columns of Width/6. The loop draws every remaining item on this page, so this
+	''' three equal columns of Width/6. The loop stops at the bottom of the draw area, and this
 	''' returns True once _jointListIndex is past the last item. Leaves _currentTableUnderLine at
 	''' the table bottom for the next list.
 	''' </summary>
@@ -1184,6 +1182,9 @@ Public Class PrintTotalTable
 		Dim groupKey As String = ""
 		While Me._jointListIndex <= Me._ulm.JointList.Count - 1
 			Dim ui As UnitListItem = Me._ulm.JointList.Values(Me._jointListIndex)
+			If Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace > Me._drawArea.Bottom Then
+				Exit While
+			End If
 			g.DrawLine(Me._linePen, cis(JointTypeColumns.継手類種類).Left, Me._currentY, cis(JointTypeColumns.数量).Right, Me._currentY)
 			_text = ui.DivisionName
 			' In 国内 mode, a DivisionName that repeats the previous row's prints as the Ditto text.
@@ -1348,6 +1349,9 @@ Public Class PrintTotalTable
 		Dim groupKey As String = ""
 		While Me._controllerListIndex <= Me._ulm.ControllerList.Count - 1
 			Dim ui As UnitListItem = Me._ulm.ControllerList.Values(Me._controllerListIndex)
+			If Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace > Me._drawArea.Bottom Then
+				Exit While
+			End If
 			g.DrawLine(Me._linePen, cis(ControllerColumns.タイプ).Left, Me._currentY, cis(ControllerColumns.数量).Right, Me._currentY)
 			_text = ui.DivisionName
 			If _text = groupKey Then
