@@ -220,6 +220,7 @@ Namespace PrintObjects
         Private _primaryPageNumber As Integer = 0
         Private _subPageNumber As Integer = 0
         Private _systemIndex As Integer = 0
+        Private _groupStartIndex As Integer = 0
         ''' <summary>
         ''' These resume positions survive across pages. Each list's For loop uses the field itself
         ''' as its counter, so a table cut off by the page bottom continues from the first row it
@@ -333,6 +334,8 @@ Namespace PrintObjects
             ' third page of the second group.
             If Me._lastPrintBlock = PrintBlockKeys.None Then
                 Me._ulm.Clear()
+                Me._groupStartIndex = Me._systemIndex
+                Me._lastPrintBlock = PrintBlockKeys.タイトル
                 Me._primaryPageNumber += 1
                 Me._subPageNumber = 1
             Else
@@ -344,15 +347,16 @@ Namespace PrintObjects
             SetVersionInfo(e)
 
 
-            ' ind is the first system index of the current page. Each of the three block loops
+            ' ind is the first system index of the current group. Each of the three block loops
             ' restarts from this same index, so each rebuild scans from the same first system.
-            Dim ind As Integer = Me._systemIndex
+            Dim ind As Integer = Me._groupStartIndex
 
             ' Blocks are tested in the declared order of PrintBlockKeys, and _lastPrintBlock holds
             ' the last block that finished. On a continuation page every block up to and including
             ' that one is skipped, so the page picks up with the block that ran out of room.
             If Me._lastPrintBlock < PrintBlockKeys.配管サイズ Then
                 Me._ulm.Clear()
+                Dim groupCount As Integer = 0
 
                 ' The field _systemIndex is the loop variable here. On Exit For it stays on the
                 ' first eligible system that did not fit, and the next group starts there. When
@@ -368,13 +372,14 @@ Namespace PrintObjects
                         ' system columns to match. Raising the constant without adding enum
                         ' members would make the column lookups ask the SortedList for keys it
                         ' does not hold.
-                        If Me._ulm.TubingSystems.Count >= _onePageSystemCount Then
+                        If groupCount >= _onePageSystemCount Then
                             Exit For
                         Else
+                            groupCount += 1
                             ' The first block takes only systems whose OperationMode is not
                             ' リニューアル. The second block takes only リニューアル systems, and the joint
-                            ' block takes both. Each block therefore fills its eight columns from
-                            ' a different subset.
+                            ' block takes both. Each block therefore fills its columns from a
+                            ' different subset of the same group.
                             If Me._document.TubingSystems.ItemAt(Me._systemIndex).OperationMode <> OperationModeKeys.リニューアル Then
                                 Me._ulm.TubingSystems.Add(Me._document.TubingSystems.ItemAt(Me._systemIndex).IndexOf, Me._document.TubingSystems.ItemAt(Me._systemIndex))
                             End If
@@ -402,13 +407,15 @@ Namespace PrintObjects
             ' renewal tube list drawn from it.
             If Me._lastPrintBlock < PrintBlockKeys.配管サイズ_リニューアル Then
                 Me._ulm.Clear()
+                Dim groupCount As Integer = 0
 
                 For Me._systemIndex = ind To Me._document.TubingSystems.Count - 1
                     If Me._document.TubingSystems.ItemAt(Me._systemIndex).DrawingMode <> DocumentObjects.DrawingModeKeys.平面図 Then
 
-                        If Me._ulm.TubingSystems.Count >= _onePageSystemCount Then
+                        If groupCount >= _onePageSystemCount Then
                             Exit For
                         Else
+                            groupCount += 1
                             If Me._document.TubingSystems.ItemAt(Me._systemIndex).OperationMode = OperationModeKeys.リニューアル Then
                                 Me._ulm.TubingSystems.Add(Me._document.TubingSystems.ItemAt(Me._systemIndex).IndexOf, Me._document.TubingSystems.ItemAt(Me._systemIndex))
                             End If
@@ -707,7 +714,7 @@ Namespace PrintObjects
                     End If
                 Next
 
-                .DrawLine(Me._linePen, Me._drawArea.Left + TubeSizeColumnsListTitle(TubingSizeColumnsTitle._1).Width, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+                .DrawLine(Me._linePen, TubeSizeColumnsListTitle(TubingSizeColumnsTitle.配管サイズ).Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
                 Me._currentY = Me._currentY + Me._normalFontHeight * 2 + Me._normalFontTopSpace * 2
 
 
@@ -760,6 +767,8 @@ Namespace PrintObjects
 
                 'チューブのアイテムを描画
                 For Me._tubeListIndex = Me._tubeListIndex To Me._ulm.TubeList.Count - 1
+                    '描画スペースに収まらなくなったので終わり
+                    If Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace > Me._drawArea.Bottom Then Exit For
 
                     unit = Me._ulm.TubeList.Values(Me._tubeListIndex)
                     ' CType throws InvalidCastException if the item's LinkObject is not a
@@ -908,6 +917,8 @@ Namespace PrintObjects
 
                 Me._currentY += Me._normalFontHeight + Me._normalFontTopSpace
 
+                Dim isSecondDevise As Boolean = False
+
                 For i As Integer = 0 To Me._ulm.TubingSystems.Count - 1
 
                     '系統情報
@@ -916,8 +927,6 @@ Namespace PrintObjects
                     ' Every system column gets its own set of charge results, drawn in column _1 +
                     ' i.
                     Dim results As DocumentObjects.TubingSystem.AddChargeResult = tubingSystem.CalcAddChargeResults(0)
-
-                    Dim isSecondDevise As Boolean = False
 
                     If tubingSystem.IsUXEquipment1600 Then
                         '１つはHBC100,１つはREF1600の場合
@@ -1123,7 +1132,7 @@ Namespace PrintObjects
                     End If
                 Next
 
-                .DrawLine(Me._linePen, Me._drawArea.Left + TubeSizeColumnsListTitle(TubingSizeColumnsTitle._1).Width, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
+                .DrawLine(Me._linePen, TubeSizeColumnsListTitle(TubingSizeColumnsTitle.配管サイズ).Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace, Me._drawArea.Right, Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace)
                 Me._currentY = Me._currentY + Me._normalFontHeight * 2 + Me._normalFontTopSpace * 2
 
 
@@ -1174,6 +1183,8 @@ Namespace PrintObjects
 
                 'チューブのアイテムを描画
                 For Me._tubeListIndexRenewal = Me._tubeListIndexRenewal To Me._ulm.TubeListRenewal.Count - 1
+                    '描画スペースに収まらなくなったので終わり
+                    If Me._currentY + Me._normalFontHeight + Me._normalFontTopSpace > Me._drawArea.Bottom Then Exit For
 
                     unit = Me._ulm.TubeListRenewal.Values(Me._tubeListIndexRenewal)
                     Dim fixedTube As FixedDataObjects.FixedTube = CType(unit.LinkObject, Lorvolin.FixedDataObjects.FixedTube)
@@ -1300,14 +1311,14 @@ Namespace PrintObjects
 
                 Me._currentY += Me._normalFontHeight + Me._normalFontTopSpace
 
+                Dim isSecondDevise As Boolean = False
+
                 For i As Integer = 0 To Me._ulm.TubingSystems.Count - 1
 
                     '系統情報
                     Dim tubingSystem As DocumentObjects.TubingSystem = Me._ulm.TubingSystems.Values(i)
 
                     Dim results As DocumentObjects.TubingSystem.AddChargeResult = tubingSystem.CalcAddChargeResults(0)
-
-                    Dim isSecondDevise As Boolean = False
 
                     If tubingSystem.IsUXEquipment1600 Then
                         '１つはHBC100,１つはREF1600の場合
