@@ -293,7 +293,7 @@ Public Class Root
         _mainWindow = New MainWindow(Me, _commandLineFilePath)
         _mainWindow.Icon = rra.ApplicationIcon
 
-        _cadPageServices = New Belnedex.CadDrawing.CadPageServices ' shapeの作成方法を定義する遅延read関数を指定しておく
+        If _cadPageServices Is Nothing Then _cadPageServices = New Belnedex.CadDrawing.CadPageServices ' shapeの作成方法を定義する遅延read関数を指定しておく
         ' CreateShape is a shared delegate, so it must be set before Application.Run opens any
         ' page that builds shapes.
         Belnedex.DrawingObjects.SdoShapeCollection.CreateShape =
@@ -324,8 +324,10 @@ Public Class Root
         _textManager.Dispose()
         _textManager = Nothing
 
-        _imageManager.Dispose()
-        _imageManager = Nothing
+        If _imageManager IsNot Nothing Then
+            _imageManager.Dispose()
+            _imageManager = Nothing
+        End If
 
     End Sub
 
