@@ -474,6 +474,8 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 							End If
 
 						End If
+						dxfPage.Dispose()
+						dxfPage = Nothing
 					End If
 
 				Catch ex As Exception
@@ -528,7 +530,7 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 
 		If _floorDrawingScreenUnitDxfDataDic Is Nothing Then _floorDrawingScreenUnitDxfDataDic = New Dictionary(Of String, FloorDrawingScreenUnitDxfData)
 
-		Dim dxfPage As SdoPage = UnitDxfConverter.CreateDxfShapePage(dxfFilePath, _unitDxfMgr.SdoRoot)
+		Dim dxfPage As SdoPage = Nothing
 
 		Dim detailLayer As SdoLayer = Nothing
 
@@ -578,8 +580,8 @@ Public Class ScreenUnitShapeManager : Implements IDisposable
 				If dxfPage IsNot Nothing Then
 
 					For Each shape In dxfPage.Shapes
-						If (detailLayer IsNot Nothing AndAlso shape.LayerKey <> detailLayer.Key) OrElse _
-						 (layer0 IsNot Nothing AndAlso shape.LayerKey <> layer0.Key) Then
+						If Not ((detailLayer IsNot Nothing AndAlso shape.LayerKey = detailLayer.Key) OrElse _
+						 (layer0 IsNot Nothing AndAlso shape.LayerKey = layer0.Key)) Then
 							dxfPage.Shapes.Selection.Add(shape)
 						End If
 					Next
