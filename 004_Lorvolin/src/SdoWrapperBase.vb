@@ -428,6 +428,8 @@ Public Class SdoWrapperBase
                     page.Shapes.Remove(sdoShape, True)
                 End If
                 sdoShape = nextShape
+            Else
+                sdoShape = page.Shapes.First
             End If
         Loop
     End Sub
@@ -784,7 +786,7 @@ Public Class SdoWrapperBase
                         ' On a vertical segment the midpoint is shifted 5 units toward the front
                         ' (unit) end. With front Y 400 and back Y 800, the midpoint Y 600 becomes
                         ' 595.
-                        letterPos.Y += If(frontPoint.Y < backPoint.Y, 10, -10) * 0.5
+                        letterPos.Y += If(frontPoint.Y < backPoint.Y, -10, 10) * 0.5
                     End If
 
                     bFindOperationPoint = True
