@@ -1,6 +1,7 @@
 Option Strict Off
 
 Imports System.ComponentModel
+Imports System.Runtime.Serialization
 Imports Belnedex.DrawingObjects
 Imports Belnedex.Utilities
 Imports Lorvolin.DocumentObjects
@@ -402,7 +403,12 @@ Public MustInherit Class ShapeLinkObject
 
     ''' <summary>プロパティ記述子情報をロックするためのオブジェクト</summary>
     <NonSerialized()> _
-    Private ReadOnly _propertyDescriptorsLockObj As Object = New Object
+    Private _propertyDescriptorsLockObj As Object = New Object
+
+    <OnDeserialized()> _
+    Private Sub OnDeserializedRestoreLock(ByVal context As StreamingContext)
+        _propertyDescriptorsLockObj = New Object
+    End Sub
 
 
     ''' <summary>
