@@ -150,6 +150,7 @@ Public Class SizeUp_HRBoxConnectedIndoorUnitsCapaOver50Per
                                 End If
                                 pipeSetInfo.Length = connectedTube.Length
                                 connectedTube.Add(pipeSetInfo)
+                                ret = True
 
                             End If
                         Next
@@ -243,6 +244,7 @@ Public Class SizeUp_HRBoxConnectedIndoorUnitsCapaOver50Per
                     End If
                     pipeSetInfo.Length = rootCnct.Length
                     rootCnct.Add(pipeSetInfo)
+                    ret = True
 
                 End If
 
