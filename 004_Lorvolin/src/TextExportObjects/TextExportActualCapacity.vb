@@ -340,13 +340,13 @@ Namespace TextExportObjects
 
                     ' This is indoor corrected total divided by outdoor corrected total, as a
                     ' percentage. For example, 22.40 / 28.00 * 100 gives 80.00. Both operands are
-                    ' Decimal, so a zero outdoor total (for example, no outdoor units) throws
-                    ' DivideByZeroException. Export catches it, and no file is saved. The per-unit
-                    ' scratch variable is reused to hold the percentage.
-                    totalOutdoorKeyCapacityCooling1 = totalIndoorKeyCapacityCooling / totalOutdoorKeyCapacityCooling * 100D
+                    ' Decimal, so a zero outdoor total (for example, no outdoor units) gives a ratio
+                    ' of 0.00, as the dialog and the printed table show it. The per-unit scratch
+                    ' variable is reused to hold the percentage.
+                    totalOutdoorKeyCapacityCooling1 = If(totalOutdoorKeyCapacityCooling > 0D, totalIndoorKeyCapacityCooling / totalOutdoorKeyCapacityCooling * 100D, 0D)
                     data = totalOutdoorKeyCapacityCooling1.ToString(PpgGlobalModule.ConvertFormat("0.00"))
                     SetData(_row, ASystemInformationColumnKeys.室内外補正能力比, data)
-                    totalOutdoorKeyCapacityHeating1 = totalIndoorKeyCapacityHeating / totalOutdoorKeyCapacityHeating * 100D
+                    totalOutdoorKeyCapacityHeating1 = If(totalOutdoorKeyCapacityHeating > 0D, totalIndoorKeyCapacityHeating / totalOutdoorKeyCapacityHeating * 100D, 0D)
                     data = totalOutdoorKeyCapacityHeating1.ToString(PpgGlobalModule.ConvertFormat("0.00"))
                     SetData(_row + 1, ASystemInformationColumnKeys.室内外補正能力比, data)
 
@@ -1025,7 +1025,7 @@ Namespace TextExportObjects
                         SetData(_row + 1, DActualCapacityColumnKeys.番号_図番, outdoor.DrawingNumber)
                         SetData(_row + 1, DActualCapacityColumnKeys.室名_品番, outdoor.Master.ModelName)
                         For y As PpgGlobalModule.CoolHeatKeys = PpgGlobalModule.CoolHeatKeys.冷房 To PpgGlobalModule.CoolHeatKeys.暖房
-                            SetData(_row + y, DActualCapacityColumnKeys.冷暖房, _root.TextManager.GetText(resKey, resOfs, 11 + y))
+                            SetData(_row + y, DActualCapacityColumnKeys.冷暖房, _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, resOfs, 11 + y))
                             data = "    " & _root.TextManager.GetText(TextResourceKeys.度) & _
                                     "    " & _root.TextManager.GetText(TextResourceKeys.Percent)
                             SetData(_row + y, DActualCapacityColumnKeys.空気条件による能力補正_空気条件, data)
