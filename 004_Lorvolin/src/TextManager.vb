@@ -181,9 +181,9 @@ Public Class TextManager
             For Each ctrl As Control In .Controls
                 '*set ctrl text
                 InitializeControl(ctrl)
-                ' The count tested is the container's, which is nonzero inside this loop, so every
-                ' child is recursed into and nested containers are reached.
-                If .Controls.Count > 0 Then
+                ' The count tested is the child's, so only children that hold controls of their
+                ' own are recursed into and nested containers are reached.
+                If ctrl.Controls.Count > 0 Then
                     InitializeWindow(ctrl)
                 End If
             Next
