@@ -103,9 +103,9 @@ Public Class UnitDxfConverter
             ' 背景色を検索してMinRectを求める
             Dim bmpData As BitmapData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadOnly, bmp.PixelFormat)
             Dim ptr As IntPtr = bmpData.Scan0
-            ' VB array bounds are inclusive, so this holds Height × Width × pixelSize + 1 bytes.
-            ' For example, 202 × 202 × 3 + 1 = 122413.
-            Dim byteData(bmpData.Height * bmpData.Width * pixelSize) As Byte
+            ' VB array bounds are inclusive, so this holds Height × Stride bytes, each row padded to
+            ' a multiple of four. For example, 202 × 608 = 122816.
+            Dim byteData(bmpData.Height * bmpData.Stride - 1) As Byte
             System.Runtime.InteropServices.Marshal.Copy(ptr, byteData, 0, byteData.Length)
 
             Dim minX = -1
@@ -113,7 +113,7 @@ Public Class UnitDxfConverter
             Dim maxX = -1
             Dim maxY = -1
             For y As Integer = 0 To bmpData.Height - 1
-                Dim ofs1 = y * bmpData.Width * pixelSize
+                Dim ofs1 = y * bmpData.Stride
                 For x As Integer = 0 To bmpData.Width - 1
                     ' 24-bit GDI+ pixels are stored as blue, green, red, which is why the bytes
                     ' are compared in that order.
@@ -132,7 +132,7 @@ Public Class UnitDxfConverter
             ' three scans are sure to find a pixel.
             If minY >= 0 Then
                 For y As Integer = bmpData.Height - 1 To 0 Step -1
-                    Dim ofs1 = y * bmpData.Width * pixelSize
+                    Dim ofs1 = y * bmpData.Stride
                     For x As Integer = 0 To bmpData.Width - 1
                         If byteData(ofs1 + 0) <> backgroundColor.B OrElse byteData(ofs1 + 1) <> backgroundColor.G OrElse byteData(ofs1 + 2) <> backgroundColor.R Then
                             ' 図形がある場合
@@ -154,7 +154,7 @@ Public Class UnitDxfConverter
                             x = bmpData.Width
                             Exit For
                         End If
-                        ofs1 += bmpData.Width * pixelSize
+                        ofs1 += bmpData.Stride
                     Next
                 Next
                 For x As Integer = bmpData.Width - 1 To 0 Step -1
@@ -166,7 +166,7 @@ Public Class UnitDxfConverter
                             x = 0
                             Exit For
                         End If
-                        ofs1 += bmpData.Width * pixelSize
+                        ofs1 += bmpData.Stride
                     Next
                 Next
 
@@ -299,9 +299,9 @@ Public Class UnitDxfConverter
     Public Shared Function GetLayer(page As SdoPage, layerName As String) As SdoLayer
         Dim layer As SdoLayer = Nothing
         For Each obj In page.Layers
-            ' Only the layer text is upper-cased, so layerName must already be upper case to
-            ' match. The first matching layer wins.
-            If obj.Text.ToUpper = layerName Then
+            ' Both the layer text and layerName are upper-cased before comparing. The first
+            ' matching layer wins.
+            If obj.Text.ToUpper = UCase(layerName) Then
                 layer = obj
                 Exit For
             End If
@@ -322,6 +322,7 @@ Public Class UnitDxfConverter
             Dim dxfPage As New DirectDXFforPage()
             ' A result of 0 from Load is treated as a failed load.
             If dxfPage.Load(page, Nothing, "", -1, directDxf, False, 0, 0) = 0 Then
+                page.Dispose()
                 page = Nothing
             End If
         End If
