@@ -362,7 +362,7 @@ EndProcess:
             End If
             ' Counts every child node of the key, sub-keys included. This count is also the index
             ' range used by the index overloads.
-            For Each valueElement As XmlElement In keyElement.ChildNodes
+            For Each valueElement As XmlNode In keyElement.ChildNodes
                 result += 1
             Next
             Return result
@@ -561,8 +561,8 @@ EndProcess:
                 GoTo EndProcess
             End If
 
-            Dim valueElement As XmlElement = keyElement.ChildNodes(valueIndex)
-            If XmlTools.ContainsAttribute(valueElement, attrName) = False Then
+            Dim valueElement As XmlElement = TryCast(keyElement.ChildNodes(valueIndex), XmlElement)
+            If valueElement Is Nothing OrElse XmlTools.ContainsAttribute(valueElement, attrName) = False Then
                 GoTo EndProcess
             End If
 
