@@ -183,11 +183,10 @@ Namespace Utilitys
         ''' <returns>子要素を含んでいれば[True]</returns>
         Public Function ContainsChildElement(parent As XmlElement, name As String) As Boolean
             Dim contains As Boolean = False
-            ' Every child node is cast to XmlElement, so parent must hold only element children. A
-            ' text or comment child fails the cast.
-            For Each subElement As XmlElement In parent.ChildNodes
+            ' Only element children are compared. Text, comment and other child nodes are skipped.
+            For Each subNode As XmlNode In parent.ChildNodes
                 ' Names are compared exactly, including case and any prefix.
-                If subElement.Name = name Then
+                If subNode.NodeType = XmlNodeType.Element AndAlso subNode.Name = name Then
                     contains = True
                     Exit For
                 End If
@@ -219,8 +218,8 @@ Namespace Utilitys
         ''' <remarks>指定された名前の子要素が存在しない場合は[Nothing]が返されます。</remarks>
         Public Function GetChildElement(parent As XmlElement, name As String) As XmlElement
             Dim subElement As XmlElement = Nothing
-            ' Same element-only precondition as ContainsChildElement. Only the first child with
-            ' the name is returned.
+            ' Every child node is cast to XmlElement, so parent must hold only element children. Only
+            ' the first child with the name is returned.
             For Each child As XmlElement In parent.ChildNodes
                 If child.Name = name Then
                     subElement = child
