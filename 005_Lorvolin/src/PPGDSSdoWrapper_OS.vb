@@ -539,7 +539,8 @@ Public Class PPGDSSdoWrapper_OS
                 Case ObjectTypeKeys.HRBox
                     If _root.HRBoxSupported = True Then
                         _toolTip.ToolTipTitle = "HRBox"
-                        txt = CType(hitShape.Tag, HRBox).Master.ModelName
+                        Dim hb As HRBox = CType(hitShape.Tag, HRBox)
+                        If hb.Master IsNot Nothing Then txt = hb.Master.ModelName
                     End If
                 Case ObjectTypeKeys.レデューサー
                     Dim rd As Reducer = CType(hitShape.Tag, Lorvolin.DocumentObjects.Reducer)
