@@ -293,7 +293,7 @@ Public Class PrintEquipmentList_OS
 							msg = ou.DrawingNumber
 						Case TableColumns.ModelNameText
 							'機種名
-							msg = ou.Master.ModelName
+							msg = If(ou.Master Is Nothing, "", ou.Master.ModelName)
 						Case TableColumns.S1SW
 							msg = "S1"
 						Case TableColumns.S3SW
@@ -466,7 +466,7 @@ Public Class PrintEquipmentList_OS
 							msg = iu.MasterDivision.ShortDivisionName
 						Case TableColumns.MasterModelNameText
 							'マスタ機種::機種名
-							msg = iu.Master.ModelName
+							msg = If(iu.Master Is Nothing, "", iu.Master.ModelName)
 					End Select
 
 					_textSize = g.MeasureString(msg, _normalFont)
@@ -501,6 +501,7 @@ Public Class PrintEquipmentList_OS
 		g.DrawRectangle(_linePen, _drawArea.Left, startYPos, _drawArea.Width - _rectangleOffset, _currentY - startYPos)
 
 		g = Nothing
+		strFormat.Dispose()
 		' True means the whole system was printed. False means the page was full, and the
 		' saved indexes mark where printing must resume.
 		Return drawResult
