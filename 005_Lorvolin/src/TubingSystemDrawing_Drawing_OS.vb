@@ -135,9 +135,9 @@ Public Class TubingSystemDrawing_Drawing_OS
                 End If
             End If
 
-            ' The main tube already had its size-up applied before this loop, so applying it
-            ' again here would size it up twice.
-            If tubeItem.Equals(_tubingSystem.MainTube) = False Then '本管以外
+            ' All main tubes already had their size-up applied before this loop, so applying
+            ' it again here would size them up twice.
+            If _tubingSystem.MainTubes.Contains(tubeItem) = False Then '本管以外
                 ' コンプレッサー台数アップ判定に伴うシステム機器のサイズアップ
                 If tubeItem.BaseMaster IsNot Nothing AndAlso sizeUpData.ContainsKey(tubeItem.BaseMaster.GasPipeSize) Then
                     MyBase.ComplsionSizeUp(tubeItem, sizeUpData(tubeItem.BaseMaster.GasPipeSize))
@@ -159,7 +159,7 @@ Public Class TubingSystemDrawing_Drawing_OS
         Next
 
         '/////Start 20220412 店舗マルチ追加'/////
-        If _tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.HCMulti Then
+        If _tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso _tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.HCMulti Then
             ' Runs only with exactly four indoor units. The master comes from the first ice
             ' unit whose first out-item is a tube, and it is that tube's Master, not its
             ' BaseMaster.
