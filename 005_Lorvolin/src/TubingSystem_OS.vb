@@ -641,7 +641,7 @@ Public Class TubingSystem_OS
                         If validLength < minLength Then minLength = validLength
 
                     Next
-                    itemValue.Value = maxLength
+                    itemValue.Value = maxLength - minLength
                     itemValue.MaxValue = 10.0#
 
                 Case TubingLengthCheckItemKeys.総冷媒量
