@@ -252,7 +252,7 @@ Public Class UnitListManager_OS
                             PpgGlobalModule.OutdoorUnitGroupKeys.HR_3Tubes_NR
                             Dim indoorSizeSum As Decimal = 0D
                             For Each indoorUnit As IndoorUnit In tubingSystem.IndoorUnits
-                                indoorSizeSum += indoorUnit.Master.UnitSize / 10.0
+                                If indoorUnit.Master IsNot Nothing Then indoorSizeSum += indoorUnit.Master.UnitSize / 10.0
                             Next
                             _totalOtherChargeRenewal += 0.1 * indoorSizeSum + 0.3
                         Case Else
@@ -277,7 +277,7 @@ Public Class UnitListManager_OS
                         tubingSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.HR_3Tubes_R410a_HWHP_180 Then
                         Dim indoorSizeSum As Decimal = 0D
                         For Each indoorUnit As IndoorUnit In tubingSystem.IndoorUnits
-                            indoorSizeSum += indoorUnit.Master.UnitSize / 10.0
+                            If indoorUnit.Master IsNot Nothing Then indoorSizeSum += indoorUnit.Master.UnitSize / 10.0
                         Next
                         _totalOtherCharge += 0.1 * indoorSizeSum + 0.3
                     Else
@@ -504,7 +504,7 @@ Public Class UnitListManager_OS
                                     ' Three-way divisions use the indoor master's
                                     ' AddBranchKey21 and AddBranchKey22; the others use
                                     ' AddBranchKey11 and AddBranchKey12.
-                                    If tubingSystem.OutdoorUnitDivision.Is3way Then
+                                    If tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso tubingSystem.OutdoorUnitDivision.Is3way Then
                                         ismaster1 = indoorUnit.Master.AddBranchKey21
                                         ismaster2 = indoorUnit.Master.AddBranchKey22
                                     Else
@@ -617,7 +617,7 @@ Public Class UnitListManager_OS
                             If indoorUnit.Master IsNot Nothing Then
                                 Dim ismaster1 As Integer = 0
                                 Dim ismaster2 As Integer = 0
-                                If tubingSystem.OutdoorUnitDivision.Is3way Then
+                                If tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso tubingSystem.OutdoorUnitDivision.Is3way Then
                                     ismaster1 = indoorUnit.Master.AddBranchKey21
                                     ismaster2 = indoorUnit.Master.AddBranchKey22
                                 Else
