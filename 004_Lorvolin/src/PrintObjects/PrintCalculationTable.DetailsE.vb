@@ -175,7 +175,7 @@ Partial Class PrintCalculationTable
 
                     '行数がテーブルより大きい時
                     getiIntY = _currentY + _normalFontHeight * (tateCnt + 5)
-                    If getiIntY > _drawArea.Height Then
+                    If getiIntY > _drawArea.Bottom Then
                         result = False
                         Exit For
                     End If
