@@ -122,6 +122,26 @@ Namespace OutputTests
         End Sub
 
         ''' <summary>
+        ''' A unit placed by its division alone has no model yet: the overseas equipment list still
+        ''' prints its system, with the model cells left blank.
+        ''' </summary>
+        <Fact>
+        Public Sub AnEquipmentListPrintsUnitsPlacedWithoutAModel()
+            Dim root As New OverseasRoot()
+            Dim ts As TubingSystem = root.ActiveDocument.TubingSystems.ItemAt(0)
+            ts.OutdoorUnits.ItemAt(0).Master = Nothing
+            ts.IndoorUnits.ItemAt(0).Master = Nothing
+            Dim document As PrintDocumentBase = root.ObjectCreator.CreatePrintEquipmentList(root)
+            Dim controller As New PreviewPrintController()
+            document.PrintDocument.PrintController = controller
+            document.OutputMode = PrintDocumentBase.OutputModes.Preview
+
+            document.Print()
+
+            Assert.Single(controller.GetPreviewPageInfo())
+        End Sub
+
+        ''' <summary>
         ''' A report printed on the printer (to its PostScript file, read back at the preview's 100
         ''' dpi by Ghostscript, which cups-pdf uses) ends where its preview ends: Mono's printer
         ''' graphics placed its text 100/72 further out than its lines, past the table's right edge.
