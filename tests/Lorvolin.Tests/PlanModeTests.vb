@@ -237,6 +237,7 @@ Namespace PlanModeTests
         <Fact>
         Public Sub ATubedPlanSystemPrintsItsCaptureModeDiagramAPageAFloor()
             Dim pages As Integer, floors As Integer
+            Dim singleFloorPages As New List(Of Integer)
             PlanSession.Run(2, Sub(s)
                                    PlanSession.PlaceUnits(s, 2)
                                    s.Menu("toolAutoTubingMenuItem")
@@ -247,9 +248,20 @@ Namespace PlanModeTests
                                    diagram.Print()
                                    pages = controller.GetPreviewPageInfo().Length
                                    floors = s.System.FloorList.Count
+                                   ' One floor a page, shown twice after the preview dialog's Reset: each showing prints every floor.
+                                   Dim capture As PrintCaptureModeSystemDiagram = CType(diagram, PrintCaptureModeSystemDiagram)
+                                   capture.PageMode = PrintCaptureModeSystemDiagram.CaptureModeDiagramPageSettings.SingleFloor
+                                   For showing As Integer = 1 To 2
+                                       capture.Reset()
+                                       controller = New PreviewPrintController()
+                                       diagram.PrintDocument.PrintController = controller
+                                       diagram.Print()
+                                       singleFloorPages.Add(controller.GetPreviewPageInfo().Length)
+                                   Next
                                End Sub)
 
             Assert.Equal(floors, pages)
+            Assert.Equal({floors, floors}, singleFloorPages)
         End Sub
 
         <Fact>
