@@ -636,6 +636,7 @@ Namespace DocumentObjects
                     If targetBranch.InItems.Count = 0 Then
                         '入力品目が存在しない場合
                         targetBranch.InItems.Add(tb)
+                        result = True
                         ' tb.OutItems was empty on entry, but the check keeps the add from
                         ' producing a duplicate.
                         If tb.OutItems.Contains(targetBranch) = False Then
