@@ -33,9 +33,12 @@ Public Class UnitListManager_OS
         ' throw.
         Dim sizedTS As New Dictionary(Of Integer, Boolean)
 
-        ' Only this total is cleared here. _totalAddChargeRenewal, _totalOtherCharge,
-        ' _totalOtherChargeRenewal and all lists are added to as they stand.
+        ' The totals are cleared here, so a rerun after Clear does not add to them. The lists
+        ' are added to as they stand.
         _totalAddCharge = 0.0
+        _totalAddChargeRenewal = 0.0
+        _totalOtherCharge = 0.0
+        _totalOtherChargeRenewal = 0.0
 
         For Each tubingSystem In _tubingSystems.Values
             sizedTS.Add(tubingSystem.Key, False)
