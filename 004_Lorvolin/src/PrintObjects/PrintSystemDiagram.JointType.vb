@@ -267,6 +267,7 @@ Namespace PrintObjects
 
                             Select Case _root.ApplicationMode
                                 Case Root.ApplicationModeKeys.国内
+                                    If ts1.IsUXEquipment1600 Then eq1600Flag = Not eq1600Flag
                                     '2個目の時には次に行かない
                                     If Not eq1600Flag Then jointIndex = jointIndex + 1
                                 Case Root.ApplicationModeKeys.海外版
