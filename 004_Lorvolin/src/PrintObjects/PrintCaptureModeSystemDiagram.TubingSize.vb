@@ -738,9 +738,9 @@ NEXT_LINE_TUBE:
                     If ts.OutdoorUnitDivision IsNot Nothing AndAlso ts.OperationMode <> OperationModeKeys.リニューアル AndAlso
                        ts.OutdoorUnitDivision.SystemAddChargeList IsNot Nothing Then
                         is_drawPipes = True
-                        ' Any non-リニューアル system with a SystemAddChargeList puts the table end four
-                        ' rows below the pipe rows. This replaces the height set above.
-                        _currentTableUnderLine = _currentY + _normalFontHeight * 4.0F
+                        ' Any non-リニューアル system with a SystemAddChargeList needs four rows below the
+                        ' pipe rows; the end set above, which covers the total rows, is kept.
+                        _currentTableUnderLine = System.Math.Max(_currentTableUnderLine, _currentY + _normalFontHeight * 4.0F)
                         Exit For
                     End If
                 Next
