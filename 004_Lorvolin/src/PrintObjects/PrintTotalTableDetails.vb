@@ -482,6 +482,15 @@ Namespace PrintObjects
                 Me._lastPrintBlock = PrintBlockKeys.None
             Else
                 e.HasMorePages = False
+                ' The positions are rewound, so a later run with this instance starts again at the
+                ' first system.
+                Me._systemIndex = 0
+                Me._tubeListIndex = 0
+                Me._tubeListIndexRenewal = 0
+                Me._jointListIndex = 0
+                Me._unitListIndex = 0
+                Me._lastPrintBlock = PrintBlockKeys.None
+                Me._primaryPageNumber = 0
             End If
 
             ' The page count is refreshed only after the final page, and only in preview output.
