@@ -142,6 +142,24 @@ Namespace OutputTests
         End Sub
 
         ''' <summary>
+        ''' A total table previewed, then output again from the same instance as the print dialog
+        ''' does after its preview, draws its lists again: they started past their last row.
+        ''' </summary>
+        <Theory>
+        <InlineData("OS", "total")>
+        <InlineData("JP", "totalDetails")>
+        Public Sub ATotalTableOutputTwiceFromOneInstanceDrawsItsListsAgain(edition As String, report As String)
+            Dim root As Root = If(edition = "JP", CType(New JapaneseRoot(), Root), New OverseasRoot())
+            Dim document As PrintDocumentBase = If(report = "total", root.ObjectCreator.CreatePrintTotalTable(root), New PrintTotalTableDetails(root))
+            Dim ink As Func(Of Bitmap, Integer) = Function(page) Enumerable.Range(0, page.Height \ 2).Sum(
+                Function(y) Enumerable.Range(0, page.Width \ 2).Count(Function(x) page.GetPixel(x * 2, y * 2).GetBrightness() < 0.5F))
+
+            Dim first As Integer = ink(WindowOutputTests.Preview(document))
+
+            Assert.Equal(first, ink(WindowOutputTests.Preview(document)))
+        End Sub
+
+        ''' <summary>
         ''' A report printed on the printer (to its PostScript file, read back at the preview's 100
         ''' dpi by Ghostscript, which cups-pdf uses) ends where its preview ends: Mono's printer
         ''' graphics placed its text 100/72 further out than its lines, past the table's right edge.
