@@ -89,10 +89,10 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 imgKey = fse.CadImageName
                 isFixedObject = True
                 objType = ObjectTypeKeys.室内機
-                ' The indoor limit is read from the master of the system's typical outdoor unit,
-                ' so that chain must resolve when indoor units are placed. It uses the same Count
-                ' + 1 rule as outdoor units.
-                If _activeSystem.IndoorUnits.Count + 1 >= _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
+                ' The indoor limit is read from the master of the system's typical outdoor unit;
+                ' one placed from its series has no master and sets no limit. It uses the same
+                ' Count + 1 rule as outdoor units.
+                If _activeSystem.OutdoorUnits.Typical.Master IsNot Nothing AndAlso _activeSystem.IndoorUnits.Count + 1 >= _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
                     isPasteContinue = False
                     isMove = False
                 End If
@@ -101,7 +101,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 imgKey = fse.CadImageName
                 isFixedObject = True
                 objType = ObjectTypeKeys.室内機
-                If _activeSystem.IndoorUnits.Count + 1 >= _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
+                If _activeSystem.OutdoorUnits.Typical.Master IsNot Nothing AndAlso _activeSystem.IndoorUnits.Count + 1 >= _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
                     isPasteContinue = False
                     isMove = False
                 End If
