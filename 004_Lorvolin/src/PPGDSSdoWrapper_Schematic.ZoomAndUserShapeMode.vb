@@ -180,7 +180,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
             ' The limit comes from the master of the typical outdoor unit, so that unit must
             ' exist before indoor units are placed.
-            If Me._activeSystem.IndoorUnits.Count + 1 >= Me._activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
+            If Me._activeSystem.OutdoorUnits.Typical.Master IsNot Nothing AndAlso Me._activeSystem.IndoorUnits.Count + 1 >= Me._activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
                 '回転と反転を抑止
                 allowRotation = False
                 allowFlip = False
@@ -191,7 +191,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             imageKey = indoorUnit.ImageKey
             objectType = ObjectTypeKeys.室内機
 
-            If Me._activeSystem.IndoorUnits.Count + 1 >= Me._activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
+            If Me._activeSystem.OutdoorUnits.Typical.Master IsNot Nothing AndAlso Me._activeSystem.IndoorUnits.Count + 1 >= Me._activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits Then
                 '回転と反転を抑止
                 allowRotation = False
                 allowFlip = False
