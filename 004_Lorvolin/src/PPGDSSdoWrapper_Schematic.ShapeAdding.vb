@@ -461,7 +461,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                                             ' master unless SetOutdoorUnit overrides it. The
                                             ' count includes the new unit, so reaching the limit
                                             ' ends chain placement.
-                                            Dim max As Integer = _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits
+                                            Dim max As Integer = If(_activeSystem.OutdoorUnits.Typical.Master Is Nothing, Integer.MaxValue, _activeSystem.OutdoorUnits.Typical.Master.MaxIndoorUnits)
                                             If _activeSystem.SetOutdoorUnit IsNot Nothing Then
                                                 max = _activeSystem.SetOutdoorUnit.MaxIndoorUnits
                                             End If
