@@ -86,7 +86,9 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 			'帯の長方形を作成
             Dim newBG As Bitmap
 			' Background width depends on whether a discharge combo is shown.
-			newBG = New System.Drawing.Bitmap(Properties.Resources.FloatingWindowBackground, If(_3wayInput, _pipeEditWidth3Way, _pipeEditWidth2Way), _pipeEditHeight)
+			Using bgSource As Image = Properties.Resources.FloatingWindowBackground
+				newBG = New System.Drawing.Bitmap(bgSource, If(_3wayInput, _pipeEditWidth3Way, _pipeEditWidth2Way), _pipeEditHeight)
+			End Using
 
 			' 表示用ウィンドウが閉じてない場合
 			' 前のウィンドウを破棄する
@@ -98,6 +100,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 				End If
 				If _pictBox.Image IsNot Nothing Then _pictBox.Image.Dispose()
 				_pictBox.Dispose()
+				If _gpLabel IsNot Nothing Then _gpLabel.Font.Dispose()
 			End If
 
 			' 新しいウィンドウを作成
