@@ -109,6 +109,23 @@ Namespace DrawingJobsTests
             Assert.Equal({2, 3, 2}, counts)
         End Sub
 
+        <Fact>
+        Public Sub ADeleteTakingATubesSizeTextWithoutTheTubeIsRefusedWholeAndKeepsTheUnitItTook()
+            Dim counts As New List(Of Integer)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.Menu("toolAutoTubingMenuItem")
+                                    ' The size text of the main tube, which stays, then an indoor unit: the page hands the unit over first.
+                                    Dim main As Tube = s.System.Tubes.Cast(Of Tube)().First(Function(t) TypeOf t.InItems(0) Is OutdoorUnit)
+                                    JapaneseEditingTests.SchematicEditingJobsTests.SelectShapes(s, main.SizeText.Shape, s.System.IndoorUnits.ItemAt(0).Shape)
+                                    s.Menu("editDeleteMenuItem")
+                                    counts.Add(s.System.IndoorUnits.Count)
+                                    counts.Add(s.Page.Shapes.Cast(Of SdoShape)().Count(Function(shape) TypeOf shape.Tag Is IndoorUnit))
+                                End Sub)
+
+            Assert.Equal({2, 2}, counts)
+        End Sub
+
         ''' <summary>
         ''' Automatic tubing clears the history, so the delete of the unit clicked at is the page's first
         ''' edit; the Normal mode ends the unit placing, as picking a tool does, so the click selects. The
