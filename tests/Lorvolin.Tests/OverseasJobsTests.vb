@@ -51,6 +51,26 @@ Namespace OverseasJobsTests
         End Sub
 
         <Fact>
+        Public Sub TheOpenProjectsPropertiesTakeTheirNewNameWithoutTheNewProjectsWizardOffer()
+            Dim root As Root = Nothing
+            Dim offers As Integer, name As String = ""
+            OverseasSession.Run(Sub(s)
+                                    root = s.Root
+                                    s.Menu("filePropertyMenuItem")
+                                    name = root.ActiveDocument.Properties.SubjectName
+                                End Sub,
+                                answer:=Function(form)
+                                            If root Is Nothing Then Return False
+                                            If form.GetType().Name = "filePropertyDialog" Then OverseasSession.Find(Of TextBox)(form, "projectNameTextBox").Text = "Renamed"
+                                            If PlanModeTests.PlanSession.BoxText(form) = root.TextManager.GetText(TextResourceKeys.画面_系統図作成ウィザード, 44) Then offers += 1
+                                            Return False
+                                        End Function)
+
+            Assert.Equal("Renamed", name)
+            Assert.Equal(0, offers)
+        End Sub
+
+        <Fact>
         Public Sub ADoubleClickOnAnIndoorUnitOpensItsDialogOnceThePlacingIsLeft()
             Dim placedWhilePlacing As Integer
             Dim refused As String = ""
