@@ -40,7 +40,7 @@ public abstract class NodeCountKeyObjectItemBase<TCollection, TItem> : DataCount
 
             while (_ownerCollection.Contains(current.ParentItemKey))
             {
-                current = ((FixedKeyCollectionBase<TCollection, int, TItem>)_ownerCollection)[current.ParentItemKey];
+                current = _ownerCollection[current.ParentItemKey];
                 count += 1;
             }
 
@@ -58,7 +58,7 @@ public abstract class NodeCountKeyObjectItemBase<TCollection, TItem> : DataCount
         TItem current = (TItem)this;
         while (_ownerCollection.Contains(current.ParentItemKey))
         {
-            current = ((FixedKeyCollectionBase<TCollection, int, TItem>)_ownerCollection)[current.ParentItemKey];
+            current = _ownerCollection[current.ParentItemKey];
             result = current.Text + separaerter + result;
         }
 
