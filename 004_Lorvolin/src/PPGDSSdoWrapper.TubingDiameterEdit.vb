@@ -273,7 +273,7 @@ Partial Public Class PPGDSSdoWrapper
                             ' equivalent-length check passes, even if the liquid master was
                             ' larger than the base.
                             If Not IsHigherRelator Then
-                                LiquidMinPipeSize = ranges.LiquidMin ''BUG_No.57再対応
+                                LiquidMinPipeSize = ranges.LiquidMin
                             End If
                         End If
                     Else

@@ -140,7 +140,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             '' 2017/4/25 GHPの切替分岐接続部を修正 (*8) ----------begin
             Case Root.ApplicationModeKeys.国内
                 If _activeSystem IsNot Nothing AndAlso _activeSystem.OutdoorUnitDivision IsNot Nothing Then
-                    If _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッドシステム OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッド_リニューアル Then '' 2018/4/18 タスク #984 GHPセットにEP追加
+                    If _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッドシステム OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.GHP_EP_ハイブリッド_リニューアル Then '' GHPセットにEP追加
                         'ハイブリッド空調システムは、組合せを変更できない
                         If _activeSystem.SetOutdoorUnit Is Nothing Then
                             ' Exit Select leaves the whole domestic case, so the PAC
@@ -175,7 +175,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
                 '' 2018/5/31 PAC分岐のDケースについて(*3) ----------begin
                 If _activeSystem IsNot Nothing AndAlso _activeSystem.OutdoorUnitDivision IsNot Nothing Then
-                    If _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_BN1形W3WAY OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_UXE3_3WAY_リニューアル Then ' 2018/11/16 タスク #1271 PACのUXE3_3WAY_リニューアル追加
+                    If _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_BN1形W3WAY OrElse _activeSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.PAC_UXE3_3WAY_リニューアル Then ' PACのUXE3_3WAY_リニューアル追加
                         ' Only the pin of the first shape in the list is used to find the
                         ' refrigerant tube at that point. When no tube is found, the capacity
                         ' check is skipped.

@@ -299,7 +299,6 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                     ' Only one triple branch is allowed per system. Exiting here also leaves
                     ' the input mode unchanged.
                     If Me._activeSystem.TripleBranches.Count > 0 Then
-                        'MODIFY UC-1754
                         'トリプル連配管が既に設置されている場合は追加させない。
                         MessageBox.Show(Me._root.TextManager.GetText(5014),
                                         Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -434,7 +433,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 
         End Select
 
-        'KEEP UC_3273 20100426 入力中は入力メニュー迄変更される
+        '入力中は入力メニュー迄変更される
         If inputModeKey <> InputModeTypes.None And Not (inputModeKey = Me._inputMode) Then
             ' The mode changes only when one was derived and differs from the current one. The
             ' input menu follows it even if placement is then cancelled.
@@ -460,13 +459,12 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             Dim shapeCollection As New SdoShapeCollection(Nothing)
             Dim sdoShape As SdoShape = Nothing
 
-            'KEEP UC_1260 室外機セットはFixedOutdoorUnitをセットして一度に25台挿入するモードに変更する
+            '室外機セットはFixedOutdoorUnitをセットして一度に25台挿入するモードに変更する
             '複数機挿入の場合
 
             Dim inserted As Boolean = False
             If objectType = ObjectTypeKeys.室外機 AndAlso TypeOf baseObject Is FixedOutdoorUnit Then
 
-                'MODIFY 001 line 20131029
                 Dim outdoorUnit As FixedOutdoorUnit = CType(baseObject, FixedOutdoorUnit)
 
                 ' A set places one shape per member unit, using the member's own image on the
