@@ -534,7 +534,6 @@ Partial Public Class PPGDSSdoWrapper_Drawing
     Protected Overrides Function PointOnSdoPolyline(ByRef p As SdoPoint, ByRef polyline As SdoShape, Optional ByRef pointOnVertex As Boolean = False) As Integer
         Dim i As Integer
         Dim j As Integer = -1
-        Dim atmp As Integer
 
         ' The last vertex is compared first so that a point at the end is reported as that vertex
         ' with pointOnVertex set. Otherwise the loop could return the last segment index Count - 2
@@ -565,8 +564,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             End If
         Next i
 
-        atmp = j
-        Return atmp
+        Return j
     End Function
 
 #End Region
