@@ -64,10 +64,10 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 			Dim valLiquidMin As Double
 
 
-            sdoPoint = GetSdoPolylineHalfPoint(CType(shape, Belnedex.DrawingObjects.SdoShape), lineDirectionKey, 0)
+            sdoPoint = GetSdoPolylineHalfPoint(shape, lineDirectionKey, 0)
             ' Kept unmoved as the pipe end of the leader line, while sdoPoint is shifted to the
             ' panel corner.
-            sdoPoint_2 = GetSdoPolylineHalfPoint(CType(shape, Belnedex.DrawingObjects.SdoShape), lineDirectionKey, 0)
+            sdoPoint_2 = GetSdoPolylineHalfPoint(shape, lineDirectionKey, 0)
 
             intStartX = 0
 			intStartY = 0

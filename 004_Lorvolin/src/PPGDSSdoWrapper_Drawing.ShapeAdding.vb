@@ -491,7 +491,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     hj.Master = DirectCast(sub_tag.Item, Global.Lorvolin.FixedDataObjects.FixedHeaderJoint)
                                 End If
 
-                                hj.Shape = DirectCast(shape, Belnedex.DrawingObjects.SdoShape)
+                                hj.Shape = shape
                                 shape.Tag = hj
 
                                 shape.Refresh()
@@ -558,7 +558,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     End If
                                     Dim sv As SolenoidValve = _activeSystem.SolenoidValves.Add
                                     sv.Floor = _activeSystem.ActiveFloor
-                                    sv.Shape = DirectCast(shape, Belnedex.DrawingObjects.SdoShape)
+                                    sv.Shape = shape
                                     shape.Tag = sv '接続情報を設定するためにTagを設定する
                                     shape.Pin = pnt
                                     shape.Refresh()
@@ -617,7 +617,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                                     Dim ssvk As SafetyShutoffValveKit = _activeSystem.SafetyShutoffValveKits.Add
                                     ssvk.Floor = _activeSystem.ActiveFloor
-                                    ssvk.Shape = DirectCast(shape, Belnedex.DrawingObjects.SdoShape)
+                                    ssvk.Shape = shape
                                     shape.Tag = ssvk '接続情報を設定するためにTagを設定する
 
                                     shape.Pin = pnt
@@ -633,7 +633,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 ' Compound valves get no master on this path.
                                 Dim csv As CompoundSolenoidValve = _activeSystem.CompoundSolenoidValves.Add
                                 csv.Floor = _activeSystem.ActiveFloor
-                                csv.Shape = DirectCast(shape, Belnedex.DrawingObjects.SdoShape)
+                                csv.Shape = shape
                                 shape.Tag = csv
 
                                 shape.Refresh()
@@ -657,7 +657,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                                     End If
 
-                                    box.Shape = DirectCast(shape, Belnedex.DrawingObjects.SdoShape)
+                                    box.Shape = shape
                                     shape.Tag = box
 
                                     shape.Refresh()
@@ -685,7 +685,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     Case "triple_bottom"
                                         brunch.Direction = BranchDirectionKeys.Bottom
                                 End Select
-                                brunch.Shape = DirectCast(shape, SdoShape)
+                                brunch.Shape = shape
                                 shape.Tag = brunch
 
                                 shape.Refresh()
@@ -699,7 +699,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 If Not conect_siran_line Is Nothing Then
                                     Dim br As Reducer = _activeSystem.Reducers.Add
                                     br.Floor = _activeSystem.ActiveFloor
-                                    br.Shape = DirectCast(shape, SdoShape)
+                                    br.Shape = shape
                                     shape.Tag = br
                                     shape.Pin = pnt
                                     shape.Refresh()
@@ -885,7 +885,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 DirectCast(shape, SdoImageShape).Image = _root.ImageManager.GetImage(tmp_itsu.Master.ImageKey)
                             End If
                             Dim itsu As IceThermalStorageUnit = _activeSystem.IceThermalStorageUnits.Add
-                            itsu.Shape = DirectCast(shape, SdoShape)
+                            itsu.Shape = shape
                             itsu.Import(tmp_itsu, False)
                             itsu.Floor = _activeSystem.ActiveFloor
                             shape.Tag = itsu
@@ -896,7 +896,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             Dim tmp_hj As HeaderJoint = DirectCast(shape.Tag, Global.Lorvolin.DocumentObjects.HeaderJoint)
                             tmp_hj.Master = FixedDatas.HeaderJoints(tmp_hj.Master.Key)
                             Dim hj As HeaderJoint = _activeSystem.HeaderJoints.Add
-                            hj.Shape = DirectCast(shape, SdoShape)
+                            hj.Shape = shape
                             hj.Import(tmp_hj)
                             hj.Floor = _activeSystem.ActiveFloor
                             shape.Tag = hj
@@ -921,7 +921,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             shape.Pin = pnt
 
                             Dim box As HRBox = _activeSystem.HRBoxes.Add
-                            box.Shape = DirectCast(shape, SdoShape)
+                            box.Shape = shape
                             box.Import(tmp_box)
                             box.Floor = _activeSystem.ActiveFloor
                             shape.Tag = box
@@ -945,7 +945,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 tmp_sv.Master = FixedDatas.SolenoidValves(tmp_sv.Master.Key)
                             End If
                             Dim sv As SolenoidValve = _activeSystem.SolenoidValves.Add
-                            sv.Shape = DirectCast(shape, SdoShape)
+                            sv.Shape = shape
                             sv.Import(tmp_sv)
                             sv.Floor = _activeSystem.ActiveFloor
                             shape.Tag = sv  '接続情報を設定するためにTagを設定する
@@ -962,7 +962,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 tmp_csv.Master = FixedDatas.CompoundSolenoidValves(tmp_csv.Master.Key)
                             End If
                             Dim csv As CompoundSolenoidValve = _activeSystem.CompoundSolenoidValves.Add
-                            csv.Shape = DirectCast(shape, SdoShape)
+                            csv.Shape = shape
                             csv.Import(tmp_csv)
                             csv.Floor = _activeSystem.ActiveFloor
                             shape.Tag = csv
@@ -988,7 +988,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 tmp_sssvk.Master = FixedDatas.SafetyShutoffValveKits(tmp_sssvk.Master.Key)
                             End If
                             Dim sssvk As SafetyShutoffValveKit = _activeSystem.SafetyShutoffValveKits.Add
-                            sssvk.Shape = DirectCast(shape, SdoShape)
+                            sssvk.Shape = shape
                             sssvk.Import(tmp_sssvk)
                             sssvk.Floor = _activeSystem.ActiveFloor
                             shape.Tag = sssvk
@@ -1006,7 +1006,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 tmp_triple.Master = Global.Lorvolin.FixedDataObjects.FixedDatas.Branches(tmp_triple.Master.Key)
                             End If
                             Dim triple As TripleBranch = _activeSystem.TripleBranches.Add
-                            triple.Shape = DirectCast(shape, SdoShape)
+                            triple.Shape = shape
                             triple.Import(tmp_triple)
                             triple.Floor = _activeSystem.ActiveFloor
                             shape.Tag = triple
@@ -1022,7 +1022,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             Dim br As Reducer = _activeSystem.Reducers.Add
                             br.Floor = _activeSystem.ActiveFloor
-                            br.Shape = DirectCast(shape, SdoShape)
+                            br.Shape = shape
                             br.Import(tmp_br)  '2020/07/22 ポイントサイズアップ情報を反映させるためImport関数を呼び出す
                             br.Floor = _activeSystem.ActiveFloor
                             shape.Tag = br
