@@ -63,8 +63,8 @@ Partial Public Class PPGDSSdoWrapper
 
 
         '最前面レイヤーがあるかどうかのチェック
-        If Not _sdoActivePage.Layers.Contains(109) Then
-            Me._sdoActivePage.Layers.Add(109)
+        If Not _sdoActivePage.Layers.Contains(ReservedLayerKeys.UserInterface) Then
+            Me._sdoActivePage.Layers.Add(ReservedLayerKeys.UserInterface)
         End If
 
         '配管径リスト
@@ -661,7 +661,7 @@ Partial Public Class PPGDSSdoWrapper
 
             ' The leader line goes on layer 109, which is why that layer is created at the
             ' start when missing.
-            With Me._sdoActivePage.Shapes.AddPolyline(109)
+            With Me._sdoActivePage.Shapes.AddPolyline(ReservedLayerKeys.UserInterface)
                 .Pin = Me.GetSdoPolylineHalfPoint(shape, lineDirection)
                 .LineStyle = Drawing2D.DashStyle.Solid
                 .LineColor = Color.DarkRed

@@ -29,7 +29,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 			_toolTip.Hide(_sdo.ActivePage.WindowClient)
 		End If
 		' The leader line below is drawn on this layer.
-		If Not _sdoActivePage.Layers.Contains(109) Then _sdoActivePage.Layers.Add(109)
+		If Not _sdoActivePage.Layers.Contains(PpgGlobalModule.ReservedLayerKeys.UserInterface) Then _sdoActivePage.Layers.Add(PpgGlobalModule.ReservedLayerKeys.UserInterface)
 
 		Dim sizeList = New List(Of String)
 		sizeList.Add("6.35")
@@ -553,7 +553,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
             _sdoActivePage.WindowEnterFocus = False
 
             ''''''''''''''''' BACKGROUND RECTANGLE DRAW
-            objShape_Bg = _sdoActivePage.Shapes.AddPolyline(109)
+            objShape_Bg = _sdoActivePage.Shapes.AddPolyline(PpgGlobalModule.ReservedLayerKeys.UserInterface)
             objShape_Bg.Pin = GetSdoPolylineHalfPoint(shape, lineDirectionKey, 0)
 
             objShape_Bg.LineStyle = System.Drawing.Drawing2D.DashStyle.Solid

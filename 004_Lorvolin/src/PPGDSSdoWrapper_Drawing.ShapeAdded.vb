@@ -260,7 +260,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         If Riser.State = DocumentObjects.RiserStateKeys.中間階 Then
                             ' A temporary red copy of the riser on layer 109 marks it while the
                             ' message is up; it is removed right after.
-                            Dim dummyShape As Belnedex.DrawingObjects.SdoPolylineShape = _sdoActivePage.Shapes.AddPolyline(109)
+                            Dim dummyShape As Belnedex.DrawingObjects.SdoPolylineShape = _sdoActivePage.Shapes.AddPolyline(PpgGlobalModule.ReservedLayerKeys.UserInterface)
                             dummyShape.Import(EndRiser)
                             dummyShape.LineColor = Drawing.Color.Red
                             dummyShape.Refresh()

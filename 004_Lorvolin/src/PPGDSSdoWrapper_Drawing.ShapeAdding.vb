@@ -1294,7 +1294,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     ' A red circle of radius 150 on layer 109 marks the point
                                     ' while the dialog is open. It is removed afterwards on every
                                     ' path below.
-                                    Dim cc As SdoCircleShape = _sdoActivePage.Shapes.AddCircle(mpnt, 150.0#, 109)
+                                    Dim cc As SdoCircleShape = _sdoActivePage.Shapes.AddCircle(mpnt, 150.0#, PpgGlobalModule.ReservedLayerKeys.UserInterface)
                                     cc.LineColor = Color.Red
                                     cc.LineWidth *= 2
                                     cc.Refresh()

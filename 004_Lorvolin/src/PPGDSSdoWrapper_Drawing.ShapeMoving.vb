@@ -74,7 +74,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         ' The red circle is drawn and the page redrawn before the modal
                         ' message. This keeps the offending riser highlighted while the
                         ' message is open. The circle is removed once the message closes.
-                        Dim cirleShape As Belnedex.DrawingObjects.SdoCircleShape = riserobj.Floor.Page.Shapes.AddCircle(riserobj.Shape.Pin, 150, 109)
+                        Dim cirleShape As Belnedex.DrawingObjects.SdoCircleShape = riserobj.Floor.Page.Shapes.AddCircle(riserobj.Shape.Pin, 150, ReservedLayerKeys.UserInterface)
                         cirleShape.LineColor = Color.Red
                         cirleShape.FillColor = Color.FromArgb(100, Color.Red)
                         cirleShape.FillDraw = True
