@@ -232,10 +232,10 @@ Partial Public Class PPGDSSdoWrapper
             ' box has four at each end). A header joint has the same: inlets in1 and in2 at its
             ' ends, then 4 outlets (80 wide) or 8 (160 wide).
             Dim w As Double = size.Width / 2
-            shape.FunctionPoints.Add(0, pt.X - w, pt.Y, 0, False, False, "")
-            shape.FunctionPoints.Add(0, pt.X + w, pt.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, pt.X - w, pt.Y, 0, False, False, "")
+            shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, pt.X + w, pt.Y, 0, False, False, "")
             For i As Integer = 0 To If(imageName = "hrbox_4x2port", 7, CInt(w / 10) - 1)
-                shape.FunctionPoints.Add(0, If(imageName = "hrbox_4x2port" AndAlso i >= 4, pt.X + w - 80 + 10 + (i - 4) * 20, pt.X - w + 10 + i * 20), pt.Y - 10, 0, False, False, "")
+                shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, If(imageName = "hrbox_4x2port" AndAlso i >= 4, pt.X + w - 80 + 10 + (i - 4) * 20, pt.X - w + 10 + i * 20), pt.Y - 10, 0, False, False, "")
             Next
         End If
         shape.Refresh()
@@ -320,7 +320,7 @@ Partial Public Class PPGDSSdoWrapper
         hr.OutItems.Clear()
         shape.FunctionPoints.Clear()
 
-        Dim myfptype As SdoFunctionPointTypes = 0
+        Dim myfptype As SdoFunctionPointTypes = SdoFunctionPointTypes.ConnectPoint
         Dim myfpWidth As Double = 0
         Dim pin As SdoPoint = shape.Pin
         Dim myfpX As Double = 0

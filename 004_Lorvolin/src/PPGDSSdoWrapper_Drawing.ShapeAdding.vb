@@ -1078,7 +1078,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                         Dim tanka_comment As Comment = DirectCast(shape.Tag, Global.Lorvolin.DocumentObjects.Comment)
                         ' An edited comment with status 0 owned by a Tube is removed from the page
                         ' instead of being registered again.
-                        If tanka_comment.Status = 0 Then
+                        If tanka_comment.Status = CommentStatusKeys.Normal Then
                             If TypeOf tanka_comment.OwnerObject Is Tube Then
                                 _sdoActivePage.Shapes.Remove(shape, True)
                                 del_flg = True
@@ -1322,7 +1322,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                                 ' variant 1 for a nonzero UpDownType and gets an
                                                 ' undo entry.
                                                 If RefreshUpDown(DirectCast(org_org.Tag, Tube), tmp_pnt) Then
-                                                    tmp_ud.Shape = CreateSimbolShapes(_sdoActivePage, ObjectTypeKeys.立上り立下がり, tmp_pnt, If(tmp_ud.UpDownType <> 0, 1, 0), PpgGlobalModule.ReservedLayerKeys.Accessories)
+                                                    tmp_ud.Shape = CreateSimbolShapes(_sdoActivePage, ObjectTypeKeys.立上り立下がり, tmp_pnt, If(tmp_ud.UpDownType <> UpDownTypeKeys.None, 1, 0), PpgGlobalModule.ReservedLayerKeys.Accessories)
                                                     tmp_ud.Shape.Tag = tmp_ud
 
                                                     _sdoActivePage.UndoBuffers.Add.AddShape(SdoUndoActionTypes.Add, tmp_ud.Shape.Key, True, False)
