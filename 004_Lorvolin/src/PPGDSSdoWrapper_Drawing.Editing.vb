@@ -225,7 +225,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 valDischargeMin = sizeInfo.DischargeOver90m
                             End If
                         End If
-					ElseIf LengthOver50m Then 'PS992 より
+					ElseIf LengthOver50m Then
                             ' With SizeUpedByDelta both gas and liquid are raised; otherwise only
                             ' gas, plus discharge for the 3-way series.
                             If objObject.SizeUpedByDelta Then
@@ -337,7 +337,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 			' and valLiquidMin keep the computed values.
 			If _activeSystem IsNot Nothing AndAlso Not objObject.Master Is Nothing Then
 				Select Case _activeSystem.OutdoorUnitDivision.GroupKey
-					Case PpgGlobalModule.OutdoorUnitGroupKeys.PAC_UL4_標準ビル用マルチ_リニューアル 'PS459 条件式の見直し
+					Case PpgGlobalModule.OutdoorUnitGroupKeys.PAC_UL4_標準ビル用マルチ_リニューアル '条件式の見直し
                         ' For this series the master sizes are shown only on the main tube, and
                         ' not when a length condition has already raised a sized-up tube.
                         If (objObject.SizeUpped AndAlso (LengthOver50m OrElse errCheck_EquivTubingLength OrElse LengthOverFirstBranchLongestShortest)) _
