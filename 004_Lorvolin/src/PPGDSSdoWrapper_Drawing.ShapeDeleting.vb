@@ -73,7 +73,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
         For Each _shape As SdoShape In e.ShapeList
             If _shape.ShapeType = SdoShapeTypes.テキスト AndAlso TypeOf _shape.Tag Is DocumentObjects.Comment Then
                 Dim _comment As DocumentObjects.Comment = DirectCast(_shape.Tag, DocumentObjects.Comment)
-                If _comment.Status = DocumentObjects.CommentStatusKeys.Normal AndAlso _shape.LayerKey = 102 AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube AndAlso _activeSystem.Tubes.Contains(CType(_comment.OwnerObject, DocumentObjects.Tube).Key) AndAlso Not e.ShapeList.Contains(CType(CType(_comment.OwnerObject, DocumentObjects.Tube).Shape, SdoShape)) Then
+                If _comment.Status = DocumentObjects.CommentStatusKeys.Normal AndAlso _shape.LayerKey = ReservedLayerKeys.RefrigerantTubingComment AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube AndAlso _activeSystem.Tubes.Contains(CType(_comment.OwnerObject, DocumentObjects.Tube).Key) AndAlso Not e.ShapeList.Contains(CType(CType(_comment.OwnerObject, DocumentObjects.Tube).Shape, SdoShape)) Then
                     'for undo redo 
                     e.Cancel = True
                     Exit Sub
@@ -216,14 +216,14 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                 ' its tube. If its tube is still in the system and not in this
                                 ' deletion, the whole deletion is cancelled before any data
                                 ' is removed.
-                                If _shape.LayerKey = 102 AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube AndAlso _activeSystem.Tubes.Contains(CType(_comment.OwnerObject, DocumentObjects.Tube).Key) AndAlso Not e.ShapeList.Contains(CType(CType(_comment.OwnerObject, DocumentObjects.Tube).Shape, SdoShape)) Then
+                                If _shape.LayerKey = ReservedLayerKeys.RefrigerantTubingComment AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube AndAlso _activeSystem.Tubes.Contains(CType(_comment.OwnerObject, DocumentObjects.Tube).Key) AndAlso Not e.ShapeList.Contains(CType(CType(_comment.OwnerObject, DocumentObjects.Tube).Shape, SdoShape)) Then
                                     'for undo redo 
                                     e.Cancel = True
                                     Exit Sub
                                 End If
                                 '配管サイズコメント作成状態によって配管サイズコメント再作成フラグ設定
                             Case DocumentObjects.CommentStatusKeys.Tube_RenewalGaz To DocumentObjects.CommentStatusKeys.Tube_RenewalDischarge
-                                If _shape.LayerKey = 102 AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube Then
+                                If _shape.LayerKey = ReservedLayerKeys.RefrigerantTubingComment AndAlso _comment.OwnerObject IsNot Nothing AndAlso TypeOf _comment.OwnerObject Is DocumentObjects.Tube Then
                                     CType(_comment.OwnerObject, DocumentObjects.Tube).SizeTextResetFlg = True
                                 End If
                         End Select

@@ -133,7 +133,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ' too long". The tag must contain at least one "|", or values(1) is out of range.
                 ' Parts after a second "|" are not shown.
                 If Not targetShape Is Nothing AndAlso _
-                    targetShape.LayerKey = 14 AndAlso _
+                    targetShape.LayerKey = PpgGlobalModule.ReservedLayerKeys.RefrigerantInformation AndAlso _
                     targetShape.ShapeType = SdoShapeTypes.テキスト AndAlso _
                     Not targetShape.Tag Is Nothing AndAlso TypeOf (targetShape.Tag) Is String Then
                     Dim values As String() = targetShape.Tag.ToString.Split(New Char() {"|"c})

@@ -238,7 +238,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
             If shape.ShapeType = SdoShapeTypes.テキスト AndAlso TypeOf shape.Tag Is Comment Then
                 Dim tempComment As Comment = DirectCast(shape.Tag, Comment)
                 Select Case tempComment.Status
-                    Case CommentStatusKeys.Normal, CType(400, CommentStatusKeys) To CType(403, CommentStatusKeys)
+                    Case CommentStatusKeys.Normal, CommentStatusKeys.Tube_LengthText To CommentStatusKeys.Tube_RenewalDischarge
                         If shape.LayerKey = ReservedLayerKeys.RefrigerantTubingComment _
                             AndAlso tempComment.OwnerObject IsNot Nothing AndAlso TypeOf tempComment.OwnerObject Is Tube _
                             AndAlso _activeSystem.Tubes.Contains(DirectCast(tempComment.OwnerObject, Tube).Key) AndAlso Not e.ShapeList.Contains(DirectCast(DirectCast(tempComment.OwnerObject, Tube).Shape, SdoShape)) Then
@@ -476,7 +476,7 @@ Partial Public Class PPGDSSdoWrapper_Schematic
                             Case CommentStatusKeys.TS_Name
                                 ' システム名称コメントの場合
                                 _activeSystem.NameComment = Nothing
-                            Case CommentStatusKeys.Normal, CType(400, CommentStatusKeys) To CType(403, CommentStatusKeys)
+                            Case CommentStatusKeys.Normal, CommentStatusKeys.Tube_LengthText To CommentStatusKeys.Tube_RenewalDischarge
                                 ' 配管に付随し得るコメントの場合
                                 If shape.LayerKey = ReservedLayerKeys.RefrigerantTubingComment _
                                     AndAlso tempComment.OwnerObject IsNot Nothing AndAlso TypeOf tempComment.OwnerObject Is Tube _
