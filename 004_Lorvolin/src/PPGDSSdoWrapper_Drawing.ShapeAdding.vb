@@ -295,7 +295,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                         End If
 
                                         '上限セット数に達したら配置を終了する
-                                        If CBool(_activeSystem.OutdoorUnits.Count >= _activeSystem.MaxOutdoorUnits) Then
+                                        If _activeSystem.OutdoorUnits.Count >= _activeSystem.MaxOutdoorUnits Then
                                             ' With MaxOutdoorUnits 2, adding the second unit makes
                                             ' the count 2 and ends placement.
                                             _shapeAddChainStopFlg = True
@@ -759,13 +759,13 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                             ' system carries the result. The scan restarts after each increment,
                             ' so the loop ends on the first pass with no match. The number is also
                             ' written back to tmp_ou.
-                            If CBool(e.ActionType = ShapeEventActionTypes.Paste) AndAlso CStr(ou.DrawingNumber) <> "" Then
+                            If e.ActionType = ShapeEventActionTypes.Paste AndAlso ou.DrawingNumber <> "" Then
                                 Dim new_num As String = Lorvolin.Utilitys.TextTools.NumberIncrement(ou.DrawingNumber)
                                 Dim duplicate As Boolean = False
                                 Do
                                     duplicate = False
                                     For Each i As OutdoorUnit In _activeSystem.OutdoorUnits
-                                        If CStr(i.DrawingNumber) = new_num Then
+                                        If i.DrawingNumber = new_num Then
                                             new_num = Lorvolin.Utilitys.TextTools.NumberIncrement(new_num)
                                             duplicate = True
                                             Exit For
@@ -819,13 +819,13 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             iu.Shape = DirectCast(shape, SdoImageShape)
                             iu.Import(tmp_iu, False)
-                            If CBool(e.ActionType = ShapeEventActionTypes.Paste) AndAlso CStr(iu.DrawingNumber) <> "" Then
+                            If e.ActionType = ShapeEventActionTypes.Paste AndAlso iu.DrawingNumber <> "" Then
                                 Dim new_num As String = Lorvolin.Utilitys.TextTools.NumberIncrement(iu.DrawingNumber)
                                 Dim duplicate As Boolean = False
                                 Do
                                     duplicate = False
                                     For Each i As IndoorUnit In _activeSystem.IndoorUnits
-                                        If CStr(i.DrawingNumber) = new_num Then
+                                        If i.DrawingNumber = new_num Then
                                             new_num = Lorvolin.Utilitys.TextTools.NumberIncrement(new_num)
                                             duplicate = True
                                             Exit For
@@ -864,7 +864,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                             ' Only copies are renumbered to the end; other actions keep the
                             ' imported Order.
-                            If CBool(e.ActionType = ShapeEventActionTypes.Paste) Then
+                            If e.ActionType = ShapeEventActionTypes.Paste Then
                                 iu.Order = _activeSystem.IndoorUnits.Count
                             End If
                             shape.Tag = iu
@@ -1164,7 +1164,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                         ' On copy or edit, the stored size texts are dropped and SizeTextResetFlg
                         ' is set, so no size text is carried over from the source.
-                        If e.ActionType = ShapeEventActionTypes.Paste OrElse CBool(e.ActionType = ShapeEventActionTypes.Change) Then
+                        If e.ActionType = ShapeEventActionTypes.Paste OrElse e.ActionType = ShapeEventActionTypes.Change Then
                             Dim tube As Tube = DirectCast(shape.Tag, Global.Lorvolin.DocumentObjects.Tube)
 
                             tube.SizeText = Nothing
@@ -1357,7 +1357,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                                     e.Cancel = True '一時的に貼りたかったシンボルは消しとく
                             End Select
                         End If
-                    ElseIf e.ActionType = ShapeEventActionTypes.Paste OrElse CBool(e.ActionType = ShapeEventActionTypes.Change) Then
+                    ElseIf e.ActionType = ShapeEventActionTypes.Paste OrElse e.ActionType = ShapeEventActionTypes.Change Then
                         If TypeOf shp.Tag Is UpDown Then
                             ' A copied or edited up/down must sit on a refrigerant tube; otherwise
                             ' message 27 is shown and the shape cancelled.
