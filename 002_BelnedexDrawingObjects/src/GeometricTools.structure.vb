@@ -76,7 +76,7 @@ Public Structure SdoPoint
 	End Function
 	Public Shared Function IdenticalPointValue(ByVal pv1 As Double,
 											   ByVal pv2 As Double) As Boolean
-		Return IdenticalPointValue(pv1, pv2, 0.0001)
+		Return IdenticalPointValue(pv1, pv2, SdoConstants.EqualPointPermitRange)
 	End Function
 	Public Shared Function IdenticalPointValue(ByVal pv1 As Double,
 											   ByVal pv2 As Double,

@@ -85,7 +85,7 @@ Partial Public NotInheritable Class SdoPage
 					' current click. A radius below 0.0001 ends the step without adding an
 					' arc.
 					Call SdoTools.GetCircleData(pin, point3, pout, center, radius)
-					If radius < 0.0001 Then
+					If radius < SdoConstants.MinValueRadius Then
 						'円弧を作成できないため、操作を終了
 						needCanceling = False
 						needFinally = False

@@ -664,7 +664,7 @@ Partial Public NotInheritable Class SdoPage
         ' 50 ms tick; the timer stays disabled until started elsewhere.
         _autoScrollTimer = New Timer
         With _autoScrollTimer
-            .Interval = 50
+            .Interval = SdoConstants.AutoScrollInterval
             .Enabled = False
         End With
         ' Removed before added, so creating the window again on the same container never attaches

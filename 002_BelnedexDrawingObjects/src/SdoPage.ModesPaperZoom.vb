@@ -887,10 +887,10 @@ Partial Public NotInheritable Class SdoPage
     ''' 値を制限してから返します。
     ''' </summary>
     Private Function ZoomLimitFilter(oldZoom As Double, newZoom As Double) As Double
-        If newZoom < 0.01 Then
-            newZoom = 0.01
-        ElseIf newZoom > 2000 Then
-            newZoom = 2000
+        If newZoom < SdoConstants.MinZoom Then
+            newZoom = SdoConstants.MinZoom
+        ElseIf newZoom > SdoConstants.MaxZoom Then
+            newZoom = SdoConstants.MaxZoom
         End If
         If CInt(SdoPoint.GetRoundPointValue(newZoom)) = 100 Then newZoom = 100
         Return newZoom

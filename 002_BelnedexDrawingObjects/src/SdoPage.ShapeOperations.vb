@@ -781,7 +781,7 @@ Partial Public NotInheritable Class SdoPage
         ' back even if no handler cancels.
         If targetShape.ShapeType = SdoShapeTypes.円弧 Then
             Dim arc As SdoArcShape = CType(targetShape, SdoArcShape)
-            If arc.Radius < 0.0001 Then
+            If arc.Radius < SdoConstants.MinValueRadius Then
                 e.Cancel = True
             End If
         End If

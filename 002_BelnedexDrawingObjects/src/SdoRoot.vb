@@ -236,7 +236,7 @@ Public Class SdoRoot
     ''' <summary>
     ''' アンドウ回数
     ''' </summary>
-    Private _maxUndoCount As Integer = 50
+    Private _maxUndoCount As Integer = SdoConstants.DefaultMaxUndoCount
 
     ''' <summary>
     ''' キーボードの複数キー押下による図形移動の 可 / 不可 を示す値のデータ用変数
@@ -411,7 +411,7 @@ Public Class SdoRoot
     ''' <summary>
     ''' 文字図形デフォルトの描画時のフォント高さ データ用変数
     ''' </summary>
-    Private _defaultTextFontHeight As Single = 200
+    Private _defaultTextFontHeight As Single = SdoConstants.DefaultTextFontHeight
 
     ''' <summary>
     ''' 図形分割時の線分の長さ（スケール50センチ）を取得・設定
@@ -497,7 +497,7 @@ Public Class SdoRoot
     ''' <summary>
     ''' マウスホイールのスクロール動作でのズームアップ率 データ用変数
     ''' </summary>
-    Private _mouseWheelZoomRate As Double = 1.6
+    Private _mouseWheelZoomRate As Double = SdoConstants.MouseWheelZoomRate
 
     ''' <summary>
     ''' 線分先端点スタイルのコレクションを取得

@@ -29,7 +29,7 @@ Public Class SdoTextShape
         Me.TextFontName = DefaultTextFontName 'デフォルトのフォント名
         ' The root's default height is used when a root is reachable; otherwise the height is
         ' 200.
-        Me.TextFontHeight = If(Root IsNot Nothing, Root.DefaultTextFontHeight, 200.0F) 'デフォルトのフォント高
+        Me.TextFontHeight = If(Root IsNot Nothing, Root.DefaultTextFontHeight, SdoConstants.DefaultTextFontHeight) 'デフォルトのフォント高
         '文字列の枠線太さは0.1mmを設定する
         Me._textDrawerLinePrintWidth.Items.Add(New SdoScalePrintValuePair(1, 0.1))
     End Sub
@@ -158,8 +158,8 @@ Public Class SdoTextShape
             ' Text longer than 16384 characters is cut to its first 16384. Nothing is stored
             ' as is, but IsMultiLineText and RefreshBefore call members on Text and need a
             ' non-Nothing value.
-            If value IsNot Nothing AndAlso value.Length > 16384 Then
-                value = value.Substring(0, 16384)
+            If value IsNot Nothing AndAlso value.Length > SdoConstants.TextMaxLength Then
+                value = value.Substring(0, SdoConstants.TextMaxLength)
             End If
             Me._text = value
         End Set

@@ -153,7 +153,7 @@ Public Class SdoTools
 
             ' A nearly straight arc gives a huge radius. It is then reported as R = 0 with the
             ' centre at the midpoint of pt1 and pt2, and the function still returns True.
-            If R > 9999999.9999 Then
+            If R > SdoConstants.MaxValueRadius Then
                 R = 0
                 cpt = GetMiddlePoint(pt1, pt2)
             Else
@@ -2007,7 +2007,7 @@ Public Class SdoTools
                                               ByVal circleDivMinCount As Integer, ByVal circleDivMaxLineLength As Integer) As SdoPointCollection
 
         '半径の制限をかける
-        If r > 9999999.9999 Then r = 9999999.9999
+        If r > SdoConstants.MaxValueRadius Then r = SdoConstants.MaxValueRadius
 
         '最小分割数の円の円弧の長さの算出
         Dim disCircleMax As Double = 2 * PI * r / circleDivMinCount
@@ -2063,8 +2063,8 @@ Public Class SdoTools
                                                ByVal circleDivMinCount As Integer, ByVal circleDivMaxLineLength As Integer) As SdoPointCollection
 
         '半径の制限をかける
-        If rx > 9999999.9999 Then rx = 9999999.9999
-        If ry > 9999999.9999 Then ry = 9999999.9999
+        If rx > SdoConstants.MaxValueRadius Then rx = SdoConstants.MaxValueRadius
+        If ry > SdoConstants.MaxValueRadius Then ry = SdoConstants.MaxValueRadius
 
         '最小分割数の円の円弧の長さの算出
         Dim disCircleMax As Double = 2 * PI * rx / circleDivMinCount
@@ -2130,8 +2130,8 @@ Public Class SdoTools
                                                   ByVal circleDivMinCount As Integer, ByVal circleDivMaxLineLength As Integer) As SdoPointCollection
         CreateEllipseArcPoints = Nothing
         ' Returns an empty collection when either radius is zero, negative or above the limit.
-        If rx <= 0 OrElse rx > 9999999.9999 Then Return New SdoPointCollection(0)
-        If ry <= 0 OrElse ry > 9999999.9999 Then Return New SdoPointCollection(0)
+        If rx <= 0 OrElse rx > SdoConstants.MaxValueRadius Then Return New SdoPointCollection(0)
+        If ry <= 0 OrElse ry > SdoConstants.MaxValueRadius Then Return New SdoPointCollection(0)
 
         Dim circlePoints As SdoPointCollection = CreateEllipsePoints(centerPoint, rx, ry, circleDivMinCount, circleDivMaxLineLength)
         Dim r As Double = Math.Max(rx, ry)
@@ -2216,7 +2216,7 @@ Public Class SdoTools
                                            endAngle As Double, ByVal circleDivMinCount As Integer, ByVal circleDivMaxLineLength As Integer) As SdoPointCollection
         CreateArcPoints = Nothing
         ' Returns an empty collection for a radius that is zero, negative or above the limit.
-        If r <= 0 OrElse r > 9999999.9999 Then Return New SdoPointCollection(0)
+        If r <= 0 OrElse r > SdoConstants.MaxValueRadius Then Return New SdoPointCollection(0)
 
         Dim points As SdoPointCollection = CreateCirclePoints(center, r, circleDivMinCount, circleDivMaxLineLength)
 
@@ -2283,7 +2283,7 @@ Public Class SdoTools
                                            endPoint As SdoPoint, ByVal circleDivMinCount As Integer, ByVal circleDivMaxLineLength As Integer) As SdoPointCollection
         CreateArcPoints = Nothing
         ' Without a usable radius, the arc collapses to its two end points.
-        If r <= 0 OrElse r > 9999999.9999 Then
+        If r <= 0 OrElse r > SdoConstants.MaxValueRadius Then
             Dim pc As New SdoPointCollection(2)
             pc.Add(startPoint)
             pc.Add(endPoint)

@@ -118,8 +118,8 @@ Public Class SdoSplineShape
                     ' start can repeat the previous segment's end; Optimize below drops such
                     ' consecutive duplicates.
                     Me.WorkDatas.Add(cvt.X1, cvt.Y1)
-                    For n As Integer = 1 To 50
-                        Dim brz As SdoPoint = SdoTools.GetBezierData(cvt, n / 50)
+                    For n As Integer = 1 To SdoConstants.SplineSeparateCount
+                        Dim brz As SdoPoint = SdoTools.GetBezierData(cvt, n / SdoConstants.SplineSeparateCount)
                         Me.WorkDatas.Add(brz.X, brz.Y)
                     Next
                 Next
