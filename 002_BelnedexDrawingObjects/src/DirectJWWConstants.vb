@@ -884,7 +884,7 @@ Public Class DirectJWWConstants
             ' The counter starts at the lowest Short value; CountSerialNumber advances it from
             ' here.
             DataSht = &H8000S
-            DataInt = CInt(&H80007FFE)
+            DataInt = &H80007FFE
         End Sub
 
     End Structure
@@ -1396,7 +1396,7 @@ Public Class DirectJWWConstants
                 ' The distance is the sum of the absolute differences of the three 8-bit channels,
                 ' each 0 to 255, since \ binds tighter than +. Example: &H0000FF against &H0000C0
                 ' gives 63.
-                penStd(i) = Math.Abs(CInt(255 And header.PenColor(i)) - CInt(255 And color)) + Math.Abs(CInt(65280 And header.PenColor(i)) - CInt(65280 And color)) \ 256 + Math.Abs(CInt(16711680 And header.PenColor(i)) - CInt(16711680 And color)) \ 65536
+                penStd(i) = Math.Abs((255 And header.PenColor(i)) - (255 And color)) + Math.Abs((65280 And header.PenColor(i)) - (65280 And color)) \ 256 + Math.Abs((16711680 And header.PenColor(i)) - (16711680 And color)) \ 65536
             Next i
 
             Dim minValue As Integer = penStd(1)

@@ -57,7 +57,7 @@ Public Class SdoLayer
     Public Overrides Sub Import(ByVal item As SdoLayer)
         MyBase.Import(item)
 
-        With CType(item, SdoLayer)
+        With item
             Me.GroupName = .GroupName
             Me.Visible = .Visible
             Me.FunctionPointsVisible = .FunctionPointsVisible

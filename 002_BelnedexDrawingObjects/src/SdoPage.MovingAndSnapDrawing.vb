@@ -543,7 +543,7 @@ Partial Public NotInheritable Class SdoPage
                                         If connectInfo Is Nothing Then
                                             connectInfo = New List(Of SdoLineTipConnectionInfo)
                                         End If
-                                        Call connectInfo.Add(New SdoLineTipConnectionInfo(foundPointDatas(i).Shape.Key, CInt(foundPointDatas(i).FunctionPointIndex)))
+                                        Call connectInfo.Add(New SdoLineTipConnectionInfo(foundPointDatas(i).Shape.Key, foundPointDatas(i).FunctionPointIndex))
                                     End If
                                 End If
                             Next
