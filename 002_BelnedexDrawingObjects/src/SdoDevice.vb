@@ -379,12 +379,10 @@ Public NotInheritable Class SdoDevice
     ''' ワールド座標をデバイス座標へ変換します（サイズ）。
     ''' </summary>
     Public Function GetDeviceSize(ByVal width As Double, ByVal height As Double) As System.Drawing.Size
-        Dim result As System.Drawing.Size = New System.Drawing.Size(GetDeviceWidth(width), GetDeviceHeight(height))
-        Return result
+        Return New System.Drawing.Size(GetDeviceWidth(width), GetDeviceHeight(height))
     End Function
     Public Function GetDeviceSize(ByRef size As SdoSize) As System.Drawing.Size
-        Dim result As System.Drawing.Size = New System.Drawing.Size(GetDeviceWidth(size.Width), GetDeviceHeight(size.Height))
-        Return result
+        Return New System.Drawing.Size(GetDeviceWidth(size.Width), GetDeviceHeight(size.Height))
     End Function
     ''' <summary>
     ''' ワールド座標をデバイス座標へ変換します。X座標専用です。
@@ -449,8 +447,7 @@ Public NotInheritable Class SdoDevice
             dy = 0
         End If
         ' CInt rounds half to even: 2.5 becomes 2 and 3.5 becomes 4.
-        Dim result As System.Drawing.Point = New System.Drawing.Point(CInt(dx), CInt(dy))
-        Return result
+        Return New System.Drawing.Point(CInt(dx), CInt(dy))
     End Function
     Public Function GetDevicePointReal(ByVal wp As SdoPoint) As SdoPoint
         Return GetDevicePointReal(wp.X, wp.Y)
@@ -470,8 +467,7 @@ Public NotInheritable Class SdoDevice
         ElseIf dy < _deviceMinValue Then
             dy = _deviceMinValue
         End If
-        Dim result As SdoPoint = New SdoPoint(dx, dy)
-        Return result
+        Return New SdoPoint(dx, dy)
     End Function
     ''' <summary>
     ''' Returns Nothing, not an empty array, when ps is empty.

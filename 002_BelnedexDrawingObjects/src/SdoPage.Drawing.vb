@@ -256,8 +256,7 @@ Partial Public NotInheritable Class SdoPage
 
     Public Function GetDrawPaperRectangle(ByVal g As SdoDevice) As Rectangle
         Dim world = Me.GetDrawPaperRectRegion()
-        Dim dev = g.GetDeviceRectangle(world)
-        Return dev
+        Return g.GetDeviceRectangle(world)
     End Function
 
     Public Function GetDrawPaperRectRegion() As SdoRectRegion
