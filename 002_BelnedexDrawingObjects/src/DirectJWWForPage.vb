@@ -329,31 +329,31 @@ Public Class DirectJWWforPage
         '楕円生成
         Dim circleArcData As DirectJWWConstants.CircleArcData =
         ConvertSolidDataToCircleArcData(solidData)
-        Dim bermudaDatas(1) As Point
+        Dim rectPoints(1) As Point
 
-        bermudaDatas = GetEllipseInf(header, circleArcData)
+        rectPoints = GetEllipseInf(header, circleArcData)
 
-        basePointX = bermudaDatas(0).X
-        basePointY = bermudaDatas(0).Y
-        Dim bermudaX As Double = bermudaDatas(1).X
-        Dim bermudaY As Double = bermudaDatas(1).Y
+        basePointX = rectPoints(0).X
+        basePointY = rectPoints(0).Y
+        Dim rectX2 As Double = rectPoints(1).X
+        Dim rectY2 As Double = rectPoints(1).Y
 
         Dim shapeObj As SdoShape
 
         Dim shapeObjCollection As New SdoShapeCollection(Nothing)
         Dim shapeObjOpp As SdoShape
         shapeObj =
-        shapeObjCollection.AddEllipse(basePointX, basePointY, bermudaX, bermudaY, layerObj.Key)
+        shapeObjCollection.AddEllipse(basePointX, basePointY, rectX2, rectY2, layerObj.Key)
 
         circleArcData.Hankei = solidData.Y3
-        bermudaDatas = GetEllipseInf(header, circleArcData)
+        rectPoints = GetEllipseInf(header, circleArcData)
 
-        basePointX = bermudaDatas(0).X
-        basePointY = bermudaDatas(0).Y
-        bermudaX = bermudaDatas(1).X
-        bermudaY = bermudaDatas(1).Y
+        basePointX = rectPoints(0).X
+        basePointY = rectPoints(0).Y
+        rectX2 = rectPoints(1).X
+        rectY2 = rectPoints(1).Y
 
-        shapeObjOpp = shapeObjCollection.AddEllipse(basePointX, basePointY, bermudaX, bermudaY, layerObj.Key)
+        shapeObjOpp = shapeObjCollection.AddEllipse(basePointX, basePointY, rectX2, rectY2, layerObj.Key)
 
         shapeObj.Angle = SdoMath.Degrees(solidData.X2)
         shapeObjOpp.Angle = SdoMath.Degrees(solidData.X2)
@@ -634,13 +634,13 @@ Public Class DirectJWWforPage
             Dim radius As Double = circleData.Hankei * header.Scale(0)
             shapeObj = page.Shapes.AddCircle(basePointX, basePointY, radius, layerObj.Key)
         Else
-            Dim bermudaDatas(1) As Point
-            bermudaDatas = GetEllipseInf(header, circleData)
-            basePointX = bermudaDatas(0).X
-            basePointY = bermudaDatas(0).Y
-            Dim bermudaX As Double = bermudaDatas(1).X
-            Dim bermudaY As Double = bermudaDatas(1).Y
-            shapeObj = page.Shapes.AddEllipse(basePointX, basePointY, bermudaX, bermudaY, layerObj.Key)
+            Dim rectPoints(1) As Point
+            rectPoints = GetEllipseInf(header, circleData)
+            basePointX = rectPoints(0).X
+            basePointY = rectPoints(0).Y
+            Dim rectX2 As Double = rectPoints(1).X
+            Dim rectY2 As Double = rectPoints(1).Y
+            shapeObj = page.Shapes.AddEllipse(basePointX, basePointY, rectX2, rectY2, layerObj.Key)
             shapeObj.Pin = New SdoPoint(circleData.StartX * header.Scale(0), circleData.StartY * header.Scale(0))
             shapeObj.PinType = SdoShapePinTypes.CenterMiddle
             shapeObj.Angle = SdoMath.Degrees(circleData.KatamukiKaku)

@@ -454,8 +454,8 @@ Partial Public NotInheritable Class SdoPage
                                     ' After the swap above, both choices pick the pointer's
                                     ' angle. The label therefore sits next to the pointer,
                                     ' half a text width outside the arc.
-                                    Dim fp_NeoA As SdoPoint = SdoTools.GetCircleOnPoint(fpCenter, r + device.GetWorldWidth(sz.Width / 2), If(DrawArc2_isRightRotation = True, sa, ea))
-                                    device.DrawString(s, Me.OwnerContainer.Font, pen.Brush, fp_NeoA)
+                                    Dim labelPoint As SdoPoint = SdoTools.GetCircleOnPoint(fpCenter, r + device.GetWorldWidth(sz.Width / 2), If(DrawArc2_isRightRotation = True, sa, ea))
+                                    device.DrawString(s, Me.OwnerContainer.Font, pen.Brush, labelPoint)
                                 Catch
                                 End Try
                             Else

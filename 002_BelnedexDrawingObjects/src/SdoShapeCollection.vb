@@ -2223,13 +2223,13 @@ Public Class SdoShapeCollection
         With searchItem.WorkDatas
             For i As Integer = 0 To .Count - 1
                 '対象ラインの設定
-                Dim rlsx As Integer = 0
+                Dim nextIndex As Integer = 0
                 ' Edges wrap from the last point back to the first whether or not the shape is
                 ' Closed.
                 If i <> .Count - 1 Then
-                    rlsx = i + 1
+                    nextIndex = i + 1
                 End If
-                If SdoTools.LineInRect(intersectRect, .Item(i), .Item(rlsx)) Then
+                If SdoTools.LineInRect(intersectRect, .Item(i), .Item(nextIndex)) Then
                     '検出領域と接触しており、交点のあるシェイプを求める
                     Dim shp As SdoShape = Me.Last
                     Do While shp IsNot Nothing
@@ -2240,22 +2240,22 @@ Public Class SdoShapeCollection
                                     shp.ShapeType <> SdoShapeTypes.テキスト Then
                                 For ri As Integer = 0 To shp.WorkDatas.Count - 1
 
-                                    Dim rjfx As Integer = 0
+                                    Dim shpNextIndex As Integer = 0
 
                                     If ri <> shp.WorkDatas.Count - 1 Then
-                                        rjfx = ri + 1
+                                        shpNextIndex = ri + 1
                                     End If
                                     Dim PD1 As SdoPoint = shp.WorkDatas.Item(ri)
-                                    Dim PD2 As SdoPoint = shp.WorkDatas.Item(rjfx)
-                                    If SdoTools.LineContactLine(.Item(i), .Item(rlsx), PD1, PD2) Then
+                                    Dim PD2 As SdoPoint = shp.WorkDatas.Item(shpNextIndex)
+                                    If SdoTools.LineContactLine(.Item(i), .Item(nextIndex), PD1, PD2) Then
                                         '接点は特異点でないか
                                         If .Item(i).Identical(PD1) Then Continue For
                                         If .Item(i).Identical(PD2) Then Continue For
-                                        If .Item(rlsx).Identical(PD1) Then Continue For
-                                        If .Item(rlsx).Identical(PD2) Then Continue For
+                                        If .Item(nextIndex).Identical(PD1) Then Continue For
+                                        If .Item(nextIndex).Identical(PD2) Then Continue For
 
                                         Dim ip As New SdoPoint
-                                        SdoTools.GetLineIntersectPoint(.Item(i), .Item(rlsx), PD1, PD2, ip)
+                                        SdoTools.GetLineIntersectPoint(.Item(i), .Item(nextIndex), PD1, PD2, ip)
                                         ' The first crossing found, walking from the topmost
                                         ' shape down, is returned, not the nearest one.
                                         If SdoTools.PointInRect(intersectRect, ip.X, ip.Y) Then
@@ -2374,7 +2374,7 @@ Public Class SdoShapeCollection
                 With fshp
                     If .FunctionPoints.Count > 0 Then
                         If .Layer.Visible Then
-                            Dim jbr As Boolean = False
+                            Dim hasPageLink As Boolean = False
                             For pi As Integer = 0 To .FunctionPoints.Count - 1
                                 With .FunctionPoints(pi)
                                     If .PageLink AndAlso .PageLinkLocationFixed = pageLinkLocationFixed Then
@@ -2395,14 +2395,14 @@ Public Class SdoShapeCollection
                                                 SdoConstants.ShapeConnectPointHarfPixel * 2 + 2, SdoConstants.ShapeConnectPointHarfPixel * 2 + 2)
                                             br.Dispose()
                                         End If
-                                        jbr = True
+                                        hasPageLink = True
                                     End If
                                 End With
                             Next
                             ' With shapeOnly, the top-most ancestor and all its descendants
                             ' are drawn with fill and function points turned off, in place of
                             ' the markers.
-                            If shapeOnly AndAlso jbr Then
+                            If shapeOnly AndAlso hasPageLink Then
                                 '接続点を含むシェイプの描画
                                 Dim shp As SdoShape = .TopMost
                                 shp.Draw(convd)

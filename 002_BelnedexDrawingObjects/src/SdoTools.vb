@@ -1942,8 +1942,8 @@ Public Class SdoTools
         ' angle.
         If a3 < 0 Then a3 = a3 + 2 * PI
         If a3 > PI Then a3 = 2 * PI - a3
-        'pw0n値を求める
-        Dim pw0n As Double = 0
+        'arcRadius値を求める
+        Dim arcRadius As Double = 0
         '角度に対し辺の長さがすくなる時角度補正する
         dis2 = Tan(PI - a3 / 2 - PI / 2) * cornerRadius
         ' The distance from the corner to each tangent point is r / tan(a3 / 2). If that does
@@ -1951,9 +1951,9 @@ Public Class SdoTools
         ' 5 puts the tangent points 5 from the corner. With edges of 6, only 3 fits, so the
         ' radius becomes 3.
         If dis < dis2 Then
-            pw0n = Tan(a3 / 2) * dis
+            arcRadius = Tan(a3 / 2) * dis
         Else
-            pw0n = cornerRadius
+            arcRadius = cornerRadius
             dis = dis2
         End If
 
@@ -1969,8 +1969,8 @@ Public Class SdoTools
         a3 = GetLineAngle(p11, vp2)
         ' The centre lies on the perpendicular to the first edge at p11, on one side or the
         ' other.
-        Dim pn0 As SdoPoint = GetRotationPoint(New SdoPoint(p11.X + pw0n, p11.Y), p11, a3 + PI / 2)
-        Dim pn1 As SdoPoint = GetRotationPoint(New SdoPoint(p11.X + pw0n, p11.Y), p11, a3 - PI / 2)
+        Dim pn0 As SdoPoint = GetRotationPoint(New SdoPoint(p11.X + arcRadius, p11.Y), p11, a3 + PI / 2)
+        Dim pn1 As SdoPoint = GetRotationPoint(New SdoPoint(p11.X + arcRadius, p11.Y), p11, a3 - PI / 2)
 
         'pn0、pn1のどちらが座標p1に近いかチェックし、円弧を求めて戻る
         Dim points As New SdoPointCollection
@@ -1979,12 +1979,12 @@ Public Class SdoTools
         ' is 5 from p12 and (5,-5) about 11.2, so (5,5) is the centre.
         If GetPointDistance(pn0.X, pn0.Y, p12.X, p12.Y) <= _
             GetPointDistance(pn1.X, pn1.Y, p12.X, p12.Y) Then
-            Dim pts As SdoPointCollection = CreateArcPoints(pn0, pw0n, p11, p12, circleDivMinCount, circleDivMaxLineLength)
+            Dim pts As SdoPointCollection = CreateArcPoints(pn0, arcRadius, p11, p12, circleDivMinCount, circleDivMaxLineLength)
             For i As Integer = 0 To pts.Count - 1
                 points.Add(pts.Item(i))
             Next
         Else
-            Dim pts As SdoPointCollection = CreateArcPoints(pn1, pw0n, p12, p11, circleDivMinCount, circleDivMaxLineLength)
+            Dim pts As SdoPointCollection = CreateArcPoints(pn1, arcRadius, p12, p11, circleDivMinCount, circleDivMaxLineLength)
             ' The points are reversed so the result always runs from the first edge's tangent
             ' point to the second's.
             For i As Integer = pts.Count - 1 To 0 Step -1
