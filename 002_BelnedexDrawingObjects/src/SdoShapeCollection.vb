@@ -1516,15 +1516,15 @@ Public Class SdoShapeCollection
         vertexList.Clear()
         vertexList.Add(New SdoPointCollection)
         vertexList.Add(New SdoPointCollection)
-        ' ErrorFlg 1 runs first: it starts at Item(1) and heads for Item(0), filling slot 1;
-        ' ErrorFlg 0 walks the other way into slot 0. A pass is skipped when the direction
+        ' startPointIndex 1 runs first: it starts at Item(1) and heads for Item(0), filling slot 1;
+        ' startPointIndex 0 walks the other way into slot 0. A pass is skipped when the direction
         ' leaving that end has already been used.
-        For ErrorFlg As Integer = 1 To 0 Step -1
-            If workLineList.Item(startWorkLineIndex).Invalid(ErrorFlg) Then Continue For
-            Dim currentPoint As SdoPoint = workLineList.Item(startWorkLineIndex).Item(ErrorFlg)  '開始座標（カレント座標）
+        For startPointIndex As Integer = 1 To 0 Step -1
+            If workLineList.Item(startWorkLineIndex).Invalid(startPointIndex) Then Continue For
+            Dim currentPoint As SdoPoint = workLineList.Item(startWorkLineIndex).Item(startPointIndex)  '開始座標（カレント座標）
             Dim currentLine As SdoRegionDivideLine = Nothing
             Dim currentPointIndex As Integer = Nothing
-            currentLine = workLineList.Item(startWorkLineIndex) : currentPointIndex = If(ErrorFlg = 0, 1, 0)
+            currentLine = workLineList.Item(startWorkLineIndex) : currentPointIndex = If(startPointIndex = 0, 1, 0)
             Dim PmtTmp As New SdoPointCollection(1024)
             PmtTmp.Add(currentPoint)
             Dim oldPoint As SdoPoint = currentPoint
@@ -1696,9 +1696,9 @@ Public Class SdoShapeCollection
                 ' are copied, and fewer than three clears the slot. When every point is
                 ' marked, the slot stays empty.
                 If Len(LTrim(Space)) = 0 Then
-                    vertexList.Item(ErrorFlg).Import(PmtTmp)
+                    vertexList.Item(startPointIndex).Import(PmtTmp)
                 ElseIf InStr(Space, " ") <> 0 Then
-                    With vertexList.Item(ErrorFlg)
+                    With vertexList.Item(startPointIndex)
                         .Clear(PmtTmp.Count)
                         For Seq1 = 0 To PmtTmp.Count - 1
                             If Mid$(Space, 1 + Seq1, 1) = " " Then
