@@ -422,7 +422,7 @@ Partial Public NotInheritable Class SdoPage
                         Dim edge As Boolean = False
                         Dim distance As Double
 
-                        If foundPointDatas(i) IsNot Nothing AndAlso foundPointDatas(i).SnapType <> 0 Then
+                        If foundPointDatas(i) IsNot Nothing AndAlso foundPointDatas(i).SnapType <> SdoSnapTypes.None Then
                             distance = SdoTools.GetPointDistance(pntDatas(i).SearchPoint, foundPointDatas(i).FoundPoint)
                             If minIndex < 0 Then
                                 edge = True
@@ -556,7 +556,7 @@ Partial Public NotInheritable Class SdoPage
                     ' top of the others.
                     For i As Integer = 0 To foundPointDatas.Count - 1
                         If foundPointDatas(i) IsNot Nothing Then
-                            If foundPointDatas(i).SnapType <> 0 AndAlso foundPointDatas(i).SnapType <> SdoSnapTypes.接続点 Then
+                            If foundPointDatas(i).SnapType <> SdoSnapTypes.None AndAlso foundPointDatas(i).SnapType <> SdoSnapTypes.接続点 Then
                                 DrawSearchPointSnapMark(pntDatas(i), foundPointDatas(i))
                             End If
                         End If

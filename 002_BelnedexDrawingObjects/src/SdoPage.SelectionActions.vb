@@ -36,7 +36,7 @@ Partial Public NotInheritable Class SdoPage
 
                 ' A handle type of 0 is handled the same as 移動: the whole shape or selection
                 ' moves. Any other handle type goes to the handle-drag branch.
-                If _mouseDownShapeEditHandle.HandleType = 0 OrElse _
+                If _mouseDownShapeEditHandle.HandleType = SdoShapeEditHandleTypes.None OrElse _
                         _mouseDownShapeEditHandle.HandleType = SdoShapeEditHandleTypes.移動 Then
                     ' Right-angle mode keeps the larger axis and pins the other. A drag from (0,0)
                     ' to (5,2) becomes (5,0); a drag to (2,5) becomes (0,5). Movement below
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class SdoPage
     Private Sub ActionMouseUpSelection(e As MouseEventArgs)
         If _actionSelectionMouseMoved Then
             Dim moveOffset As SdoPoint = New SdoPoint(0, 0)
-            If _mouseDownShapeEditHandle.HandleType = 0 OrElse _
+            If _mouseDownShapeEditHandle.HandleType = SdoShapeEditHandleTypes.None OrElse _
                     _mouseDownShapeEditHandle.HandleType = SdoShapeEditHandleTypes.移動 Then
                 ' Moves are measured from the mouse-down location, while handle edits are measured
                 ' from the handle point, matching the preview's diffX and diffY. A handle at
@@ -334,7 +334,7 @@ Partial Public NotInheritable Class SdoPage
             ' An offset that is zero within the IdenticalPointValue tolerance commits nothing,
             ' even though the moved flag was set.
             If Not (SdoPoint.IdenticalPointValue(moveOffset.X, 0) AndAlso SdoPoint.IdenticalPointValue(moveOffset.Y, 0)) Then
-                If _mouseDownShapeEditHandle.HandleType = 0 OrElse _
+                If _mouseDownShapeEditHandle.HandleType = SdoShapeEditHandleTypes.None OrElse _
                         _mouseDownShapeEditHandle.HandleType = SdoShapeEditHandleTypes.移動 Then
                     If copyMove Then
                         ' A copy takes every selected shape, not the filtered list used for a
