@@ -136,7 +136,7 @@ Public Structure SdoPoint
 	Public Shared Function GetRoundPointValue(ByVal pValue As Double) As Double
 		' AwayFromZero rounds a midpoint upward in magnitude, so a value ending in 5 at the
 		' fifth decimal rounds away from zero instead of to even.
-		Return Math.Round(pValue, 4, MidpointRounding.AwayFromZero)
+		Return Math.Round(pValue, SdoConstants.EqualPointPermitCount, MidpointRounding.AwayFromZero)
 	End Function
 	Public Sub Offset(ByVal dp As SdoPoint)
 		Me.X += dp.X

@@ -283,10 +283,10 @@ Public Class SdoTools
         ' reported, not the whole overlap.
         If SdoPoint.IdenticalPointValue(u.Y, v.Y) Then
             If SdoPoint.IdenticalPointValue(v.Y, l1p1.Y) Then
-                If v.X >= l1p1.X - 0.0001 AndAlso v.X <= q.X + 0.0001 Then
+                If v.X >= l1p1.X - SdoConstants.EqualPointPermitRange AndAlso v.X <= q.X + SdoConstants.EqualPointPermitRange Then
                     intersectPoint.X = v.X
                     blnOK = True
-                ElseIf u.X >= l1p1.X - 0.0001 AndAlso u.X <= q.X + 0.0001 Then
+                ElseIf u.X >= l1p1.X - SdoConstants.EqualPointPermitRange AndAlso u.X <= q.X + SdoConstants.EqualPointPermitRange Then
                     intersectPoint.X = u.X
                     blnOK = True
                 End If
@@ -294,8 +294,8 @@ Public Class SdoTools
         Else
             ' For non-parallel segments, at least one end of segment 2 must be on or above the
             ' axis and one on or below it, within 0.0001.
-            If v.Y >= l1p1.Y - 0.0001 OrElse u.Y >= l1p1.Y - 0.0001 Then
-                If v.Y <= l1p1.Y + 0.0001 OrElse u.Y <= l1p1.Y + 0.0001 Then
+            If v.Y >= l1p1.Y - SdoConstants.EqualPointPermitRange OrElse u.Y >= l1p1.Y - SdoConstants.EqualPointPermitRange Then
+                If v.Y <= l1p1.Y + SdoConstants.EqualPointPermitRange OrElse u.Y <= l1p1.Y + SdoConstants.EqualPointPermitRange Then
                     If SdoPoint.IdenticalPointValue(v.X, u.X) Then
                         intersectPoint.X = v.X
                     Else
@@ -326,8 +326,8 @@ Public Class SdoTools
                     End If
                     ' Only segment 1's extent is checked here, with 0.0001 of slack. Segment
                     ' 2's extent was covered by the Y test above.
-                    If intersectPoint.X >= l1p1.X - 0.0001 Then
-                        If intersectPoint.X <= q.X + 0.0001 Then
+                    If intersectPoint.X >= l1p1.X - SdoConstants.EqualPointPermitRange Then
+                        If intersectPoint.X <= q.X + SdoConstants.EqualPointPermitRange Then
                             blnOK = True
                         End If
                     End If
@@ -2194,12 +2194,12 @@ Public Class SdoTools
 
     Public Shared Function RoundAngleDegrees(ByVal angleDegrees As Double) As Double
         ' One decimal, with halves rounded away from zero: 12.25 gives 12.3.
-        Return Math.Round(angleDegrees, 1, MidpointRounding.AwayFromZero)
+        Return Math.Round(angleDegrees, SdoConstants.EqualAngleDegreesPermitCount, MidpointRounding.AwayFromZero)
     End Function
 
     Public Shared Function RoundAngle(ByVal angle As Double) As Double
         ' Six decimals, which CreatePolygon relies on to make near-zero turns exactly 0.
-        Return Math.Round(angle, 6, MidpointRounding.AwayFromZero)
+        Return Math.Round(angle, SdoConstants.EqualAnglePermitCount, MidpointRounding.AwayFromZero)
     End Function
 
     '円弧の周囲座標の集合(開始角度円弧開始座標と終端座標から円弧を求める)
@@ -2865,16 +2865,16 @@ Public Class SdoTools
         ' 2 inside segment 1.
         If SdoPoint.IdenticalPointValue(f.Y, h.Y) Then
             If SdoPoint.IdenticalPointValue(h.Y, l1p1.Y) Then
-                If h.X >= l1p1.X - 0.0001 AndAlso h.X <= k.X + 0.0001 Then
+                If h.X >= l1p1.X - SdoConstants.EqualPointPermitRange AndAlso h.X <= k.X + SdoConstants.EqualPointPermitRange Then
                     LineContactLine = True
-                ElseIf f.X >= l1p1.X - 0.0001 AndAlso f.X <= k.X + 0.0001 Then
+                ElseIf f.X >= l1p1.X - SdoConstants.EqualPointPermitRange AndAlso f.X <= k.X + SdoConstants.EqualPointPermitRange Then
                     LineContactLine = True
                     Exit Function
                 End If
             End If
         Else
-            If h.Y >= l1p1.Y - 0.0001 OrElse f.Y >= l1p1.Y - 0.0001 Then
-                If h.Y <= l1p1.Y + 0.0001 OrElse f.Y <= l1p1.Y + 0.0001 Then
+            If h.Y >= l1p1.Y - SdoConstants.EqualPointPermitRange OrElse f.Y >= l1p1.Y - SdoConstants.EqualPointPermitRange Then
+                If h.Y <= l1p1.Y + SdoConstants.EqualPointPermitRange OrElse f.Y <= l1p1.Y + SdoConstants.EqualPointPermitRange Then
                     If SdoPoint.IdenticalPointValue(h.X, f.X) Then
                         u = h.X
                     Else
@@ -2895,8 +2895,8 @@ Public Class SdoTools
                             u = h.X - v / (f.Y - h.Y)
                         End If
                     End If
-                    If u >= l1p1.X - 0.0001 Then
-                        If u <= k.X + 0.0001 Then
+                    If u >= l1p1.X - SdoConstants.EqualPointPermitRange Then
+                        If u <= k.X + SdoConstants.EqualPointPermitRange Then
                             LineContactLine = True
                         End If
                     End If
