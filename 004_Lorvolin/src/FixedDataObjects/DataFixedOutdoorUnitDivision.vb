@@ -11,7 +11,7 @@ Public Class FixedOutdoorUnitDivision
     Public Type As EnergyTypes
     Public Is3way As Boolean = False
     Public IsMulti As Boolean = False
-    Public IsSuperEspacio As Boolean = False 'C4-624 Delete-S 室内機日本国内専用である為MultiかSuperEspacioのみ
+    Public IsSuperEspacio As Boolean = False '室内機日本国内専用である為MultiかSuperEspacioのみ
     Public Order As Integer = 0
     Public TubingTableKey As Integer = 0
     Public MaxOutdoorUnits As Integer = 0 'Cycle(Key=29)の時の台数
@@ -21,32 +21,32 @@ Public Class FixedOutdoorUnitDivision
     Public IceThemalStorageUnitModeKey As Integer = 0
     Public BranchGroupKey As Integer
     Public BranchGroupKey2 As Integer
-    'R2V-041 ADD-S 合併ヘッダー追加　SATA
+    'ADD-S 合併ヘッダー追加　SATA
     Public HeaderBranchGroupKey As Integer = 0
-    'R2V-041 ADD-E 合併ヘッダー追加　SATA
-    Public SolenoidValveGroupKey As Integer = 0 ' C4-624 Insert-S
-    Public CompoundSolenoidValveGroupKey As Integer = 0 ' C4-624 Insert-S
-    Public SafetyShutoffValveKitGroupKey As Integer = 0 ' C4-624 Insert-S
-    Public BallValveGroupKey As Integer 'C4-984
+    'ADD-E 合併ヘッダー追加　SATA
+    Public SolenoidValveGroupKey As Integer = 0
+    Public CompoundSolenoidValveGroupKey As Integer = 0
+    Public SafetyShutoffValveKitGroupKey As Integer = 0
+    Public BallValveGroupKey As Integer
     Public AllowTriple As Boolean = False
     Public GroupKey As OutdoorUnitGroupKeys
-    Public ActualCapacityLayoutKey As LayoutKeys = LayoutKeys.旧レイアウト 'R2V-253 ADD
-    Public ActualCapacityCancel As Boolean = False 'R2V-253 ADD
-    Public FrostHeatRevisionCategoryKey As Integer = 0 'R2V-266 ADD
+    Public ActualCapacityLayoutKey As LayoutKeys = LayoutKeys.旧レイアウト
+    Public ActualCapacityCancel As Boolean = False
+    Public FrostHeatRevisionCategoryKey As Integer = 0
     Public CalcPatternKey As CalcPatternKeys = CalcPatternKeys.一般
     Public CoolOnly As Boolean = False
     Public AddChargeIndex As Integer = 0   '基本冷媒量インデックス
-    ' ADD (A) 2016/06/01 TA1650-----------------------------------
+    ' ADD (A) 2016/06/01-----------------------------------
     Public IsInverter As Boolean = False
     ' ADD (A) ---------------------------------------------------------
     Public HideFlg As Boolean = False
-    Public ShowTubingLengthOver90mMessage As Boolean = False         'C4-65
+    Public ShowTubingLengthOver90mMessage As Boolean = False
     Public GHPTempCalcPatternID As CalcPatternKeys                           'G3
     ''' <summary>
     ''' Two elements: index 0 is LC and index 1 is LH (see ReadField).
     ''' </summary>
-    Public GHP_PipeCalcPatternID_Over90(1) As Integer  'C4-65
-    Public GHP_PipeCalcPatternID_Under90(1) As Integer 'C4-65
+    Public GHP_PipeCalcPatternID_Over90(1) As Integer
+    Public GHP_PipeCalcPatternID_Under90(1) As Integer
     Public MinTemperature As Temperature = Nothing
     Public MaxTemperature As Temperature = Nothing
 
@@ -59,11 +59,9 @@ Public Class FixedOutdoorUnitDivision
     Public AttachedRAPValveIndex As Integer = 0
     Public MaxMainTubeLength As Double = 0
     Public MaxFirstBranchLongestShortest As Double = 0
-    Public AlertFirstBranchLongestShortest As Double = 0 'C4-335
+    Public AlertFirstBranchLongestShortest As Double = 0
     Public MaxBranchToIndoor As Double = 0
-    'C4-263--Start 
     Public MaxLimitDensity As Double = 0
-    'C4-263--End 
     Public DoubleTwinGasPipeSize As Decimal
     Public DoubleTwinLiquidPipeSize As Decimal
     ''' <summary>
@@ -74,24 +72,20 @@ Public Class FixedOutdoorUnitDivision
     Public IsOldProducts As Boolean = False
     Public AutoCreationReducer As Boolean = False
     Public AutoGrouping As Boolean = False '商品ごとの運転グループフラグ
-    'C4-827--Start
     Public Renewal As Boolean = False
-    'C4-827--End
     Public WaterHeatSource As Boolean = False      '熱源水 '管理項目8 ↓
     '制約値
     '海外向
-    'C4-263--Start 
     Public MaxOutdoorPipingLongestShortest As Integer = 0
-    'C4-263--End 
     Public SystemAddChargeList As System.Collections.Generic.Dictionary(Of Integer, Decimal) = Nothing
     Public HRBoxGroupKey As Integer = 0 '# ADD 2018/07/18 交換
 
-    Public RefrigerantType As RefrigerantTypeKeys = RefrigerantTypeKeys.None  'C4-603
-    '2019.07.18(138)増設ウィンドウの表示確認　START
+    Public RefrigerantType As RefrigerantTypeKeys = RefrigerantTypeKeys.None
+    '2019.07.18増設ウィンドウの表示確認　START
     Public FolderName As String = ""
-    '2019.07.18(138)増設ウィンドウの表示確認　END
+    '2019.07.18増設ウィンドウの表示確認　END
     '2023/11/07 画面確認対応
-    Public ForbidAloneIndoorUnit As Boolean = False 'C4-866
+    Public ForbidAloneIndoorUnit As Boolean = False
     'fix max solenoid point to indoor point
     Public MaxSolenoidToIndoorUnit As Double = 0
     '2024/05/02 起動時パスワード解除 Start
@@ -146,13 +140,11 @@ Public Class FixedOutdoorUnitDivision
         Me.Type = dr("Type") 'テーブル結合が不要になったので
         Me.Is3way = dr("Is3Way")
         Me.IsMulti = dr("IsMulti")
-        'C4-624 Delete-S
         If FixedDatas.Root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
             ' Overseas, these stay False.
             Me.IsSuperEspacio = dr("IsSuperEspacio")
             Me.IsOldProducts = dr("IsOldProducts")
         End If
-        'C4-624 Delete-E
         Me.Order = dr("Order")
         Me._text = dr("DivisionName")
         Me.TubingTableKey = dr("TubingTableKey")
@@ -170,16 +162,16 @@ Public Class FixedOutdoorUnitDivision
         '2024/05/02 起動時パスワード解除 E
         Me.BranchGroupKey = ConvertValue.ToInt(dr("BranchGroupKey").ToString)
         Me.BranchGroupKey2 = ConvertValue.ToInt(dr("BranchGroupKey2").ToString)
-        '  R2V-041 ADD-S 合併ヘッダー 
+        '  ADD-S 合併ヘッダー 
         Me.HeaderBranchGroupKey = dr("HeaderBranchGroupKey")
-        '  R2V-041 ADD-E 合併ヘッダー 
-        Me.SolenoidValveGroupKey = dr("SVGroupKey") ' C4-624 Insert-S
-        Me.CompoundSolenoidValveGroupKey = dr("CSVGroupKey") ' C4-624 Insert-S
+        '  ADD-E 合併ヘッダー 
+        Me.SolenoidValveGroupKey = dr("SVGroupKey")
+        Me.CompoundSolenoidValveGroupKey = dr("CSVGroupKey")
         If FixedDatas.Root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
             ' Overseas, this group key stays 0.
-            Me.SafetyShutoffValveKitGroupKey = dr("SSVGroupKey") ' C4-624 Insert-S
+            Me.SafetyShutoffValveKitGroupKey = dr("SSVGroupKey")
         End If
-        Me.BallValveGroupKey = dr("BallvalveGroupKey") 'C4-984 Insert-S
+        Me.BallValveGroupKey = dr("BallvalveGroupKey")
         Me.AllowTriple = dr("AllowTriple")
         Me.GroupKey = dr("GroupKey")
 
@@ -191,13 +183,9 @@ Public Class FixedOutdoorUnitDivision
             Me.ActualCapacityLayoutKey = dr("ActualCapacityLayout")
         End If
 
-        'R2V-253 ADD-S
         Me.ActualCapacityCancel = dr("ActualCapacityCancelFlg")
-        'R2V-253 ADD-S
 
-        'R2V-266 ADD-S
         Me.FrostHeatRevisionCategoryKey = dr("FrostHeatRevisionCategoryKey")
-        'R2V-266 ADD-E
 
         Me.CalcPatternKey = dr("CalcPatternKey")
         Me.CoolOnly = dr("CoolOnly")
@@ -205,18 +193,16 @@ Public Class FixedOutdoorUnitDivision
         Me.HideFlg = dr("HideFlg")
 
         If FixedDatas.Root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
-            'C4-263--Start 
             Me.MaxOutdoorPipingLongestShortest = dr("MaxOutdoorPipingLongestShortest")
-            'C4-263--End 
-            '2019.07.18(138)増設ウィンドウの表示確認　START
+            '2019.07.18増設ウィンドウの表示確認　START
             Me.FolderName = dr("FolderName").ToString
-            '2019.07.18(138)増設ウィンドウの表示確認　END
+            '2019.07.18増設ウィンドウの表示確認　END
         End If
         Me.MaxMainTubeLength = dr("MaxMainTubeLength")
         Me.MaxFirstBranchLongestShortest = dr("MaxFirstBranchLongestShortest")
-        Me.MaxBranchToIndoor = dr("MaxBranchToIndoor")      '(A) TA1318 追加
-        Me.ShowTubingLengthOver90mMessage = dr("ShowTubingLengthOver90mMessage") 'C4-65
-        Me.AttachedBranchIndex = dr("AttachedBranchIndex")  'C4-304
+        Me.MaxBranchToIndoor = dr("MaxBranchToIndoor")      '(A) 追加
+        Me.ShowTubingLengthOver90mMessage = dr("ShowTubingLengthOver90mMessage")
+        Me.AttachedBranchIndex = dr("AttachedBranchIndex")
         Me.AttachedRAPValveIndex = dr("AttachedRAPValveIndex")  '2_③既設対応(既設Reducer追加対応)
 
         ' "0" in the sheet means no balance pipe and is stored as an empty string.
@@ -249,7 +235,7 @@ Public Class FixedOutdoorUnitDivision
             s = dr("Max_wWB") : If s <> 0 Then .WB.Winter = s
             s = dr("Max_wRH") : If s <> 0 Then .RH.Winter = s
         End With
-        Me.AddChargeIndex = dr("AddChargeIndex") '基本冷媒量インデックス CHANGE 2016/07/28 TFS3377
+        Me.AddChargeIndex = dr("AddChargeIndex") '基本冷媒量インデックス
         ' After this shift, a sheet value of 1 becomes 0, the first list entry. Only a sheet value
         ' of 0 is treated as an empty index and replaced by the default below.
         If Not Me.AddChargeIndex = 0 Then
@@ -258,16 +244,16 @@ Public Class FixedOutdoorUnitDivision
         End If
         Select Case FixedDatas.Root.ApplicationMode
             Case Root.ApplicationModeKeys.国内
-                Me.Renewal = dr("Renewal") 'C4-827
+                Me.Renewal = dr("Renewal")
                 Me.WaterHeatSource = dr("WaterHeatSource") '熱源水 '管理項目8 ↓
                 ' The domestic edition reads four amounts into indexes 0 to 3.
                 For i As Integer = 1 To 4
                     Me.MaxRefrigerantAmount(i - 1) = dr("MaxRefrigerantAmount" & i.ToString)
                 Next
-                Me.RefrigerantType = dr("RefrigerantType") 'C4-603
+                Me.RefrigerantType = dr("RefrigerantType")
                 ' An empty cell keeps the default False.
                 If TypeOf (dr("ForbidAloneIndoorUnit")) IsNot System.DBNull Then
-                    Me.ForbidAloneIndoorUnit = dr("ForbidAloneIndoorUnit") 'C4-866
+                    Me.ForbidAloneIndoorUnit = dr("ForbidAloneIndoorUnit")
                 End If
                 '2024/05/02 起動時パスワード解除 S
                 Me.PasswordManegement = dr("PasswordManegement")
@@ -276,13 +262,11 @@ Public Class FixedOutdoorUnitDivision
                 Me.LimitDensityDisableFlag = dr("LimitDensityDisableFlag")
                 '2024/05/02 起動時パスワード解除 E
             Case Root.ApplicationModeKeys.海外版
-                'C4-263--Start 
                 Me.MaxLimitDensity = dr("MaxLimitDensity")
-                'C4-263--End 
                 Me.RAPValveNotAutoFlg = dr("RAPValveNotAutoFlg")
                 '2_③既設対応（初期表示の漏れ対応）
         End Select
-        '2020.12.11(248)仕様変更納品 v1.8.0.5　どちらのアプリケーションモードか判定できない場合の処理追加 START
+        '2020.12.11仕様変更納品 v1.8.0.5　どちらのアプリケーションモードか判定できない場合の処理追加 START
         If CInt(dr("AddChargeIndex")) = 0 Then
             ' Default basic-charge index when none was given: 4 for GHP, 2 for non-multi, and 4
             ' for multi.
@@ -296,7 +280,7 @@ Public Class FixedOutdoorUnitDivision
                 End If
             End If
         End If
-        '2020.12.11(248)仕様変更納品 v1.8.0.5　どちらのアプリケーションモードか判定できない場合の処理追加 E N D
+        '2020.12.11仕様変更納品 v1.8.0.5　どちらのアプリケーションモードか判定できない場合の処理追加 E N D
         Me.AutoGrouping = dr("AutoGrouping")
 
         If FixedDatas.Root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
@@ -314,11 +298,9 @@ Public Class FixedOutdoorUnitDivision
             Me.AutoCreationReducer = dr("AutoCreationReducer")
         End If
 
-        'Add (A) 2016/03/19 TFS No.1726
         Me.IceThermalStorageUnitBitFlg = dr("IceThermalStorageUnitBitFlg")
         Me.IceThemalStorageUnitModeKey = dr("IceThemalStorageUnitModeKey")
 
-        'C4-65
         Me.GHPTempCalcPatternID = dr("GHPTempCalcPatternKey")
         ' Index 0 holds the LC patterns and index 1 the LH patterns. Key1 columns feed Over90 and
         ' Key2 columns feed Under90.
@@ -328,7 +310,7 @@ Public Class FixedOutdoorUnitDivision
         Me.GHP_PipeCalcPatternID_Under90(1) = dr("GHPLHCalcPatternKey2")
 
         Me.DoubleTwinGasPipeSize = dr("DoubleTwinGasPipeSize")
-        Me.DoubleTwinLiquidPipeSize = dr("DoubleTwinLiquidPipeSize") 'C4-224 '# ADD 2018/07/05
+        Me.DoubleTwinLiquidPipeSize = dr("DoubleTwinLiquidPipeSize")
 
         If FixedDatas.Root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
             ' Domestic only; overseas this stays 0.
@@ -364,9 +346,7 @@ Public Class FixedOutdoorUnitDivision
                 Me.HRBoxGroupKey = dr("HRBoxGroupKey")
             End If
             '# INS 2018/07/18 交換機対応 END
-            'ADD S 2019/07/19 v1.7.0.16 No.138
             Me.RefrigerantType = dr("RefrigerantType")
-            'ADD E 2019/07/19 v1.7.0.16 No.138
 
             '2024/06/17 起動時パスワード解除 S
             Me.PasswordManegement = dr("PasswordManegement")
@@ -416,18 +396,17 @@ Public Class FixedOutdoorUnitDivision
         ' is assigned elsewhere.
         If Me.FrequencyKey > 0 AndAlso Me.FrequencyKey <> ts.OwnerCollection.Document.Properties.Cycle Then Return False '周波数の判定
         If Not ts.OutdoorUnitDivision Is Nothing Then
-            'Modify S 2019/07/19 v1.7.0.16 No.94
             Select Case FixedDatas.Root.ApplicationMode
                 Case Root.ApplicationModeKeys.国内
                     ' Domestic divisions in each listed pair can replace each other. Every other
                     ' domestic division, and every overseas one, must match the system's division
                     ' exactly.
                     Select Case ts.OutdoorUnitDivisionID
-                        Case 10018, 10026 'CHANGE 2017/04/16 ALBサイズ変更対応, mod 2016/09/13 TFS3790
+                        Case 10018, 10026 'CHANGE 2017/04/16 ALBサイズ変更対応
                             If Me.Key <> 10018 AndAlso Me.Key <> 10026 Then Return False
-                        Case 15008, 15015 'C4-718 GHP空冷
+                        Case 15008, 15015 'GHP空冷
                             If Me.Key <> 15008 AndAlso Me.Key <> 15015 Then Return False
-                        Case 10031, 10032 'R2V-042
+                        Case 10031, 10032
                             If Me.Key <> 10031 AndAlso Me.Key <> 10032 Then Return False
                         Case 15020, 15021
                             If Me.Key <> 15020 AndAlso Me.Key <> 15021 Then Return False
@@ -437,7 +416,6 @@ Public Class FixedOutdoorUnitDivision
                 Case Root.ApplicationModeKeys.海外版
                     If ts.OutdoorUnitDivisionID <> Me.Key Then Return False
             End Select
-            'Modify E 2019/07/19 v1.7.0.16 No.94
         End If
 
         Dim isUsable As Boolean = True

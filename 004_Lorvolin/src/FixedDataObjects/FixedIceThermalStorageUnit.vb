@@ -43,7 +43,6 @@ Namespace FixedDataObjects
         ''' Nothing.
         ''' </summary>
         Public SetIceThermalStorageUnits As Hashtable = Nothing
-        '2022.07.05 Add.9 
         Private _setNumbers As String = ""
 
         Public Sub New(ownerCollection As FixedIceThermalStorageUnits, key As Integer)

@@ -101,7 +101,7 @@ Namespace FixedDataObjects
             ControlTerminal2 = dr.Item("ControlTerminal2").ToString
             IsNeedT10 = CBool(dr.Item("IsNeedT10").ToString)
 
-            'Ver.20.03 リモコン（選択可能な組み合わせ）にダイアグラム追加　Mantis No.107
+            'Ver.20.03 リモコン（選択可能な組み合わせ）にダイアグラム追加
             CancelMainOnlyInDiviKeys = New List(Of Integer)
             ' Unlike the lists above, entries here are not filtered. A non-numeric entry makes
             ' CInt throw instead of being skipped.

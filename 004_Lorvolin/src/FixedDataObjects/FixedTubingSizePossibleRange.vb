@@ -276,7 +276,7 @@ Public Class FixedTubingSizePossibleRange
                 Else
                     dvs = DivisionEnum.gcdGHP_multi
                 End If
-                '2016.01.12 20160105要望20　追加ここから---------------------------------------
+                '2016.01.12 追加ここから---------------------------------------
             Case PpgGlobalModule.OutdoorUnitGroupKeys.PAC_UL4_標準ビル用マルチ_リニューアル
                 dvs = DivisionEnum.PAC既設UL
             Case PpgGlobalModule.OutdoorUnitGroupKeys.PAC_UXE3_3WAY_リニューアル
@@ -669,7 +669,7 @@ Public Class FixedTubingSizePossibleRange
 
             End Select
 
-            ' 2017/01/30 2017一覧要望No.10 追加ここから-------------------------------------------------------
+            ' 2017/01/30 追加ここから-------------------------------------------------------
 
             ''主配管だったら（頻出データに移行）
             If div = DivisionEnum.PAC設備用 Then
@@ -776,7 +776,7 @@ Public Class FixedTubingSizePossibleRange
 
             End If
 
-            ' 2017/01/30 2017一覧要望No.10 追加ここまで-------------------------------------------------------
+            ' 2017/01/30 追加ここまで-------------------------------------------------------
 
             Dim key As Integer = div * 1000 + pos
             ' Same smallest-covering-row rule as the GHP 3-way lookup. A cap above all rows leaves

@@ -180,7 +180,7 @@ Namespace PrintObjects
                             ' These two items get an extra first line, so they take two line
                             ' heights.
                             Case TubingLengthCheckItemKeys.限界濃度
-                                '#121 変更依頼No.30 項目名変更
+                                '項目名変更
                                 text = "限界濃度"
                                 g.DrawString(text, _normalFont, Brushes.Black, columns(TubingLengthColumns.許容範囲).Left + _normalFontWidth / 2, _currentY + _normalFontMarginTop)
                                 _currentY += _normalFontHeight

@@ -732,7 +732,7 @@ NEXT_LINE_TUBE:
                     _currentTableUnderLine += _normalFontHeight
                 End If
 
-                'PPG-495 環境別対応
+                '環境別対応
                 Dim is_drawPipes As Boolean = False
                 For Each ts As DocumentObjects.TubingSystem In _usedTubingSystems.Values
                     If ts.OutdoorUnitDivision IsNot Nothing AndAlso ts.OperationMode <> OperationModeKeys.リニューアル AndAlso

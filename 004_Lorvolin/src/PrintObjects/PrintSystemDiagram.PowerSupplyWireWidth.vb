@@ -441,7 +441,7 @@ Namespace PrintObjects
                         Else '記載がある場合
                             ' Systems that are not two-wire are looked up in the power supply
                             ' table. Two-wire systems read the unit master data directly.
-                            If tubingSystem.PowerSupplyWiringType <> PowerSupplyWiringTypeKeys.電源配線2線式 Then   '####phase3
+                            If tubingSystem.PowerSupplyWiringType <> PowerSupplyWiringTypeKeys.電源配線2線式 Then
                                 '2015load追加
                                 '必要情報の取得 ☆E形主幹線
                                 Dim mainIndoorUnit As Lorvolin.DocumentObjects.IndoorUnit
