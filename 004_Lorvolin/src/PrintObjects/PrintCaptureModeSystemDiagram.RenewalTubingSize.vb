@@ -767,13 +767,13 @@ Partial Public Class PrintCaptureModeSystemDiagram
                         Dim _ts As TubingSystem = _usedTubingSystems.Values(tubingSystemIndex)
                         ' Right-aligned numbers end here, one third of a column in from the right
                         ' edge plus half a character width.
-                        Dim TotalHeap = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Right - columnDic(RenewalTubeColumnsHeader._1).Width / 3 + (_normalFontWidth / 2)
+                        Dim numberRightEdge = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Right - columnDic(RenewalTubeColumnsHeader._1).Width / 3 + (_normalFontWidth / 2)
 
                         If _ts.OutdoorUnitDivision IsNot Nothing AndAlso
                            _ts.OperationMode = OperationModeKeys.リニューアル Then
 
                             Dim tempY = _currentY
-                            Dim TempX = TotalHeap
+                            Dim TempX = numberRightEdge
                             '追加冷媒量　最大
                             Dim addCharge1 As Double = _ts.AdditionalChargeAmount
 
@@ -907,11 +907,11 @@ Partial Public Class PrintCaptureModeSystemDiagram
                             tempY = _currentY + _normalFontMarginTop
 
                             ' A "-" is centred in the column, while numbers are right-aligned to
-                            ' TotalHeap.
+                            ' numberRightEdge.
                             If stringHelapler = "-" Then
                                 TempX = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Center - _textSize.Width / 2
                             Else
-                                TempX = TotalHeap - _textSize.Width
+                                TempX = numberRightEdge - _textSize.Width
                             End If
                             .DrawString(stringHelapler, _normalFont, Brushes.Black, TempX, tempY)
 
@@ -928,7 +928,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                             If str2 = "-" Then
                                 TempX = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Center - _textSize.Width / 2
                             Else
-                                TempX = TotalHeap - _textSize.Width
+                                TempX = numberRightEdge - _textSize.Width
                             End If
                             .DrawString(str2, _normalFont, Brushes.Black, TempX, tempY)
 
@@ -942,7 +942,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                             If str3 = "-" Then
                                 TempX = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Center - _textSize.Width / 2
                             Else
-                                TempX = TotalHeap - _textSize.Width
+                                TempX = numberRightEdge - _textSize.Width
                             End If
                             .DrawString(str3, _normalFont, Brushes.Black, TempX, tempY)
 
@@ -956,7 +956,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                             If str4 = "-" Then
                                 TempX = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Center - _textSize.Width / 2
                             Else
-                                TempX = TotalHeap - _textSize.Width
+                                TempX = numberRightEdge - _textSize.Width
                             End If
                             .DrawString(str4, _normalFont, Brushes.Black, TempX, tempY)
 
@@ -975,7 +975,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                                 If str7 = "-" Then
                                     TempX = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Center - _textSize.Width / 2
                                 Else
-                                    TempX = TotalHeap - _textSize.Width
+                                    TempX = numberRightEdge - _textSize.Width
                                 End If
                                 .DrawString(str7, _normalFont, Brushes.Black, TempX, tempY)
 
@@ -1006,7 +1006,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                             If str5 = "-" Then
                                 TempX = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Center - _textSize.Width / 2
                             Else
-                                TempX = TotalHeap - _textSize.Width
+                                TempX = numberRightEdge - _textSize.Width
                             End If
                             .DrawString(str5, _normalFont, Brushes.Black, TempX, tempY)
 
@@ -1027,7 +1027,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                                 If str8 = "-" Then
                                     TempX = columnDic(CType(2 + z, RenewalTubeColumnsHeader)).Center - _textSize.Width / 2
                                 Else
-                                    TempX = TotalHeap - _textSize.Width
+                                    TempX = numberRightEdge - _textSize.Width
                                 End If
                                 .DrawString(str8, _normalFont, Brushes.Black, TempX, tempY)
 

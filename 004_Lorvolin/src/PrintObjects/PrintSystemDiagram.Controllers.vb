@@ -123,8 +123,8 @@ Partial Public Class PrintSystemDiagram
                 If i > _usedTubingSystems.Count - 1 Then
                     Exit For
                 End If
-                Dim RM As TubingSystem = _usedTubingSystems.Values(i)
-                For Each IDU As IndoorUnit In RM.IndoorUnits
+                Dim ts As TubingSystem = _usedTubingSystems.Values(i)
+                For Each IDU As IndoorUnit In ts.IndoorUnits
                     If IDU.Panel IsNot Nothing AndAlso _
                             Not idList.ContainsValue(IDU.Panel) AndAlso Not idList.ContainsKey(IDU.Panel.Key) Then
                         idList.Add(IDU.Panel.Key, IDU.Panel)
@@ -154,7 +154,7 @@ Partial Public Class PrintSystemDiagram
                     End If
                 Next
 
-                For Each cA As ControllerAdaptor In RM.ControllerAdaptors
+                For Each cA As ControllerAdaptor In ts.ControllerAdaptors
                     If cA.Master IsNot Nothing AndAlso _
                             Not idList.ContainsValue(cA.Master) AndAlso Not idList.ContainsKey(1000 + cA.Master.Key) Then
                         idList.Add(1000 + cA.Master.Key, cA.Master)
@@ -165,7 +165,7 @@ Partial Public Class PrintSystemDiagram
                     End If
                 Next
 
-                For Each odu As OutdoorUnit In RM.OutdoorUnits
+                For Each odu As OutdoorUnit In ts.OutdoorUnits
                     ' One outdoor relay-board row is added per block if any outdoor unit in the
                     ' four systems has a relay board.
                     If odu.RelayBoard Then

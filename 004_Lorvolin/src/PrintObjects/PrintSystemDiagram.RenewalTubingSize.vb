@@ -113,15 +113,15 @@ Namespace PrintObjects
                 ElseIf ghpRein OrElse pacRein = True Then
 
                     'SizeとAddGazと同じ長さの配列を用意
-                    Dim tim1(addGaz.Length - 1) As Decimal
-                    Dim tim2(tubeSizes.Length - 1) As Decimal
+                    Dim addGazCopy(addGaz.Length - 1) As Decimal
+                    Dim tubeSizesCopy(tubeSizes.Length - 1) As Decimal
 
                     'SizeとAddGazの配列を新配列にコピー
                     For i As Integer = 0 To addGaz.Length - 1
-                        tim1(i) = addGaz(i)
+                        addGazCopy(i) = addGaz(i)
                     Next
                     For i As Integer = 0 To tubeSizes.Length - 1
-                        tim2(i) = tubeSizes(i)
+                        tubeSizesCopy(i) = tubeSizes(i)
                     Next
 
                     '通常新全、GHP+PAC-UXマルチ
@@ -135,15 +135,15 @@ Namespace PrintObjects
                     End If
 
                     Dim cnt As Integer = 0
-                    For i As Integer = 0 To tim1.Length - 1
-                        addGaz(cnt) = tim1(i)
-                        tubeSizes(cnt) = tim2(i)
+                    For i As Integer = 0 To addGazCopy.Length - 1
+                        addGaz(cnt) = addGazCopy(i)
+                        tubeSizes(cnt) = tubeSizesCopy(i)
                         cnt += 1
                         'GHP-UX1600の小計なし行削除と通常
 
-                        If Not (ghpRein AndAlso pacRein) OrElse Not i = tim1.Length - 1 Then
+                        If Not (ghpRein AndAlso pacRein) OrElse Not i = addGazCopy.Length - 1 Then
                             addGaz(cnt) = size1(i)
-                            tubeSizes(cnt) = tim2(i)
+                            tubeSizes(cnt) = tubeSizesCopy(i)
                             cnt += 1
                         End If
                     Next
@@ -648,16 +648,16 @@ Namespace PrintObjects
                                         totalCapacity += unit.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房)
                                     Next
                                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
-                                        Dim uh As Integer = 1
+                                        Dim divisor As Integer = 1
                                         If t.IsUXEquipment1600 Then
-                                            uh = 2
+                                            divisor = 2
                                         End If
                                         ' Indoor charge is 0.1 × total cooling capacity + 0.3,
                                         ' halved for a UX1600 system because each half column
                                         ' shows its own share. It is rounded to 2 places with the
                                         ' default to-even midpoint. Capacity 28.0 gives 3.10, or
                                         ' 1.55 per half. Outside domestic mode it stays 0.
-                                        addAirConRefAmountOfIndoorUnit = Math.Round(((0.1 * CType(totalCapacity, Double)) + 0.3) / uh, 2)
+                                        addAirConRefAmountOfIndoorUnit = Math.Round(((0.1 * CType(totalCapacity, Double)) + 0.3) / divisor, 2)
                                     End If
 
                                 ' エアコン用ビルマルチニュー
@@ -668,11 +668,11 @@ Namespace PrintObjects
                                         For Each unit As IndoorUnit In t.IndoorUnits
                                             totalCapacity += unit.GetCapacity(PpgGlobalModule.CoolHeatKeys.冷房)
                                         Next
-                                        Dim ug As Integer = 1
+                                        Dim divisor As Integer = 1
                                         If t.IsUXEquipment1600 Then
-                                            ug = 2
+                                            divisor = 2
                                         End If
-                                        addAirConRefAmountOfIndoorUnit = Math.Round(((0.1 * CType(totalCapacity, Double)) + 0.3) / ug, 2)
+                                        addAirConRefAmountOfIndoorUnit = Math.Round(((0.1 * CType(totalCapacity, Double)) + 0.3) / divisor, 2)
                                     End If
 
                                 ' GHP

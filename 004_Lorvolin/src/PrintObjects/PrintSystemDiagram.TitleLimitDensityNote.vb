@@ -30,8 +30,8 @@ Namespace PrintObjects
 
             If _root.RenewalSupported Then
                 Dim cntRenewal As Integer = 0
-                For Each dbgkey As KeyValuePair(Of Integer, TubingSystem) In _usedTubingSystems
-                    If dbgkey.Value.OperationMode = OperationModeKeys.リニューアル Then
+                For Each entry As KeyValuePair(Of Integer, TubingSystem) In _usedTubingSystems
+                    If entry.Value.OperationMode = OperationModeKeys.リニューアル Then
                         cntRenewal = cntRenewal + 1
                     End If
                 Next
