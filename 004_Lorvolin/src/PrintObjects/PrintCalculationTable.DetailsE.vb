@@ -102,7 +102,7 @@ Partial Class PrintCalculationTable
                 Else
                     ' This wraps the system's set master in a new OutdoorUnit so it can go through
                     ' the same SetOutdoorUnit_E path as the individual units.
-                    Dim iOU As OutdoorUnit = CType(_root.ObjectCreator.CreateOutdoorUnit, OutdoorUnit)
+                    Dim iOU As OutdoorUnit = _root.ObjectCreator.CreateOutdoorUnit
                     iOU.Master = ts.SetOutdoorUnit
 
                     ' 室外機（一括）
@@ -349,7 +349,7 @@ Partial Class PrintCalculationTable
 
                                     Case EColKeys.実能力_kW
                                         If Not iIU.MasterDivision.AHUkitFlg Then
-                                            text = (calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW(CType(iCoolHeat, PpgGlobalModule.CoolHeatKeys))).ToString(PpgGlobalModule.ConvertFormat("0.00"))
+                                            text = (calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW(iCoolHeat)).ToString(PpgGlobalModule.ConvertFormat("0.00"))
                                             taJyous = TextAlignKeys.Right
                                         Else
                                             text = "-"
@@ -360,7 +360,7 @@ Partial Class PrintCalculationTable
 
                                     Case EColKeys.実能力_kW_顕熱表示用_潜熱
                                         If Not iIU.MasterDivision.AHUkitFlg Then
-                                            text = (calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW(CType(iCoolHeat, PpgGlobalModule.CoolHeatKeys))).ToString(PpgGlobalModule.ConvertFormat("0.00"))
+                                            text = (calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW(iCoolHeat)).ToString(PpgGlobalModule.ConvertFormat("0.00"))
                                             taJyous = TextAlignKeys.Right
                                         Else
                                             text = "-"

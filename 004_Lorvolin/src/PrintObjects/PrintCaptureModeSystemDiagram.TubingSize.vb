@@ -678,8 +678,7 @@ NEXT_COLUMN:
                                     ' the FixedTube value at AddChargeIndex. Otherwise district is
                                     ' divided by 1000, e.g. 40 prints as 0.040.
                                     If district > 0 Then
-                                        Dim economize As Double = district / 1000.0
-                                        text = economize.ToString(PpgGlobalModule.ConvertFormat("0.000"))
+                                        text = (district / 1000.0).ToString(PpgGlobalModule.ConvertFormat("0.000"))
                                     Else
                                         'Fixedマスタから値を取得する
                                         text = fixed.AddCharge(system.OutdoorUnitDivision.AddChargeIndex).ToString(PpgGlobalModule.ConvertFormat("0.000"))

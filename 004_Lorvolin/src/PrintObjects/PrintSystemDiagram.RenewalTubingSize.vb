@@ -586,7 +586,7 @@ Namespace PrintObjects
 
                         If Not t.OutdoorUnitDivision Is Nothing AndAlso t.OperationMode = PpgGlobalModule.OperationModeKeys.リニューアル Then
                             Dim _y As Single = _currentY
-                            Dim _x As Single = CSng(r_right)
+                            Dim _x As Single = r_right
                             Dim addChargeValue As Double = t.AdditionalChargeAmount
 
                             ' For UX1600 halves, a clear flag means the first half, so the first
@@ -854,7 +854,7 @@ Namespace PrintObjects
                     End If
                     tubingSystemCounter = tubingSystemCounter_prev1
 
-                    g.DrawRectangle(Me._linePen, CSng(_infoArea.Left), CSng(_currentTableTopLine), CSng(_infoArea.Width), _currentTableUnderLine - _currentTableTopLine)
+                    g.DrawRectangle(Me._linePen, _infoArea.Left, _currentTableTopLine, _infoArea.Width, _currentTableUnderLine - _currentTableTopLine)
                 End If
 
                 'Prev When Beginning Next Block
