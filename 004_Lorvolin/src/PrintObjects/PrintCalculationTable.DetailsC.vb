@@ -204,10 +204,10 @@ Namespace PrintObjects
                             myIndoor = ts.IndoorUnits.ItemAt(_IndoorIndex)
                             currentCRow = currentCRow + 1
 
-                            ' Columns run from 番号_図番 up to value 18 of CColKeys. Only those for
+                            ' Columns run from 番号_図番 up to CColKeys.max. Only those for
                             ' which exclusionCheck_CColKeys returns True get text or vertical
                             ' lines.
-                            For corow = CColKeys.番号_図番 To CType(18, CColKeys)
+                            For corow = CColKeys.番号_図番 To CColKeys.max
                                 If exclusionCheck_CColKeys(corow) Then
                                     ' Each indoor unit takes two sub-rows. colorow 0 is the
                                     ' cooling row and the next value is the heating row; the same
@@ -533,7 +533,7 @@ Namespace PrintObjects
             ' also when the table is incomplete, so each page's part of the table is boxed.
             p.DrawRectangle(_linePen, _drawArea.Left, _currentTableTopLine, _drawArea.Width, _currentTableUnderLine - _currentTableTopLine)
 
-            For corow = CColKeys.番号_図番 To CType(18, CColKeys)
+            For corow = CColKeys.番号_図番 To CColKeys.max
                 If exclusionCheck_CColKeys(corow) Then
                     Select Case corow
                         Case CColKeys.空気条件_補正係数, CColKeys.配管相当長_相当長, CColKeys.配管相当長_補正係数

@@ -59,7 +59,7 @@ Namespace PrintObjects
             tmpTubingSystem = Nothing
 
             ' タイトル行
-            For key As AColKeys = AColKeys.系統名 To CType(19, AColKeys)
+            For key As AColKeys = AColKeys.系統名 To AColKeys.max
                 If exclusionCheck_AColKeys(key) = True Then
                     Select Case key
                         Case AColKeys.系統名

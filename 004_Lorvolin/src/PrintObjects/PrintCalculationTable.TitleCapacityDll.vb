@@ -56,7 +56,7 @@ Partial Friend Class PrintCalculationTable
 			End With
 			
 			' Only columns that pass exclusionCheck_DColKeys get headings and dividers.
-			For currentCold As DColKeys = DColKeys.系統名 To CType(21, DColKeys)
+			For currentCold As DColKeys = DColKeys.系統名 To DColKeys.max
 				If exclusionCheck_DColKeys(currentCold) Then
 					' Each case sets only some of the four strings, so all four are cleared first.
 					' Otherwise a heading or unit from the previous column would be printed again

@@ -166,7 +166,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                                 ' an outdoor division, the cell stays blank.
                                 If targetTS.OutdoorUnitDivision.CalcPatternKey = PpgGlobalModule.CalcPatternKeys.能力計算DLL Then
                                     '文言
-                                    header = _root.TextManager.GetFormattedText(50339, New String() {targetTS(PpgGlobalModule.CoolHeatKeys.冷房).ToString("0.00"), targetTS(PpgGlobalModule.CoolHeatKeys.暖房).ToString("0.00")})
+                                    header = _root.TextManager.GetFormattedText(TextResourceKeys.印刷_能力計算DLL負荷率表示, New String() {targetTS(PpgGlobalModule.CoolHeatKeys.冷房).ToString("0.00"), targetTS(PpgGlobalModule.CoolHeatKeys.暖房).ToString("0.00")})
                                 Else
                                     header = targetTS(PpgGlobalModule.CoolHeatKeys.冷房).ToString("0.00") & "%"
                                 End If

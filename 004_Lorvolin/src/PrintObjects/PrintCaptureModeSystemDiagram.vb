@@ -316,7 +316,7 @@ Namespace PrintObjects
             args.PrintMode = True
             args.ShapeColor = Color.Empty
             args.LineWidthDraw = True
-            args.PaperColorRightDarkMode = CType(0, SdoColorRightDarkModes)
+            args.PaperColorRightDarkMode = SdoColorRightDarkModes.OuterPrintMode
 
             DeviceSetClip(args, rg, originPoint.Y)
             _sdoPage.Shapes.DrawBackground(args)

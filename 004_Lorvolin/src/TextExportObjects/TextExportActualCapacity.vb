@@ -286,7 +286,7 @@ Namespace TextExportObjects
 
                     Next
 
-                    SetData(_row, ASystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(70314, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
+                    SetData(_row, ASystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(TextResourceKeys.Const0314_, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
 
                     Dim totalIndoorKeyCapacityCooling As Decimal = Decimal.Zero
                     For i As Integer = 0 To ts.IndoorUnits.Count - 1
@@ -591,7 +591,7 @@ Namespace TextExportObjects
                     SetData(_row + y, BSystemInformationColumnKeys.室外温湿度条件, data)
                 Next
 
-                SetData(_row, BSystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(70314, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
+                SetData(_row, BSystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(TextResourceKeys.Const0314_, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
             End If
 
             ' This skips the two value rows and one blank row.
@@ -697,7 +697,7 @@ Namespace TextExportObjects
                     data &= _root.TextManager.GetText(TextResourceKeys.Percent)
                     SetData(_row + y, CSystemInformationColumnKeys.室外温湿度条件, data)
                 Next
-                SetData(_row, CSystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(70314, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
+                SetData(_row, CSystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(TextResourceKeys.Const0314_, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
             End If
 
             ' This skips the two value rows and one blank row before the table headings.
@@ -898,7 +898,7 @@ Namespace TextExportObjects
 
                     Next
 
-                    SetData(_row, DSystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(70314, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
+                    SetData(_row, DSystemInformationColumnKeys.相当長, _root.TextManager.GetFormattedText(TextResourceKeys.Const0314_, New String() {ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0"))}))
 
                     ' This sums rated capacities from GetCapacity, not calculated results. An
                     ' empty indoor list gives 0.00.
