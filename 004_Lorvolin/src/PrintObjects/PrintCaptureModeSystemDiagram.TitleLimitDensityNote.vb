@@ -238,20 +238,20 @@ Partial Public Class PrintCaptureModeSystemDiagram
             Dim targetTS As Lorvolin.DocumentObjects.TubingSystem = _usedTubingSystems.Values(index)
 
             Dim refrAmount As Double = targetTS.GetRefrigerantAmount(False, 0)
-            Dim match As Double = targetTS.RoomCapacity
-            Dim matchDensity = 0.0R
+            Dim roomCap As Double = targetTS.RoomCapacity
+            Dim roomDensity = 0.0R
             '標準アップは居室容量で検証
-            If match <> 0.0R Then
+            If roomCap <> 0.0R Then
                 ' Density is kg per m3, rounded to three places before the limit checks. For
                 ' example, 12.5 kg / 30 m3 = 0.41667, which rounds to 0.417 and passes 0.42. A raw
                 ' 0.4204 rounds to 0.420 and also passes. A zero capacity leaves the density at 0,
                 ' which avoids dividing by zero.
-                matchDensity = Math.Round(refrAmount / match, 3)
+                roomDensity = Math.Round(refrAmount / roomCap, 3)
             End If
-            Dim bmatch As Double = targetTS.BottomRoomCapacity
-            Dim bmatchDensity = 0.0R
-            If bmatch <> 0.0R Then
-                bmatchDensity = Math.Round(refrAmount / targetTS.BottomRoomCapacity, 3)
+            Dim bottomRoomCap As Double = targetTS.BottomRoomCapacity
+            Dim bottomRoomDensity = 0.0R
+            If bottomRoomCap <> 0.0R Then
+                bottomRoomDensity = Math.Round(refrAmount / targetTS.BottomRoomCapacity, 3)
             End If
 
             '系統間の横線
@@ -282,12 +282,12 @@ Partial Public Class PrintCaptureModeSystemDiagram
                 sfmt.Dispose()
                 _currentY += drawArea.Height + _normalFontMarginTop
 
-            ElseIf match = 0 And bmatch = 0 Then
+            ElseIf roomCap = 0 And bottomRoomCap = 0 Then
                 text = _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 8)
                 _textSize = g.MeasureString(text, _normalFont)
                 g.DrawString(text, _normalFont, Brushes.Black, columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 2.5F, _currentY + _normalFontMarginTop)
                 _currentY += _normalFontHeight
-            ElseIf matchDensity <= 0.42 And bmatchDensity <= 0.39 Then
+            ElseIf roomDensity <= 0.42 And bottomRoomDensity <= 0.39 Then
                 text = _root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 6)
                 _textSize = g.MeasureString(text, _normalFont)
                 g.DrawString(text, _normalFont, Brushes.Black, columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 2.5F, _currentY + _normalFontMarginTop)
@@ -295,7 +295,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
             Else
                 Dim DrawOk As Boolean
                 DrawOk = True
-                If matchDensity > 0.42 Then
+                If roomDensity > 0.42 Then
                     DrawOk = False
 
                     'エラー文言出力
@@ -305,7 +305,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                     _currentY += _normalFontHeight
 
                     '冷媒量を出力する
-                    text = "冷媒量(" + refrAmount.ToString("0.000") + "kg) 最小居室容量(" + match.ToString("0.0") + "m3)"
+                    text = "冷媒量(" + refrAmount.ToString("0.000") + "kg) 最小居室容量(" + roomCap.ToString("0.0") + "m3)"
                     g.DrawString(text, _normalFont, Brushes.Black, columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 3.5F, _currentY + _normalFontMarginTop)
                     _currentY += _normalFontHeight
 
@@ -327,7 +327,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                 ' Bottom-room density above 0.42 uses message 53, and density above 0.39 up to
                 ' 0.42 uses message 52. Only the 52 branch adds a blank line when the room-density
                 ' error was already printed.
-                If bmatchDensity > 0.42 Then
+                If bottomRoomDensity > 0.42 Then
 
                     'エラー文言出力
                     Dim strError As String = _root.TextManager.GetText(TextResourceKeys.MSG_エラーチェック関連, 50) + "で基準値を超えています。"
@@ -336,7 +336,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                     _currentY += _normalFontHeight
 
                     '冷媒量を出力する
-                    text = "冷媒量(" + refrAmount.ToString("0.000") + "kg) 最小居室容量(" + bmatch.ToString("0.0") + "m3)"
+                    text = "冷媒量(" + refrAmount.ToString("0.000") + "kg) 最小居室容量(" + bottomRoomCap.ToString("0.0") + "m3)"
                     g.DrawString(text, _normalFont, Brushes.Black, columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 3.5F, _currentY + _normalFontMarginTop)
                     _currentY += _normalFontHeight
 
@@ -351,7 +351,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                     sfmt.Dispose()
                     _currentY += drawArea.Height + _normalFontMarginTop
 
-                ElseIf bmatchDensity > 0.39 Then
+                ElseIf bottomRoomDensity > 0.39 Then
                     If DrawOk = False Then
                         _currentY += _normalFontHeight
                     End If
@@ -362,7 +362,7 @@ Partial Public Class PrintCaptureModeSystemDiagram
                     _currentY += _normalFontHeight
 
                     '冷媒量を出力する
-                    text = "冷媒量(" + refrAmount.ToString("0.000") + "kg) 最小居室容量(" + bmatch.ToString("0.0") + "m3)"
+                    text = "冷媒量(" + refrAmount.ToString("0.000") + "kg) 最小居室容量(" + bottomRoomCap.ToString("0.0") + "m3)"
                     g.DrawString(text, _normalFont, Brushes.Black, columnMap(LimitDensityColumns.記号).Left + _normalFontWidth * 3.5F, _currentY + _normalFontMarginTop)
                     _currentY += _normalFontHeight
 
