@@ -372,7 +372,7 @@ Partial Class PrintCalculationTable
                                     Case EColKeys.実能力_kW_顕熱表示用_顕熱
                                         If Not iIU.MasterDivision.AHUkitFlg Then
                                             If iCoolHeat = CoolHeatKeys.冷房 Then
-                                                text = (calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW_SH(CType(iCoolHeat, CoolHeatKeys))).ToString(PpgGlobalModule.ConvertFormat("0.00"))
+                                                text = (calc.IndoorUnitCalcResult(iIU.Key).ActualCapacity_KW_SH(iCoolHeat)).ToString(PpgGlobalModule.ConvertFormat("0.00"))
                                                 taJyous = TextAlignKeys.Right
                                             Else
                                                 text = "-"

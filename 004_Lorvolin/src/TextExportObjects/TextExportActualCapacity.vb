@@ -318,7 +318,7 @@ Namespace TextExportObjects
                             totalOutdoorKeyCapacityCooling1 = cr.TotalOutdoorUnitResult.EstimationCapa_kw( _
                             PpgGlobalModule.CoolHeatKeys.冷房)
                         End If
-                        totalOutdoorKeyCapacityCooling += CDec(totalOutdoorKeyCapacityCooling1)
+                        totalOutdoorKeyCapacityCooling += totalOutdoorKeyCapacityCooling1
                     Next
                     data = totalOutdoorKeyCapacityCooling.ToString(PpgGlobalModule.ConvertFormat("0.00"))
                     SetData(_row, ASystemInformationColumnKeys.合計室外機補正能力, data)
@@ -333,7 +333,7 @@ Namespace TextExportObjects
                             totalOutdoorKeyCapacityHeating1 = cr.TotalOutdoorUnitResult.EstimationCapa_kw( _
                             PpgGlobalModule.CoolHeatKeys.暖房)
                         End If
-                        totalOutdoorKeyCapacityHeating += CDec(totalOutdoorKeyCapacityHeating1)
+                        totalOutdoorKeyCapacityHeating += totalOutdoorKeyCapacityHeating1
                     Next
                     data = totalOutdoorKeyCapacityHeating.ToString(PpgGlobalModule.ConvertFormat("0.00"))
                     SetData(_row + 1, ASystemInformationColumnKeys.合計室外機補正能力, data)
@@ -974,7 +974,7 @@ Namespace TextExportObjects
                     Dim totalInKeyCapacity_c As Decimal = Decimal.Zero
                     Dim totalInKeyCapacity_c1 As Decimal = Decimal.Zero
                     For i As Integer = 0 To ts.IndoorUnits.Count - 1
-                        totalInKeyCapacity_c1 = CDec(cr.IndoorUnitCalcResult(ts.IndoorUnits.ItemAt(i).Key).ActualCapacity_kw(PpgGlobalModule.CoolHeatKeys.冷房))
+                        totalInKeyCapacity_c1 = cr.IndoorUnitCalcResult(ts.IndoorUnits.ItemAt(i).Key).ActualCapacity_kw(PpgGlobalModule.CoolHeatKeys.冷房)
                         totalInKeyCapacity_c += totalInKeyCapacity_c1
                     Next
                     data = totalInKeyCapacity_c.ToString(PpgGlobalModule.ConvertFormat("0.00"))
@@ -983,7 +983,7 @@ Namespace TextExportObjects
                     Dim totalInKeyCapacity_h As Decimal = Decimal.Zero
                     Dim totalInKeyCapacity_h1 As Decimal = Decimal.Zero
                     For i As Integer = 0 To ts.IndoorUnits.Count - 1
-                        totalInKeyCapacity_h1 = CDec(cr.IndoorUnitCalcResult(ts.IndoorUnits.ItemAt(i).Key).ActualCapacity_kw(PpgGlobalModule.CoolHeatKeys.暖房))
+                        totalInKeyCapacity_h1 = cr.IndoorUnitCalcResult(ts.IndoorUnits.ItemAt(i).Key).ActualCapacity_kw(PpgGlobalModule.CoolHeatKeys.暖房)
                         totalInKeyCapacity_h += totalInKeyCapacity_h1
                     Next
                     data = totalInKeyCapacity_h.ToString(PpgGlobalModule.ConvertFormat("0.00"))
