@@ -169,7 +169,7 @@ Friend Class AddressSettingsDialog
         '****************************************************************************************************
         '   必要ない機能は非表示にする
         '****************************************************************************************************
-        Me.zoneNoCorrectionsButton.Visible = False      'BUG-4219 対応(2013/03/29)
+        Me.zoneNoCorrectionsButton.Visible = False
 
 
         ' The label depends on _controllerType and _zoneRangeKey, so it must follow the controller
@@ -330,7 +330,7 @@ Friend Class AddressSettingsDialog
     End Sub
 
     Private Sub WriteAddress()
-        ' 2013/01/21 BUG-1109 コントローラタイプ毎にアドレスリストを精査
+        ' コントローラタイプ毎にアドレスリストを精査
         Select Case Me._controllerType
 
             Case ObjectTypeKeys.インテリジェントコントローラ
@@ -362,7 +362,7 @@ Friend Class AddressSettingsDialog
                     Dim indoorUnit As DocumentObjects.IndoorUnit = CType(.Rows(row).UserData, DocumentObjects.IndoorUnit)
                     Dim controllerAddressInUnit As DocumentObjects.ControllerAddress = Nothing
 
-                    ' 2013/01/21 BUG-1109 コントローラタイプ毎にアドレスリストを作成
+                    ' コントローラタイプ毎にアドレスリストを作成
                     Select Case Me._controllerType
                         Case ObjectTypeKeys.インテリジェントコントローラ
                             controllerAddressInUnit = Me._ic.Addresses.Add()

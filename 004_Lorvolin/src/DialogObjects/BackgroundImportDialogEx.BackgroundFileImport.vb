@@ -95,13 +95,13 @@ Partial Public Class BackgroundImportDialogEx
             End Try
         End If
 
-        '// 2014.06.26 ステータスバーの表示のクリア W2000001815 追加
+        '// ステータスバーの表示のクリア
         ShowStatusLabel("")
 
         If Not imageInfo Is Nothing Then
             Me.Cursor = Cursors.WaitCursor
 
-            '// 2014.06.26 選択シェイプのクリア W2000001815 修正
+            '// 選択シェイプのクリア
             _sdoActivePage.Selection.Clear()
 
             '-- UndoBuffer作成 
@@ -280,7 +280,7 @@ Partial Public Class BackgroundImportDialogEx
     ' <returns>生成したSdoImageInfoクラスのオブジェクト。指定ファイルが画像ファイルでない場合は空オブジェクト</returns>
     ' <remarks></remarks>
     ' <history>
-    '   2011.12.06  PDF取込で解像度を指定する（W2000001025）
+    '   2011.12.06  PDF取込で解像度を指定する
     ' </history>
     ' *****************************************************************************************************
     Private Function GetSdoImageInfo(ByVal pdfPage As Aspose.Pdf.Page, ByRef retException As System.Exception, _
@@ -404,8 +404,8 @@ Partial Public Class BackgroundImportDialogEx
     ' <remarks></remarks>
     ' <history>
     '   2010.06.03  SdoImageシェイプサイズを2000mm*1414mmになるように書く倍率を計算し保存する
-    '   2010.06.04  印刷サイズをA4サイズに変更（W2000001028）
-    '   2013.12.04  UnDo中にダイアログを開くのでは操作に支障をきたすためImportより先に倍率計算 W2000001664
+    '   2010.06.04  印刷サイズをA4サイズに変更
+    '   2013.12.04  UnDo中にダイアログを開くのでは操作に支障をきたすためImportより先に倍率計算
     ' </history>
     ' *******************************************************************************************************************
     Private Function InsertImageData(ByVal page As SdoPage, ByVal undoBuffer As SdoUndoBuffer, _
@@ -747,8 +747,7 @@ Partial Public Class BackgroundImportDialogEx
     ' <param name="adjustValue">補正値オブジェクト</param>
     ' <remarks></remarks>
     ' <history>
-    '   2010.06.09  「背景図のインポート中に正確に背景を取り込む（W2000000814対応）」
-    '   2010.06.29  「W2000000999」対応
+    '   2010.06.09  「背景図のインポート中に正確に背景を取り込む」
     ' </history>
     '***********************************************************************************
     Private Sub LoadBackgroundAdjustValue(ByVal adjustValue As BackgroundAdjustValue)

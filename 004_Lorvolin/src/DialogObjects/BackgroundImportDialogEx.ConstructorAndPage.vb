@@ -401,7 +401,7 @@ Partial Public Class BackgroundImportDialogEx
             Dim sourceShape As SdoShape = _sourceSdoPage.Shapes.Last
             While Not sourceShape Is Nothing
 
-                '2019.4.15 A_バグ票対応 No.404 図面のインポートでテキスト除外を行わない場合、Undoが正しく行われない
+                '図面のインポートでテキスト除外を行わない場合、Undoが正しく行われない
                 If sourceShape.Layer.Background Then
 
                     If Not _sdoActivePage.Shapes.Contains(sourceShape.Key) Then
@@ -452,7 +452,7 @@ Partial Public Class BackgroundImportDialogEx
                 If layer.OwnerData <> -1 Then
 
 
-                    '2019.4.8 A_バグ票対応 No.389 図面インポートする際にcadのレイヤー名がタイトルに記されてしまうことが起こるため修正
+                    '図面インポートする際にcadのレイヤー名がタイトルに記されてしまうことが起こるため修正
                     If _sourceSdoPage.Layers.Contains(layer.Key) Then
 
                         ' 更新
@@ -599,7 +599,7 @@ Partial Public Class BackgroundImportDialogEx
         ' unchanged. A shape with no vertices is tested by its pin.
         Dim _checkPointColl As SdoPointCollection = shape.Vertexes.Clone
 
-        '2015.11.10 点が存在しないシェイプについて描画エリアに無条件で重なるよう修正 UT_No10
+        '点が存在しないシェイプについて描画エリアに無条件で重なるよう修正
         If _checkPointColl.Count = 0 Then
             _checkPointColl.Add(shape.Pin)
         End If

@@ -83,7 +83,6 @@ Partial Public Class CentralizedControlEquipmentDialog
         InitializeImageList()
         InitializeEquipmentTree()
         InitializeSystemTree()
-        'StepNo:7
         expandSystemNodeToolStripButton.Visible = False
         expandSystemNodeToolStripSeparator.Visible = False
         ' Data is loaded only after both the equipment tree and the system tree are initialized.

@@ -113,9 +113,9 @@ Partial Friend Class IndoorUnitProperty
 
         InitializeAngleUpDown()                    'UIの初期化
 
-        InitializeElevention()                      'UI初期化 #3174
+        InitializeElevention()                      'UI初期化
 
-        Me.InitializeRoomNameComboBox()             'UI初期化 #3327
+        Me.InitializeRoomNameComboBox()             'UI初期化
 
         'メインリモコンコンボボックス
         Me.InitMainRmCombo()
@@ -321,9 +321,9 @@ Partial Friend Class IndoorUnitProperty
 
         InitializeAngleUpDown()                    'UIの初期化
 
-        InitializeElevention()                      'UI初期化 #3174
+        InitializeElevention()                      'UI初期化
 
-        Me.InitializeRoomNameComboBox()             'UI初期化 #3327
+        Me.InitializeRoomNameComboBox()             'UI初期化
 
         'メインリモコンコンボボックス
         Me.InitMainRmCombo()

@@ -121,7 +121,7 @@ Namespace DialogObjects
                     ' selection.
                     .SelectedItem = Nothing
                 ElseIf Me._indoorUnit.RemoteControllerCount > 0 Then
-                    '台数選択時のデフォルト値変更　チェックリストNo.61対応
+                    '台数選択時のデフォルト値変更
                     .SelectedIndex = Me._indoorUnit.RemoteControllerCount - 1
                 End If
             End With
@@ -260,7 +260,7 @@ Namespace DialogObjects
                         Next
                     End If
                 Case DrawingModeKeys.平面図
-                    '現在平面図のみ状態表示にルームのコンボを表示するため　チェックリストNo.25対応
+                    '現在平面図のみ状態表示にルームのコンボを表示するため
                     'ルーム情報を取得し、ルーム名称を入れる
                     If (Me._document.Rooms.Count) > 0 Then
                         For Each roomItem As Room In Me._document.Rooms
@@ -503,7 +503,7 @@ Namespace DialogObjects
                         If useFlg Then
                             Me.indoorUnitComboBox.Items.Add(indoorUnit)
 
-                            '相違する場合があるので元オブジェクトの方で比較する修正　チェックリストNo.116
+                            '相違する場合があるので元オブジェクトの方で比較する修正
                             If indoorUnit Is Me._indoorUnit.Master Then
                                 Me.indoorUnitComboBox.SelectedItem = indoorUnit
                             End If

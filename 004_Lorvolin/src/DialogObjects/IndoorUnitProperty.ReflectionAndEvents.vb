@@ -15,7 +15,6 @@ Namespace DialogObjects
         ''' </summary>
         Public Sub ReflectionInputData(ByVal iu As DocumentObjects.IndoorUnit)
 
-            '2018/06/04 SD005TSF
             If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
                 ' Checked before Master is reassigned; only a change of model clears the capacity
                 ' error.
@@ -105,7 +104,6 @@ Namespace DialogObjects
 
                     If Not _modelNameVarious Or indoorUnitComboBox.SelectedItem IsNot Nothing Then
 
-                        '2018/06/04 SD005TSF
                         If Not iu.Master Is FixedDataObjects.FixedDatas.IndoorUnits(CType(Me.indoorUnitComboBox.SelectedItem, FixedDataObjects.FixedIndoorUnit).Key) Then
                             iu.IsCapacityError = False
                         End If
@@ -220,7 +218,6 @@ Namespace DialogObjects
 
                     End If
 
-                    '2018/01/18 タブSD001TSF
                     If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
 
                         ' In overseas mode, a unit fed by exactly one item that is a tube has that
@@ -360,7 +357,7 @@ Namespace DialogObjects
                 'パネルの場合
                 If remote.CategoryKey = RemoteControllerKeys.コントローラパネル Then isAvailable = False
 
-                '子機の場合(No.614)
+                '子機の場合
                 If remote.IsWirelessSender = True Then isAvailable = False
 
                 'ゾーンコントローラー
@@ -434,7 +431,7 @@ Namespace DialogObjects
 
             Dim mainRemote As FixedDataObjects.FixedRemoteController = GetSelectMainRm()
 
-            'ワイヤレスレシーバーが既定かどうか(No.614)
+            'ワイヤレスレシーバーが既定かどうか
             Dim isWirelessReceiver As Boolean = False
 
             ' No main controller, or a wireless receiver, means wireless senders are offered as
@@ -449,7 +446,6 @@ Namespace DialogObjects
             If mainRemote IsNot Nothing AndAlso mainRemote.IsZoneController = True Then
                 isZoneController = True
             End If
-            '2019/10/11 修正No.685
             If isWirelessReceiver = True Then isZoneController = False
 
             ' The label text and the offered items differ for zone controllers (text 192) and for
@@ -465,7 +461,7 @@ Namespace DialogObjects
 
                 Dim isAvailable As Boolean = False
 
-                'ワイヤレスレシーバーの場合(No.614)
+                'ワイヤレスレシーバーの場合
                 If isWirelessReceiver = True AndAlso remote.IsWirelessSender = True Then isAvailable = True
 
                 'ゾーンコントローラの場合
@@ -534,8 +530,6 @@ Namespace DialogObjects
                 'パネルの場合
                 If remote.CategoryKey = RemoteControllerKeys.コントローラパネル Then isAvailable = False
 
-                ' 2019/06/10 修正No.647
-                ''In mantis #381
                 ''When PAW-23FA2 is selected, main remote of subremote isn't displayed in section of main remote.
                 'subremote is displayed when other main remote does not include it, but is not displayed on main section.
                 If mainRemote Is Nothing OrElse Not (mainRemote.CombinedRemoConKeys.Contains(remote.Key)) OrElse Not (remote.CombinedRemoConKeys.Contains(mainRemote.Key)) Then
@@ -601,7 +595,7 @@ Namespace DialogObjects
 
             If _subRmList.Count = 0 Then
 
-                'サブリモコンの文字は常に有効(No.593)
+                'サブリモコンの文字は常に有効
                 SetC1ComboEnable(_subRmC1Combo, False)
                 rmSubLabel.Enabled = False
                 _subRmC1Combo.Text = item_None

@@ -253,7 +253,6 @@ Partial Friend Class IndoorUnitProperty
         End If
     End Sub
 
-    '//Issue.344 20160726
     Private Sub drawingNoText_input(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles drawingNumberTextBox.KeyPress
         If (_root.ApplicationMode = Root.ApplicationModeKeys.国内) Then
             If e.KeyChar = Chr(Keys.Back) Then Return

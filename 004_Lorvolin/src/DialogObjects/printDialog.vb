@@ -1053,7 +1053,7 @@ Public Class printDialog
 
         End If
         'メモリに展開されている図面を再描画する
-        Dim tubingSysytem As TubingSystem  '#4100 2012/08/20 Add
+        Dim tubingSysytem As TubingSystem
         Dim tubingSystems As TubingSystems = _root.ActiveDocument.TubingSystems
         For Each tubingSysytem In tubingSystems
             Select Case tubingSysytem.DrawingMode
@@ -1217,7 +1217,6 @@ Public Class printDialog
         Return result
     End Function
 
-    '#4095 2012/05/23 Add
     Private Sub OutputExcelFileButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
                 Handles OutputExcelFileButton.Click
         '出力対象のExcelファイルが選択されているか
