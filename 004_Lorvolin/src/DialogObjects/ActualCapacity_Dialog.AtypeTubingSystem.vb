@@ -294,7 +294,7 @@ Partial Friend Class actualCapacity_Dialog
                                     Select Case j
                                         Case 2
                                             Dim flowvalue As String = ""
-                                            For Each owform As OutdoorUnit In ts.OutdoorUnits
+                                            For Each ou As OutdoorUnit In ts.OutdoorUnits
                                                 ' The separator goes only between values. For
                                                 ' example, two outdoor units with flows 12 and 15
                                                 ' give "12/15", and a system with no outdoor units
@@ -302,7 +302,7 @@ Partial Friend Class actualCapacity_Dialog
                                                 If flowvalue.Length > 0 Then
                                                     flowvalue += "/"
                                                 End If
-                                                flowvalue += owform.WaterFlow.ToString
+                                                flowvalue += ou.WaterFlow.ToString
                                             Next
 
                                             Me._item.Data = flowvalue

@@ -526,16 +526,16 @@ TypeOf mainGrid.Rows(row).UserData Is Lorvolin.DocumentObjects.Floor Then
                 flr = _document.Floors.Add
                 flr.Page.OwnerContainer = flr.Container
                 If _document.Floors.Count > 1 Then
-                    For Each fff As Lorvolin.DocumentObjects.Floor In _document.Floors
-                        If fff IsNot flr Then
-                            flr.Page.PaperKey = fff.Page.PaperKey
+                    For Each otherFloor As Lorvolin.DocumentObjects.Floor In _document.Floors
+                        If otherFloor IsNot flr Then
+                            flr.Page.PaperKey = otherFloor.Page.PaperKey
                             ' PaperOriginalSize is copied only for user-defined paper.
                             ' OnPaperInfoChanged is raised after all paper fields are set.
                             If flr.Page.PaperKey = SdoPaperKeys.User Then
-                                flr.Page.PaperOriginalSize = fff.Page.PaperOriginalSize
+                                flr.Page.PaperOriginalSize = otherFloor.Page.PaperOriginalSize
                             End If
-                            flr.Page.PaperOrientation = fff.Page.PaperOrientation
-                            flr.Page.PaperScale = fff.Page.PaperScale
+                            flr.Page.PaperOrientation = otherFloor.Page.PaperOrientation
+                            flr.Page.PaperScale = otherFloor.Page.PaperScale
                             flr.Page.OnPaperInfoChanged(EventArgs.Empty)
                             Exit For
                         End If

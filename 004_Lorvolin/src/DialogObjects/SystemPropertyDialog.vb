@@ -512,29 +512,29 @@ Public Class systemPropertyDialog
     ''' inclusive. On failure the text is selected and e.Cancel keeps focus in the box.
     ''' </summary>
     Private Sub OnTemperatureValidating(ByVal sender As Object, ByVal e As ComponentModel.CancelEventArgs)
-        Dim alwaysTemp As Temperature = _document.ActiveSystem.GetMaxTemperature()
+        Dim maxTemp As Temperature = _document.ActiveSystem.GetMaxTemperature()
         Dim minTemp As Temperature = _document.ActiveSystem.GetMinTemperature()
         Dim min As Double, max As Double
         Dim value As Double = ConvertValue.ToDouble(DirectCast(sender, TextBox).Text)
         Dim txt As TextBox = DirectCast(sender, TextBox)
         If sender Is dbSummerTextBox Then
             min = minTemp.DB.Summer
-            max = alwaysTemp.DB.Summer
+            max = maxTemp.DB.Summer
         ElseIf sender Is dbWinterTextBox Then
             min = minTemp.DB.Winter
-            max = alwaysTemp.DB.Winter
+            max = maxTemp.DB.Winter
         ElseIf sender Is wbSummerTextBox Then
             min = minTemp.WB.Summer
-            max = alwaysTemp.WB.Summer
+            max = maxTemp.WB.Summer
         ElseIf sender Is wbWinterTextBox Then
             min = minTemp.WB.Winter
-            max = alwaysTemp.WB.Winter
+            max = maxTemp.WB.Winter
         ElseIf sender Is rhSummerTextBox Then
             min = minTemp.RH.Summer
-            max = alwaysTemp.RH.Summer
+            max = maxTemp.RH.Summer
         ElseIf sender Is rhWinterTextBox Then
             min = minTemp.RH.Winter
-            max = alwaysTemp.RH.Winter
+            max = maxTemp.RH.Winter
         End If
         If value < min Or value > max Then
             Dim lowerMessage As String = _root.TextManager.GetText(11905)

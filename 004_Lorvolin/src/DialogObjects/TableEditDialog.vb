@@ -696,19 +696,19 @@ Partial Class tableEditDialog
             '図番
             Me.outdoorUnitC1FlexGrid.Item(_outdoorWR, 1) = ou.DrawingNumber
             If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
-                Dim ano As String = ""
+                Dim unitNumberList As String = ""
                 ' The unit-number choices are 1 up to the unit count, capped at 3, in the "|"
                 ' separated form used by ComboList. Example: 2 units give "1|2", and 5 units give
                 ' "1|2|3".
                 For index As Integer = 1 To ts.OutdoorUnits.Count
-                    If ano.Length = 0 Then
-                        ano = CStr(index)
+                    If unitNumberList.Length = 0 Then
+                        unitNumberList = CStr(index)
                     Else
-                        ano += "|" & CStr(index)
+                        unitNumberList += "|" & CStr(index)
                     End If
                     If index >= 3 Then Exit For
                 Next
-                Me.outdoorUnitC1FlexGrid.Cols(CInt(OutdoorUnitCols.ユニットNo)).ComboList = ano
+                Me.outdoorUnitC1FlexGrid.Cols(CInt(OutdoorUnitCols.ユニットNo)).ComboList = unitNumberList
                 ' 0 means no number has been assigned, and the cell is left empty.
                 If ou.UnitNumber <> 0 Then
                     Me.outdoorUnitC1FlexGrid.Item(_outdoorWR, CInt(OutdoorUnitCols.ユニットNo)) = ou.UnitNumber
