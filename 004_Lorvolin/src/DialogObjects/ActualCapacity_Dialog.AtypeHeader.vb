@@ -134,21 +134,21 @@ Partial Class actualCapacity_Dialog
                 ' first column.
                 Select Case CType(col, AActualCapacityHeaderColumns)
                     Case AActualCapacityHeaderColumns.定格能力_顕熱表示用_潜熱, AActualCapacityHeaderColumns.定格能力_顕熱表示用_顕熱, AActualCapacityHeaderColumns.空気条件による能力補正_空気条件, AActualCapacityHeaderColumns.空気条件による能力補正_補正係数, AActualCapacityHeaderColumns.配管相当長による能力補正_高低差, AActualCapacityHeaderColumns.配管相当長による能力補正_相当長, AActualCapacityHeaderColumns.配管相当長による能力補正_補正係数, AActualCapacityHeaderColumns.補正能力_kW, AActualCapacityHeaderColumns.補正能力_kcal_h, AActualCapacityHeaderColumns.実能力_kW, AActualCapacityHeaderColumns.実能力_kcal_h, AActualCapacityHeaderColumns.実能力_kW_顕熱表示用_潜熱, AActualCapacityHeaderColumns.実能力_kcal_h_顕熱表示用_潜熱, AActualCapacityHeaderColumns.実能力_kW_顕熱表示用_顕熱, AActualCapacityHeaderColumns.実能力_kcal_h_顕熱表示用_顕熱
-                        _item = .GetCellRange(2, CType(col, Integer), 3, CType(col, Integer))
+                        _item = .GetCellRange(2, col, 3, col)
                         If CType(col, AActualCapacityHeaderColumns) = AActualCapacityHeaderColumns.空気条件による能力補正_空気条件 Or CType(col, AActualCapacityHeaderColumns) = AActualCapacityHeaderColumns.補正能力_kW Or CType(col, AActualCapacityHeaderColumns) = AActualCapacityHeaderColumns.実能力_kW Or CType(col, AActualCapacityHeaderColumns) = AActualCapacityHeaderColumns.定格能力_顕熱表示用_潜熱 Then
                             ' A group range starts at its lead column and reaches right: +1 spans
                             ' two columns, +2 three, +3 four. The members of a group must
                             ' therefore stay contiguous, directly after their lead in the enum, or
                             ' the merge covers the wrong columns.
-                            _item2 = .GetCellRange(0, CType(col, Integer), 1, CType(col, Integer) + 1)
+                            _item2 = .GetCellRange(0, col, 1, col + 1)
                         ElseIf CType(col, AActualCapacityHeaderColumns) = AActualCapacityHeaderColumns.配管相当長による能力補正_高低差 Then
-                            _item2 = .GetCellRange(0, CType(col, Integer), 1, CType(col, Integer) + 2)
+                            _item2 = .GetCellRange(0, col, 1, col + 2)
                         ElseIf CType(col, AActualCapacityHeaderColumns) = AActualCapacityHeaderColumns.実能力_kW_顕熱表示用_潜熱 Then
-                            _item2 = .GetCellRange(0, CType(col, Integer), 1, CType(col, Integer) + 3)
+                            _item2 = .GetCellRange(0, col, 1, col + 3)
                         End If
                     Case Else
                         ' A column outside any group merges all four header rows into one cell.
-                        _item = .GetCellRange(0, CType(col, Integer), 3, CType(col, Integer))
+                        _item = .GetCellRange(0, col, 3, col)
                 End Select
 
                 ' Group text is written to _item2 only in the lead column's case. These are the
@@ -156,93 +156,93 @@ Partial Class actualCapacity_Dialog
                 Select Case CType(col, AActualCapacityHeaderColumns)
                     Case AActualCapacityHeaderColumns.番号_図番
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 70).Replace("|", vbCrLf)
-                        .Cols(CType(col, Integer)).Width = 81
+                        .Cols(col).Width = 81
                     Case AActualCapacityHeaderColumns.室名_品番
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 41).Replace("|", vbCrLf)
-                        .Cols(CType(col, Integer)).Width = 130
+                        .Cols(col).Width = 130
                     Case AActualCapacityHeaderColumns.冷暖房
                         ' The heating/cooling column gets only a width, so its merged header stays
                         ' empty.
-                        .Cols(CType(col, Integer)).Width = 49
+                        .Cols(col).Width = 49
                     Case AActualCapacityHeaderColumns.定格能力
                         ' The unit text goes on its own line under the label.
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 42).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 81)
-                        .Cols(CType(col, Integer)).Width = 61
+                        .Cols(col).Width = 61
                         ' SHDisplayMode swaps the total-capacity columns for the latent/sensible
                         ' split columns. Columns are hidden rather than removed, so all 23 indices
                         ' keep matching the enum in either mode.
-                        If _root.ActiveDocument.Properties.SHDisplayMode = True Then .Cols(CType(col, Integer)).Visible = False
+                        If _root.ActiveDocument.Properties.SHDisplayMode = True Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.定格能力_顕熱表示用_潜熱
                         _item2.Data = _root.TextManager.GetText(ikey, jkey, 116)
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 119) + _root.TextManager.GetText(ikey, jkey, 121)
-                        .Cols(CType(col, Integer)).Width = 61
+                        .Cols(col).Width = 61
                         If _root.ActiveDocument.Properties.SHDisplayMode = False Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.定格能力_顕熱表示用_顕熱
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 120) + _root.TextManager.GetText(ikey, jkey, 121)
-                        .Cols(CType(col, Integer)).Width = 61
+                        .Cols(col).Width = 61
                         If _root.ActiveDocument.Properties.SHDisplayMode = False Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.機種による能力補正係数
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 43).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 44).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 80)
-                        .Cols(CType(col, Integer)).Width = 77
+                        .Cols(col).Width = 77
                     Case AActualCapacityHeaderColumns.空気条件による能力補正_空気条件
                         _item2.Data = _root.TextManager.GetText(ikey, jkey, 96).Replace("|", vbCrLf)
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 75).Replace("|", vbCrLf)
-                        .Cols(CType(col, Integer)).Width = 73
+                        .Cols(col).Width = 73
                     Case AActualCapacityHeaderColumns.空気条件による能力補正_補正係数
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 76).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 80)
-                        .Cols(CType(col, Integer)).Width = 73
+                        .Cols(col).Width = 73
                     Case AActualCapacityHeaderColumns.配管相当長による能力補正_高低差
                         _item2.Data = _root.TextManager.GetText(ikey, jkey, 51).Replace("|", vbCrLf) + _root.TextManager.GetText(ikey, jkey, 64).Replace("|", vbCrLf)
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 71).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 83)
-                        .Cols(CType(col, Integer)).Width = 65
+                        .Cols(col).Width = 65
                     Case AActualCapacityHeaderColumns.配管相当長による能力補正_相当長
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 72).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 83)
-                        .Cols(CType(col, Integer)).Width = 65
+                        .Cols(col).Width = 65
                     Case AActualCapacityHeaderColumns.配管相当長による能力補正_補正係数
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 76).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 80)
-                        .Cols(CType(col, Integer)).Width = 65
+                        .Cols(col).Width = 65
                     Case AActualCapacityHeaderColumns.着霜_除霜による補正係数
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 53).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 55).Replace("|", vbCrLf)
-                        .Cols(CType(col, Integer)).Width = 79
+                        .Cols(col).Width = 79
                     Case AActualCapacityHeaderColumns.補正能力_kW
                         _item2.Data = _root.TextManager.GetText(ikey, jkey, 59).Replace("|", vbCrLf)
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 84)
-                        .Cols(CType(col, Integer)).Width = 64
+                        .Cols(col).Width = 64
                     Case AActualCapacityHeaderColumns.補正能力_kcal_h
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 82)
-                        .Cols(CType(col, Integer)).Width = 64
+                        .Cols(col).Width = 64
                     Case AActualCapacityHeaderColumns.室内外補正能力比による補正係数
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 61).Replace("|", vbCrLf)
-                        .Cols(CType(col, Integer)).Width = 86
+                        .Cols(col).Width = 86
                     Case AActualCapacityHeaderColumns.実能力_kW
                         _item2.Data = _root.TextManager.GetText(ikey, jkey, 62).Replace("|", vbCrLf)
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 84)
-                        .Cols(CType(col, Integer)).Width = 66
-                        If _root.ActiveDocument.Properties.SHDisplayMode Then .Cols(CType(col, Integer)).Visible = False
+                        .Cols(col).Width = 66
+                        If _root.ActiveDocument.Properties.SHDisplayMode Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.実能力_kcal_h
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 82)
-                        .Cols(CType(col, Integer)).Width = 66
-                        If _root.ActiveDocument.Properties.SHDisplayMode Then .Cols(CType(col, Integer)).Visible = False
+                        .Cols(col).Width = 66
+                        If _root.ActiveDocument.Properties.SHDisplayMode Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.実能力_kW_顕熱表示用_潜熱
                         _item2.Data = _root.TextManager.GetText(ikey, jkey, 62).Replace("|", vbCrLf)
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 119) + _root.TextManager.GetText(ikey, jkey, 121)
-                        .Cols(CType(col, Integer)).Width = 66
+                        .Cols(col).Width = 66
                         If _root.ActiveDocument.Properties.SHDisplayMode = False Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.実能力_kcal_h_顕熱表示用_潜熱
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 119) + _root.TextManager.GetText(ikey, jkey, 122)
-                        .Cols(CType(col, Integer)).Width = 66
+                        .Cols(col).Width = 66
                         If _root.ActiveDocument.Properties.SHDisplayMode = False Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.実能力_kW_顕熱表示用_顕熱
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 120) + _root.TextManager.GetText(ikey, jkey, 121)
-                        .Cols(CType(col, Integer)).Width = 66
+                        .Cols(col).Width = 66
                         If _root.ActiveDocument.Properties.SHDisplayMode = False Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.実能力_kcal_h_顕熱表示用_顕熱
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 120) + _root.TextManager.GetText(ikey, jkey, 122)
-                        .Cols(CType(col, Integer)).Width = 66
+                        .Cols(col).Width = 66
                         If _root.ActiveDocument.Properties.SHDisplayMode = False Then .Cols(col).Visible = False
                     Case AActualCapacityHeaderColumns.電気ヒータ
                         _item.Data = _root.TextManager.GetText(ikey, jkey, 63).Replace("|", vbCrLf) + vbCrLf + _root.TextManager.GetText(ikey, jkey, 81)
-                        .Cols(CType(col, Integer)).Width = 64
+                        .Cols(col).Width = 64
                 End Select
                 Select Case CType(col, AActualCapacityHeaderColumns)
                     ' Only the lead columns add _item2. For the other members of a group, _item2

@@ -166,10 +166,10 @@ Partial Friend Class actualCapacity_Dialog
                       ' The air condition text joins dry bulb, degree text, a space, relative
                       ' humidity and percent text. For example, summer 35 and 40 give "35.0", the
                       ' degree text, " 40" and the percent text.
-                      Dim c1 As Double = CType(If(e = CoolHeatKeys.冷房, ts.Temperature.DB.Summer, ts.Temperature.DB.Winter), Double)
+                      Dim c1 As Double = If(e = CoolHeatKeys.冷房, ts.Temperature.DB.Summer, ts.Temperature.DB.Winter)
                       Dim s As String = c1.ToString(ConvertFormat("0.0"))
                       s &= _root.TextManager.GetText(TextResourceKeys.度) & " "
-                      c1 = CType(If(e = CoolHeatKeys.冷房, ts.Temperature.RH.Summer, ts.Temperature.RH.Winter), Double)
+                      c1 = If(e = CoolHeatKeys.冷房, ts.Temperature.RH.Summer, ts.Temperature.RH.Winter)
                       s &= c1.ToString(ConvertFormat("0"))
                       s &= _root.TextManager.GetText(TextResourceKeys.Percent)
                       Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = s
@@ -256,10 +256,10 @@ Partial Friend Class actualCapacity_Dialog
                         .Data = "-"
                       End With
                     Case EActualCapacityHeaderColumns.空気条件による能力補正_空気条件
-                      Dim c1 As Double = CType(If(e = CoolHeatKeys.冷房, ts.Temperature.DB.Summer, ts.Temperature.DB.Winter), Double)
+                      Dim c1 As Double = If(e = CoolHeatKeys.冷房, ts.Temperature.DB.Summer, ts.Temperature.DB.Winter)
                       Dim s As String = c1.ToString(ConvertFormat("0.0"))
                       s &= _root.TextManager.GetText(TextResourceKeys.度) & " "
-                      c1 = CType(If(e = CoolHeatKeys.冷房, ts.Temperature.RH.Summer, ts.Temperature.RH.Winter), Double)
+                      c1 = If(e = CoolHeatKeys.冷房, ts.Temperature.RH.Summer, ts.Temperature.RH.Winter)
                       s &= c1.ToString(ConvertFormat("0"))
                       s &= _root.TextManager.GetText(TextResourceKeys.Percent)
                       Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = s
@@ -406,10 +406,10 @@ Partial Friend Class actualCapacity_Dialog
                       End If
                     Case EActualCapacityHeaderColumns.空気条件による能力補正_空気条件
                       If ind.MasterDivision.AHUkitFlg = False Then
-                        Dim c1 As Double = CType(If(e = CoolHeatKeys.冷房, ind.Temperature.DB.Summer, ind.Temperature.DB.Winter), Double)
+                        Dim c1 As Double = If(e = CoolHeatKeys.冷房, ind.Temperature.DB.Summer, ind.Temperature.DB.Winter)
                         Dim s As String = c1.ToString(ConvertFormat("0.0"))
                         s &= _root.TextManager.GetText(TextResourceKeys.度) & " "
-                        c1 = CType(If(e = CoolHeatKeys.冷房, ind.Temperature.RH.Summer, ind.Temperature.RH.Winter), Double)
+                        c1 = If(e = CoolHeatKeys.冷房, ind.Temperature.RH.Summer, ind.Temperature.RH.Winter)
                         s &= c1.ToString(ConvertFormat("0"))
                         s &= _root.TextManager.GetText(TextResourceKeys.Percent)
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = s

@@ -777,7 +777,7 @@ Namespace DialogObjects
                             Dim cadShape As CadPageShape = CType(sibling, CadPageShape)
                         Case SdoShapeTypes.イメージ
                             Dim cadShape = CType(sibling, SdoImageShape)
-                            cadShape.AlphaRatio = CType(opacityDouble, Single)
+                            cadShape.AlphaRatio = opacityDouble
                         Case SdoShapeTypes.テキスト
                             Dim cadShape = CType(sibling, SdoTextShape)
                             ' Color.FromArgb(alpha, baseColor) keeps the red, green and blue of

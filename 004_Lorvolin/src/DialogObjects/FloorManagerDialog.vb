@@ -741,7 +741,7 @@ TypeOf mainGrid.Rows(row).UserData Is Lorvolin.DocumentObjects.Floor Then
             For col As Integer = dialog.NumberOfFloor To 1 Step -1
                 mainGrid.Rows.Count += 1
                 mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.フロア名, col.ToString & "F")
-                mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.階高, CStr(CDbl(dialog.FloorHeight).ToString("0.00")))
+                mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.階高, dialog.FloorHeight.ToString("0.00"))
                 If col = 1 Then
                     mainGrid.SetCellCheck(mainGrid.Rows.Count - 1, Columns.GLフロアフラグ, CheckEnum.Checked)
                 End If
@@ -749,7 +749,7 @@ TypeOf mainGrid.Rows(row).UserData Is Lorvolin.DocumentObjects.Floor Then
             For col As Integer = 1 To dialog.NumberOfUndergroundFloor
                 mainGrid.Rows.Count += 1
                 mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.フロア名, "B" & col.ToString & "F")
-                mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.階高, CStr(CDbl(dialog.FloorHeight).ToString("0.00")))
+                mainGrid.SetData(mainGrid.Rows.Count - 1, Columns.階高, dialog.FloorHeight.ToString("0.00"))
             Next
         End If
         mainGrid.Redraw = True

@@ -502,7 +502,7 @@ Partial Friend Class IndoorUnitProperty
                     Exit Sub
                 Else
                     ' A default sender missing from the option list shows item_None instead.
-                    _mainRmOptionC1Combo.Text = CStr(item_None)
+                    _mainRmOptionC1Combo.Text = item_None
                 End If
             End If
 
@@ -533,7 +533,7 @@ Partial Friend Class IndoorUnitProperty
                     _subRmOptionC1Combo.SelectedIndex = defIndex + 1
                     Exit Sub
                 Else
-                    _subRmOptionC1Combo.Text = CStr(item_None)
+                    _subRmOptionC1Combo.Text = item_None
                 End If
             End If
 

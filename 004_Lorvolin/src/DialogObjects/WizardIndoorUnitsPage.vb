@@ -210,7 +210,7 @@ Public Class WizardIndoorUnitsPage
             If TypeOf (model) Is FixedIndoorUnit Then
                 Dim tempModel As FixedIndoorUnit = CType(model, FixedIndoorUnit)
                 If Convert.ToDouble(If(_parentForm.Document.Properties.Cycle = CycleKeys.Hz50, tempModel.Cool50Hz, tempModel.Cool60Hz)) >= rowData.Rated Then
-                    returnValue = CType(tempModel, FixedIndoorUnit)
+                    returnValue = tempModel
                     Exit For
                 End If
             End If
