@@ -214,7 +214,7 @@ Partial Friend Class actualCapacity_Dialog
                                 Next
 
                             Case ASystemInformationHeaderColumns.相当長
-                                Me._item.Data = Me._root.TextManager.GetFormattedText(70314, ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0")))
+                                Me._item.Data = Me._root.TextManager.GetFormattedText(TextResourceKeys.Const0314_, ts.MeasureCoefficient.ToString(PpgGlobalModule.ConvertFormat("0.0")))
 
                             Case ASystemInformationHeaderColumns.室内機補正能力合計
                                 ' In AHU kit capacity mode these cells keep their styling but get

@@ -344,7 +344,7 @@ Partial Friend Class actualCapacity_Dialog
                         Case CSystemInformationHeaderColumns.相当長
                             ' MeasureCoefficient is inserted, formatted to one decimal, into the
                             ' resource text 70314.
-                            _item.Data = _root.TextManager.GetFormattedText(70314, New String() {ts.MeasureCoefficient.ToString(ConvertFormat("0.0"))})
+                            _item.Data = _root.TextManager.GetFormattedText(TextResourceKeys.Const0314_, New String() {ts.MeasureCoefficient.ToString(ConvertFormat("0.0"))})
 
                     End Select
 

@@ -105,7 +105,7 @@ Namespace DialogObjects
                             Case ESystemInformationHeaderColumns.相当長
                                 ' Text 70314 is a template filled with the coefficient formatted
                                 ' to one decimal.
-                                _item.Data = _root.TextManager.GetFormattedText(70314, New String() {ts.MeasureCoefficient.ToString(ConvertFormat("0.0"))})
+                                _item.Data = _root.TextManager.GetFormattedText(TextResourceKeys.Const0314_, New String() {ts.MeasureCoefficient.ToString(ConvertFormat("0.0"))})
                         End Select
                         ' Merged columns add only _item here, because _item2 still holds the
                         ' previous column's cell range and would be added a second time.

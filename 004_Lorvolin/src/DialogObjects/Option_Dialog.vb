@@ -191,7 +191,7 @@ Partial Friend Class Option_Dialog
             .Items.Clear()
             For secKey As SystemDiagramSectionKeys = SystemDiagramSectionKeys.冷媒配管_配管サイズ To 6
                 ' The text id is 20800 + key - 1, so key 3 reads text 20802.
-                With .Items.Add(_root.TextManager.GetText(20800 + secKey - 1))
+                With .Items.Add(_root.TextManager.GetText(TextResourceKeys.画面_環境設定_系統図印刷項目 + secKey - 1))
                     .Tag = secKey
                     .Checked = _root.AppConfig.PrintSystemDiagramSection(secKey)
                 End With
