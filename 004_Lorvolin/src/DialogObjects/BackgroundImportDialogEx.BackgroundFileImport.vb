@@ -553,7 +553,7 @@ Partial Public Class BackgroundImportDialogEx
                 ' The CAD background layer uses key 257 and OwnerData 1. The picture layer uses
                 ' 256 and 0. Background and OwnerData together are what GetBackgroundLayerList and
                 ' DeleteBackgroundLayerAndShape match on.
-                layer = page.Layers.Add(257, backgroundLayerKey)
+                layer = page.Layers.Add(PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundCAD, backgroundLayerKey)
                 layer.Background = True
                 layer.GroupName = Constants.LayerGroupNameOfCAD
                 layer.Visible = True
@@ -585,7 +585,7 @@ Partial Public Class BackgroundImportDialogEx
                         shape.Import(fromShape)
                         ' 257 must match the key of the CAD background layer above. The group
                         ' below uses it too.
-                        shape.LayerKey = 257
+                        shape.LayerKey = PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundCAD
                         ' Only the alpha changes, scaled by Opacity and converted with CInt, which
                         ' uses banker's rounding: 255 * 0.5 = 127.5 gives 128. The product must
                         ' stay within 0..255, or FromArgb throws.
@@ -600,7 +600,7 @@ Partial Public Class BackgroundImportDialogEx
                 Next
 
                 '// シェイプグループ
-                Dim groupShape As SdoShape = page.Shapes.AddGroup(groupShapes, 257)
+                Dim groupShape As SdoShape = page.Shapes.AddGroup(groupShapes, PpgGlobalModule.ReservedLayerKeys.DrawingCaptureBackgroundCAD)
                 groupShape.GroupLocked = True
                 groupShape.NonSnapFlags = CType(-17, SdoShapeNonSnapFlags)
 

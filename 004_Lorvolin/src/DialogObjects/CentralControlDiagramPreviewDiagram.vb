@@ -160,7 +160,7 @@ Partial Public Class CentralControlDiagramPreviewDiagram
 
     Private Sub showGridToolStripButton_Click(sender As Object, e As EventArgs) Handles showGridToolStripButton.Click
         Me.showGridToolStripButton.Checked = Not Me.showGridToolStripButton.Checked 'グリッド表示
-        Me._sdoActivePage.Layers(255).Visible = Me.showGridToolStripButton.Checked 'グリッド表示
+        Me._sdoActivePage.Layers(PpgGlobalModule.ReservedLayerKeys.Grid).Visible = Me.showGridToolStripButton.Checked 'グリッド表示
         Me._sdoActivePage.Draw()
     End Sub
 

@@ -550,8 +550,8 @@ Partial Friend Class DXFExportDialog
               page.OwnerContainer = ownerPanel
               wrapper.InitializeSdoPage(page)
               page.Activate()
-              page.Layers(255).Visible = False
-              page.Layers(262).Visible = False
+              page.Layers(PpgGlobalModule.ReservedLayerKeys.Grid).Visible = False
+              page.Layers(PpgGlobalModule.ReservedLayerKeys.PowerInformation).Visible = False
               For Each layer As SdoLayer In page.Layers
                 layer.FunctionPointsVisible = False
               Next
@@ -696,7 +696,7 @@ Partial Friend Class DXFExportDialog
               ' The floor's shapes are copied first, so the image loop below sees the copied unit
               ' images.
               InitShapes(page.Shapes, targetFloor.Page.Shapes)
-              page.Layers(255).Visible = False
+              page.Layers(PpgGlobalModule.ReservedLayerKeys.Grid).Visible = False
               For Each layer As SdoLayer In page.Layers
                 layer.FunctionPointsVisible = False
               Next
@@ -899,7 +899,7 @@ Partial Friend Class DXFExportDialog
           Dim paperWidth As Double = 200 * blockCount
           Dim paperHeight As Double = 200 * blockCount
           page.PaperOriginalSize = New Size(CInt(paperWidth), CInt(paperHeight))
-          page.Layers(255).Visible = False
+          page.Layers(PpgGlobalModule.ReservedLayerKeys.Grid).Visible = False
           For Each layer As SdoLayer In page.Layers
             layer.FunctionPointsVisible = False
           Next

@@ -283,10 +283,10 @@ Partial Public Class FloorManagerDialog
                             Dim rect As SdoRectRegion = Nothing
                             Dim layerShape As Belnedex.DrawingObjects.SdoShape = Nothing
                             For Each shp As SdoShape In flr.Page.Shapes
-                                If shp.LayerKey = 257 Then
+                                If shp.LayerKey = ReservedLayerKeys.DrawingCaptureBackgroundCAD Then
                                     layerShape = shp.TopMost()
                                     Exit For
-                                ElseIf shp.LayerKey = 256 Then
+                                ElseIf shp.LayerKey = ReservedLayerKeys.DrawingCaptureBackgroundPicture Then
                                     layerShape = shp
                                     Exit For
                                 End If

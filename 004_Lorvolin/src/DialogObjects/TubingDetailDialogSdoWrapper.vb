@@ -75,7 +75,7 @@ Namespace DialogObjects
                         tubingSys.LastGridShape = line
                     End If
                     With line
-                        .LayerKey = 255
+                        .LayerKey = ReservedLayerKeys.Grid
                         .Closed = False
                         .LineColor = SpgDrawingConfig.PageCenterColor
                         .Vertexes.Clear()           'コンテナは初期状態にクリアがされている。初期状態が不明なため、あえてクリアしている。
@@ -108,7 +108,7 @@ Namespace DialogObjects
                         If (j = 0 Or (j = 1 And (width2 Mod 200.0#) > 0.0#)) Then
                             line = page.Shapes.Add(SdoShapeTypes.線分, primaryKey, -1) '[Add]メソッドで図形を追加する。
                             With line
-                                .LayerKey = 255
+                                .LayerKey = ReservedLayerKeys.Grid
                                 .Closed = False
                                 .LineColor = If(j = 0, SpgDrawingConfig.GridColor, SpgDrawingConfig.GridLightColor)
                                 .Vertexes.Clear()           'コンテナは初期状態にクリアがされている。初期状態が不明なため、あえてクリアしている。

@@ -1061,24 +1061,24 @@ Public Class printDialog
                     ' Layer 263 follows the balance-pipe setting while layer 1 is visible. Layers
                     ' 260 and 262 follow the terminal and power settings while layer 2 is visible.
                     ' When layer 1 or 2 is hidden, its dependent layers keep their state.
-                    If tubingSysytem.SdoPage.Layers.Item(1).Visible = True Then
+                    If tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.RefrigerantTubing).Visible = True Then
                         If Me._root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
-                            tubingSysytem.SdoPage.Layers.Item(263).Visible = False
+                            tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = False
                         Else
-                            tubingSysytem.SdoPage.Layers.Item(263).Visible = True
+                            tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = True
                         End If
                     End If
-                    If tubingSysytem.SdoPage.Layers.Item(2).Visible = True Then
+                    If tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.ControlWiring).Visible = True Then
                         If Me._root.ActiveDocument.Properties.TerminalConnection = TextDisplayModes.Hide Then
-                            tubingSysytem.SdoPage.Layers.Item(260).Visible = False
+                            tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.TerminalConnection).Visible = False
                         Else
-                            tubingSysytem.SdoPage.Layers.Item(260).Visible = True
+                            tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.TerminalConnection).Visible = True
                         End If
                         If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
                             If _root.ActiveDocument.Properties.PowerInformation = TextDisplayModes.Hide Then
-                                tubingSysytem.SdoPage.Layers.Item(262).Visible = False
+                                tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.PowerInformation).Visible = False
                             Else
-                                tubingSysytem.SdoPage.Layers.Item(262).Visible = True
+                                tubingSysytem.SdoPage.Layers.Item(ReservedLayerKeys.PowerInformation).Visible = True
                             End If
                         End If
                     End If
@@ -1087,9 +1087,9 @@ Public Class printDialog
                     ' floor.
                     For Each itm As Floor In tubingSysytem.FloorList.Values
                         If Me._root.ActiveDocument.Properties.BalancePipeDisplayMode = TextDisplayModes.Hide Then
-                            itm.Page.Layers.Item(258).Visible = False
+                            itm.Page.Layers.Item(ReservedLayerKeys.DrawingCaptureBalanceTube).Visible = False
                         Else
-                            itm.Page.Layers.Item(258).Visible = True
+                            itm.Page.Layers.Item(ReservedLayerKeys.DrawingCaptureBalanceTube).Visible = True
                         End If
                     Next
             End Select

@@ -577,9 +577,9 @@ Partial Friend Class tubingDetailDialog
                             '分岐管使用しないためコピーしない
                         Case Else
                             '分岐関連の線にも、電気配線関連の線が含まれているため、ここでコピー対象に追加する.
-                            If sp.LayerKey = 15 OrElse
-                               sp.LayerKey = 258 OrElse
-                               sp.LayerKey = 263 Then
+                            If sp.LayerKey = ReservedLayerKeys.GroupControlWire OrElse
+                               sp.LayerKey = ReservedLayerKeys.DrawingCaptureBalanceTube OrElse
+                               sp.LayerKey = ReservedLayerKeys.DrawingSchematicBalanceTube Then
                                 jointFlg = True
                             End If
                     End Select
