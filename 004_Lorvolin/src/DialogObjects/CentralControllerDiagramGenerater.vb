@@ -208,7 +208,7 @@ Namespace DialogObjects
         ''' </summary>
         Private Function AddTextShape(pin As SdoPoint, textHeight As Integer, text As String, Optional ByVal hAlign As SdoTextHAlignTypes = SdoTextHAlignTypes.中央揃え, Optional ByVal vAlign As SdoTextVAlignTypes = SdoTextVAlignTypes.中央揃え, Optional ByVal pinType As SdoShapePinTypes = SdoShapePinTypes.CenterMiddle, Optional ByVal margin As Integer = 0, Optional ByVal rectRegion As Boolean = True) As SdoTextShape
             Dim textShape As SdoTextShape = Nothing
-            textShape = _page.Shapes.AddText(pin, text, 100)
+            textShape = _page.Shapes.AddText(pin, text, PpgGlobalModule.ReservedLayerKeys.Information)
             textShape.TextHAligin = hAlign
             textShape.TextVAligin = vAlign
             textShape.PinType = pinType
@@ -225,7 +225,7 @@ Namespace DialogObjects
                 ' text's Y2.
                 Dim rectStartPt As New SdoPoint(textShape.RectRegion.X1, textShape.RectRegion.Y2 + TextRectRegionOffset)
                 Dim rectEndPt As New SdoPoint(textShape.RectRegion.X2, textShape.RectRegion.Y1)
-                Dim rect As SdoRectangleShape = _page.Shapes.AddRectangle(rectStartPt, rectEndPt, 100)
+                Dim rect As SdoRectangleShape = _page.Shapes.AddRectangle(rectStartPt, rectEndPt, PpgGlobalModule.ReservedLayerKeys.Information)
                 rect.LineDraw = True
                 rect.LineColor = Color.Green
                 rect.FillDraw = True
@@ -524,7 +524,7 @@ Namespace DialogObjects
             '機器の左上座標取得
             Dim pin As New SdoPoint(pageBox.Left + ControllerWidth, pageBox.Bottom + ControllerHeight)
             '機器を配置
-            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topController.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
+            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topController.RelatedObject, FixedCentralControllerBase).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
 
             ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
             unitShape.PinType = SdoShapePinTypes.CenterMiddle
@@ -632,7 +632,7 @@ Namespace DialogObjects
                             nextPinX.Offset(400, 0)
 
                             ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
-                            Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(nextPinX, _imageManager.GetImage(DirectCast(branch.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
+                            Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(nextPinX, _imageManager.GetImage(DirectCast(branch.RelatedObject, FixedCentralControllerBase).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
                             unitShapeEx.PinType = SdoShapePinTypes.CenterMiddle
 
                             ' 機器を調整
@@ -725,7 +725,7 @@ Namespace DialogObjects
             Dim pin As New SdoPoint(pageBox.Left + ControllerWidth * 2 - 20, pageBox.Bottom + ControllerHeight)
 
             '機器を配置
-            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
+            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedCentralControllerBase).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
 
             ' 機器を調整
             InitUnitImage(unitShape, ImageTypes.Intelligent)
@@ -774,7 +774,7 @@ Namespace DialogObjects
                         'アダプターデバイスの位置
                         adapterPin.Offset(ControllerWidth * 4, 0)
                         ' 機器オブジェクトの作成
-                        Dim disUnitShape As SdoImageShape = _page.Shapes.AddImage(adapterPin, _imageManager.GetImage(DirectCast(Child.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
+                        Dim disUnitShape As SdoImageShape = _page.Shapes.AddImage(adapterPin, _imageManager.GetImage(DirectCast(Child.RelatedObject, FixedCentralControllerBase).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
                         disUnitShape.PinType = SdoShapePinTypes.CenterMiddle
 
                         ' 機器を調整
@@ -852,7 +852,7 @@ Namespace DialogObjects
             Dim pin As New SdoPoint(pageBox.Left + ControllerWidth * 2 - 20, pageBox.Bottom + ControllerHeight)
 
             '機器を配置
-            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedSystemController).ImageFileName), 12)
+            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedSystemController).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
 
             ' 機器を調整
             InitUnitImage(unitShape, ImageTypes.System)
@@ -892,7 +892,7 @@ Namespace DialogObjects
             Dim pin As New SdoPoint(pageBox.Left + ControllerWidth * 2 - 20, pageBox.Bottom + ControllerHeight)
 
             '機器を配置
-            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedCloudController).ImageFileName), 12)
+            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedCloudController).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
 
             ' 機器を調整
             InitUnitImage(unitShape, ImageTypes.SmartCloud)
@@ -943,7 +943,7 @@ Namespace DialogObjects
             Dim pin As New SdoPoint(pageBox.Left + ControllerWidth * 2 - 20, pageBox.Bottom + ControllerHeight)
 
             '機器を配置
-            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, Fixed3rdPartyController).ImageFileName), 12)
+            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, Fixed3rdPartyController).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
 
             ' 機器を調整
             InitUnitImage(unitShape, ImageTypes.ThirdParty)
@@ -1015,7 +1015,7 @@ Namespace DialogObjects
             '機器の左上座標取得
             Dim pin As New SdoPoint(pageBox.Left + ControllerWidth * 2, pageBox.Bottom + ControllerHeight)
             '機器を配置
-            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
+            Dim unitShape As SdoImageShape = _page.Shapes.AddImage(pin, _imageManager.GetImage(DirectCast(topcontroller.RelatedObject, FixedCentralControllerBase).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
 
             ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
             unitShape.PinType = SdoShapePinTypes.CenterMiddle
@@ -1060,7 +1060,7 @@ Namespace DialogObjects
             For Each child As CentralizedControllerNode In topcontroller.Childs
                 nextPin.Offset(200, 0)
                 ' 機器オブジェクトのPterType プロパティを "中央-中央位置" に設定する
-                Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(nextPin, _imageManager.GetImage(DirectCast(child.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
+                Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(nextPin, _imageManager.GetImage(DirectCast(child.RelatedObject, FixedCentralControllerBase).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
                 unitShapeEx.PinType = SdoShapePinTypes.CenterMiddle
                 ' 機器を調整
                 InitUnitImage(unitShapeEx, ImageTypes.Adaptor)
@@ -1134,7 +1134,7 @@ Namespace DialogObjects
                     ' Y1; the text is reordered against it afterwards.
                     Dim transparentStartPt As New SdoPoint(textShape.RectRegion.X1, textShape.RectRegion.Y2 + 2)
                     Dim transparentEndPt As New SdoPoint(textShape.RectRegion.X1 + 160, textShape.RectRegion.Y1)
-                    Dim transparent As SdoRectangleShape = _page.Shapes.AddRectangle(transparentStartPt, transparentEndPt, 100)
+                    Dim transparent As SdoRectangleShape = _page.Shapes.AddRectangle(transparentStartPt, transparentEndPt, PpgGlobalModule.ReservedLayerKeys.Information)
                     transparent.LineDraw = True
                     transparent.LineColor = Color.Black
                     transparent.FillDraw = True
@@ -1179,7 +1179,7 @@ Namespace DialogObjects
                     pulseMeterCount = pulseMeterCount + 1
                 Else
                     ' Any other type is drawn as a device and needs a FixedCentralControllerBase.
-                    Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(linkPin, _imageManager.GetImage(DirectCast(linkItem.RelatedObject, FixedCentralControllerBase).ImageFileName), 12)
+                    Dim unitShapeEx As SdoImageShape = _page.Shapes.AddImage(linkPin, _imageManager.GetImage(DirectCast(linkItem.RelatedObject, FixedCentralControllerBase).ImageFileName), PpgGlobalModule.ReservedLayerKeys.Controllers)
                     InitUnitImage(unitShapeEx, ImageTypes.Controler)
 
                     unitShapeEx.Refresh()

@@ -298,7 +298,7 @@ Partial Public Class FloorManagerDialog
                             End If
                             Dim _p1 As New SdoPoint(rect.X1, rect.Y2)
                             Dim _p2 As New SdoPoint(rect.X2, rect.Y1)
-                            Dim newPRShape As Belnedex.DrawingObjects.SdoRectangleShape = flr.Page.Shapes.AddRectangle(_p1, _p2, 259)
+                            Dim newPRShape As Belnedex.DrawingObjects.SdoRectangleShape = flr.Page.Shapes.AddRectangle(_p1, _p2, ReservedLayerKeys.PrintRange)
                             newPRShape.LineStyle = Drawing2D.DashStyle.Dot
                             newPRShape.LineColor = Color.DodgerBlue
                             newPRShape.LinePrintWidth.Items.Clear()

@@ -379,7 +379,7 @@ Namespace DialogObjects
         End Sub
 
         Private Function SetShape(ByRef ts As DocumentObjects.TubingSystem, pin As Belnedex.DrawingObjects.SdoPoint, image As System.Drawing.Image) As Belnedex.DrawingObjects.SdoImageShape
-            Dim result As Belnedex.DrawingObjects.SdoImageShape = ts.SdoPage.Shapes.AddImage(pin, image, 10)
+            Dim result As Belnedex.DrawingObjects.SdoImageShape = ts.SdoPage.Shapes.AddImage(pin, image, ReservedLayerKeys.Unit)
             ' An 80x60 shape stays clear of its neighbours on the 200 grid.
             result.Width = 80
             result.Height = 60

@@ -197,7 +197,7 @@ Partial Friend Class tubingDetailDialog
                 ' Each riser drops 80 units (100 less pageMargin 20), so a pin at Y 500 meets the
                 ' main at 420. ouBottom keeps the value from the last unit enumerated, and every
                 ' horizontal main below uses that height.
-                mainLine = page.Shapes.AddLine(ou.Shape.Pin.X, ou.Shape.Pin.Y, ou.Shape.Pin.X, ou.Shape.Pin.Y - 100 + pageMargin, 1)
+                mainLine = page.Shapes.AddLine(ou.Shape.Pin.X, ou.Shape.Pin.Y, ou.Shape.Pin.X, ou.Shape.Pin.Y - 100 + pageMargin, ReservedLayerKeys.RefrigerantTubing)
                 InitLineShape(mainLine)
             Next
 
@@ -254,9 +254,9 @@ Partial Friend Class tubingDetailDialog
                 If locType = 0 Then
                     ' The gas main runs to the system border edge on the storage side, not just to
                     ' the storage block.
-                    mainLine = page.Shapes.AddLine(ouMostLeft, ouBottom, _ts.BorderRect.X2, ouBottom, 1)
+                    mainLine = page.Shapes.AddLine(ouMostLeft, ouBottom, _ts.BorderRect.X2, ouBottom, ReservedLayerKeys.RefrigerantTubing)
                 Else
-                    mainLine = page.Shapes.AddLine(ouMostRight, ouBottom, _ts.BorderRect.X1, ouBottom, 1)
+                    mainLine = page.Shapes.AddLine(ouMostRight, ouBottom, _ts.BorderRect.X1, ouBottom, ReservedLayerKeys.RefrigerantTubing)
                 End If
                 InitLineShape(mainLine)
 
@@ -265,9 +265,9 @@ Partial Friend Class tubingDetailDialog
                 If _ts.OutdoorUnits.Count > 1 Then
                     '分岐マーク
                     If locType = 0 Then
-                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostRight, ouBottom), _root.ImageManager.GetImage("branch_right"), 13)
+                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostRight, ouBottom), _root.ImageManager.GetImage("branch_right"), ReservedLayerKeys.Branch)
                     Else
-                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostLeft, ouBottom), _root.ImageManager.GetImage("branch_left"), 13)
+                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostLeft, ouBottom), _root.ImageManager.GetImage("branch_left"), ReservedLayerKeys.Branch)
                     End If
                     InitImageShape(mainImage)
                 End If
@@ -283,7 +283,7 @@ Partial Friend Class tubingDetailDialog
 
                     '接続高さ位置
                     isBottom = insu.Shape.Pin.Y - isMainWidth
-                    mainLine = page.Shapes.AddLine(insu.Shape.Pin.X, insu.Shape.Pin.Y, insu.Shape.Pin.X, isBottom, 1)
+                    mainLine = page.Shapes.AddLine(insu.Shape.Pin.X, insu.Shape.Pin.Y, insu.Shape.Pin.X, isBottom, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
 
                     tempString = "φ" & gasSize.ToString("0.00")
@@ -297,22 +297,22 @@ Partial Friend Class tubingDetailDialog
                 If locType = 0 Then
                     ' Joins the storage-side collector back to the edge of the storage block, then
                     ' rises to the main at ouBottom.
-                    mainLine = page.Shapes.AddLine(isMostRight, isBottom, isRect.X1, isBottom, 1)
+                    mainLine = page.Shapes.AddLine(isMostRight, isBottom, isRect.X1, isBottom, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
-                    mainLine = page.Shapes.AddLine(isRect.X1, isBottom, isRect.X1, ouBottom, 1)
+                    mainLine = page.Shapes.AddLine(isRect.X1, isBottom, isRect.X1, ouBottom, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
                 Else
-                    mainLine = page.Shapes.AddLine(isMostLeft, isBottom, isRect.X2, isBottom, 1)
+                    mainLine = page.Shapes.AddLine(isMostLeft, isBottom, isRect.X2, isBottom, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
-                    mainLine = page.Shapes.AddLine(isRect.X2, isBottom, isRect.X2, ouBottom, 1)
+                    mainLine = page.Shapes.AddLine(isRect.X2, isBottom, isRect.X2, ouBottom, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
                 End If
 
                 If _ts.IceThermalStorageUnits.Count > 1 Then
                     If locType = 0 Then
-                        mainImage = page.Shapes.AddImage(New SdoPoint(isMostLeft, isBottom), _root.ImageManager.GetImage("branch_left"), 13)
+                        mainImage = page.Shapes.AddImage(New SdoPoint(isMostLeft, isBottom), _root.ImageManager.GetImage("branch_left"), ReservedLayerKeys.Branch)
                     Else
-                        mainImage = page.Shapes.AddImage(New SdoPoint(isMostRight, isBottom), _root.ImageManager.GetImage("branch_right"), 13)
+                        mainImage = page.Shapes.AddImage(New SdoPoint(isMostRight, isBottom), _root.ImageManager.GetImage("branch_right"), ReservedLayerKeys.Branch)
                     End If
                     InitImageShape(mainImage)
 
@@ -333,7 +333,7 @@ Partial Friend Class tubingDetailDialog
                     Else
                         _tsMarginImage = "branch_left"
                     End If
-                    mainImage = page.Shapes.AddImage(New SdoPoint(isRect.X1, ouBottom), _root.ImageManager.GetImage(_tsMarginImage), 13)
+                    mainImage = page.Shapes.AddImage(New SdoPoint(isRect.X1, ouBottom), _root.ImageManager.GetImage(_tsMarginImage), ReservedLayerKeys.Branch)
                 Else
                     Dim _tsMarginImage As String = ""
                     If _ts.IceThermalStorageUnits.Count = 1 Then
@@ -341,7 +341,7 @@ Partial Friend Class tubingDetailDialog
                     Else
                         _tsMarginImage = "branch_right"
                     End If
-                    mainImage = page.Shapes.AddImage(New SdoPoint(isRect.X2, ouBottom), _root.ImageManager.GetImage(_tsMarginImage), 13)
+                    mainImage = page.Shapes.AddImage(New SdoPoint(isRect.X2, ouBottom), _root.ImageManager.GetImage(_tsMarginImage), ReservedLayerKeys.Branch)
                 End If
                 InitImageShape(mainImage)
 
@@ -359,18 +359,18 @@ Partial Friend Class tubingDetailDialog
             Else
                 '機器毎の分岐メインの台数表記
                 If locType = 0 Then
-                    mainLine = page.Shapes.AddLine(ouMostLeft, ouBottom, isRect.X1, ouBottom, 1)
+                    mainLine = page.Shapes.AddLine(ouMostLeft, ouBottom, isRect.X1, ouBottom, ReservedLayerKeys.RefrigerantTubing)
                 Else
-                    mainLine = page.Shapes.AddLine(ouMostRight, ouBottom, isRect.X2, ouBottom, 1)
+                    mainLine = page.Shapes.AddLine(ouMostRight, ouBottom, isRect.X2, ouBottom, ReservedLayerKeys.RefrigerantTubing)
                 End If
                 InitLineShape(mainLine)
 
                 If _ts.OutdoorUnits.Count > 1 Then
                     '分岐マーク
                     If locType = 0 Then
-                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostRight, ouBottom), _root.ImageManager.GetImage("branch_right"), 13)
+                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostRight, ouBottom), _root.ImageManager.GetImage("branch_right"), ReservedLayerKeys.Branch)
                     Else
-                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostLeft, ouBottom), _root.ImageManager.GetImage("branch_left"), 13)
+                        mainImage = page.Shapes.AddImage(New SdoPoint(ouMostLeft, ouBottom), _root.ImageManager.GetImage("branch_left"), ReservedLayerKeys.Branch)
                     End If
 
                     InitImageShape(mainImage)
@@ -408,20 +408,20 @@ Partial Friend Class tubingDetailDialog
                     '枝管分の座標
                     targetPoint = New SdoPoint(locByPinX.Keys(i) + (If(locType = 0, -1, 1) * 10), ouBottom)
                     '枝線描画
-                    mainLine = page.Shapes.AddLine(basePoint.X, basePoint.Y, targetPoint.X, targetPoint.Y, 1)
+                    mainLine = page.Shapes.AddLine(basePoint.X, basePoint.Y, targetPoint.X, targetPoint.Y, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
                     textArray.Add(textArray.Count + 1, New TextOutputInfo(tempString,
                                                                             New SdoPoint(locByPinX.Values(i).Shape.Pin.X - 20, locByPinX.Values(i).Shape.Pin.Y - 40),
                                                                             SdoShapePinTypes.CenterBottom))
 
                     'targetPoint位置から上昇している枝管を描画
-                    mainLine = page.Shapes.AddLine(targetPoint.X, targetPoint.Y, targetPoint.X, locByPinX.Values(i).Shape.Pin.Y, 1)
+                    mainLine = page.Shapes.AddLine(targetPoint.X, targetPoint.Y, targetPoint.X, locByPinX.Values(i).Shape.Pin.Y, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
 
                     ' Only the first unit reached gets a branch mark and model label, and only
                     ' when there are several units.
                     If i = loc1 And _ts.IceThermalStorageUnits.Count > 1 Then
-                        mainImage = page.Shapes.AddImage(targetPoint, _root.ImageManager.GetImage(If(locType = 0, "branch_left", "branch_right")), 13)
+                        mainImage = page.Shapes.AddImage(targetPoint, _root.ImageManager.GetImage(If(locType = 0, "branch_left", "branch_right")), ReservedLayerKeys.Branch)
                         InitImageShape(mainImage)
                         'ブランチ型式----------
                         If branchData IsNot Nothing Then
@@ -456,7 +456,7 @@ Partial Friend Class tubingDetailDialog
                     '枝管分の座標
                     targetPoint = New SdoPoint(locByPinX.Keys(i) + (If(locType = 1, -1, 1) * 10), marginFromMain)
                     '枝線描画
-                    mainLine = page.Shapes.AddLine(basePoint.X, basePoint.Y, targetPoint.X, targetPoint.Y, 1)
+                    mainLine = page.Shapes.AddLine(basePoint.X, basePoint.Y, targetPoint.X, targetPoint.Y, ReservedLayerKeys.RefrigerantTubing)
                     InitLineShape(mainLine)
 
                     ' Every riser except the farthest one crosses the outbound run at ouBottom, so
@@ -464,21 +464,21 @@ Partial Friend Class tubingDetailDialog
                     ' show a crossing rather than a joint.
                     If i <> loc1 Then
                         'targetPoint位置から上昇している枝管を描画
-                        mainLine = page.Shapes.AddLine(targetPoint.X, targetPoint.Y, targetPoint.X, ouBottom - 5, 1)
+                        mainLine = page.Shapes.AddLine(targetPoint.X, targetPoint.Y, targetPoint.X, ouBottom - 5, ReservedLayerKeys.RefrigerantTubing)
                         InitLineShape(mainLine)
 
-                        mainLine = page.Shapes.AddLine(targetPoint.X, ouBottom + 5, targetPoint.X, locByPinX.Values(i).Shape.Pin.Y, 1)
+                        mainLine = page.Shapes.AddLine(targetPoint.X, ouBottom + 5, targetPoint.X, locByPinX.Values(i).Shape.Pin.Y, ReservedLayerKeys.RefrigerantTubing)
                         InitLineShape(mainLine)
                     Else
                         'targetPoint位置から上昇している枝管を描画
-                        mainLine = page.Shapes.AddLine(targetPoint.X, targetPoint.Y, targetPoint.X, locByPinX.Values(i).Shape.Pin.Y, 1)
+                        mainLine = page.Shapes.AddLine(targetPoint.X, targetPoint.Y, targetPoint.X, locByPinX.Values(i).Shape.Pin.Y, ReservedLayerKeys.RefrigerantTubing)
                         InitLineShape(mainLine)
                     End If
                     textArray.Add(textArray.Count + 1, New TextOutputInfo(tempString,
                                                                             New SdoPoint(locByPinX.Values(i).Shape.Pin.X + 20, locByPinX.Values(i).Shape.Pin.Y - 40),
                                                                             SdoShapePinTypes.CenterBottom))
                     If i = loc1 And _ts.IceThermalStorageUnits.Count > 1 Then
-                        mainImage = page.Shapes.AddImage(targetPoint, _root.ImageManager.GetImage(If(locType = 1, "branch_left", "branch_right")), 13)
+                        mainImage = page.Shapes.AddImage(targetPoint, _root.ImageManager.GetImage(If(locType = 1, "branch_left", "branch_right")), ReservedLayerKeys.Branch)
                         InitImageShape(mainImage)
                         'ブランチ型式----------
                         If branchData IsNot Nothing Then
@@ -495,7 +495,7 @@ Partial Friend Class tubingDetailDialog
             For Each ta As TextOutputInfo In textArray.Values
                 ' Empty texts are skipped so no blank text shapes are added.
                 If ta.Text.Length > 0 Then
-                    Dim outputText As SdoTextShape = page.Shapes.AddText(ta.Point.X, ta.Point.Y, ta.Text, 100)
+                    Dim outputText As SdoTextShape = page.Shapes.AddText(ta.Point.X, ta.Point.Y, ta.Text, ReservedLayerKeys.Information)
                     outputText.PinType = ta.PinType
                     outputText.TextFontName = _root.RootRunArgs.InformationFontName
                     outputText.TextFontHeight = CType(_root.RootRunArgs.NormalTextBaseHeight, Short)
