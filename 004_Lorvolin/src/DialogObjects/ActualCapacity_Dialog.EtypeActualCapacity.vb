@@ -87,7 +87,7 @@ Partial Friend Class actualCapacity_Dialog
           dummyOUnit.Master = ts.SetOutdoorUnit
           ' When the set unit's key has no result, every value in its rows falls back to the total
           ' outdoor result.
-          Dim OUnitRList As Boolean = c.OutdoorUnitCalcResults.ContainsKey(dummyOUnit.Key)
+          Dim hasOUnitResult As Boolean = c.OutdoorUnitCalcResults.ContainsKey(dummyOUnit.Key)
           '室外機行の表示
           For index As EActualCapacityHeaderColumns = EActualCapacityHeaderColumns.番号_図番 To EActualCapacityHeaderColumns.実能力_顕熱表示用_顕熱
             Select Case index
@@ -145,13 +145,13 @@ Partial Friend Class actualCapacity_Dialog
                       ' adding the CoolHeatKeys value to 11.
                       Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, TestResourceOffsetKeys.Spread, 11 + e)
                     Case EActualCapacityHeaderColumns.定格能力
-                      If OUnitRList = True Then
+                      If hasOUnitResult = True Then
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.OutdoorUnitCalcResult(dummyOUnit.Key).RatedCapacity(e).ToString(ConvertFormat("0.0"))
                       Else
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.TotalOutdoorUnitResult.RatedCapacity(e).ToString(ConvertFormat("0.0"))
                       End If
                     Case EActualCapacityHeaderColumns.定格能力_顕熱表示用_潜熱
-                      If OUnitRList = True Then
+                      If hasOUnitResult = True Then
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.OutdoorUnitCalcResult(dummyOUnit.Key).RatedCapacity(e).ToString(ConvertFormat("0.0"))
                       Else
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.TotalOutdoorUnitResult.RatedCapacity(e).ToString(ConvertFormat("0.0"))
@@ -174,7 +174,7 @@ Partial Friend Class actualCapacity_Dialog
                       s &= _root.TextManager.GetText(TextResourceKeys.Percent)
                       Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = s
                     Case EActualCapacityHeaderColumns.補正能力
-                      If OUnitRList = True Then
+                      If hasOUnitResult = True Then
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.OutdoorUnitCalcResult(dummyOUnit.Key).TempCapacity2(e).ToString(ConvertFormat("0.00"))
                       Else
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.TotalOutdoorUnitResult.TempCapacity2(e).ToString(ConvertFormat("0.00"))
@@ -199,7 +199,7 @@ Partial Friend Class actualCapacity_Dialog
         For Each u As OutdoorUnit In ts.OutdoorUnits
           _count += 1
           Dim OUnitCount As Integer = ts.OutdoorUnits.Count
-          Dim OUnitRList As Boolean = c.OutdoorUnitCalcResults.ContainsKey(u.Key)
+          Dim hasOUnitResult As Boolean = c.OutdoorUnitCalcResults.ContainsKey(u.Key)
           ' Column alignment is set again for each outdoor unit. The last assignment for a column
           ' applies to every row.
           For index As EActualCapacityHeaderColumns = EActualCapacityHeaderColumns.番号_図番 To EActualCapacityHeaderColumns.実能力_顕熱表示用_顕熱
@@ -239,13 +239,13 @@ Partial Friend Class actualCapacity_Dialog
                     Case EActualCapacityHeaderColumns.冷暖房
                       Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = _root.TextManager.GetText(TextResourceKeys.実能力計算結果確認, TestResourceOffsetKeys.Spread, 11 + e)
                     Case EActualCapacityHeaderColumns.定格能力
-                      If OUnitRList = True Then
+                      If hasOUnitResult = True Then
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.OutdoorUnitCalcResult(u.Key).RatedCapacity(e).ToString(ConvertFormat("0.0"))
                       Else
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.TotalOutdoorUnitResult.RatedCapacity(e).ToString(ConvertFormat("0.0"))
                       End If
                     Case EActualCapacityHeaderColumns.定格能力_顕熱表示用_潜熱
-                      If OUnitRList = True Then
+                      If hasOUnitResult = True Then
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.OutdoorUnitCalcResult(u.Key).RatedCapacity(e).ToString(ConvertFormat("0.0"))
                       Else
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.TotalOutdoorUnitResult.RatedCapacity(e).ToString(ConvertFormat("0.0"))
@@ -264,13 +264,13 @@ Partial Friend Class actualCapacity_Dialog
                       s &= _root.TextManager.GetText(TextResourceKeys.Percent)
                       Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = s
                     Case EActualCapacityHeaderColumns.補正能力
-                      If OUnitRList = True Then
+                      If hasOUnitResult = True Then
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.OutdoorUnitCalcResult(u.Key).TempCapacity2(e).ToString(ConvertFormat("0.00"))
                       Else
                         Me.actualCapacityOfIndoorUnitC1FlexGrid(ri + e, index) = c.TotalOutdoorUnitResult.TempCapacity2(e).ToString(ConvertFormat("0.00"))
                       End If
                     Case EActualCapacityHeaderColumns.着霜_除霜による補正係数
-                      If OUnitRList = True Then
+                      If hasOUnitResult = True Then
                         Select Case _root.ApplicationMode
                           Case Root.ApplicationModeKeys.国内
                             ' In domestic mode, the frost and defrost coefficient is shown only on
