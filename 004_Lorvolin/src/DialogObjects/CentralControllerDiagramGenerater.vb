@@ -403,7 +403,7 @@ Namespace DialogObjects
                     pinTop.Offset(0, unitShape.Height / 2 - 10)
 
                     textShape = AddTextShape(pinTop, textHeight, (num + 1).ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
-                    Dim textRect As SdoRectangleShape = CType(CType(textShape.Tag, SdoRectangleShape), SdoRectangleShape)
+                    Dim textRect As SdoRectangleShape = CType(textShape.Tag, SdoRectangleShape)
 
                     If num = 0 Then
                         textRect.Pin = New SdoPoint(textRect.Pin.X - textRect.Width / 2, textRect.Pin.Y)
@@ -422,7 +422,7 @@ Namespace DialogObjects
                     pinTop.Offset(0, unitShape.Height / 2 * -1 + 10)
 
                     textShape = AddTextShape(pinTop, textHeight, "U" + (num + 1).ToString, SdoTextHAlignTypes.中央揃え, SdoTextVAlignTypes.中央揃え, SdoShapePinTypes.CenterMiddle, margin:=2, rectRegion:=True)
-                    Dim textRect As SdoRectangleShape = CType(CType(textShape.Tag, SdoRectangleShape), SdoRectangleShape)
+                    Dim textRect As SdoRectangleShape = CType(textShape.Tag, SdoRectangleShape)
 
                     If num = 0 Then
                         textRect.Pin = New SdoPoint(textRect.Pin.X - textRect.Width / 2, textRect.Pin.Y)

@@ -181,7 +181,7 @@ Namespace DialogObjects
 
             ' Builds one box spanning every pasted shape. ShapeList must hold at least one shape.
             Dim shpRect As New SdoRectRegion
-            shpRect = CType(e.ShapeList(0), SdoShape).RectRegion
+            shpRect = e.ShapeList(0).RectRegion
             For idx As Integer = 1 To e.ShapeList.Count - 1
                 Dim targetShape As SdoShape = Nothing
                 targetShape = e.ShapeList(idx)
@@ -203,9 +203,9 @@ Namespace DialogObjects
         Private Sub _sdoActivePage_ShapeMoved(ByVal sender As Object, ByVal e As SdoShapesEventArgs) Handles _sdoActivePage.ShapeMoved
 
             Dim shpRect As New SdoRectRegion
-            shpRect = CType(e.ShapeList(0), SdoShape).RectRegion
+            shpRect = e.ShapeList(0).RectRegion
             For idx As Integer = 1 To e.ShapeList.Count - 1
-                Dim targetShape As SdoShape = CType(e.ShapeList(idx), SdoShape)
+                Dim targetShape As SdoShape = e.ShapeList(idx)
                 If targetShape.RectRegion.X1 < shpRect.X1 Then shpRect.X1 = targetShape.RectRegion.X1
                 If targetShape.RectRegion.Y1 < shpRect.Y1 Then shpRect.Y1 = targetShape.RectRegion.Y1
                 If targetShape.RectRegion.X2 > shpRect.X2 Then shpRect.X2 = targetShape.RectRegion.X2
@@ -216,7 +216,7 @@ Namespace DialogObjects
             ' finding its block.
             Dim pasteRect As SdoRectangle = GetBlockRect(New SdoPoint(shpRect.X1 + 10, shpRect.Y2 - 10))
 
-            Dim movedShape As SdoShape = CType(e.ShapeList(0), SdoShape)
+            Dim movedShape As SdoShape = e.ShapeList(0)
             ' Only the first moved shape's tag is updated, and only when it holds a
             ' PrintItemDetail. Other shapes are ignored.
             If TypeOf movedShape.Tag Is PrintItemDetail Then

@@ -148,7 +148,7 @@ Partial Friend Class IndoorUnitProperty
         ' CreateIndoorUnit, and the order box stays enabled because the count is not above 1.
         For iLoop As Integer = 0 To sdoShapeSelection.Count - 1
 
-            Dim _sdoShape As Belnedex.DrawingObjects.SdoShape = CType(sdoShapeSelection.ItemAt(iLoop), Belnedex.DrawingObjects.SdoShape)
+            Dim _sdoShape As Belnedex.DrawingObjects.SdoShape = sdoShapeSelection.ItemAt(iLoop)
 
             ' Shapes whose Tag is not an IndoorUnit are skipped but still count in
             ' sdoShapeSelection.Count. The first indoor unit found is imported as the baseline.
