@@ -24,7 +24,7 @@ Namespace DocumentObjects
                 ' bounding the range.
                 For ch As CoolHeatKeys = CoolHeatKeys.冷房 To CoolHeatKeys.暖房
 
-                    '開発No.45 能力未満運転
+                    '能力未満運転
                     If ch = CoolHeatKeys.冷房 Then
                         ' Only models with a maximum set replace the rated capacity. Domestic mode
                         ' takes Master.GetCapacity for the typical outdoor unit, and only when
@@ -64,8 +64,8 @@ Namespace DocumentObjects
 
 
                     'ベース能力
-                    ' 開発No.132　単相エスパシオ対応を追加
-                    ' 開発No.152 スーパーエスパシオ対応
+                    ' 単相エスパシオ対応を追加
+                    ' スーパーエスパシオ対応
                     If calcPattern = CalcPatternKeys.Eエスパシオ OrElse
                             calcPattern = CalcPatternKeys.Eスーパーエスパシオ OrElse
                             calcPattern = CalcPatternKeys.PAC_P1 OrElse
@@ -96,13 +96,13 @@ Namespace DocumentObjects
                         ' capacity. A rate of 1 or less keeps the corrected value.
                         tempActualCapacity = calcResult.RatedCapacity(ch)
                     End If
-                    ' 開発No.47　暖房加算
+                    ' 暖房加算
                     If ch = CoolHeatKeys.暖房 And iu.Master.HeaterCapacity > 0 Then
                         ' The heater is added after that cap, so the total can exceed the rated
                         ' capacity.
                         tempActualCapacity += iu.Master.HeaterCapacity
                     End If
-                    ' 開発No.49　暖房計算の際、加算能力を本体と同時に考慮
+                    ' 暖房計算の際、加算能力を本体と同時に考慮
                     calcResult.ActualCapacity_kw(ch) = Math.Round(tempActualCapacity, 2)
 
                     ' Sensible heat is derived from the kW value already rounded to two places.
@@ -142,13 +142,13 @@ Namespace DocumentObjects
             Dim sumCapacity As Decimal = 0
             For Each ic As IndoorUnit In _ts.IndoorUnits
                 If CoolFlag Then
-                    '開発No.45 能力未満運転
-                    ' 開発No.171 加算能力修正 2016/12/08
+                    '能力未満運転
+                    ' 加算能力修正
                     If ic.Master.CoolMax > 0 Or ic.Master.CoolMax2 > 0 Then
 
                         Select Case _ts.Document.Root.ApplicationMode
 
-                            ' 開発No.178 国内版加算能力反映　2017/01/16
+                            ' 国内版加算能力反映
                             Case Root.ApplicationModeKeys.国内
                                 sumCapacity += ic.Master.GetCapacity(CoolHeatKeys.冷房, Me._ts.OutdoorUnits.Typical)
 
@@ -166,13 +166,13 @@ Namespace DocumentObjects
 
                     End If
                 Else
-                    '開発No.45 能力未満運転
-                    ' 開発No.171 加算能力修正 2016/12/08
+                    '能力未満運転
+                    ' 加算能力修正
                     If ic.Master.HotMax > 0 Or ic.Master.HotMax2 > 0 Then
 
                         Select Case _ts.Document.Root.ApplicationMode
 
-                            ' 開発No.178 国内版加算能力反映　2017/01/16
+                            ' 国内版加算能力反映
                             Case Root.ApplicationModeKeys.国内
                                 sumCapacity += ic.Master.GetCapacity(CoolHeatKeys.暖房, Me._ts.OutdoorUnits.Typical)
 
@@ -195,14 +195,14 @@ Namespace DocumentObjects
             'target room capacity
 
             Dim mcap As Double
-            '開発No.45 能力未満運転
-            ' 開発No.171 加算能力修正 2016/12/08
+            '能力未満運転
+            ' 加算能力修正
             If CoolFlag Then
                 If iu.Master.CoolMax > 0 Or iu.Master.CoolMax2 > 0 Then
 
                     Select Case _ts.Document.Root.ApplicationMode
 
-                        ' 開発No.178 国内版加算能力反映　2017/01/16
+                        ' 国内版加算能力反映
                         Case Root.ApplicationModeKeys.国内
                             mcap = CDbl(iu.Master.GetCapacity(CoolHeatKeys.冷房, Me._ts.OutdoorUnits.Typical))
 
@@ -225,7 +225,7 @@ Namespace DocumentObjects
 
                     Select Case _ts.Document.Root.ApplicationMode
 
-                        ' 開発No.178 国内版加算能力反映　2017/01/16
+                        ' 国内版加算能力反映
                         Case Root.ApplicationModeKeys.国内
                             mcap = CDbl(iu.Master.GetCapacity(CoolHeatKeys.暖房, Me._ts.OutdoorUnits.Typical))
 
@@ -254,7 +254,7 @@ Namespace DocumentObjects
             If sumOCapacity = 0 Or sumCapacity = 0 Then
                 devided = 1
             Else
-                '開発No.1(2014/06/02) 補正1*補正2 = 補正3 に変更
+                '補正1*補正2 = 補正3 に変更
                 If CoolFlag Then
                     ' Below 101 the factor is 1, although the first band starts at 100. Example:
                     ' ptemp 120 gives 1.05. With 28.0 kW outdoor over 33.6 kW indoor, the factor
@@ -278,7 +278,7 @@ Namespace DocumentObjects
 
                     End If
                 Else
-                    ' 開発No.74　暖房時の容量制御対応
+                    ' 暖房時の容量制御対応
                     If 101 <= ptemp Then
 
                         ' Heating uses a slope of 0.11, so ptemp 120 gives 1.022 and the ceiling
@@ -338,7 +338,7 @@ Namespace DocumentObjects
 
                         Select Case Me._ts.OutdoorUnits.Typical.Master.UnitSize
                             Case 40 To 160
-                                ' 開発No.46　外気温度条件
+                                ' 外気温度条件
                                 If systemTemp >= 34 Then
                                     capaTemp = -(0.0083 * iutemp - 0.0195) * systemTemp ^ 2 + (0.525 * iutemp - 0.725) * systemTemp _
                                     - (6.6667 * iutemp - 71.389) + 0.8
@@ -357,7 +357,7 @@ Namespace DocumentObjects
                                 End If
 
                             Case Else
-                                ' 開発No.46　外気温度条件
+                                ' 外気温度条件
                                 If systemTemp >= 35 Then
                                     capaTemp = -(0.0208 * iutemp - 0.2514) * (systemTemp) ^ 2 + (1.4792 * iutemp - 18.171) * systemTemp - (23.917 * iutemp - 383.7) - 0.8
                                 ElseIf systemTemp > 5 Then
@@ -466,7 +466,7 @@ Namespace DocumentObjects
                         'PLR3(外気16℃)
                         Select Case Me._ts.OutdoorUnits.Typical.Master.UnitSize
                             Case 40 To 160
-                                ' 開発No.46　外気温度条件
+                                ' 外気温度条件
                                 If systemTemp >= 35 Then
                                     capaTemp = -(0.0208 * iutemp - 0.2514) * systemTemp ^ 2 + (1.4792 * iutemp - 18.171) * systemTemp _
                                     - (23.917 * iutemp - 383.7) - 0.8
@@ -481,7 +481,7 @@ Namespace DocumentObjects
                                 End If
 
                             Case Else
-                                ' 開発No.46　外気温度条件
+                                ' 外気温度条件
                                 If systemTemp >= 35 Then
                                     capaTemp = -(0.0208 * iutemp - 0.2514) * (systemTemp) ^ 2 + (1.4792 * iutemp - 18.171) * systemTemp - (23.917 * iutemp - 383.7) - 0.8
                                 ElseIf systemTemp > 5 Then
@@ -664,7 +664,7 @@ Namespace DocumentObjects
                         ' exclusive. Any combination other than those three is treated as both
                         ' bounds inclusive.
                         For Each v As Single_pac_Actual_Capacity In Me._singlePacActualCapacitys(reiDan).Values
-                            ' 開発No.75　外気の温度換算基準温度条件を能力台数に拡張
+                            ' 外気の温度換算基準温度条件を能力台数に拡張
                             If v.MinOutdoorTempCondition = 0 AndAlso v.MaxOutdoorTempCondition = 0 Then
 
                                 If (v.MinOutdoorTemp < systemTemp AndAlso systemTemp < v.MaxOutdoorTemp) Then
@@ -697,7 +697,7 @@ Namespace DocumentObjects
                         + lastRecord.Value4 * iutemp ^ 2 + lastRecord.Value5 * iutemp + lastRecord.Value6
 
                         If Not ReibouFlag Then
-                            ' 開発No.298 霜取り運転で外気温計算
+                            ' 霜取り運転で外気温計算
                             If Me._ts.OutdoorUnitDivision.CalcPatternKey = CalcPatternKeys.AKR Then
 
                                 systemTemp = Localize.GetTemperature(Me._ts.Temperature.WB.Winter)
@@ -709,7 +709,7 @@ Namespace DocumentObjects
                             Dim i As Integer
                             Dim fhc As Double
                             For i = 0 To _frostHeaterRevisions.Count - 1
-                                ' 開発No.298 霜取り運転で外気温計算
+                                ' 霜取り運転で外気温計算
                                 If Me._ts.OutdoorUnitDivision.CalcPatternKey = CalcPatternKeys.AKR Then
 
                                     ' AKR compares outdoor wet bulb with Temp, while PAC_P1
@@ -741,7 +741,7 @@ Namespace DocumentObjects
 
                     If ReibouFlag Then  '冷房
 
-                        ' 開発No.75　外気の温度換算基準温度条件を能力台数に拡張
+                        ' 外気の温度換算基準温度条件を能力台数に拡張
                         Dim systemTemp As Double = Localize.GetTemperature(Me._ts.Temperature.DB.Summer)
                         Dim iutemp As Double = Localize.GetTemperature(iu.Temperature.WB.Summer)
                         ' Cubic in outdoor dry bulb, plus 3.33 per degree of indoor wet bulb above

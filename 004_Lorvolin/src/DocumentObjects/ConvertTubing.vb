@@ -238,7 +238,7 @@ Namespace DocumentObjects
             ' of whatever the refresh leaves.
             _ts_Schematic.RefreshResult()
             _root.MainWindow.SdoWrapper.AfterEditProcedure(True)
-            '2023/11/21 #5008 コンポーネントペインの反映
+            'コンポーネントペインの反映
             _root.MainWindow.RefreshComponentTreeView()
 
             ' A schematic tube with SizeUpIndex 0 takes a positive SizeUpIndex from its paired
@@ -324,7 +324,7 @@ Namespace DocumentObjects
             'プロパティをリセットにする
             _root.MainWindow.SdoWrapper.InputMode = _root.MainWindow.SdoWrapper.InputMode
 
-            '2023/09/22 #4925 コンポーネントペインの反映
+            'コンポーネントペインの反映
             _root.MainWindow.RefreshComponentTreeView()
 
         End Sub

@@ -54,7 +54,7 @@ Namespace DocumentObjects
         '--------
         '図面表示
         '--------
-        ' #10 Import Excel 帳票に記載しないので、マスター情報を読み込まない
+        ' Import Excel 帳票に記載しないので、マスター情報を読み込まない
         Private _shape As SdoImageShape = Nothing
 
         ''' <summary>
@@ -216,7 +216,7 @@ Namespace DocumentObjects
         '--------
         '図面表示
         '--------
-        ' #10 Import Excel 帳票に記載しないので、マスター情報を読み込まない
+        ' Import Excel 帳票に記載しないので、マスター情報を読み込まない
         Private _shape As SdoImageShape = Nothing
 
         Public Sub New(ByVal ownerCollection As MultiControllers, ByVal key As Integer)

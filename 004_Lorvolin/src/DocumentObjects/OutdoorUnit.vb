@@ -321,11 +321,11 @@ Namespace DocumentObjects
                     ' The tag is set before the image is replaced and the shape is resized.
                     _shape.Tag = Me
 
-                    ' #12 エスコン読込対応
+                    ' エスコン読込対応
                     '配置階への設定がデータに無ければ変る事が多いので存在する型番画像を再設定
                     If _master IsNot Nothing Then _shape.Image = _ownerCollection.Root.ImageManager.GetImage(_master.ImageKey)
 
-                    ' #12 エスコン読込対応 強制リサイズ
+                    ' エスコン読込対応 強制リサイズ
                     ResetImageShapeSize(_shape)
 
                 ElseIf _floor IsNot Nothing AndAlso _master IsNot Nothing Then

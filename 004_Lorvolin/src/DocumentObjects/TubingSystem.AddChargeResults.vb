@@ -441,7 +441,7 @@ Namespace DocumentObjects
             Return ret
         End Function
 
-        '#771天吊比が小さい場合でも20%のT1ユニットが使える
+        '天吊比が小さい場合でも20%のT1ユニットが使える
         Function GetT1MultiMaxCapacityRatio() As Double
             Dim ratio As Double = 0
             Dim bCombination As Boolean = False
@@ -473,7 +473,6 @@ Namespace DocumentObjects
                 ' With no indoor units, an unlisted group key, or no flag set, the ratio stays 0
                 ' rather than raising an error.
                 If Me.IndoorUnits.Count > 0 Then
-                    '#771
                     Dim bHiFreshFlg As Boolean = False
                     Dim bCeilingBuilt As Boolean = False
                     Dim bCeilingHangFlg As Boolean = False

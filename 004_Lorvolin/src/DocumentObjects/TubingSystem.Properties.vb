@@ -12,23 +12,13 @@ Namespace DocumentObjects
 #Region "変数"
         ' "ルート
 
-        '## 2020/03/03 #62 S
-        '## 2020/03/03 #62 E
 
-        '## 2020/06/08 #71 グローブバルブ対応 S
-        '## 2020/06/08 #71 E
+        '## グローブバルブ対応
 
-        '## 2019/12/20 #8 S
-        '## 2019/12/20 #8 E
-        '## 2020/01/10 #25 S
-        '## 2020/01/10 #25 E
-        '## 2020/02/27 #61 コメント追加 S
-        '## 2020/02/27 #61 E
-        '## 2021/01/20 #98 エラー配管対応 S
-        '## 2021/01/20 #98 E
+        '## コメント追加
+        '## エラー配管対応
 
-        '## 2020/11/19 #83 配管長さ制限対応 S
-        '## 2020/11/19 #83 E
+        '## 配管長さ制限対応
         '## 2020/11/16 ファイル連結対応 S
         '## 2020/11/16 E
 
@@ -64,13 +54,11 @@ Namespace DocumentObjects
             Return ret
         End Function
 
-        '## 2020/03/03 #62 S
         Public ReadOnly Property FloorList As Dictionary(Of Integer, Floor)
             Get
                 Return _floorList
             End Get
         End Property
-        '## 2020/03/03 #62 E
 
         Public Property DrawingMode As DrawingModeKeys
             Get
@@ -223,7 +211,7 @@ Namespace DocumentObjects
             End Set
         End Property
 
-        '## 2020/01/18 #28 実測係数
+        '## 実測係数
         Public Property MeasureCoefficient As Double
             Get
                 Return _measureCoefficient
@@ -402,13 +390,12 @@ Namespace DocumentObjects
                 Return _compoundSolenoidValves
             End Get
         End Property
-        '## 2020/06/08 #71 グローブバルブ対応 S
+        '## グローブバルブ対応
         Public ReadOnly Property SafetyShutoffValveKits As SafetyShutoffValveKits
             Get
                 Return _safetyShutoffValveKits
             End Get
         End Property
-        '## 2020/06/08 #71 E
         '## 2021/06/17 EQ1600のSVラインの短縮対応 S
         Public ReadOnly Property Eq1600Tubes1 As Tubes
             Get
@@ -471,13 +458,11 @@ Namespace DocumentObjects
                 Return _linkSystems
             End Get
         End Property
-        '## 2019/12/20 #8 S
         Public ReadOnly Property ControllerAdaptors As ControllerAdaptors
             Get
                 Return _controllerAdaptors
             End Get
         End Property
-        '## 2019/12/20 #8 E
         '## 2021/06/15 洗浄レス配管 S
         Public ReadOnly Property CleanlessPipingKits As CleanlessPipingKits
             Get
@@ -486,7 +471,6 @@ Namespace DocumentObjects
         End Property
         '## 2021/06/15 E
 
-        '## 2020/01/10 #25 S
         Public ReadOnly Property PowerWires As PowerWires
             Get
                 Return _powerWires
@@ -497,7 +481,6 @@ Namespace DocumentObjects
                 Return _powerSwitches
             End Get
         End Property
-        '## 2020/01/10 #25 E
 
         Public Property PowerSupplyWiringType As PpgGlobalModule.PowerSupplyWiringTypeKeys
             Get
@@ -508,15 +491,13 @@ Namespace DocumentObjects
             End Set
         End Property
 
-        '## 2020/02/27 #61 コメント追加 S
+        '## コメント追加
         Public ReadOnly Property Comments As Comments
             Get
                 Return _comments
             End Get
         End Property
-        '## 2020/02/27 #61 E
 
-        '## 2020/03/03 #62 S
         Public Function GetFloorIndexFromAsignedFloors(ByVal targetFloor As Floor) As Integer
             Dim ret As Integer = -1
             Dim counter As Integer = 0
@@ -533,7 +514,6 @@ Namespace DocumentObjects
             Return ret
 
         End Function
-        '## 2020/03/03 #62 E
 
         Public ReadOnly Property GroupKey As PpgGlobalModule.OutdoorUnitGroupKeys
             Get
@@ -628,13 +608,12 @@ Namespace DocumentObjects
             End Get
         End Property
 
-        '## 2020/11/19 #83 配管長さ制限対応 S
+        '## 配管長さ制限対応
         Public ReadOnly Property LengthCheckItems As Dictionary(Of TubingLengthCheckItemKeys, PpgGlobalModule.TubingLengthCheckItem)
             Get
                 Return _lengthCheckItems
             End Get
         End Property
-        '## 2020/11/19 #83 E
         '## 2021/06/15 EQ1600横展開 S
         Public ReadOnly Property EqLengthCheckItems2 As Dictionary(Of TubingLengthCheckItemKeys, PpgGlobalModule.TubingLengthCheckItem)
             Get
@@ -642,7 +621,7 @@ Namespace DocumentObjects
             End Get
         End Property
         '## 2021/06/15 EQ1600横展開 E
-        '## 2021/01/20 #98 エラー配管対応 S
+        '## エラー配管対応
         Public Property TubingError As Boolean
             Get
                 Return _tubingError
@@ -651,7 +630,6 @@ Namespace DocumentObjects
                 _tubingError = value
             End Set
         End Property
-        '## 2021/01/20 #98 E
 
         Public Property SetOutdoorUnit As FixedDataObjects.FixedOutdoorUnit
             Get

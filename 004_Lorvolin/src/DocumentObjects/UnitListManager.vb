@@ -52,12 +52,10 @@ Namespace DocumentObjects
         Private _eq1600tubeList2 As New SortedList(Of Integer, UnitListItem)
         Private _eq1600tubeListR1 As New SortedList(Of Integer, UnitListItem)
         Private _eq1600tubeListR2 As New SortedList(Of Integer, UnitListItem)
-        '###013
         Private _eq1600unitList1 As New SortedList(Of Integer, UnitListItem)
         Private _eq1600unitList2 As New SortedList(Of Integer, UnitListItem)
         Private _eq1600jointList1 As New SortedList(Of Integer, UnitListItem)
         Private _eq1600jointList2 As New SortedList(Of Integer, UnitListItem)
-        '###013
         Private _eq1600totalAddCharge1 As Double = 0
         Private _eq1600totalOtherCharge1 As Double = 0
         Private _eq1600totalAddChargeRenewal1 As Double = 0
@@ -72,7 +70,7 @@ Namespace DocumentObjects
 
         'Constructor,Destructor.
         '-------------------
-        '###002l↓(リニューアル)
+        '↓(リニューアル)
         Public Sub New(ByVal root As Root)
             MyBase.New()
 
@@ -91,7 +89,7 @@ Namespace DocumentObjects
             ' Reached only through the PAC shift in GetRenewalTubeAddCharge, which turns a 25.40
             ' lookup into 25.41.
             _liquidGazArray.Add(CStr(CDbl(25.41).ToString("0.00")), CDec(0.49))
-            ' ###007↓(外国向け対応)
+            ' ↓(外国向け対応)
             _liquidGazArray_GHPAseries = New Dictionary(Of String, Decimal)
             ' These keys are the general table's sizes plus 0.02, matching the shift in
             ' GetRenewalTubeAddCharge. Example: 6.35 is stored as 6.37.
@@ -102,8 +100,8 @@ Namespace DocumentObjects
             _liquidGazArray_GHPAseries.Add(CStr(CDbl(19.07).ToString("0.00")), CDec(0.195))
             _liquidGazArray_GHPAseries.Add(CStr(CDbl(22.24).ToString("0.00")), CDec(0.28))
             _liquidGazArray_GHPAseries.Add(CStr(CDbl(25.42).ToString("0.00")), CDec(0.355))
-            ' ###007↑(外国向け対応)
-            '###002l↑(リニューアル)
+            ' ↑(外国向け対応)
+            '↑(リニューアル)
         End Sub 'New
 
         '/// <summary>データを消去する</summary>
@@ -212,7 +210,6 @@ Namespace DocumentObjects
                 Return _eq1600tubeListR2
             End Get
         End Property
-        '###013
         Public ReadOnly Property Eq1600UnitList1() As SortedList(Of Integer, UnitListItem)
             Get
                 Return _eq1600unitList1
@@ -1160,7 +1157,6 @@ Namespace DocumentObjects
                     ts.RefreshEq1600TubesAndBranches()
                     '################################################################################
                     'Tubes
-                    '###001
                     If ts.OperationMode = OperationModeKeys.リニューアル Then
                         For Each tb As Tube In ts.Eq1600Tubes1
                             If tb.RenewalLiquidPipe.Length > 0 Then
