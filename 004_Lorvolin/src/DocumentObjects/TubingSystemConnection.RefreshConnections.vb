@@ -1072,9 +1072,9 @@ Namespace DocumentObjects
                                                 ' In 海外版 mode, a reducer at the far end is crossed,
                                                 ' and at most one more reducer after it, as for
                                                 ' header joints.
-                                                Dim foradea As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
-                                                If Not foradea Is Nothing AndAlso TypeOf foradea.Tag Is Reducer Then
-                                                    Dim solv As Reducer = CType(foradea.Tag, Reducer)
+                                                Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
+                                                If Not accessoriesShape Is Nothing AndAlso TypeOf accessoriesShape.Tag Is Reducer Then
+                                                    Dim solv As Reducer = CType(accessoriesShape.Tag, Reducer)
                                                     solv.OutItems.Add(tubeWork)
                                                     tubeWork.InItems.Add(solv)
                                                     Dim p3 As SdoShape = psw.SearchSdoPolylineShapeByVertex(_tubingSystem.SdoPage, p2, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Nothing, solv.OutItems)
@@ -1212,10 +1212,10 @@ Namespace DocumentObjects
                                         End If
                                         'アクセサリー処理
 
-                                        Dim foradea As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
-                                        If Not foradea Is Nothing Then
-                                            If TypeOf foradea.Tag Is SolenoidValve Then
-                                                Dim solv As SolenoidValve = CType(foradea.Tag, SolenoidValve)
+                                        Dim accessoriesShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
+                                        If Not accessoriesShape Is Nothing Then
+                                            If TypeOf accessoriesShape.Tag Is SolenoidValve Then
+                                                Dim solv As SolenoidValve = CType(accessoriesShape.Tag, SolenoidValve)
 
                                                 solv.OutItems.Add(t)
 
@@ -1230,9 +1230,9 @@ Namespace DocumentObjects
                                                     Else
                                                         p3 = p4.Vertexes.Item(0)
                                                     End If
-                                                    Dim foradeaRed As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
-                                                    If Not foradeaRed Is Nothing AndAlso TypeOf foradeaRed.Tag Is Reducer Then
-                                                        Dim redc As Reducer = CType(foradeaRed.Tag, Reducer)
+                                                    Dim redShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
+                                                    If Not redShape Is Nothing AndAlso TypeOf redShape.Tag Is Reducer Then
+                                                        Dim redc As Reducer = CType(redShape.Tag, Reducer)
 
                                                         If redc.OutItems.Contains(t) = False Then
                                                             redc.OutItems.Add(t)
@@ -1314,9 +1314,9 @@ Namespace DocumentObjects
                                                     End If
 
                                                 End If
-                                            ElseIf TypeOf foradea.Tag Is SafetyShutoffValveKit Then
+                                            ElseIf TypeOf accessoriesShape.Tag Is SafetyShutoffValveKit Then
 
-                                                Dim solv As SafetyShutoffValveKit = CType(foradea.Tag, SafetyShutoffValveKit)
+                                                Dim solv As SafetyShutoffValveKit = CType(accessoriesShape.Tag, SafetyShutoffValveKit)
 
                                                 ' A kit that already has an output is not followed
                                                 ' again. A second indoor unit reaching the same kit
@@ -1338,9 +1338,9 @@ Namespace DocumentObjects
                                                             p3 = p4.Vertexes.Item(0)
                                                         End If
 
-                                                        Dim foradeaRed As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
-                                                        If Not foradeaRed Is Nothing AndAlso TypeOf foradeaRed.Tag Is Reducer Then
-                                                            Dim redc As Reducer = CType(foradeaRed.Tag, Reducer)
+                                                        Dim redShape As SdoShape = psw.SearchSdoShapeEx(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.Accessories, SdoShapeTypes.イメージ, Nothing)
+                                                        If Not redShape Is Nothing AndAlso TypeOf redShape.Tag Is Reducer Then
+                                                            Dim redc As Reducer = CType(redShape.Tag, Reducer)
 
                                                             If redc.OutItems.Contains(t) = False Then
                                                                 redc.OutItems.Add(t)
@@ -1426,8 +1426,8 @@ Namespace DocumentObjects
                                                 End If
 
 
-                                            ElseIf Not foradea Is Nothing AndAlso TypeOf foradea.Tag Is Reducer Then
-                                                Dim redc As Reducer = CType(foradea.Tag, Reducer)
+                                            ElseIf Not accessoriesShape Is Nothing AndAlso TypeOf accessoriesShape.Tag Is Reducer Then
+                                                Dim redc As Reducer = CType(accessoriesShape.Tag, Reducer)
 
                                                 redc.OutItems.Add(t)
                                                 t.InItems.Add(redc)

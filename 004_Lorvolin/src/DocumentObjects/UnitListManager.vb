@@ -278,7 +278,7 @@ Namespace DocumentObjects
             ' a rerun, or every figure doubles.
             Dim key As Integer = 0
             ' Records per system key whether any tube of that system is size-upped.
-            Dim oiln As New Dictionary(Of Integer, Boolean)
+            Dim sizeUppedSystems As New Dictionary(Of Integer, Boolean)
 
             _totalAddCharge = 0
             _totalAddChargeRenewal = 0
@@ -289,7 +289,7 @@ Namespace DocumentObjects
 
             For Each ts As TubingSystem In _tubingSystems.Values
                 ' Dictionary.Add throws if two systems share a Key.
-                oiln.Add(ts.Key, False)
+                sizeUppedSystems.Add(ts.Key, False)
 
                 Dim charges As TubingSystem.AddChargeResult = Nothing
 
@@ -371,7 +371,7 @@ Namespace DocumentObjects
                                 ' GetaddCharge returns the rate scaled by 1000 as an Integer, so
                                 ' it can form part of the row key. The assignment below divides it
                                 ' back, for example 56 becomes 0.056.
-                                Dim addCharge As Integer = GetaddCharge(ts, tb, oiln)
+                                Dim addCharge As Integer = GetaddCharge(ts, tb, sizeUppedSystems)
                                 key = GetTubeKey(tb.Master.TubeType, tb.Master.Key, addCharge)
 
                                 If Not _tubeList.ContainsKey(key) Then
@@ -398,7 +398,7 @@ Namespace DocumentObjects
                                     If rs.InItems.Count > 0 AndAlso TypeOf rs.InItems(0) Is Tube Then
                                         Dim tb As Tube = DirectCast(rs.InItems(0), Tube)
                                         If tb.Master IsNot Nothing Then
-                                            Dim addCharge As Integer = GetaddCharge(ts, tb, oiln)
+                                            Dim addCharge As Integer = GetaddCharge(ts, tb, sizeUppedSystems)
                                             key = GetTubeKey(tb.Master.TubeType, tb.Master.Key, addCharge)
 
                                             If Not _tubeList.ContainsKey(key) Then
@@ -414,7 +414,7 @@ Namespace DocumentObjects
                                     If connectedRiser.OutItems.Count > 0 AndAlso TypeOf connectedRiser.OutItems(0) Is Tube Then
                                         Dim tb As Tube = DirectCast(connectedRiser.OutItems(0), Tube)
                                         If tb.Master IsNot Nothing Then
-                                            Dim addCharge As Integer = GetaddCharge(ts, tb, oiln)
+                                            Dim addCharge As Integer = GetaddCharge(ts, tb, sizeUppedSystems)
                                             key = GetTubeKey(tb.Master.TubeType, tb.Master.Key, addCharge)
 
                                             If Not _tubeList.ContainsKey(key) Then
@@ -440,7 +440,7 @@ Namespace DocumentObjects
                                     End If
 
                                     If tb IsNot Nothing AndAlso tb.Master IsNot Nothing Then
-                                        Dim addCharge As Integer = GetaddCharge(ts, tb, oiln)
+                                        Dim addCharge As Integer = GetaddCharge(ts, tb, sizeUppedSystems)
                                         key = GetTubeKey(tb.Master.TubeType, tb.Master.Key, addCharge)
 
                                         If Not _tubeList.ContainsKey(key) Then
@@ -461,7 +461,7 @@ Namespace DocumentObjects
                                 If ud.InItems.Count > 0 AndAlso TypeOf ud.InItems(0) Is Tube Then
                                     Dim tb As Tube = DirectCast(ud.InItems(0), Tube)
                                     If tb.Master IsNot Nothing Then
-                                        Dim addCharge As Integer = GetaddCharge(ts, tb, oiln)
+                                        Dim addCharge As Integer = GetaddCharge(ts, tb, sizeUppedSystems)
                                         key = GetTubeKey(tb.Master.TubeType, tb.Master.Key, addCharge)
 
                                         If Not _tubeList.ContainsKey(key) Then
@@ -477,7 +477,7 @@ Namespace DocumentObjects
                                         ' Selects the rate table and shift used by
                                         ' GetRenewalTubeAddCharge. othere uses the general table
                                         ' with no shift.
-                                        Dim addCharge As Integer = GetaddCharge(ts, tb, oiln)
+                                        Dim addCharge As Integer = GetaddCharge(ts, tb, sizeUppedSystems)
                                         key = GetTubeKey(tb.Master.TubeType, tb.Master.Key, addCharge)
 
                                         If Not _tubeList.ContainsKey(key) Then
@@ -499,7 +499,7 @@ Namespace DocumentObjects
                                 End If
 
                                 If tb IsNot Nothing AndAlso tb.Master IsNot Nothing Then
-                                    Dim addCharge As Integer = GetaddCharge(ts, tb, oiln)
+                                    Dim addCharge As Integer = GetaddCharge(ts, tb, sizeUppedSystems)
                                     key = GetTubeKey(tb.Master.TubeType, tb.Master.Key, addCharge)
 
                                     If Not _tubeList.ContainsKey(key) Then
@@ -1206,7 +1206,7 @@ Namespace DocumentObjects
                                 ' Size-up is recorded per system here too, as GetaddCharge does
                                 ' for the whole-system rows.
                                 If tb.SizeUpped Then
-                                    oiln.Item(ts.Key) = True
+                                    sizeUppedSystems.Item(ts.Key) = True
                                 End If
 
                                 Dim addCharge As Integer = 0
@@ -1231,7 +1231,7 @@ Namespace DocumentObjects
                         For Each tb As Tube In ts.Eq1600Tubes2
                             If tb.Master IsNot Nothing Then
                                 If tb.SizeUpped Then
-                                    oiln.Item(ts.Key) = True
+                                    sizeUppedSystems.Item(ts.Key) = True
                                 End If
                                 Dim addCharge As Integer = 0
 
