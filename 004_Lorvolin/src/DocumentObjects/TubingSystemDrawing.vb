@@ -468,7 +468,7 @@ Namespace DocumentObjects
 				End If
 				Dim rd As Reducer = CType(fTube.OutItems(0), Reducer)
 				If rd.OutItems.Count > 0 And TypeOf rd.OutItems(0) Is Tube Then
-					Dim nextTubeAs As Tube = CType(rTube, Tube)
+					Dim nextTubeAs As Tube = rTube
 					' The merged tube carries the sum of both lengths, e.g. 12.5 + 7.5 = 20.
 					Dim tubeLength As Double = fTube.Length + nextTubeAs.Length
 
@@ -3397,7 +3397,7 @@ FirstFg:
 									For Each inite As IndoorUnit In _tubingSystem.Connection.GetBottomConnectedIndoorUnits(backHRBox)
 										If Not cncList.Contains(inite) Then
 											cncList.Add(inite)
-											capacity += CType(inite, IndoorUnit).Master.Cool50Hz
+											capacity += inite.Master.Cool50Hz
 										End If
 									Next inite
 							End Select

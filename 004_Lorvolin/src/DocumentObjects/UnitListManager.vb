@@ -79,27 +79,27 @@ Namespace DocumentObjects
             ' Keys are formatted with ToString("0.00") in the current culture, the same way
             ' GetRenewalTubeAddCharge formats its lookups. If one changes, the other must follow
             ' or every lookup misses.
-            _liquidGazArray.Add(CStr(CDec(6.35).ToString("0.00")), CDec(0.026))
-            _liquidGazArray.Add(CStr(CDec(9.52).ToString("0.00")), CDec(0.056))
-            _liquidGazArray.Add(CStr(CDec(12.7).ToString("0.00")), CDec(0.128))
-            _liquidGazArray.Add(CStr(CDec(15.88).ToString("0.00")), CDec(0.185))
-            _liquidGazArray.Add(CStr(CDec(19.05).ToString("0.00")), CDec(0.259))
-            _liquidGazArray.Add(CStr(CDec(22.22).ToString("0.00")), CDec(0.366))
-            _liquidGazArray.Add(CStr(CDec(25.4).ToString("0.00")), CDec(0.456))
+            _liquidGazArray.Add(CDec(6.35).ToString("0.00"), CDec(0.026))
+            _liquidGazArray.Add(CDec(9.52).ToString("0.00"), CDec(0.056))
+            _liquidGazArray.Add(CDec(12.7).ToString("0.00"), CDec(0.128))
+            _liquidGazArray.Add(CDec(15.88).ToString("0.00"), CDec(0.185))
+            _liquidGazArray.Add(CDec(19.05).ToString("0.00"), CDec(0.259))
+            _liquidGazArray.Add(CDec(22.22).ToString("0.00"), CDec(0.366))
+            _liquidGazArray.Add(CDec(25.4).ToString("0.00"), CDec(0.456))
             ' Reached only through the PAC shift in GetRenewalTubeAddCharge, which turns a 25.40
             ' lookup into 25.41.
-            _liquidGazArray.Add(CStr(CDbl(25.41).ToString("0.00")), CDec(0.49))
+            _liquidGazArray.Add(CDbl(25.41).ToString("0.00"), CDec(0.49))
             ' ↓(外国向け対応)
             _liquidGazArray_GHPAseries = New Dictionary(Of String, Decimal)
             ' These keys are the general table's sizes plus 0.02, matching the shift in
             ' GetRenewalTubeAddCharge. Example: 6.35 is stored as 6.37.
-            _liquidGazArray_GHPAseries.Add(CStr(CDbl(6.37).ToString("0.00")), CDec(0.023))
-            _liquidGazArray_GHPAseries.Add(CStr(CDbl(9.54).ToString("0.00")), CDec(0.05))
-            _liquidGazArray_GHPAseries.Add(CStr(CDbl(12.72).ToString("0.00")), CDec(0.09))
-            _liquidGazArray_GHPAseries.Add(CStr(CDbl(15.9).ToString("0.00")), CDec(0.135))
-            _liquidGazArray_GHPAseries.Add(CStr(CDbl(19.07).ToString("0.00")), CDec(0.195))
-            _liquidGazArray_GHPAseries.Add(CStr(CDbl(22.24).ToString("0.00")), CDec(0.28))
-            _liquidGazArray_GHPAseries.Add(CStr(CDbl(25.42).ToString("0.00")), CDec(0.355))
+            _liquidGazArray_GHPAseries.Add(CDbl(6.37).ToString("0.00"), CDec(0.023))
+            _liquidGazArray_GHPAseries.Add(CDbl(9.54).ToString("0.00"), CDec(0.05))
+            _liquidGazArray_GHPAseries.Add(CDbl(12.72).ToString("0.00"), CDec(0.09))
+            _liquidGazArray_GHPAseries.Add(CDbl(15.9).ToString("0.00"), CDec(0.135))
+            _liquidGazArray_GHPAseries.Add(CDbl(19.07).ToString("0.00"), CDec(0.195))
+            _liquidGazArray_GHPAseries.Add(CDbl(22.24).ToString("0.00"), CDec(0.28))
+            _liquidGazArray_GHPAseries.Add(CDbl(25.42).ToString("0.00"), CDec(0.355))
             ' ↑(外国向け対応)
             '↑(リニューアル)
         End Sub 'New
@@ -248,14 +248,14 @@ Namespace DocumentObjects
             Dim genreKey As String = liquidPipeSize
             ' Only a PAC pipe whose text is exactly 25.40 moves to the 25.41 entry. PAC therefore
             ' gets 0.49 at that size, while every other type keeps 0.456 there.
-            If genreKey = CStr(CDec(25.4).ToString("0.00")) And addChargeType = AddChargeTypes.PAC Then
-                genreKey = CStr((CDec(liquidPipeSize) + 0.01).ToString("0.00"))
+            If genreKey = CDec(25.4).ToString("0.00") And addChargeType = AddChargeTypes.PAC Then
+                genreKey = (CDec(liquidPipeSize) + 0.01).ToString("0.00")
             ElseIf addChargeType = AddChargeTypes.GHPAseries Then
                 ' Every A-series size is shifted by 0.02 before the lookup, which is why the
                 ' A-series table keys sit 0.02 above the general sizes. Example: "9.52" looks up
                 ' "9.54" and gets 0.05. A new size must be added to that table with the same
                 ' shift.
-                genreKey = CStr((CDec(liquidPipeSize) + 0.02).ToString("0.00"))
+                genreKey = (CDec(liquidPipeSize) + 0.02).ToString("0.00")
             End If
             If addChargeType = AddChargeTypes.GHPAseries Then
                 If _liquidGazArray_GHPAseries.ContainsKey(genreKey) Then
