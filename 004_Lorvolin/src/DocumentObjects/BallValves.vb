@@ -28,9 +28,8 @@ Namespace DocumentObjects
 
             ' Each item gets this collection as its owner, through which it reaches the tubing
             ' system page.
-            Dim item As New BallValve(Me, key)
 
-            Return item
+            Return New BallValve(Me, key)
 
         End Function
 

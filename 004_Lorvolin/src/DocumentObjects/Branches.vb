@@ -28,9 +28,8 @@ Namespace DocumentObjects
 
             ' Each item gets this collection as its owner, through which it reaches the tubing
             ' system page.
-            Dim item As New Branch(Me, key)
 
-            Return item
+            Return New Branch(Me, key)
 
         End Function
 

@@ -706,8 +706,7 @@ Namespace DocumentObjects
 
         Private Function ConvergenceJudgment(iu As IndoorUnit, indoorCapacity As Double, intakeAirDB As Double,
                                         blownAirDB As Double, blownAirWB As Double, atmosphericPressure As Double) As Double
-            Dim kekka As Double = ClacSensibleHeatActualCapacity(iu, intakeAirDB, blownAirDB, blownAirWB, atmosphericPressure) / indoorCapacity
-            Return kekka
+            Return ClacSensibleHeatActualCapacity(iu, intakeAirDB, blownAirDB, blownAirWB, atmosphericPressure) / indoorCapacity
         End Function
 
         '全熱実能力

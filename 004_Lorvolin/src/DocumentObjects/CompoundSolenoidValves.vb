@@ -32,10 +32,8 @@ Namespace DocumentObjects
         Protected Overrides Function CreateItem(ByVal key As Integer) As Object
 
             ' Every valve is created with this collection as its owner.
-            Dim value As CompoundSolenoidValve = _
-                    New CompoundSolenoidValve(Me, key)
 
-            Return value
+            Return New CompoundSolenoidValve(Me, key)
 
         End Function
 

@@ -22,8 +22,7 @@ Namespace DocumentObjects
         ''' <returns>通信アダプタオブジェクト</returns>
         Protected Overrides Function CreateItem(ByVal key As Integer) As Object
 
-            Dim value As ComunicationAdapter = New ComunicationAdapter(Me, key)
-            Return value
+            Return New ComunicationAdapter(Me, key)
 
         End Function
 

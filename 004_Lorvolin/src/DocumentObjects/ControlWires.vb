@@ -19,10 +19,8 @@ Namespace DocumentObjects
 
       Protected Overrides Function CreateItem(ByVal key As Integer) As Object
 
-        Dim value As ControlWire = _
-                New ControlWire(Me, key)
 
-        Return value
+        Return New ControlWire(Me, key)
 
       End Function
 

@@ -161,8 +161,7 @@ Namespace DocumentObjects
 		End Sub
 
 		Protected Overrides Function CreateItem(ByVal key As Integer) As Object
-			Dim item As Object = New ControllerAdaptor(Me, key)
-			Return item
+			Return New ControllerAdaptor(Me, key)
 		End Function
 
 	End Class

@@ -23,8 +23,7 @@ Namespace DocumentObjects
 
       Protected Overrides Function CreateItem(ByVal key As Integer) As Object
 
-            Dim value As ControllerAddress = New ControllerAddress(Me, key)
-            Return value
+            Return New ControllerAddress(Me, key)
         End Function
 
         ''' <summary>

@@ -362,8 +362,7 @@ Public Class Document
 	''' <remarks></remarks>
 	Public Shadows ReadOnly Property Saved() As Boolean
 		Get
-			Dim result As Boolean = False
-			Return result
+			Return False
 		End Get
 	End Property
 

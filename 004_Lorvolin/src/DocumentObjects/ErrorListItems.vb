@@ -31,8 +31,7 @@ Namespace DocumentObjects
         ''' <returns></returns>
         ''' <remarks></remarks>
         Protected Overrides Function CreateItem(ByVal key As Integer) As Object
-            Dim item As New ErrorListItem(Me, key)
-            Return item
+            Return New ErrorListItem(Me, key)
         End Function
 
         Private _tubingSystem As TubingSystem = Nothing

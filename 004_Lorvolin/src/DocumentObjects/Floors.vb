@@ -34,8 +34,7 @@ Namespace DocumentObjects
         Protected Overrides Function CreateItem(key As Integer) As Object
             ' Each new Floor made through the collection creates its own drawing page in its
             ' constructor.
-            Dim item As New Floor(Me, key)
-            Return item
+            Return New Floor(Me, key)
         End Function
 
         ''' <summary>

@@ -300,8 +300,7 @@ Namespace DocumentObjects
         ''' <returns></returns>
         ''' <remarks></remarks>
         Protected Overrides Function CreateItem(key As Integer) As Object
-            Dim item As New HRBox(Me, key)
-            Return item
+            Return New HRBox(Me, key)
         End Function
 
 #End Region

@@ -17,8 +17,7 @@ Namespace DocumentObjects
 
         Protected Overrides Function CreateItem(ByVal key As Integer) As Object
             ' The root's ObjectCreator decides the concrete indoor-unit object.
-            Dim item As Object = _document.Root.ObjectCreator.CreateIndoorUnit(Me, key)
-            Return item
+            Return _document.Root.ObjectCreator.CreateIndoorUnit(Me, key)
         End Function
 
         '空いている操作配線グループキーを取得する

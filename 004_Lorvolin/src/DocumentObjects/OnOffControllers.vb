@@ -35,8 +35,7 @@ Namespace DocumentObjects
         ''' <remarks></remarks>
         Protected Overrides Function CreateItem(ByVal key As Integer) As Object
             ' Creating the controller also creates its address list.
-            Dim item As New OnOffController(Me, key)
-            Return item
+            Return New OnOffController(Me, key)
         End Function
 
 #End Region

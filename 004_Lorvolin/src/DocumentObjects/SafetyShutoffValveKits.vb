@@ -8,8 +8,7 @@ Namespace DocumentObjects
         Inherits SpgDocumentCountKeyCollectionBase(Of SafetyShutoffValveKits, SafetyShutoffValveKit)
 
         Protected Overrides Function CreateItem(ByVal key As Integer) As Object
-            Dim item As SafetyShutoffValveKit = New SafetyShutoffValveKit(Me, key)
-            Return item
+            Return New SafetyShutoffValveKit(Me, key)
         End Function
 
         Public Sub New(ByVal document As Document, ByVal ts As TubingSystem)
