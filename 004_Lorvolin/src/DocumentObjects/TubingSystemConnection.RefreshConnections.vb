@@ -2223,7 +2223,7 @@ Namespace DocumentObjects
                                         Do
                                             Dim currentTube As Tube = CType(tempTubeListInit.Item(tubeArrayIndex), Tube)
 
-                                            If GetTopConnectedObjectType(currentTube, CType(1, PpgGlobalModule.ObjectTypeKeys), Nothing) Then
+                                            If GetTopConnectedObjectType(currentTube, PpgGlobalModule.ObjectTypeKeys.室外機, Nothing) Then
                                                 currentTube.OutItems.Add(tempCompoundSolenoidValve)
                                                 tempCompoundSolenoidValve.InItems.Add(currentTube)
 
