@@ -22,7 +22,7 @@ Namespace DocumentObjects
             Dim minX As SdoPoint
             Dim maxX As SdoPoint
             ' Any other indoor unit count draws nothing and shows no message.
-            If _ts.IndoorUnits.Count = 1 Then       '【FIPPS-64】
+            If _ts.IndoorUnits.Count = 1 Then
                 Dim OUSortedList As SortedList(Of Double, Lorvolin.FixedDataObjects.FixedOutdoorUnit)
                 Dim index As Integer
                 ' Outdoor layouts spanning more than 2000 from Top to Bottom are rejected before

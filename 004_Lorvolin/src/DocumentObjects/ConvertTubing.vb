@@ -231,7 +231,6 @@ Namespace DocumentObjects
             _root.MainWindow.SdoWrapper.InputMode = workDrawMode
 
             ''''更新系 after
-            ''VD-652
             _root.MainWindow.SdoWrapper.CollectPolygonShapes(_ts_Schematic.SdoPage.Shapes, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing)
             _root.MainWindow.SdoWrapper.SetRefreshFlg_All(True)
             ' RefreshResult runs before the SizeUpIndex copy below, so the copy is applied on top
