@@ -59,7 +59,7 @@ Public Class TextManager
                         ' fieldIndex starts at None (-1), so the first field becomes ID (0), the
                         ' second 日本語 (1) and the third 英語 (2).
                         fieldIndex = CType(fieldIndex + 1, FieldIndexKeys)
-                        Select Case CType(fieldIndex, FieldIndexKeys)
+                        Select Case fieldIndex
                             Case FieldIndexKeys.ID
                                 ' The first column must be an integer. CInt raises on other text,
                                 ' and nothing here catches it, so the exception leaves the
