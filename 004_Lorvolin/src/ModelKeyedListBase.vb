@@ -72,8 +72,7 @@ Public MustInherit Class ModelKeyedListBase(Of TKey, TItem As ModelKeyedListItem
         End If
         If (_undoManager IsNot Nothing) AndAlso (_undoManager.IsRecording()) Then
             ' The memory is added before the clear runs, while the items are still in the list.
-            Dim umTemp As ClearItemsUndoMemory(Of TItem) = New ClearItemsUndoMemory(Of TItem)(Me._crearItemAction, Me._insertItemAction, Me)
-            _undoManager.AddMemory(umTemp)
+            _undoManager.AddMemory(New ClearItemsUndoMemory(Of TItem)(Me._crearItemAction, Me._insertItemAction, Me))
         End If
         _crearItemAction.Invoke()
     End Sub
@@ -102,8 +101,7 @@ Public MustInherit Class ModelKeyedListBase(Of TKey, TItem As ModelKeyedListItem
             Return
         End If
         If (_undoManager IsNot Nothing) AndAlso (_undoManager.IsRecording()) Then
-            Dim umTemp As InsertItemUndoMemory(Of TItem) = New InsertItemUndoMemory(Of TItem)(Me._insertItemAction, Me._removeItemAction, index, item)
-            _undoManager.AddMemory(umTemp)
+            _undoManager.AddMemory(New InsertItemUndoMemory(Of TItem)(Me._insertItemAction, Me._removeItemAction, index, item))
         End If
         _insertItemAction.Invoke(index, item)
     End Sub
@@ -135,8 +133,7 @@ Public MustInherit Class ModelKeyedListBase(Of TKey, TItem As ModelKeyedListItem
         If (_undoManager IsNot Nothing) AndAlso (_undoManager.IsRecording()) Then
             ' The item is captured before removal together with its index.
             Dim item As TItem = Me(index)
-            Dim umTemp As RemoveItemUndoMemory(Of TItem) = New RemoveItemUndoMemory(Of TItem)(Me._removeItemAction, Me._insertItemAction, index, item)
-            _undoManager.AddMemory(umTemp)
+            _undoManager.AddMemory(New RemoveItemUndoMemory(Of TItem)(Me._removeItemAction, Me._insertItemAction, index, item))
         End If
         _removeItemAction.Invoke(index)
     End Sub
@@ -166,8 +163,7 @@ Public MustInherit Class ModelKeyedListBase(Of TKey, TItem As ModelKeyedListItem
         End If
         If (_undoManager IsNot Nothing) AndAlso (_undoManager.IsRecording()) Then
             ' The old item is captured before it is replaced.
-            Dim umTemp As SetItemUndoMemory(Of TItem) = New SetItemUndoMemory(Of TItem)(Me._setItemAction, index, Me(index), item)
-            _undoManager.AddMemory(umTemp)
+            _undoManager.AddMemory(New SetItemUndoMemory(Of TItem)(Me._setItemAction, index, Me(index), item))
         End If
         _setItemAction.Invoke(index, item)
     End Sub
@@ -196,8 +192,7 @@ Public MustInherit Class ModelKeyedListBase(Of TKey, TItem As ModelKeyedListItem
         End If
         If (_undoManager IsNot Nothing) AndAlso (_undoManager.IsRecording()) Then
             ' The old position is read from IndexOf, so it must be current when this is called.
-            Dim umTemp As ChangeItemIndexUndoMemory(Of TItem) = New ChangeItemIndexUndoMemory(Of TItem)(Me._changeItemIndexAction, item, item.IndexOf, index)
-            _undoManager.AddMemory(umTemp)
+            _undoManager.AddMemory(New ChangeItemIndexUndoMemory(Of TItem)(Me._changeItemIndexAction, item, item.IndexOf, index))
         End If
         _changeItemIndexAction.Invoke(item, index)
     End Sub

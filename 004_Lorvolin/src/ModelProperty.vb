@@ -11,15 +11,13 @@ Public Class ModelProperty
     ''' shared field, and registering a name twice gives two unequal properties.
     ''' </summary>
     Public Shared Function Register(name As String, propertyType As Type, ownerType As Type) As ModelProperty
-        Dim mp As ModelProperty = New ModelProperty(name, propertyType, ownerType, False)
-        Return mp
+        Return New ModelProperty(name, propertyType, ownerType, False)
     End Function
     ''' <summary>
     ''' Only the flag is stored here; this class does not enforce it.
     ''' </summary>
     Public Shared Function RegisterReadOnly(name As String, propertyType As Type, ownerType As Type) As ModelProperty
-        Dim mp As ModelProperty = New ModelProperty(name, propertyType, ownerType, True)
-        Return mp
+        Return New ModelProperty(name, propertyType, ownerType, True)
     End Function
 
     Private ReadOnly _name As String = Nothing

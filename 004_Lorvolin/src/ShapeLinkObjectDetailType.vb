@@ -47,8 +47,7 @@ Public Class ShapeLinkObjectDetail
     ''' </summary>
     Public Overrides Sub [Import](ByVal item As ShapeLinkObjectDetail)
         MyBase.Import(item)
-        Dim src As ShapeLinkObjectDetail = item
-        Me.Value = src.Value
+        Me.Value = item.Value
     End Sub
 
     Public Overrides Sub LoadXml(ByVal parent As System.Xml.XmlElement, ByVal args As Belnedex.BaseCollections.XmlIOArgs)
