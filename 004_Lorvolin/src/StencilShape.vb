@@ -171,7 +171,7 @@ Public Class StencilShapeCollection
     End Function
 
     Public Function GetFirstItemDetail(ByVal productCalcTypeKey As ShapeLinkObjectTypeKeys) As StencilShapeDetail
-        Return Me.GetFirstItemDetail(productCalcTypeKey, 0)
+        Return Me.GetFirstItemDetail(productCalcTypeKey, Belnedex.DrawingObjects.SdoShapeTypes.None)
     End Function
     Public Function GetFirstItemDetail(ByVal productCalcTypeKey As ShapeLinkObjectTypeKeys, ByVal mainShapeType As Belnedex.DrawingObjects.SdoShapeTypes) As StencilShapeDetail
         Dim ret As StencilShapeDetail = Nothing
@@ -183,7 +183,7 @@ Public Class StencilShapeCollection
         Return ret
     End Function
     Public Function GetItemDetails(ByVal productCalcTypeKey As ShapeLinkObjectTypeKeys) As List(Of StencilShapeDetail)
-        Return Me.GetItemDetails(productCalcTypeKey, 0)
+        Return Me.GetItemDetails(productCalcTypeKey, Belnedex.DrawingObjects.SdoShapeTypes.None)
     End Function
     Public Function GetItemDetails(ByVal productCalcTypeKey As ShapeLinkObjectTypeKeys, ByVal mainShapeType As Belnedex.DrawingObjects.SdoShapeTypes) As List(Of StencilShapeDetail)
         Dim ret As New List(Of StencilShapeDetail)
@@ -194,7 +194,7 @@ Public Class StencilShapeCollection
 
                     ' A mainShapeType of 0 means no shape-type filter. The one-argument overloads
                     ' pass this value.
-                    If mainShapeType = 0 Then
+                    If mainShapeType = Belnedex.DrawingObjects.SdoShapeTypes.None Then
                         ret.Add(shapeDetail)
 
                     Else
