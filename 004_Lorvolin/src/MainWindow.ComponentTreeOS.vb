@@ -141,7 +141,7 @@ Partial Public Class MainWindow
 
                 Dim [structure] As TreeNode = Nothing
 
-                Dim XXList As New List(Of FixedOutdoorUnitDivision)
+                Dim folderDivisions As New List(Of FixedOutdoorUnitDivision)
 
                 '地域コード名を含みいている場合
                 If fixedOUD.FolderName.Length > 0 Then
@@ -167,18 +167,18 @@ Partial Public Class MainWindow
 
                         If (eachFixedOUD.FolderName = fixedOUD.FolderName) AndAlso (eachFixedOUD.Type = fixedOUD.Type) Then
 
-                            XXList.Add(eachFixedOUD)
+                            folderDivisions.Add(eachFixedOUD)
 
                         End If
                     Next
                 Else
-                    XXList.Add(fixedOUD)
+                    folderDivisions.Add(fixedOUD)
                 End If
 
                 [structure] = Nothing
 
 
-                For Each oud As FixedOutdoorUnitDivision In XXList
+                For Each oud As FixedOutdoorUnitDivision In folderDivisions
 
                     existItems.Add(oud)
 

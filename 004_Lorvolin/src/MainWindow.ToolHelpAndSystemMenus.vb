@@ -380,8 +380,8 @@ Partial Public Class MainWindow
                             Dim prevFirstTubingSystemTCD As TubingSystem = DirectCast(.TabPages(1).Tag, TubingSystem)
                             _root.ActiveDocument.TubingSystems.MovePositionBefore(selectedSystem, prevFirstTubingSystemTCD.Key)
                         Else
-                            Dim prevNextPrevTCD As TubingSystem = DirectCast(.TabPages(systemC1DockingTab.SelectedIndex - 1).Tag, TubingSystem)
-                            _root.ActiveDocument.TubingSystems.MovePositionAfter(selectedSystem, prevNextPrevTCD.Key)
+                            Dim prevTubingSystemTCD As TubingSystem = DirectCast(.TabPages(systemC1DockingTab.SelectedIndex - 1).Tag, TubingSystem)
+                            _root.ActiveDocument.TubingSystems.MovePositionAfter(selectedSystem, prevTubingSystemTCD.Key)
                         End If
 
                     End If

@@ -37,17 +37,17 @@ Public Class RedoCommand
         Get
             Dim result As Boolean = False
 
-            Dim plan As Belnedex.DrawingObjects.SdoPage = _page
+            Dim page As Belnedex.DrawingObjects.SdoPage = _page
             ' Redo is offered only in pointer-select mode with no action running. While any other
             ' mode or action is active it stays disabled, even if the page could redo.
             Select Case True
-                Case plan Is Nothing
-                Case plan.OperationMode <> SdoOperationModes.None
+                Case page Is Nothing
+                Case page.OperationMode <> SdoOperationModes.None
 
-                Case plan.ActionMode <> SdoActionModes.None
+                Case page.ActionMode <> SdoActionModes.None
 
                 Case Else
-                    result = plan.CanRedo()
+                    result = page.CanRedo()
 
             End Select
 

@@ -119,13 +119,13 @@ Public Class SizeUp_HRBoxConnectedIndoorUnitsCapaOver50Per
                         '室内機に接続されている直近のHRBOXを取得
                         If connectedIndoorUnit.InConnectors.Count > 0 Then
                             If connectedIndoorUnit.InConnectors(0).InObject.ObjectType = PpgGlobalModule.ObjectTypeKeys.分岐菅 Then
-                                Dim tmpVeh = connectedIndoorUnit.InConnectors(0).InObject
+                                Dim tmpBranch = connectedIndoorUnit.InConnectors(0).InObject
                                 ' Only a branch with one inlet and two outlets is collected, and
                                 ' each branch inlet only once. It is checked after all units are
                                 ' walked.
-                                If tmpVeh.InConnectors.Count = 1 AndAlso tmpVeh.OutConnectors.Count = 2 Then
-                                    If tmpBranchHRBoxes.Contains(tmpVeh.InConnectors(0)) = False Then
-                                        tmpBranchHRBoxes.Add(tmpVeh.InConnectors(0))
+                                If tmpBranch.InConnectors.Count = 1 AndAlso tmpBranch.OutConnectors.Count = 2 Then
+                                    If tmpBranchHRBoxes.Contains(tmpBranch.InConnectors(0)) = False Then
+                                        tmpBranchHRBoxes.Add(tmpBranch.InConnectors(0))
                                     End If
                                 End If
                             End If
