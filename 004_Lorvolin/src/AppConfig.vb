@@ -306,8 +306,8 @@ Public Class AppConfig
         ''' These initial values match the read defaults in GetDrawingPaperSizeDatas, and the
         ''' two must be changed together.
         ''' </summary>
-        Public Property PaperKey As Belnedex.DrawingObjects.SdoPaperKeys = CType(8, Belnedex.DrawingObjects.SdoPaperKeys)
-        Public Property PaperOrientation As Belnedex.DrawingObjects.SdoPaperOrientations = CType(2, Belnedex.DrawingObjects.SdoPaperOrientations)
+        Public Property PaperKey As Belnedex.DrawingObjects.SdoPaperKeys = Belnedex.DrawingObjects.SdoPaperKeys.A3
+        Public Property PaperOrientation As Belnedex.DrawingObjects.SdoPaperOrientations = Belnedex.DrawingObjects.SdoPaperOrientations.Landscape
         ''' <summary>
         ''' Nothing here gives an empty Size, so width and height are 0 until set.
         ''' </summary>

@@ -409,7 +409,7 @@ Partial Public Class MainWindow
 
             If TypeOf e.Node.Tag Is PpgGlobalModule.InputModeTypes Then
                 If CType(e.Node.Tag, PpgGlobalModule.InputModeTypes) = PpgGlobalModule.InputModeTypes.テキスト Then
-                    Me._sdoWrapper.ActivePage.ActionMode = CType(51, SdoActionModes)
+                    Me._sdoWrapper.ActivePage.ActionMode = SdoActionModes.テキスト
                     _sdoWrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.テキスト入力
                     Me._sdoWrapper.ActivePage.AutoScroll = False
                 ElseIf CType(e.Node.Tag, PpgGlobalModule.InputModeTypes) = PpgGlobalModule.InputModeTypes.リンク Then
@@ -540,7 +540,7 @@ Partial Public Class MainWindow
 
         ' Function points are shown only on visible layers and only in these action modes.
         Select Case _sdoActivePage.ActionMode
-            Case CType(11, SdoActionModes), CType(21, SdoActionModes) To CType(23, SdoActionModes)
+            Case SdoActionModes.単線, SdoActionModes.ポリライン To SdoActionModes.スプライン
                 'SdoLayerOption が選択モードならば、アンカーポイントを表示する
                 sno = True
             Case Else
