@@ -82,7 +82,7 @@ Partial Public Class MainWindow
                 If (Me._activeSystem IsNot Nothing AndAlso Me._activeSystem.DrawingMode = DrawingModeKeys.平面図 AndAlso Me._activeSystem.FloorList.Count = 0) Then
                     Me._activeSystem.ShowFloorSettingTab = True
                     Me.systemPropertyMenuItem.PerformClick()
-                    Me.SelectSdoWrapper(DirectCast(Me._activeSystem.DrawingMode, DrawingModeKeys), True)
+                    Me.SelectSdoWrapper(Me._activeSystem.DrawingMode, True)
                     '←フロア設定タブに切り替え
                 End If
             End If
