@@ -50,14 +50,14 @@ Partial Public Class MainWindow
                 Case DrawingModeKeys.系統図
                     ' In 系統図 mode, layer 263 is changed only while layer 1 is visible. If layer 1
                     ' is hidden, only the document property above records the choice.
-                    If ts.SdoPage.Layers.Item(1).Visible Then
-                        ts.SdoPage.Layers.Item(263).Visible = True
+                    If ts.SdoPage.Layers.Item(ReservedLayerKeys.RefrigerantTubing).Visible Then
+                        ts.SdoPage.Layers.Item(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = True
                     End If
                 ' In 平面図 mode there is one page per floor, so layer 258 is set on every floor, not
                 ' just the active one.
                 Case DrawingModeKeys.平面図
                     For Each f As Floor In ts.FloorList.Values
-                        f.Page.Layers.Item(258).Visible = True
+                        f.Page.Layers.Item(ReservedLayerKeys.DrawingCaptureBalanceTube).Visible = True
                     Next
             End Select
         Next
@@ -74,12 +74,12 @@ Partial Public Class MainWindow
         For Each ts As TubingSystem In Me._root.ActiveDocument.TubingSystems
             Select Case ts.DrawingMode
                 Case DrawingModeKeys.系統図
-                    If ts.SdoPage.Layers.Item(1).Visible Then
-                        ts.SdoPage.Layers.Item(263).Visible = False
+                    If ts.SdoPage.Layers.Item(ReservedLayerKeys.RefrigerantTubing).Visible Then
+                        ts.SdoPage.Layers.Item(ReservedLayerKeys.DrawingSchematicBalanceTube).Visible = False
                     End If
                 Case DrawingModeKeys.平面図
                     For Each f As Floor In ts.FloorList.Values
-                        f.Page.Layers.Item(258).Visible = False
+                        f.Page.Layers.Item(ReservedLayerKeys.DrawingCaptureBalanceTube).Visible = False
                     Next
             End Select
         Next
@@ -138,8 +138,8 @@ Partial Public Class MainWindow
                 Case DrawingModeKeys.系統図
                     ' Layer 260 follows layer 2 in the same way that layer 263 follows layer 1 for
                     ' balance pipes. Pages in 平面図 mode are left as they are.
-                    If ts.SdoPage.Layers.Item(2).Visible Then
-                        ts.SdoPage.Layers.Item(260).Visible = False
+                    If ts.SdoPage.Layers.Item(ReservedLayerKeys.ControlWiring).Visible Then
+                        ts.SdoPage.Layers.Item(ReservedLayerKeys.TerminalConnection).Visible = False
                     End If
             End Select
         Next
@@ -155,8 +155,8 @@ Partial Public Class MainWindow
         For Each ts As TubingSystem In Me._root.ActiveDocument.TubingSystems
             Select Case ts.DrawingMode
                 Case DrawingModeKeys.系統図
-                    If ts.SdoPage.Layers.Item(2).Visible Then
-                        ts.SdoPage.Layers.Item(260).Visible = True
+                    If ts.SdoPage.Layers.Item(ReservedLayerKeys.ControlWiring).Visible Then
+                        ts.SdoPage.Layers.Item(ReservedLayerKeys.TerminalConnection).Visible = True
                     End If
             End Select
         Next
@@ -173,8 +173,8 @@ Partial Public Class MainWindow
             Select Case ts.DrawingMode
                 Case DrawingModeKeys.系統図
                     ' Layer 262 changes only while layer 2 is visible, and only for 系統図 pages.
-                    If ts.SdoPage.Layers.Item(2).Visible Then
-                        ts.SdoPage.Layers.Item(262).Visible = False
+                    If ts.SdoPage.Layers.Item(ReservedLayerKeys.ControlWiring).Visible Then
+                        ts.SdoPage.Layers.Item(ReservedLayerKeys.PowerInformation).Visible = False
                     End If
             End Select
         Next
@@ -190,8 +190,8 @@ Partial Public Class MainWindow
         For Each ts As TubingSystem In Me._root.ActiveDocument.TubingSystems
             Select Case ts.DrawingMode
                 Case DrawingModeKeys.系統図
-                    If ts.SdoPage.Layers.Item(2).Visible Then
-                        ts.SdoPage.Layers.Item(262).Visible = True
+                    If ts.SdoPage.Layers.Item(ReservedLayerKeys.ControlWiring).Visible Then
+                        ts.SdoPage.Layers.Item(ReservedLayerKeys.PowerInformation).Visible = True
                     End If
             End Select
         Next
