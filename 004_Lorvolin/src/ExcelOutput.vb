@@ -777,7 +777,7 @@ Public Class ExcelOutput
         ' tree adds adaptor CZ-CAPRA1 once, because the node loop stops at the first match. Every
         ' system node's RelatedObject is cast to TubingSystem.
         If ts.OutdoorUnitDivision IsNot Nothing _
-            AndAlso ts.OutdoorUnitDivision.Key = 20001 Then
+            AndAlso ts.OutdoorUnitDivision.Key = Lorvolin.PpgGlobalModule.OutdoorUnitDivisionKeys.GHP_M1_GE Then
             For Each ccn As Lorvolin.DocumentObjects.CentralizedControllerNode In _root.ActiveDocument.Controllers
                 If ccn.Type = Lorvolin.DocumentObjects.CentralControllerNodeTypes.系統 AndAlso _
                     CType(ccn.RelatedObject, Lorvolin.DocumentObjects.TubingSystem).Key = ts.Key Then

@@ -440,7 +440,7 @@ Partial Public Class MainWindow
         ' WM_USER is 1024, so 1025 is the first private message; WndProc handles it. Posting
         ' defers the reset until the current message handling has returned, and reading Handle
         ' creates the window handle if it does not exist yet.
-        PostMessage(Me.Handle, 1025UI, IntPtr.Zero, IntPtr.Zero)
+        PostMessage(Me.Handle, WM_RESET_UNDOBUFFERS, IntPtr.Zero, IntPtr.Zero)
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
@@ -448,7 +448,7 @@ Partial Public Class MainWindow
             Select Case m.Msg
                 ' Undo reset queued by ResetUndoBuffers. If no system is active when the message
                 ' arrives, nothing is reset and the edit menu is left as it is.
-                Case 1025
+                Case WM_RESET_UNDOBUFFERS
                     If Me._activeSystem IsNot Nothing Then
                         Me._activeSystem.ResetUndoBuffer()
                         RefreshEditMenuEnabled()
@@ -457,7 +457,7 @@ Partial Public Class MainWindow
                     ' Both private messages return without MyBase.WndProc, so the base form never
                     ' sees them.
                     Return
-                Case 1026
+                Case WM_RELEASE_DEBUGINFORMATIONWINDOW
                     ' This only clears the stored reference; the dialog itself is not closed or
                     ' disposed here.
                     Me._debugInformationDialog = Nothing

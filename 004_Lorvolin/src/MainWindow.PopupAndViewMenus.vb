@@ -223,7 +223,7 @@ Partial Public Class MainWindow
         ' DrawingMode 0 uses editInputLineMenuItem; every other value uses the free-angle line
         ' item.
         Select Case _activeSystem.DrawingMode
-            Case 0
+            Case DrawingModeKeys.系統図
                 editInputLineMenuItem.PerformClick()
             Case Else
                 editInputFreeAngleLineMenuItem.PerformClick()
@@ -400,7 +400,7 @@ Partial Public Class MainWindow
                 ' With DrawingMode 0, a free-angle action mode goes back to point-to-point. Any
                 ' other DrawingMode switches point-to-point to free-angle.
                 Select Case _activeSystem.DrawingMode
-                    Case 0
+                    Case DrawingModeKeys.系統図
                         ' 入力モードの変更
                         _sdoWrapper.InputMode = InputModeTypes.冷媒配管
 
