@@ -531,10 +531,8 @@ Public MustInherit Class CommandBase
 
 						'使用可能状態を取得する
 						Dim enabled As Boolean = command.Enabled
-						Dim somethingHappens As Boolean
-						somethingHappens = enabled
 						'現在の状態と異なっていれば変更する
-						If toolStripItem.Enabled <> somethingHappens Then toolStripItem.Enabled = somethingHappens
+						If toolStripItem.Enabled <> enabled Then toolStripItem.Enabled = enabled
 
 					Else
 						' A hidden item's text is cleared.
