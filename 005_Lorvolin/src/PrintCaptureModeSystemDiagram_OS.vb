@@ -86,7 +86,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
 #Region "管・冷媒システム図"
     Public Overrides Function SetTubingSize(ByVal e As System.Drawing.Printing.PrintPageEventArgs, Optional ByVal getBlockSize As Boolean = False) As Single
         'メモ
-        '#0 新RBC連動したシステムをスキップする処理を追加
+        '新RBC連動したシステムをスキップする処理を追加
         If Me._root.RenewalSupported Then
             Dim deleteTubingCount As Integer = 0
             For Each item As KeyValuePair(Of Integer, TubingSystem) In Me._usedTubingSystems
