@@ -410,7 +410,7 @@ Public Class PPGDSSdoWrapper_JP
                                         Dim stgs As ShapeTagItem = CType(sp.Tag, ShapeTagItem)
                                         Select Case stgs.ItemType
                                             Case ObjectTypeKeys.ボールバルブ
-                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(59010)
+                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ボールバルブ)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.BallValveConnected = True Then
                                                     If tb.BallValveMaster IsNot Nothing Then
@@ -418,7 +418,7 @@ Public Class PPGDSSdoWrapper_JP
                                                     End If
                                                 End If
                                             Case ObjectTypeKeys.ガス管弁キット
-                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(59011)
+                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ガス管弁キット)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.RAPValveConnected = True Then
                                                     If tb.RAPValveMaster IsNot Nothing Then
@@ -426,7 +426,7 @@ Public Class PPGDSSdoWrapper_JP
                                                     End If
                                                 End If
                                             Case ObjectTypeKeys.EEEバルブ
-                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(59012)
+                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_EEEバルブ)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.EEEValveConnected = True Then
                                                     If tb.EEEValveMaster IsNot Nothing Then
@@ -434,7 +434,7 @@ Public Class PPGDSSdoWrapper_JP
                                                     End If
                                                 End If
                                             Case ObjectTypeKeys.洗浄レス配管キット
-                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(100001)
+                                                _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.洗浄レス配管キット)
                                                 Dim tb As Tube = CType(stgs.SubItem, Tube)
                                                 If tb.CleanlessPipingKitConnected = True Then
                                                     If tb.CleanlessPipingKitMaster IsNot Nothing Then
@@ -444,7 +444,7 @@ Public Class PPGDSSdoWrapper_JP
                                         End Select
                                     Case ObjectTypeKeys.室外機
                                         Dim ou As OutdoorUnit = CType(sp.Tag, OutdoorUnit)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59001)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_室外機)
                                         If ou.Master IsNot Nothing Then
                                             ' In ESPP mode, a line with the system's set model
                                             ' number comes first.
@@ -463,31 +463,31 @@ Public Class PPGDSSdoWrapper_JP
                                             ' capacity lines.
                                             Modelname = Modelname & vbCrLf
                                             Modelname = Modelname & vbCrLf & ou.Master.HorsePower.ToString & " "
-                                            Modelname = Modelname & _root.TextManager.GetText(15000, 160, 6)
-                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(56023) & ": " & vbTab
+                                            Modelname = Modelname & _root.TextManager.GetText(TextResourceKeys.画面_室外機設定, TestResourceOffsetKeys.Label, 6)
+                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(TextResourceKeys.冷房) & ": " & vbTab
                                             ' Capacities follow the document's power cycle: 50
                                             ' Hz values for Cycle50Hz and 60 Hz values
                                             ' otherwise.
                                             Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, ou.Master.Cool50Hz, ou.Master.Cool60Hz).ToString & " kW"
-                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(56024) & ": " & vbTab
+                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(TextResourceKeys.暖房) & ": " & vbTab
 
                                             Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, ou.Master.Hot50Hz, ou.Master.Hot60Hz).ToString & " kW"
                                         End If
                                     Case ObjectTypeKeys.室内機
                                         Dim iu As IndoorUnit = CType(sp.Tag, IndoorUnit)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59002)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_室内機)
                                         If iu.Master IsNot Nothing Then
                                             Modelname = iu.Master.Division.Text
                                             Modelname = Modelname & vbCrLf & iu.Master.ModelName
                                             Modelname = Modelname & vbCrLf
-                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(56023) & ": " & vbTab
+                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(TextResourceKeys.冷房) & ": " & vbTab
                                             Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, iu.Master.Cool50Hz, iu.Master.Cool60Hz).ToString & " kW"
-                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(56024) & ": " & vbTab
+                                            Modelname = Modelname & vbCrLf & _root.TextManager.GetText(TextResourceKeys.暖房) & ": " & vbTab
                                             Modelname = Modelname & If(_activeSystem.Document.Properties.Cycle = CycleKeys.Hz50, iu.Master.Hot50Hz, iu.Master.Hot60Hz).ToString & " kW"
                                         End If
                                     Case ObjectTypeKeys.分岐菅
                                         Dim br As Branch = CType(sp.Tag, Branch)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59004)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_分岐管)
                                         If br.Master IsNot Nothing Then
                                             Modelname = br.Master.ModelName
                                         End If
@@ -496,7 +496,7 @@ Public Class PPGDSSdoWrapper_JP
                                         ' Tubes place the tip at the cursor rather than at
                                         ' their bounding box.
                                         shop = New Point(e.Location.X + 15, e.Location.Y + 15)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59003)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_配管)
                                         If tb.Master IsNot Nothing Then
                                             If _activeSystem.OperationMode = OperationModeKeys.リニューアル Then
                                                 ' In cooling-and-heating mode the renewal sizes are
@@ -518,52 +518,52 @@ Public Class PPGDSSdoWrapper_JP
                                         ' The length line is added even when the tube has no
                                         ' master, which gives "unknown" followed by the
                                         ' length.
-                                        Modelname = Modelname & vbCrLf & tb.Length.ToString(ConvertFormat("0.0")) & " " & _root.TextManager.GetText(56001)
+                                        Modelname = Modelname & vbCrLf & tb.Length.ToString(ConvertFormat("0.0")) & " " & _root.TextManager.GetText(TextResourceKeys.m)
                                     Case ObjectTypeKeys.ボールバルブ
                                         Dim bv As FixedBallValve = CType(CType(sp.Tag, ShapeTagItem).SubItem, Tube).BallValveMaster
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59010)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ボールバルブ)
                                         If bv IsNot Nothing Then
                                             Modelname = bv.ModelName
                                         End If
                                     Case ObjectTypeKeys.ガス管弁キット
                                         Dim rap As FixedRAPValve = CType(CType(sp.Tag, ShapeTagItem).SubItem, Tube).RAPValveMaster
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59011)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ガス管弁キット)
                                         If rap IsNot Nothing Then
                                             Modelname = rap.ModelName
                                         End If
                                     Case ObjectTypeKeys.トリプル
                                         Dim lj As TripleBranch = CType(sp.Tag, TripleBranch)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59004)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_分岐管)
                                         If lj.Master IsNot Nothing Then
                                             Modelname = lj.Master.ModelName
                                         End If
                                     Case ObjectTypeKeys.ヘッダー
                                         Dim hj As HeaderJoint = CType(sp.Tag, HeaderJoint)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59005)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ヘッダー)
                                         If hj.Master IsNot Nothing Then
                                             Modelname = hj.Master.ModelName
                                         End If
                                     Case ObjectTypeKeys.氷蓄熱ユニット
                                         Dim its As IceThermalStorageUnit = CType(sp.Tag, IceThermalStorageUnit)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59007)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_蓄熱槽)
                                         If its.Master IsNot Nothing Then
                                             Modelname = its.Master.ModelName
                                         End If
                                     Case ObjectTypeKeys.電磁弁
                                         Dim sv As SolenoidValve = CType(sp.Tag, SolenoidValve)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59008)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_電磁弁)
                                         If sv.Master IsNot Nothing Then
                                             Modelname = sv.Master.ModelName
                                         End If
                                     Case ObjectTypeKeys.安全しゃ断弁キット
                                         Dim os As SafetyShutoffValveKit = CType(sp.Tag, SafetyShutoffValveKit)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59019)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_安全しゃ遮断弁キット)
                                         If os.Master IsNot Nothing Then
                                             Modelname = os.Master.ModelName
                                         End If
                                     Case ObjectTypeKeys.集合電磁弁
                                         Dim csv As CompoundSolenoidValve = CType(sp.Tag, CompoundSolenoidValve)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59009)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_集合電磁弁)
                                         If csv.Master IsNot Nothing Then
                                             Modelname = csv.Master.ModelName
                                         End If
@@ -579,15 +579,15 @@ Public Class PPGDSSdoWrapper_JP
                                         End If
                                     Case ObjectTypeKeys.レデューサー
                                         Dim rd As Reducer = CType(sp.Tag, Reducer)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59013)
-                                        Modelname = _root.TextManager.GetText(56028)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_レデューサー)
+                                        Modelname = _root.TextManager.GetText(TextResourceKeys.現地手配)
                                     Case ObjectTypeKeys.操作配線
                                         Dim cn As ControlWire = CType(sp.Tag, ControlWire)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59101)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_操作配線)
                                         Modelname = ""
                                     Case ObjectTypeKeys.インテリジェントコントローラ
                                         Dim tcc As IntelligentController = CType(sp.Tag, IntelligentController)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59106)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_インテリジェントコントローラ)
                                         ' Controllers have no master of their own, so sft
                                         ' picks their model name from the "For Printing
                                         ' Diagram" table below.
@@ -595,7 +595,7 @@ Public Class PPGDSSdoWrapper_JP
                                     Case ObjectTypeKeys.マルチコントローラ
                                         Dim mcc As MultiController = CType(sp.Tag, MultiController)
                                         If mcc.Type = MultiControllerKeys.MultiController Then
-                                            _toolTip.ToolTipTitle = _root.TextManager.GetText(59104)
+                                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_マルチコントローラ)
                                             sft = ForPrintingDiagramKeys.マルチコントローラ
                                         Else
                                             _toolTip.ToolTipTitle = "ON/OFF集中コントローラー"
@@ -604,19 +604,19 @@ Public Class PPGDSSdoWrapper_JP
                                         End If
                                     Case ObjectTypeKeys.システムコントローラ
                                         Dim ctr As SystemController = CType(sp.Tag, SystemController)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59105)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_システムコントローラ)
                                         sft = ForPrintingDiagramKeys.システムコントローラ
                                     Case ObjectTypeKeys.ゲートウェイ
                                         Dim gw As GateWay = CType(sp.Tag, GateWay)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59107)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_ゲートウェイ)
                                         sft = ForPrintingDiagramKeys.ＡＭＹアダプター_ゲートウェイ
                                     Case ObjectTypeKeys.スケジュールタイマー
                                         Dim st As ScheduleTimer = CType(sp.Tag, ScheduleTimer)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59103)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_スケジュールタイマー)
                                         sft = ForPrintingDiagramKeys.スケジュールタイマー
                                     Case ObjectTypeKeys.通信アダプタ
                                         Dim ca As ComunicationAdapter = CType(sp.Tag, ComunicationAdapter)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(59108)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_通信アダプタ)
                                         sft = ForPrintingDiagramKeys.通信アダプタ
                                     Case ObjectTypeKeys.リンク配線
                                         Dim ls As LinkSystem = CType(sp.Tag, LinkSystem)
@@ -624,19 +624,19 @@ Public Class PPGDSSdoWrapper_JP
                                         Modelname = ""
                                     Case ObjectTypeKeys.電源配線
                                         If _root.PowerWiringSupported = True Then
-                                            _toolTip.ToolTipTitle = _root.TextManager.GetText(59201)
+                                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_電源配線)
                                             Modelname = ""
                                         End If
                                     Case ObjectTypeKeys.電源開閉器
                                         If _root.PowerWiringSupported = True Then
                                             Dim ps As PowerSwitch = CType(sp.Tag, PowerSwitch)
-                                            _toolTip.ToolTipTitle = _root.TextManager.GetText(59202)
+                                            _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_電源開閉器)
                                             Modelname = ""
                                         End If
 
                                     Case ObjectTypeKeys.内蔵式洗浄レス配管キット
                                         Dim cpk As CleanlessPipingKit = CType(sp.Tag, CleanlessPipingKit)
-                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(100000)
+                                        _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.内蔵式洗浄レス配管キット)
                                         If cpk.Master IsNot Nothing Then
                                             Modelname = cpk.Master.ModelName
                                         End If

@@ -971,17 +971,17 @@ Partial Public Class TubingSystemDrawing_JP
                             If Tube.Type = TubeTypes._3Way Then
 
                                 If Tube.Master IsNot Nothing Then
-                                    Dim strG As String = CStr(Me._root.TextManager.GetText(27000, 460, 25)) & CStr(Tube.Master.GasPipeSize)
-                                    Dim strD As String = CStr(Me._root.TextManager.GetText(27000, 460, 26)) & CStr(Tube.Master.DischargePipeSize)
-                                    Dim strL As String = CStr(Me._root.TextManager.GetText(27000, 460, 27)) & CStr(Tube.Master.LiquidPipeSize)
+                                    Dim strG As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25)) & CStr(Tube.Master.GasPipeSize)
+                                    Dim strD As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 26)) & CStr(Tube.Master.DischargePipeSize)
+                                    Dim strL As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27)) & CStr(Tube.Master.LiquidPipeSize)
                                     LinesizeStg = strG & "/" & strD & "/" & strL
                                 Else
                                     LinesizeStg = "?"
                                 End If
                             Else
                                 If Tube.Master IsNot Nothing Then
-                                    Dim strG As String = CStr(Me._root.TextManager.GetText(27000, 460, 25)) & CStr(Tube.Master.GasPipeSize)
-                                    Dim strL As String = CStr(Me._root.TextManager.GetText(27000, 460, 27)) & CStr(Tube.Master.LiquidPipeSize)
+                                    Dim strG As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25)) & CStr(Tube.Master.GasPipeSize)
+                                    Dim strL As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27)) & CStr(Tube.Master.LiquidPipeSize)
                                     LinesizeStg = strG & "/" & strL
 
                                 Else

@@ -25,7 +25,7 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
         Me._currentTableTopLine = Me._currentTableUnderLine + Me._normalFontHeight / 2
         Me._currentY = Me._currentTableTopLine
 
-        s = Me._root.TextManager.GetText(50300, 0, 5)
+        s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 5)
         Me._textSize = g.MeasureString(s, Me._normalFont)
         g.DrawString(s, Me._normalFont, Brushes.Black, Me._infoArea.Left + Me._infoArea.Width / 2 - Me._textSize.Width / 2, Me._currentY + Me._normalFontMarginTop)
         Me._currentY += Me._normalFontHeight
@@ -53,12 +53,12 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                         ' A zero room capacity skips the density comparison and prints a separate
                         ' text. A density equal to the limit counts as within it.
                         If ts.RoomCapacity = 0.0 Then
-                            s = String.Concat(s, Me._root.TextManager.GetText(50300, 0, 8))
+                            s = String.Concat(s, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 8))
                         Else
                             If ts.LimitDensity <= Utilitys.ConvertValue.ToDouble(FixedDataObjects.FixedDatas.LimitValues(LimitValueKeys.LimitDensity)) Then
-                                s = String.Concat(s, Me._root.TextManager.GetText(50300, 0, 6))
+                                s = String.Concat(s, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 6))
                             Else
-                                s = String.Concat(s, Me._root.TextManager.GetText(50300, 0, 7))
+                                s = String.Concat(s, Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 7))
                             End If
                         End If
                     Case LimitDensityColumns.冷媒量_室容量
@@ -188,23 +188,23 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
             ' exactly as in drawing mode. The returned height therefore matches a real print.
             If getBlockSize = False Then
                 'ヘッダー『冷媒管（銅管）』の表示
-                s = Me._root.TextManager.GetText(50300, 0, 19)
+                s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 19)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 ' The size header is half a row lower, so it sits centred across both header rows.
                 g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
 
                 '『液管』の表示
-                s = Me._root.TextManager.GetText(50300, 0, 13)
+                s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 13)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.配管サイズ).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
 
                 '追加冷媒量
-                s = Me._root.TextManager.GetText(50300, 0, 14)
+                s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 14)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.配管サイズ).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight + Me._normalFontMarginTop)
 
                 '追充填冷媒量[kg]
-                s = Me._root.TextManager.GetText(50300, 0, 15)
+                s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 15)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 ' This title is centred across the four charge columns, which all share the width
                 ' of TubingPurpose1.
@@ -572,42 +572,42 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                 '室外機追加管　[m]
                 If remarkUsed Then
                     'タイトル
-                    s = Me._root.TextManager.GetText(50300, 0, 48)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 48)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, Me._infoArea.Left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
 
-                    s = Me._root.TextManager.GetText(50300, 0, 49)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 49)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, Me._infoArea.Left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontHeight + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
 
-                    s = Me._root.TextManager.GetText(50300, 0, 45)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 45)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
 
-                    s = Me._root.TextManager.GetText(50300, 0, 46)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 46)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontHeight + Me._normalFontMarginTop)
 
-                    s = Me._root.TextManager.GetText(50300, 0, 47)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 47)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, left + Me._normalFontWidth / 2, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontMarginTop)
 
                     'データ行
-                    s = Me._root.TextManager.GetText(50300, 0, 44)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 44)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight * 3 + Me._normalFontMarginTop)
                 Else
                     'タイトル
-                    s = Me._root.TextManager.GetText(50300, 0, 41)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 41)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontMarginTop)
 
-                    s = Me._root.TextManager.GetText(50300, 0, 42)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 42)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight + Me._normalFontMarginTop)
 
                     'データ行
-                    s = Me._root.TextManager.GetText(50300, 0, 44)
+                    s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 44)
                     Me._textSize = g.MeasureString(s, Me._normalFont)
                     g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingSizeColumnsHeader.記号).Left + (col(TubingSizeColumnsHeader.記号).Width + col(TubingSizeColumnsHeader.配管サイズ).Width - Me._textSize.Width) / 2, Me._currentY + Me._normalFontHeight * 2 + Me._normalFontMarginTop)
                 End If
@@ -818,12 +818,12 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
             Me._currentTableTopLine = Me._currentTableUnderLine
 
             If getBlockSize = False Then
-                s = Me._root.TextManager.GetText(50300, 0, 27)
+                s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 27)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns.許容範囲).Center - Me._textSize.Width / 2, Me._currentTableTopLine + Me._normalFontHeight / 2 + Me._normalFontMarginTop)
 
                 '「室内機連結長」を描画
-                s = Me._root.TextManager.GetText(50300, 0, 29)
+                s = Me._root.TextManager.GetText(TextResourceKeys.印刷_冷媒配管系統図, TestResourceOffsetKeys.Base, 29)
                 Me._textSize = g.MeasureString(s, Me._normalFont)
                 g.DrawString(s, Me._normalFont, Brushes.Black, col(TubingLengthColumns._1).Left + (col(TubingLengthColumns._1).Width * 4 - Me._textSize.Width) / 2, Me._currentTableTopLine + Me._normalFontMarginTop)
 
