@@ -392,7 +392,7 @@ Partial Public Class TubingSystemDrawing_JP
                 ' The elevation label is created afresh on every call and never registered as
                 ' a comment. It sits 30 from the unit pin in Y. Example: elevation 2.5 gives
                 ' "[2.5]".
-                ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(IDU.Shape.Pin.X, IDU.Shape.Pin.Y - 30, elevtext, 103)
+                ModelText_AddMode = Me._tubingSystem.SdoPage.Shapes.AddText(IDU.Shape.Pin.X, IDU.Shape.Pin.Y - 30, elevtext, ReservedLayerKeys.Elevation)
                 ModelText_AddMode.TextFontName = Me._root.RootRunArgs.InformationFontName
                 ModelText_AddMode.TextFontHeight = CShort(Me._root.RootRunArgs.InfomationTextBaseHeight)
                 ModelText_AddMode.FillColor = SpgDrawingConfig.PaperColor
@@ -464,7 +464,7 @@ Partial Public Class TubingSystemDrawing_JP
                 If IDU.Extension = True Then
                     If IDU.Shape IsNot Nothing Then
                         Dim dash_rect = Me._tubingSystem.SdoPage.Shapes.AddRectangle(IDU.Shape.RectRegion.X1, IDU.Shape.RectRegion.Y1, IDU.Shape.RectRegion.X2, IDU.Shape.RectRegion.Y2, -1)
-                        dash_rect.LayerKey = 100
+                        dash_rect.LayerKey = ReservedLayerKeys.Information
                         dash_rect.LineStyle = Drawing.Drawing2D.DashStyle.Dash
                         dash_rect.LineColor = Color.Black
                         dash_rect.Refresh()

@@ -577,7 +577,7 @@ Public Class TubingSystemDrawing_OS
     ''' <summary>
     ''' 情報レイヤーのテキスト等を再構築する
     ''' </summary>
-    Public Overrides Sub RefreshInformationLayer(Optional sdoMode As PPGDSSdoWrapper.SdoWrapperActionModeKeys = 1)
+    Public Overrides Sub RefreshInformationLayer(Optional sdoMode As PPGDSSdoWrapper.SdoWrapperActionModeKeys = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal)
         ' A cancelled edit leaves before anything is removed, so existing texts and frames
         ' stay until the next call that is not cancelled.
         If _tubingSystem.AfterEditEventCancel = True Then
