@@ -388,7 +388,7 @@ Partial Public Class TubingSystemDrawing_JP
                 ModelText_AddMode.Refresh()
 
                 'L1 L2レベルの追加
-                Dim elevtext = "[" & CStr(IDU.Elevation.ToString("0.0")) & "]"
+                Dim elevtext = "[" & IDU.Elevation.ToString("0.0") & "]"
                 ' The elevation label is created afresh on every call and never registered as
                 ' a comment. It sits 30 from the unit pin in Y. Example: elevation 2.5 gives
                 ' "[2.5]".
@@ -971,17 +971,17 @@ Partial Public Class TubingSystemDrawing_JP
                             If Tube.Type = TubeTypes._3Way Then
 
                                 If Tube.Master IsNot Nothing Then
-                                    Dim strG As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25)) & CStr(Tube.Master.GasPipeSize)
-                                    Dim strD As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 26)) & CStr(Tube.Master.DischargePipeSize)
-                                    Dim strL As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27)) & CStr(Tube.Master.LiquidPipeSize)
+                                    Dim strG As String = Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25) & CStr(Tube.Master.GasPipeSize)
+                                    Dim strD As String = Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 26) & CStr(Tube.Master.DischargePipeSize)
+                                    Dim strL As String = Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27) & CStr(Tube.Master.LiquidPipeSize)
                                     LinesizeStg = strG & "/" & strD & "/" & strL
                                 Else
                                     LinesizeStg = "?"
                                 End If
                             Else
                                 If Tube.Master IsNot Nothing Then
-                                    Dim strG As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25)) & CStr(Tube.Master.GasPipeSize)
-                                    Dim strL As String = CStr(Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27)) & CStr(Tube.Master.LiquidPipeSize)
+                                    Dim strG As String = Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 25) & CStr(Tube.Master.GasPipeSize)
+                                    Dim strL As String = Me._root.TextManager.GetText(TextResourceKeys.画面_メインウィンドウ, TestResourceOffsetKeys.Other, 27) & CStr(Tube.Master.LiquidPipeSize)
                                     LinesizeStg = strG & "/" & strL
 
                                 Else

@@ -688,10 +688,10 @@ Public Class TubingSystemDrawing_OS
                 End If
 
                 text &= "(" & (OutdoorUnit.IndexOf + 1).ToString & ") "
-                If CType(OutdoorUnit.Master, FixedDataObjects.FixedOutdoorUnit).Text.Length > deliminator.Length AndAlso CType(OutdoorUnit.Master, FixedDataObjects.FixedOutdoorUnit).Text.StartsWith(deliminator) = True Then
-                    text &= CType(OutdoorUnit.Master, FixedDataObjects.FixedOutdoorUnit).Text.Substring(deliminator.Length)
+                If OutdoorUnit.Master.Text.Length > deliminator.Length AndAlso OutdoorUnit.Master.Text.StartsWith(deliminator) = True Then
+                    text &= OutdoorUnit.Master.Text.Substring(deliminator.Length)
                 Else
-                    text &= CType(OutdoorUnit.Master, FixedDataObjects.FixedOutdoorUnit).Text
+                    text &= OutdoorUnit.Master.Text
                 End If
                 Dim addShape As SdoTextShape = Nothing
                 If commentText Is Nothing Then
@@ -783,10 +783,10 @@ Public Class TubingSystemDrawing_OS
                 Next
 
                 Dim text As String = "(" & (iceThermalStorageUnit.IndexOf + 1).ToString & ") "
-                If CType(iceThermalStorageUnit.Master, FixedDataObjects.FixedIceThermalStorageUnit).Text.Length > deliminator.Length AndAlso CType(iceThermalStorageUnit.Master, FixedDataObjects.FixedIceThermalStorageUnit).Text.StartsWith(deliminator) = True Then
-                    text &= CType(iceThermalStorageUnit.Master, FixedDataObjects.FixedIceThermalStorageUnit).Text.Substring(deliminator.Length)
+                If iceThermalStorageUnit.Master.Text.Length > deliminator.Length AndAlso iceThermalStorageUnit.Master.Text.StartsWith(deliminator) = True Then
+                    text &= iceThermalStorageUnit.Master.Text.Substring(deliminator.Length)
                 Else
-                    text &= CType(iceThermalStorageUnit.Master, FixedDataObjects.FixedIceThermalStorageUnit).Text
+                    text &= iceThermalStorageUnit.Master.Text
                 End If
                 Dim addShape As SdoTextShape = Nothing
                 If roomNameComment Is Nothing Then
@@ -861,13 +861,13 @@ Public Class TubingSystemDrawing_OS
                 '機器番号・型番
                 Dim modelName As String = "("
                 modelName &= (indoorUnit.IndexOf + 1).ToString & ")"
-                CType(indoorUnit.Master, FixedDataObjects.FixedIndoorUnit).Text.IndexOfAny(modelNameUnderErrorChars)
-                If CType(indoorUnit.Master, FixedDataObjects.FixedIndoorUnit).Text.Length > deliminator.Length AndAlso CType(indoorUnit.Master, FixedDataObjects.FixedIndoorUnit).Text.StartsWith(deliminator) = True Then
+                indoorUnit.Master.Text.IndexOfAny(modelNameUnderErrorChars)
+                If indoorUnit.Master.Text.Length > deliminator.Length AndAlso indoorUnit.Master.Text.StartsWith(deliminator) = True Then
                     modelName &= vbCrLf
-                    modelName &= CType(indoorUnit.Master, FixedDataObjects.FixedIndoorUnit).Text.Substring(deliminator.Length)
+                    modelName &= indoorUnit.Master.Text.Substring(deliminator.Length)
                 Else
                     modelName &= vbCrLf
-                    modelName &= CType(indoorUnit.Master, FixedDataObjects.FixedIndoorUnit).Text
+                    modelName &= indoorUnit.Master.Text
                 End If
                 Dim addShape As SdoTextShape = Nothing
                 If modelNameComment Is Nothing Then
@@ -1261,7 +1261,7 @@ Public Class TubingSystemDrawing_OS
                             '冷暖切替の場合
                             sizeText = lengthText
                         Else
-                            sizeText = If(tube.Master IsNot Nothing, CType(tube.Master, FixedDataObjects.FixedTube).Text, "?")
+                            sizeText = If(tube.Master IsNot Nothing, tube.Master.Text, "?")
                             If (sizeText.Length > 0 AndAlso lengthText.Length > 0) Then
                                 sizeText &= ":"
                             End If
@@ -1907,7 +1907,7 @@ Public Class TubingSystemDrawing_OS
                 Dim text As String = "("
                 text &= (controllerAdaptor.IndexOf + 1).ToString & ")"
                 text &= vbCrLf
-                text &= CType(controllerAdaptor.Master, FixedDataObjects.FixedControllerAdaptor).Text
+                text &= controllerAdaptor.Master.Text
 
                 Dim addShape As SdoTextShape = Nothing
                 ' A new adaptor text is placed by the room-name-underbar offset. A reused one
