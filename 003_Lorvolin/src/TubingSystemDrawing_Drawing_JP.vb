@@ -489,7 +489,7 @@ Public Class TubingSystemDrawing_Drawing_JP
             pos.X += 150
           End If
 
-          tb.RAPValveShape = DirectCast(rapValveShape, Belnedex.DrawingObjects.SdoImageShape)
+          tb.RAPValveShape = rapValveShape
         Else
           tb.RAPValveShape = Nothing
         End If

@@ -337,7 +337,7 @@ Partial Public Class TubingSystemDrawing_JP
                 Dim ModelText = "(" & (IDU.IndexOf + 1).ToString & ")"
                 ' IndexOfAny gives the position of the first hyphen or digit in the model
                 ' text, or −1 if there is none.
-                Dim index = CInt(IDU.Master.Text.IndexOfAny(indoorUnitNumberKey))
+                Dim index = IDU.Master.Text.IndexOfAny(indoorUnitNumberKey)
 
                 If IDU.Master.Text.Length > Prefix.Length AndAlso IDU.Master.Text.StartsWith(Prefix) Then
                     ModelText = ModelText & vbCrLf
