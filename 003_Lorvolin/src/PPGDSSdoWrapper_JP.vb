@@ -390,9 +390,9 @@ Public Class PPGDSSdoWrapper_JP
                         Dim Modelname As String = "unknown"
                         ' The tip sits 15 pixels right of and below the top centre of the
                         ' shape's bounding box.
-                        Dim shop As Point = _sdo.ActivePage.ScreenDevice.GetDevicePoint(((sp.RectRegion.X1 + sp.RectRegion.X2) / 2), (sp.RectRegion.Y1))
-                        shop.X += 15
-                        shop.Y += 15
+                        Dim tipPoint As Point = _sdo.ActivePage.ScreenDevice.GetDevicePoint(((sp.RectRegion.X1 + sp.RectRegion.X2) / 2), (sp.RectRegion.Y1))
+                        tipPoint.X += 15
+                        tipPoint.Y += 15
 
                         ' Nothing gives the enum's zero value. Only the cases that set sft
                         ' lead to the table lookup.
@@ -495,7 +495,7 @@ Public Class PPGDSSdoWrapper_JP
                                         Dim tb As Tube = CType(sp.Tag, Tube)
                                         ' Tubes place the tip at the cursor rather than at
                                         ' their bounding box.
-                                        shop = New Point(e.Location.X + 15, e.Location.Y + 15)
+                                        tipPoint = New Point(e.Location.X + 15, e.Location.Y + 15)
                                         _toolTip.ToolTipTitle = _root.TextManager.GetText(TextResourceKeys.オブジェクト_配管)
                                         If tb.Master IsNot Nothing Then
                                             If _activeSystem.OperationMode = OperationModeKeys.リニューアル Then
@@ -660,7 +660,7 @@ Public Class PPGDSSdoWrapper_JP
                                 ' the Popup event and _toolTip_Popup counts the lines of this
                                 ' field to size the tip.
                                 _toolTipText = Modelname
-                                _toolTip.Show(Modelname, _sdoActivePage.Window, shop, 4000)
+                                _toolTip.Show(Modelname, _sdoActivePage.Window, tipPoint, 4000)
 
                         End Select
                     End If

@@ -263,9 +263,9 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
 
                                 If ts1.OutdoorUnitDivision.BalancePipeSize = pipeDia Then
                                     'なぜかとぶ？
-                                    For Each submit As DocumentObjects.Tube In ts1.Tubes
-                                        If submit.IsConnectOutdoorUnit Then
-                                            totalLength += submit.Length
+                                    For Each tube As DocumentObjects.Tube In ts1.Tubes
+                                        If tube.IsConnectOutdoorUnit Then
+                                            totalLength += tube.Length
                                         End If
                                     Next
                                 End If

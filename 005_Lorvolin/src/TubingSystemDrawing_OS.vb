@@ -402,28 +402,28 @@ Public Class TubingSystemDrawing_OS
                         lineShape.Refresh()
                     Next
 
-                    Dim BLY As Double = 0
-                    Dim BRY As Double = 0
-                    ' BLY and BRY hold the left and right X of each horizontal segment at
+                    Dim lineLeftX As Double = 0
+                    Dim lineRightX As Double = 0
+                    ' lineLeftX and lineRightX hold the left and right X of each horizontal segment at
                     ' lineTop. Example with units at X 100, 200 and 300: segments run 110–195
                     ' and 205–295, plus an end piece 305–310.
                     For cntPoint As Integer = 0 To linePoints.Count - 1
                         If cntPoint = linePoints.Count - 1 Then
-                            BLY = linePoints.Values(linePoints.Count - 1) + 5
-                            BRY = linePoints.Values(linePoints.Count - 1) + 10
+                            lineLeftX = linePoints.Values(linePoints.Count - 1) + 5
+                            lineRightX = linePoints.Values(linePoints.Count - 1) + 10
                         Else
-                            BLY = linePoints.Values(cntPoint)
-                            BRY = linePoints.Values(cntPoint + 1)
+                            lineLeftX = linePoints.Values(cntPoint)
+                            lineRightX = linePoints.Values(cntPoint + 1)
                         End If
                         If cntPoint = 0 Then
-                            BLY += 10
+                            lineLeftX += 10
                         ElseIf cntPoint < linePoints.Count - 1 Then
-                            BLY += 5
+                            lineLeftX += 5
                         End If
                         If cntPoint < linePoints.Count - 1 Then
-                            BRY -= 5
+                            lineRightX -= 5
                         End If
-                        lineShape = _tubingSystem.SdoPage.Shapes.AddLine(BLY, lineTop, BRY, lineTop, -1)
+                        lineShape = _tubingSystem.SdoPage.Shapes.AddLine(lineLeftX, lineTop, lineRightX, lineTop, -1)
                         _root.MainWindow.SdoWrapper.InitializeSpgSdoLineShape(lineShape, InputModeTypes.Equipment, 0)
                         lineShape.LayerKey = ReservedLayerKeys.TubingAccessories
                         lineShape.Refresh()

@@ -28,9 +28,9 @@ Friend Class TextExportTotalTable_JP
         Me._row += 2
 
         '配管データ設定
-        For Each pue As KeyValuePair(Of Integer, Global.Lorvolin.DocumentObjects.UnitListItem) In Me._ulm.TubeList
+        For Each kvp As KeyValuePair(Of Integer, Global.Lorvolin.DocumentObjects.UnitListItem) In Me._ulm.TubeList
             ' CType throws if LinkObject is not a FixedTube.
-            Dim tube As Global.Lorvolin.FixedDataObjects.FixedTube = CType(pue.Value.LinkObject, Global.Lorvolin.FixedDataObjects.FixedTube)
+            Dim tube As Global.Lorvolin.FixedDataObjects.FixedTube = CType(kvp.Value.LinkObject, Global.Lorvolin.FixedDataObjects.FixedTube)
             Me.SetData(Me._row, TubingListColumnKeys.記号, tube.Text)
             '配管サイズ設定
             cellDataBuff = (tube.GasPipeSize.ToString("0.00") & value)
@@ -40,8 +40,8 @@ Friend Class TextExportTotalTable_JP
                 cellDataBuff = (cellDataBuff & value & tube.DischargePipeSize.ToString("0.00"))
             End If
             Me.SetData(Me._row, TubingListColumnKeys.配管サイズ, cellDataBuff)
-            Me.SetData(Me._row, TubingListColumnKeys.数量, pue.Value.LengthTotal.ToString("0.0"))
-            Me.SetData(Me._row, TubingListColumnKeys.チャージ量, pue.Value.AddChargeTotalText)
+            Me.SetData(Me._row, TubingListColumnKeys.数量, kvp.Value.LengthTotal.ToString("0.0"))
+            Me.SetData(Me._row, TubingListColumnKeys.チャージ量, kvp.Value.AddChargeTotalText)
             Me._row += 1
         Next
 
