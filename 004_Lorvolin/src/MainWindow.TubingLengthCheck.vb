@@ -139,7 +139,6 @@ Partial Public Class MainWindow
                         End If
                     End If
 
-                    'ACHE-551 追加
                     If _activeSystem.LengthCheckItems.ContainsKey(TubingLengthCheckItemKeys.室内間高低差) Then
                         If _activeSystem.LengthCheckItems(TubingLengthCheckItemKeys.室内間高低差).IsError2 Then
                             maxCapacityRatio = 100.0  'エラーの場合当然110％と判定される

@@ -190,13 +190,13 @@ Public Class SdoWrapperBase
         layers.Add(ReservedLayerKeys.DrawingSchematicBalanceTube, "DrawingSchematicBalanceTube")    '2.7.0.0 add
         layers.Add(ReservedLayerKeys.UnitComment, "UnitComment")                    '2.9.0.1 add
         layers.Add(ReservedLayerKeys.TubingSystemName, "TubingSystemName")
-        layers.Add(ReservedLayerKeys.UserInterface, "UserInterface") 'No.19 add 
+        layers.Add(ReservedLayerKeys.UserInterface, "UserInterface")
         layers.Add(ReservedLayerKeys.DrawingCaptureBackgroundPicture, "DrawingCaptureBackgroundPicture")   '2.7.3.0 add
         layers.Add(ReservedLayerKeys.DrawingCaptureBackgroundCAD, "DrawingCaptureBackgroundCAD")    '2.7.3.0 add
         layers.Add(ReservedLayerKeys.DrawingCaptureBalanceTube, "DrawingCaptureBalanceTube")    '2.7.3.0 add
         layers.Add(ReservedLayerKeys.PrintRange, "PrintRange")                          '2.7.4.0 add
         layers.Add(ReservedLayerKeys.TerminalConnection, "TerminalConnection")
-        layers.Add(ReservedLayerKeys.BranchInfomation, "BranchInfomation")      'No.31: 2014/10/21 add 
+        layers.Add(ReservedLayerKeys.BranchInfomation, "BranchInfomation")
         layers.Add(ReservedLayerKeys.PowerInformation, "PowerInformation")              '2.6.0.1 ADD
         ' The editions' own annotation layers (keys from 300 on), e.g. the elevation input's HeightLayer.
         For Each key As ReservedLayerKeys In [Enum].GetValues(GetType(ReservedLayerKeys))

@@ -177,11 +177,9 @@ Namespace DocumentObjects
                     ' A zero pattern on the unit's master falls back to its division's pattern.
                     NewCalcGHPColtBalancePattern.CalcPatternKey = rname.OutdoorUnit.Master.GHPTempCalcPatternID
 
-                    'PJ19-06009-19　対応　ADD S -----
                     If CType(NewCalcGHPColtBalancePattern.CalcPatternKey, Integer) = 0 Then
                         NewCalcGHPColtBalancePattern.CalcPatternKey = rname.OutdoorUnit.MasterDivision.GHPTempCalcPatternID
                     End If
-                    'PJ19-06009-19　対応　ADD E -----
 
                     NewCalcGHPColtBalancePattern.OUT_CAP_TRUE = rname.OutdoorUnit.Master.UnitSize / 10
                     NewCalcGHPColtBalancePattern.OUT_CAP = MasterCoolTotalCapa
