@@ -8,10 +8,9 @@ Public NotInheritable Class SdoSerializeData
     Implements IDisposable
 
     ''' <summary>
-    ''' Runtime serialization of this class skips this field, so the contents travel through
-    ''' ToBytes and the byte constructor instead.
+    ''' Runtime serialization of this class writes this field with its values; ToBytes and the
+    ''' byte constructor carry only the Byte() values.
     ''' </summary>
-    <NonSerialized()>
     Private _datas As Dictionary(Of String, Object)
 
     ''' <summary><see cref="IDisposable.Dispose"/>が呼ばれたときにtrue</summary>

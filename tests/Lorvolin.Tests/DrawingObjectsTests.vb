@@ -90,6 +90,19 @@ Namespace DrawingObjectsTests
         End Sub
 
         <Fact>
+        Public Sub AnUndoStepKeepsItsShapeDataThroughRuntimeSerialization()
+            Dim line As SdoShape = New SdoPage(New SdoRoot()).Shapes.AddLine(5, 5, 50, 5)
+            Dim item As New SdoUndoBufferItem With {.ShapeSerializeDatas = line.Serialize(False)}
+            Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+            Using ms As New MemoryStream()
+                formatter.Serialize(ms, item)
+                ms.Position = 0
+                Dim copy As SdoUndoBufferItem = CType(formatter.Deserialize(ms), SdoUndoBufferItem)
+                Assert.True(SdoSerializeData.Compare(item.ShapeSerializeDatas, copy.ShapeSerializeDatas))
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub UndoOfADeletedImageKeepsItsFlip()
             Dim page As New SdoPage(New SdoRoot())
             Dim image As SdoImageShape = page.Shapes.AddImage(New SdoPoint(0, 0), New SdoSize(20, 10), New Bitmap(4, 2))
