@@ -201,6 +201,16 @@ Namespace DrawingObjectsTests
             Assert.Equal(2.0, found.X, 6)
         End Sub
 
+        <Fact>
+        Public Sub AnArcEndJustShortOfA45DegreeStepSnapsOntoIt()
+            Dim page As New SdoPage(New SdoRoot())
+            Dim device As New SdoDevice(New Size(800, 600), False) With {.ViewWorldWidth = 800, .ViewWorldHeight = 600}
+            GetType(SdoPage).GetField("_backDevice", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(page, device)
+            Dim args As Object() = {New SdoPoint(0, 0), New SdoPoint(100, 0), New SdoPoint(100 * Math.Cos(0.776), 100 * Math.Sin(0.776)), Nothing}
+            Assert.True(CBool(GetType(SdoPage).GetMethod("SearchAngleSnapLine", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(page, args)))
+            Assert.Equal(CType(args(3), SdoPoint).X, CType(args(3), SdoPoint).Y, 6)
+        End Sub
+
     End Class
 
     Public Class DxfExportTests
