@@ -247,6 +247,33 @@ Namespace ViewJobsTests
             Assert.Equal(widths(0) * 20000 / widths(1), widths(2), 3)
         End Sub
 
+        ''' <summary>A second picture imported while the measure bar lies on the page replaces the first, and the bar goes with it.</summary>
+        <Fact>
+        Public Sub APictureImportedAgainWhileTheMeasureBarLiesOnThePageReplacesTheFirst()
+            Dim counts As New List(Of Integer)
+            Dim imageFile As String = Path.Combine(Path.GetTempPath(), "Lorvolin.Tests." & Guid.NewGuid().ToString("N") & ".png")
+            Using bmp As New Bitmap(400, 300)
+                bmp.Save(imageFile, Imaging.ImageFormat.Png)
+            End Using
+            DrawingJobsTests.JapaneseSession.Run(
+                Sub(s)
+                    Using dialog As New BackgroundImportDialogEx("", s.Root.ActiveDocument.Floors.Add(1).Page, s.Root, s.Root.ActiveDocument)
+                        dialog.Show()
+                        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                        Dim import As Reflection.MethodInfo = GetType(BackgroundImportDialogEx).GetMethod("UpdateBackgroundFile", flags)
+                        Assert.True(CBool(import.Invoke(dialog, {imageFile})))
+                        CType(dialog.Controls.Find("backgroundAdjustStartButton", True)(0), Button).PerformClick()
+                        Assert.True(CBool(import.Invoke(dialog, {imageFile})))
+                        Dim page As SdoPage = CType(GetType(BackgroundImportDialogEx).GetProperty("_sdoActivePage", flags).GetValue(dialog), SdoPage)
+                        counts.Add(page.Shapes.OfType(Of SdoImageShape)().Count())
+                        counts.Add(page.Shapes.Cast(Of SdoShape)().Count(Function(shape) shape.Tag IsNot Nothing AndAlso shape.Tag.GetType().Name = "MeasureShapeTag"))
+                    End Using
+                End Sub)
+            File.Delete(imageFile)
+
+            Assert.Equal({1, 0}, counts)
+        End Sub
+
         ''' <summary>A left-button drag on a page from one point to another as the mouse gives it; from a point to itself, a click.</summary>
         Friend Shared Sub Drag(ByVal page As SdoPage, ByVal from As SdoPoint, ByVal [to] As SdoPoint)
             Dim a As Point = page.ScreenDevice.GetDevicePoint(from)

@@ -125,11 +125,13 @@ Partial Public Class BackgroundImportDialogEx
             While sdoS IsNot Nothing
                 If _sdoActivePage.Shapes.Contains(sdoS) Then
                     ' The successor is read before the current shape may be removed, so the walk
-                    ' carries on from a shape that is still in the collection.
+                    ' carries on from a shape that is still in the collection; when the successor
+                    ' was a child removed with it, the walk starts again from the first shape left.
                     Dim nextSdo As SdoShape = _sdoActivePage.Shapes.Next(sdoS)
                     If Not keepLayerKeys.Contains(sdoS.LayerKey) Then
                         _sdoActivePage.Shapes.Remove(sdoS, True)
                     End If
+                    If nextSdo IsNot Nothing AndAlso Not _sdoActivePage.Shapes.Contains(nextSdo) Then nextSdo = _sdoActivePage.Shapes.First()
                     sdoS = nextSdo
                 End If
             End While
@@ -227,6 +229,7 @@ Partial Public Class BackgroundImportDialogEx
                 If Not keepLayerKeys.Contains(sdoS.LayerKey) Then
                     _sdoActivePage.Shapes.Remove(sdoS, True)
                 End If
+                If nextSdo IsNot Nothing AndAlso Not _sdoActivePage.Shapes.Contains(nextSdo) Then nextSdo = _sdoActivePage.Shapes.First()
                 sdoS = nextSdo
             End If
         End While
