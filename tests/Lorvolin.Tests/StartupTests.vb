@@ -69,6 +69,31 @@ Namespace StartupTests
             Assert.Equal(Copyright(GetType(Root).Assembly), Copyright(GetType(Root_OS).Assembly))
         End Sub
 
+        ''' <summary>
+        ''' Help > Manager Mode takes its code from the program's .config (the tests' own code there), and
+        ''' the code turns manager mode on.
+        ''' </summary>
+        <Fact>
+        Public Sub TheManagerCodeOfTheProgramsConfigTurnsManagerModeOn()
+            Dim managerMode As Boolean = False
+            DrawingJobsTests.JapaneseSession.Run(
+                Sub(s)
+                    ' The result message is closed.
+                    DrawingJobsTests.JapaneseSession.Answer = Function(form)
+                                                                  form.Close()
+                                                                  Return True
+                                                              End Function
+                    Using dialog As New PasswordInputDialog(s.Root)
+                        dialog.Show()
+                        dialog.Controls.Find("_passTextBox", True)(0).Text = "TEST90"
+                        CType(dialog.Controls.Find("_okButton", True)(0), Button).PerformClick()
+                    End Using
+                    managerMode = s.Root.ActiveDocument.Properties.ManagerMode
+                End Sub)
+
+            Assert.True(managerMode)
+        End Sub
+
         Private Shared Function Copyright(ByVal program As Reflection.Assembly) As String
             Return CType(Attribute.GetCustomAttribute(program, GetType(Reflection.AssemblyCopyrightAttribute)), Reflection.AssemblyCopyrightAttribute)?.Copyright
         End Function

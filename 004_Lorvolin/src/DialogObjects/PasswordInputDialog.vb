@@ -24,11 +24,6 @@ Friend Class PasswordInputDialog
         AddHandler Me.FormClosed, AddressOf this_FormClosed
 
         InitializeComponent()
-        ' Field initializers run before this body, so the overseas edition replaces the manager
-        ' code here before any comparison.
-        If _root.ApplicationMode = Root.ApplicationModeKeys.海外版 Then
-            passChr = "GH90"
-        End If
         Me.Text = root.TextManager.GetText(TextResourceKeys.管理者パス入力_タイトル)
         Me._infoLabel.Text = root.TextManager.GetText(TextResourceKeys.管理者パス入力_ラベル)
     End Sub
@@ -39,9 +34,11 @@ Friend Class PasswordInputDialog
     Protected _root As Root = Nothing
     Protected _document As DocumentObjects.Document = Nothing
     Private _saveSize As New Size
-    Dim passChr As String = "VH90"
-    Dim passChr_SH As String = "SHC001"
-    Dim passChr_ADMIN_SH As String = "GHSHC001"
+    ' The codes come from the appSettings of the edition's .config (its App.config), so they can
+    ' be changed without a rebuild; a code that is missing there matches nothing.
+    Dim passChr As String = System.Configuration.ConfigurationManager.AppSettings("ManagerPassword")
+    Dim passChr_SH As String = System.Configuration.ConfigurationManager.AppSettings("SensibleHeatDisplayPassword")
+    Dim passChr_ADMIN_SH As String = System.Configuration.ConfigurationManager.AppSettings("ManagerSensibleHeatDisplayPassword")
 
     '//////////////////////////////////////////////////////////////////////////
     '// メンバ関数
