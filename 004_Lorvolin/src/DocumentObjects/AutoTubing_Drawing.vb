@@ -131,7 +131,7 @@ Partial Public Class AutoTubing_Drawing
                     ''ライザーの領域を決める
 
                     Dim riserItemRect As New SdoRectangle(r.Shape.Pin.X - 300.0#, r.Shape.Pin.Y + 300.0#, r.Shape.Pin.X + 300.0#, r.Shape.Pin.Y - 300.0#)
-                    If (riserItemRect.Left - 500) < Me._riserRangeRect.Left Then Me._riserRangeRect.Left = riserItemRect.Left
+                    If riserItemRect.Left < Me._riserRangeRect.Left Then Me._riserRangeRect.Left = riserItemRect.Left
                     If riserItemRect.Top > Me._riserRangeRect.Top Then Me._riserRangeRect.Top = riserItemRect.Top
                     If riserItemRect.Right > Me._riserRangeRect.Right Then Me._riserRangeRect.Right = riserItemRect.Right
                     If riserItemRect.Bottom < Me._riserRangeRect.Bottom Then Me._riserRangeRect.Bottom = riserItemRect.Bottom
