@@ -653,6 +653,47 @@ Namespace PlanModeTests
             Assert.Equal({1, 2, 1, 2, 1, 2}, counts)
         End Sub
 
+        ''' <summary>
+        ''' A plan system of an ice storage division with its storage unit at the end of the main
+        ''' tube from the outdoor unit (the single-storage path). The plan toolbox's ice unit lands
+        ''' as a bare symbol, so the test gives it its unit and its two side points, as a pasted one
+        ''' has; the connection refresh read the empty outputs of the main outlet and threw.
+        ''' </summary>
+        <Fact>
+        Public Sub APlanIceUnitAtTheEndOfTheMainTubeFromTheOutdoorUnitIsLinkedBetweenItsTwoTubes()
+            Dim links As New List(Of String)
+            PlanSession.Run(2, Sub(s)
+                                   s.Wrapper.StartUserShapeMode(FixedDatas.OutdoorUnits.Cast(Of FixedOutdoorUnit)().First(Function(u) u.ModelName = "AXI-224M"))
+                                   s.Click(PlanSession.OutdoorAt)
+                                   s.Wrapper.StartUserShapeMode(FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(Function(u) u.ModelName = "AI-056C"))
+                                   s.Click(PlanSession.IndoorAt(1))
+                                   Dim master As FixedIceThermalStorageUnit = FixedDatas.IceThermalStorageUnits.Cast(Of FixedIceThermalStorageUnit)().First()
+                                   Dim shape As SdoShape = s.Wrapper.SpgAddSdoImageShape(s.Page.Shapes, New SdoPoint(9000, 7000), New SdoSize(600, 600), s.Root.ImageManager.GetImage(master.ImageKey), ObjectTypeKeys.氷蓄熱ユニット, ReservedLayerKeys.Unit, master.ImageKey)
+                                   shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, 8700, 7000, 0, False, False, "")
+                                   shape.FunctionPoints.Add(SdoFunctionPointTypes.ConnectPoint, 9300, 7000, 0, False, False, "")
+                                   Dim ice As IceThermalStorageUnit = s.System.IceThermalStorageUnits.Add
+                                   ice.Master = master
+                                   ice.Floor = s.System.ActiveFloor
+                                   ice.Shape = shape
+                                   shape.Tag = ice
+                                   Dim ou As OutdoorUnit = s.System.OutdoorUnits.ItemAt(0), iu As IndoorUnit = s.System.IndoorUnits.ItemAt(0)
+                                   For Each line As SdoPoint() In {New SdoPoint() {ou.Shape.Pin, New SdoPoint(8700, ou.Shape.Pin.Y), New SdoPoint(8700, 7000)},
+                                                                   New SdoPoint() {New SdoPoint(9300, 7000), New SdoPoint(9300, iu.Shape.Pin.Y), iu.Shape.Pin}}
+                                       s.Menu("editInputFreeAngleLineMenuItem")
+                                       For Each at As SdoPoint In line
+                                           s.Click(at)
+                                       Next
+                                       s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
+                                   Next
+                                   For Each items As ArrayList In {ou.OutItems, ice.InItems, ice.OutItems, iu.InItems}
+                                       links.Add(String.Join(",", items.Cast(Of Object)().Select(Function(o) o.GetType().Name)))
+                                   Next
+                               End Sub)
+
+            ' The outdoor unit feeds the ice unit, which feeds the indoor unit, each through one tube.
+            Assert.Equal({"Tube", "Tube", "Tube", "Tube"}, links)
+        End Sub
+
         ''' <summary>The tag of the plan toolbox's node for a riser, an up/down or a header joint.</summary>
         Private Shared Function ToolboxNode(ByVal s As JapaneseSession, ByVal type As ObjectTypeKeys) As ShapeTagItem
             Dim nodes As IEnumerable(Of TreeNode) = s.Find(Of TreeView)("equipmentTreeView").Nodes.Cast(Of TreeNode)()

@@ -1933,13 +1933,13 @@ Namespace DocumentObjects
                                                 Dim pointS As SdoPoint
                                                 If TypeOf _tubingSystem.InMainTube.InItems.Item(0) Is Branch Then
                                                     If DirectCast(_tubingSystem.InMainTube.InItems.Item(0), Branch).Shape.Pin.Identical(_tubingSystem.InMainTube.Shape.Vertexes.Item(0)) Then
-                                                        If TypeOf _tubingSystem.InMainTube.OutItems.Item(_tubingSystem.InMainTube.Shape.Vertexes.Count - 1) Is Riser Then
+                                                        If _tubingSystem.InMainTube.OutItems.Count > 0 AndAlso TypeOf _tubingSystem.InMainTube.OutItems.Item(0) Is Riser Then
                                                             pointS = If(DirectCast(_tubingSystem.OutMainTube.InItems.Item(0), Riser).Shape.Pin.Identical(_tubingSystem.OutMainTube.Shape.Vertexes.Item(0)), _tubingSystem.OutMainTube.Shape.Vertexes.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), _tubingSystem.OutMainTube.Shape.Vertexes.Item(0))
                                                         Else
                                                             pointS = _tubingSystem.InMainTube.Shape.Vertexes.Item(_tubingSystem.InMainTube.Shape.Vertexes.Count - 1)
                                                         End If
                                                     Else
-                                                        If TypeOf _tubingSystem.InMainTube.OutItems.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1) Is Riser Then
+                                                        If _tubingSystem.InMainTube.OutItems.Count > 0 AndAlso TypeOf _tubingSystem.InMainTube.OutItems.Item(0) Is Riser Then
                                                             pointS = If(DirectCast(_tubingSystem.OutMainTube.InItems.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), Riser).Shape.Pin.Identical(_tubingSystem.OutMainTube.Shape.Vertexes.Item(0)), _tubingSystem.OutMainTube.Shape.Vertexes.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), _tubingSystem.OutMainTube.Shape.Vertexes.Item(0))
                                                         Else
                                                             pointS = _tubingSystem.InMainTube.Shape.Vertexes.Item(0)
@@ -1948,13 +1948,13 @@ Namespace DocumentObjects
                                                     pageS = _tubingSystem.OutMainTube.Floor.Page
                                                 ElseIf TypeOf _tubingSystem.InMainTube.InItems.Item(0) Is OutdoorUnit Then
                                                     If DirectCast(_tubingSystem.InMainTube.InItems.Item(0), OutdoorUnit).Shape.Pin.Identical(_tubingSystem.InMainTube.Shape.Vertexes.Item(0)) Then
-                                                        If TypeOf _tubingSystem.OutMainTube.OutItems.Item(_tubingSystem.InMainTube.Shape.Vertexes.Count - 1) Is Riser Then
+                                                        If _tubingSystem.InMainTube.OutItems.Count > 0 AndAlso TypeOf _tubingSystem.InMainTube.OutItems.Item(0) Is Riser Then
                                                             pointS = If(DirectCast(_tubingSystem.OutMainTube.InItems.Item(0), Riser).Shape.Pin.Identical(_tubingSystem.OutMainTube.Shape.Vertexes.Item(0)), _tubingSystem.OutMainTube.Shape.Vertexes.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), _tubingSystem.OutMainTube.Shape.Vertexes.Item(0))
                                                         Else
                                                             pointS = _tubingSystem.InMainTube.Shape.Vertexes.Item(_tubingSystem.InMainTube.Shape.Vertexes.Count - 1)
                                                         End If
                                                     Else
-                                                        If TypeOf _tubingSystem.OutMainTube.OutItems.Item(0) Is Riser Then
+                                                        If _tubingSystem.InMainTube.OutItems.Count > 0 AndAlso TypeOf _tubingSystem.InMainTube.OutItems.Item(0) Is Riser Then
                                                             pointS = If(DirectCast(_tubingSystem.OutMainTube.InItems.Item(0), Riser).Shape.Pin.Identical(_tubingSystem.OutMainTube.Shape.Vertexes.Item(0)), _tubingSystem.OutMainTube.Shape.Vertexes.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), _tubingSystem.OutMainTube.Shape.Vertexes.Item(0))
                                                         Else
                                                             pointS = _tubingSystem.InMainTube.Shape.Vertexes.Item(0)
@@ -1972,8 +1972,10 @@ Namespace DocumentObjects
                                                     Dim hit As SdoPoint
                                                     If unitShape.SearchFunctionPoint(pointS, SdoFunctionPointTypes.ConnectPoint, False, False, funcIndex, hit) = True Then
                                                         ' The main inlet also gets the storage unit as an
-                                                        ' output unless its first output is a riser.
-                                                        If Not TypeOf (_tubingSystem.InMainTube.OutItems.Item(0)) Is Riser Then
+                                                        ' output when it has a first output that is not a
+                                                        ' riser; a main inlet that is the main outlet itself
+                                                        ' gets it once, below.
+                                                        If _tubingSystem.InMainTube.OutItems.Count > 0 AndAlso Not TypeOf (_tubingSystem.InMainTube.OutItems.Item(0)) Is Riser Then
                                                             _tubingSystem.InMainTube.OutItems.Add(itsu) 'メインIn配管のOut側があるかもしれない
                                                         End If
                                                         _tubingSystem.OutMainTube.OutItems.Add(itsu)   'メインOut配管のOut側に蓄熱入って流れを逆にする
