@@ -226,9 +226,10 @@ Namespace DocumentObjects
                         If currRiser.InItems.Count > 0 Then
                             ' The walk leaves through the paired riser's upstream side, so the
                             ' paired riser is never visited itself. The height between the pair is
-                            ' therefore counted only once.
+                            ' therefore counted only once. If the pair is missing, only this
+                            ' riser's height is counted.
                             Dim otherRiser As Riser = currRiser.ConnectedRiser
-                            If otherRiser.InItems.Count > 0 Then
+                            If otherRiser IsNot Nothing AndAlso otherRiser.InItems.Count > 0 Then
                                 returnValue += GetTopConnectedTubeLength(otherRiser.InItems(0), endObjType, validSizeUp)
                             End If
                         End If
@@ -524,7 +525,7 @@ Namespace DocumentObjects
                         returnValue += betweenRiserlength
                         If currRiser.OutItems.Count > 0 Then
                             Dim otherRiser As Riser = currRiser.ConnectedRiser
-                            If otherRiser.OutItems.Count > 0 Then
+                            If otherRiser IsNot Nothing AndAlso otherRiser.OutItems.Count > 0 Then
                                 If Not checkedList.ContainsKey(ObjectTypeKeys.ライザー) Then
                                     checkedList.Add(ObjectTypeKeys.ライザー, New List(Of Integer))
                                 End If
