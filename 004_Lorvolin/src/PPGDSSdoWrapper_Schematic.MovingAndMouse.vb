@@ -138,8 +138,8 @@ Partial Public Class PPGDSSdoWrapper_Schematic
 #Region "屋外機が全体移動するときはビジー全体移動とみなし室内機同士をコネクトする"
 
         ' Stays True only when every outdoor and indoor unit that has a shape is part of this
-        ' drag. With no unit shapes at all it also stays True.
-        Dim bBushConnectUnit As Boolean = True
+        ' drag and at least one unit shape is, so a drag without units moves its own shapes only.
+        Dim bBushConnectUnit As Boolean = e.ShapeList.Exists(Function(s) TypeOf s.Tag Is OutdoorUnit OrElse TypeOf s.Tag Is IndoorUnit)
 
         For Each outUnit As OutdoorUnit In _activeSystem.OutdoorUnits
             If outUnit.Shape IsNot Nothing AndAlso e.ShapeList.Contains(CType(outUnit.Shape, SdoShape)) = False Then

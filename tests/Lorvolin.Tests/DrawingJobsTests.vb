@@ -158,6 +158,32 @@ Namespace DrawingJobsTests
             Assert.Equal(2, system.Branches.Count)
         End Sub
 
+        <Fact>
+        Public Sub ALineDraggedOnAPageWithoutUnitsMovesAlone()
+            Dim starts As New List(Of Double)
+            JapaneseSession.Run(Sub(s)
+                                    ' The page's first click ends the line input it starts, so one click on the empty page goes first.
+                                    s.Click(New SdoPoint(100, 100))
+                                    s.DrawLine(New SdoPoint(300, 300), New SdoPoint(300, 500))
+                                    s.DrawLine(New SdoPoint(700, 300), New SdoPoint(700, 500))
+                                    ' The Normal mode ends the line input, as picking a tool does; then the first tube is pressed, moved
+                                    ' 200 to the right with the button held, and let go.
+                                    s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
+                                    Dim down As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(New SdoPoint(300, 350))
+                                    Dim up As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(New SdoPoint(500, 350))
+                                    s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, down.X, down.Y, 0))
+                                    s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, down.X, down.Y, 0))
+                                    s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, up.X, up.Y, 0))
+                                    s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, up.X, up.Y, 0))
+                                    For Each tb As Tube In s.System.Tubes
+                                        starts.Add(tb.Shape.Vertexes.Item(0).X)
+                                    Next
+                                End Sub)
+
+            starts.Sort()
+            Assert.Equal({500.0, 700.0}, starts)
+        End Sub
+
     End Class
 
     ''' <summary>
