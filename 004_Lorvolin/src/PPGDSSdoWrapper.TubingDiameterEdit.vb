@@ -29,7 +29,7 @@ Partial Public Class PPGDSSdoWrapper
     Public Overridable Sub EditTubingDiameter(ByVal shape As SdoShape)
         ' This flag decides the window width, whether the discharge label and combo exist, and
         ' the three-part size text.
-        Me._3wayInput = DirectCast(shape.Tag, Tube).Type = Lorvolin.PpgGlobalModule.TubeTypes._3Way
+        If TypeOf shape.Tag Is Tube Then Me._3wayInput = DirectCast(shape.Tag, Tube).Type = Lorvolin.PpgGlobalModule.TubeTypes._3Way
         Dim DsLabel As Windows.Forms.Label = Nothing   '吐出し
 
         Dim lineDirection As LineDirectionKeys
