@@ -94,9 +94,9 @@ Partial Public Class PPGDSSdoWrapper
                     line.LayerKey = ReservedLayerKeys.PowerSupplyWire
                     line.LineStyle = Drawing2D.DashStyle.Solid
                     line.LineWidth = 3
-                    ' In this overload optionData 0 selects the single-phase colour and any other
-                    ' value the multi-phase colour.
-                    If optionData = 0 Then
+                    ' As in the polyline overload, optionData 1 (単相) selects the single-phase colour
+                    ' and any other value the multi-phase colour.
+                    If optionData = 1 Then
                         line.LineColor = SpgDrawingConfig.PowerSupplyWire_Single
                     Else
                         line.LineColor = SpgDrawingConfig.PowerSupplyWire_Multiple
