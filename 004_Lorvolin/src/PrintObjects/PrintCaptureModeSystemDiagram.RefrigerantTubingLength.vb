@@ -22,7 +22,7 @@ Namespace PrintObjects
             Dim text As String = ""
             Dim isUx1600 As Boolean = False
 
-            ' If any system is a UX 1600 unit, the next row's start index comes from the header
+            ' If any system is a UX 1600 unit, the next row's start index comes from the item
             ' pass instead of a plain step of four.
             For Each st In _usedTubingSystems
                 If st.Value.IsUXEquipment1600 Then
@@ -113,11 +113,6 @@ Namespace PrintObjects
                         End If
                     Next
 
-                    ' Where the header pass ended is taken as the start of the next row.
-                    If isUx1600 Then
-                        i_Up1600 = i
-                        isUp1600HpddInBackEqRow_Up1600 = isUp1600HpddInBackEqRow
-                    End If
                     isUp1600HpddInBackEqRow = isUp1600HpddInBackEqRow_Re
                     i = i_Re
 
@@ -167,6 +162,12 @@ Namespace PrintObjects
                 Next
                 ''' 項目列抽出ここまで
 
+                ' Where the item pass ended, which is where the header pass ends too, is taken as
+                ' the start of the next row; measuring skips the header pass.
+                If isUx1600 Then
+                    i_Up1600 = i
+                    isUp1600HpddInBackEqRow_Up1600 = isUp1600HpddInBackEqRow
+                End If
                 i = i_Re
                 isUp1600HpddInBackEqRow = isUp1600HpddInBackEqRow_Re
 
