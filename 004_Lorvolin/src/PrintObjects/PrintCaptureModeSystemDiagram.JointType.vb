@@ -23,7 +23,7 @@ Namespace PrintObjects
         ''' </summary>
         Private Function SetJointType(ByVal e As System.Drawing.Printing.PrintPageEventArgs, Optional ByVal getBlockSize As Boolean = False) As Single
             ' True only in domestic mode when any used system is a 1600 unit. Only then is the
-            ' next block's start taken from the header pass instead of a plain step of four.
+            ' next block's start taken from the unit-list pass instead of a plain step of four.
             Dim useCleanlessPipingKit As Boolean = False
             If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                 For Each ut As KeyValuePair(Of Integer, TubingSystem) In _usedTubingSystems
@@ -143,6 +143,15 @@ Namespace PrintObjects
                     ' 取り込み後にユニットリストを作成しなおす
                     unitListManager.UpdateUnitList()
 
+                    ' After the unit-list pass, as after the header pass that measuring skips,
+                    ' tsIndex points at the first system of the next block, and the flag is True if
+                    ' the block ended right after a ① column. Both are kept so the next block starts
+                    ' on that same system with its ② column. Example: systems A, B, C and 1600
+                    ' system D fill columns A, B, C and D①, so the next block begins with D②.
+                    If useCleanlessPipingKit = True Then
+                        sameAs1600Before = tsIndex
+                        sameAs1600IsFirstUnit = lastCleanlessPipingKit1600
+                    End If
                     tsIndex = sameAsTsIndex
 
                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
@@ -219,16 +228,7 @@ Namespace PrintObjects
                                     tsIndex += 1
                             End Select
                         Next
-                        ' After the header pass tsIndex points at the first system of the next
-                        ' block, and the flag is True if the block ended right after a ① column.
-                        ' Both are kept so the next block starts on that same system with its ②
-                        ' column. Example: systems A, B, C and 1600 system D fill columns A, B, C
-                        ' and D①, so the next block begins with D②.
                         If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
-                            If useCleanlessPipingKit = True Then
-                                sameAs1600Before = tsIndex
-                                sameAs1600IsFirstUnit = lastCleanlessPipingKit1600
-                            End If
                             lastCleanlessPipingKit1600 = sameLineUseCleanlessPipingKit1600
                         End If
                         tsIndex = sameAsTsIndex
@@ -672,8 +672,8 @@ Namespace PrintObjects
                     _currentY = _currentTableUnderLine
 
                     ' The plain step is four systems per block. In domestic mode with any 1600
-                    ' system, the position and flag saved by the header pass replace it, because a
-                    ' block can then hold fewer than four systems.
+                    ' system, the position and flag saved by the unit-list pass replace it, because
+                    ' a block can then hold fewer than four systems.
                     tsIndex = tsIndex + 4
                     If _root.ApplicationMode = Root.ApplicationModeKeys.国内 Then
                         If useCleanlessPipingKit = True Then
