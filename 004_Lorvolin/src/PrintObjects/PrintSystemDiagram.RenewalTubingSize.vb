@@ -209,18 +209,16 @@ Namespace PrintObjects
                             Select Case _root.ApplicationMode
                                 Case Root.ApplicationModeKeys.国内
                                     Dim usingTubes As Tubes = ts.Tubes
-                                    ' In domestic mode a UX1600 system fills two columns. The
-                                    ' first visit reads Eq1600Tubes1 and sets ux1600bln; the
-                                    ' second reads Eq1600Tubes2 and clears it. The counter
-                                    ' advances only while the flag is clear, so both visits land
-                                    ' on the same system.
+                                    ' In domestic mode a UX1600 system fills two columns. Every
+                                    ' row of the first visit reads Eq1600Tubes1 and every row of
+                                    ' the second reads Eq1600Tubes2; the flag flips once per
+                                    ' visit, after its rows. The counter advances only while the
+                                    ' flag is clear, so both visits land on the same system.
                                     If ts.IsUXEquipment1600 Then
                                         If ux1600bln = False Then
                                             usingTubes = ts.Eq1600Tubes1
-                                            ux1600bln = True
                                         ElseIf ux1600bln Then
                                             usingTubes = ts.Eq1600Tubes2
-                                            ux1600bln = False
                                         End If
                                     End If
 
@@ -308,6 +306,9 @@ Namespace PrintObjects
                             ' is rate times summed length, e.g. 0.128 kg/m × 10.5 m = 1.344 kg.
                             slotTubes.Add(newData)
                         Next
+                        If _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso ts.IsUXEquipment1600 Then
+                            ux1600bln = Not ux1600bln
+                        End If
                     ElseIf _root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso ts.IsUXEquipment1600 Then
 
                         If Not ux1600bln Then
