@@ -129,6 +129,61 @@ Namespace RenewalJobsTests
             Assert.Equal({"BJN-22", "BJ-22", "BJN-22"}, joints)
         End Sub
 
+        ''' <summary>
+        ''' A renewal system of a UX 1600 unit prints in two columns of the renewal pipe table, ① with
+        ''' the existing pipes of its first half on every size row and ② with those of its second half.
+        ''' </summary>
+        <Fact>
+        Public Sub ARenewalUx1600SystemPrintsEachHalfsExistingPipesInItsOwnColumn()
+            Dim ink As New Dictionary(Of String, Integer)
+            JapaneseSession.Run(Sub(s)
+                                    PlaceTubedSystem(s, "AX-224MR")
+                                    Dim division As FixedOutdoorUnitDivision = s.System.OutdoorUnitDivision
+                                    Dim groupKey As OutdoorUnitGroupKeys = division.GroupKey
+                                    division.GroupKey = OutdoorUnitGroupKeys.PAC_UX4_設備用_リニューアル
+                                    s.System.SetOutdoorUnit = New FixedOutdoorUnit(Nothing, 1) With {.UnitSize = 1600}
+                                    Try
+                                        ' The first half has 10 m of 9.52 existing liquid pipe, the second 5 m of 12.70.
+                                        For Each half As Tuple(Of Tubes, String, Double) In {Tuple.Create(s.System.Eq1600Tubes1, "9.52", 10.0), Tuple.Create(s.System.Eq1600Tubes2, "12.70", 5.0)}
+                                            half.Item1.Add(1)
+                                            half.Item1(1).Length = half.Item3
+                                            half.Item1(1).RenewalLiquidPipe = half.Item2
+                                            half.Item1(1).RenewalGazPipe = "15.88"
+                                        Next
+                                        Dim document As PrintObjects.PrintSystemDiagram
+                                        Using dialog As New DialogObjects.printDialog(s.Root)
+                                            document = CType(s.Root.ObjectCreator.CreatePrintSystemDiagram(s.Root, s.Root.ActiveDocument.SystemDiagramPrintItems.ItemAt(0)), PrintObjects.PrintSystemDiagram)
+                                        End Using
+                                        ' The table drawn as the page handler lays it out, in an info area of 800 at the top left.
+                                        Dim field As Func(Of String, Reflection.FieldInfo) = Function(name) GetType(PrintObjects.PrintSystemDiagram).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                                        Using sheet As New Bitmap(820, 1200), g As Graphics = Graphics.FromImage(sheet)
+                                            g.Clear(Color.White)
+                                            Dim m As SizeF = g.MeasureString("M", CType(field("_normalFont").GetValue(document), Font))
+                                            Dim h As Single = m.Height * 1.2F
+                                            field("_normalFontWidth").SetValue(document, m.Width)
+                                            field("_normalFontHeight").SetValue(document, h)
+                                            field("_normalFontMarginTop").SetValue(document, m.Height * 0.15F)
+                                            field("_infoArea").SetValue(document, New RectangleF(0, 0, 800, 1180))
+                                            field("_currentTableUnderLine").SetValue(document, 0.0F)
+                                            Dim bounds As New Rectangle(0, 0, 820, 1200)
+                                            GetType(PrintObjects.PrintSystemDiagram).GetMethod("SetRenewalTubingSize", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(document, {New Drawing.Printing.PrintPageEventArgs(g, bounds, bounds, New Drawing.Printing.PageSettings()), False})
+                                            ' The length half of column ① or ② on the 9.52 or 12.70 row (rows 2 and 3 below the two header lines).
+                                            For Each cell As String In {"1-9.52", "2-9.52", "1-12.70", "2-12.70"}
+                                                Dim left As Integer = CInt(800 * (0.36 + 0.16 * (Val(cell) - 1)))
+                                                Dim top As Integer = CInt(h / 2 + h * (If(cell.EndsWith("9.52"), 3, 4)))
+                                                ink(cell) = Enumerable.Range(left + 3, 58).Sum(Function(x) Enumerable.Range(top + 2, CInt(h) - 4).Count(Function(y) sheet.GetPixel(x, y).GetBrightness() < 0.5F))
+                                            Next
+                                        End Using
+                                    Finally
+                                        division.GroupKey = groupKey
+                                    End Try
+                                End Sub)
+
+            ' 10.0 stands under ① on the 9.52 row and 5.0 under ② on the 12.70 row; the other cells hold a dash.
+            Assert.True(ink("1-9.52") > 2 * ink("2-9.52"), String.Join(",", ink))
+            Assert.True(ink("2-12.70") > 2 * ink("1-12.70"), String.Join(",", ink))
+        End Sub
+
     End Class
 
 End Namespace
