@@ -187,6 +187,58 @@ Namespace OutputTests
             End Using
         End Sub
 
+        ''' <summary>
+        ''' A system diagram of three systems, the first two UX 1600 units of two columns each, takes two
+        ''' blocks in its pipe size table: the height measured before the table is drawn, as the page
+        ''' measures it, is the height drawn.
+        ''' </summary>
+        <Fact>
+        Public Sub APipeSizeTableOfUx1600SystemsIsMeasuredAsHighAsItIsDrawn()
+            Dim root As New JapaneseRoot()
+            Dim systems As TubingSystems = root.ActiveDocument.TubingSystems
+            Dim third As TubingSystem = systems.Add("A-3", DrawingModeKeys.系統図)
+            third.OutdoorUnits.Add().Master = systems.ItemAt(0).OutdoorUnits.ItemAt(0).Master
+            third.OutdoorUnits.ItemAt(0).MasterDivision = third.OutdoorUnits.ItemAt(0).Master.Division
+            third.IndoorUnits.Add().Master = systems.ItemAt(0).IndoorUnits.ItemAt(0).Master
+            third.IndoorUnits.ItemAt(0).MasterDivision = third.IndoorUnits.ItemAt(0).Master.Division
+            Dim division As FixedOutdoorUnitDivision = third.OutdoorUnitDivision
+            Dim groupKey As OutdoorUnitGroupKeys = division.GroupKey
+            division.GroupKey = OutdoorUnitGroupKeys.PAC_UX4_設備用
+            Try
+                ' Each half of the two UX 1600 systems has one tube of a master; the third system has none.
+                For Each ts As TubingSystem In {systems.ItemAt(0), systems.ItemAt(1)}
+                    ts.SetOutdoorUnit = New FixedOutdoorUnit(Nothing, 1) With {.UnitSize = 1600}
+                    For Each half As Tubes In {ts.Eq1600Tubes1, ts.Eq1600Tubes2}
+                        half.Add(1)
+                        half(1).BaseMaster = FixedDatas.Tubes.Cast(Of FixedTube)().First()
+                        half(1).Length = 10
+                    Next
+                Next
+                Dim item As SystemDiaglamPrintItem = root.ActiveDocument.SystemDiagramPrintItems.Add()
+                For Each ts As TubingSystem In systems
+                    item.Details.Add(New PrintItemDetail(ts, InputModeTypes.冷媒配管, New SdoPoint(0, 0)))
+                Next
+                Dim document As PrintSystemDiagram = CType(root.ObjectCreator.CreatePrintSystemDiagram(root, item), PrintSystemDiagram)
+                Dim field As Func(Of String, Reflection.FieldInfo) = Function(name) GetType(PrintSystemDiagram).GetField(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                Using sheet As New Bitmap(820, 1200), g As Graphics = Graphics.FromImage(sheet)
+                    ' The fonts' sizes and the info area set as the page handler sets them.
+                    Dim m As SizeF = g.MeasureString("M", CType(field("_normalFont").GetValue(document), Font))
+                    field("_normalFontWidth").SetValue(document, m.Width)
+                    field("_normalFontHeight").SetValue(document, m.Height * 1.2F)
+                    field("_normalFontMarginTop").SetValue(document, m.Height * 0.15F)
+                    field("_infoArea").SetValue(document, New RectangleF(0, 0, 800, 1180))
+                    Dim bounds As New Rectangle(0, 0, 820, 1200)
+                    Dim e As New PrintPageEventArgs(g, bounds, bounds, New PageSettings())
+
+                    Dim measured As Single = document.SetTubingSize(e, True)
+
+                    Assert.Equal(measured, document.SetTubingSize(e, False))
+                End Using
+            Finally
+                division.GroupKey = groupKey
+            End Try
+        End Sub
+
     End Class
 
     Public Class TextExportTests
