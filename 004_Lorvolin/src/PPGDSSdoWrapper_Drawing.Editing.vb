@@ -21,7 +21,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 		Dim intStartX, intStartY As Integer
 
 		' Drives the panel width, label texts, the discharge combo and the 3-part size text.
-		_3wayInput = CType(shape.Tag, DocumentObjects.Tube).Type = PpgGlobalModule.TubeTypes._3Way
+		If TypeOf shape.Tag Is DocumentObjects.Tube Then _3wayInput = CType(shape.Tag, DocumentObjects.Tube).Type = PpgGlobalModule.TubeTypes._3Way
 
 		Dim xlbl As System.Windows.Forms.Label = Nothing
 
