@@ -139,8 +139,13 @@ Namespace PrintObjects
                             End If
 
                         End If
+                        ' Each column takes the next system; an EQ1600 system fills two, as in the loops below.
+                        If _usedTubingSystems.Values(_outerSystemsIndex).IsUXEquipment1600 = True Then _isOuterEq1600 = Not _isOuterEq1600
+                        If _isOuterEq1600 = False Then _outerSystemsIndex += 1
                     End If
                 Next
+                _outerSystemsIndex = tmpOuterIndex
+                _isOuterEq1600 = IsTmpOuterEq1600
 
                 '次の行のバランス配管用に配列を初期化
                 list.Clear()
