@@ -464,13 +464,31 @@ Namespace PrintObjects
                                     End If
                                 Next
 
+                                If Me._root.ApplicationMode = Root.ApplicationModeKeys.国内 AndAlso usedTubingSystem.IsUXEquipment1600 = True Then
+                                    If isEquipmentCount = False Then
+                                        isEquipmentCount = True
+                                    Else
+                                        ' Like indoor units, counted only under ①.
+                                        unitCount = 0
+                                        isEquipmentCount = False
+                                    End If
+                                End If
+
                                 If unitCount > 0 Then
                                     str = unitCount.ToString
                                     Me._textSize = g.MeasureString(str, Me._normalFont)
                                     g.DrawString(str, Me._normalFont, Brushes.Black, columnInfoList(UnitListColumns._1 + i).Right - Me._textSize.Width - Me._normalFontWidth / 2, Me._currentY + Me._normalFontMarginTop)
                                 End If
 
-                                indexCount += 1
+                                Select Case Me._root.ApplicationMode
+                                    Case Root.ApplicationModeKeys.国内
+                                        '1600拡張系統の表記は最後
+                                        If isEquipmentCount = False Then
+                                            indexCount += 1
+                                        End If
+                                    Case Root.ApplicationModeKeys.海外版
+                                        indexCount += 1
+                                End Select
                             Next
 
                             indexCount = currentIndex
