@@ -239,6 +239,39 @@ Namespace OutputTests
             End Try
         End Sub
 
+        ''' <summary>
+        ''' The calculation table of GHP systems (the shipped masters hold PAC divisions only, so the
+        ''' division is made GHP): nine indoor units of the first system and the second system fill two
+        ''' pages, each page's rows running down to its print area's bottom, not to its height, which
+        ''' is the bottom less the top margin and broke the rows a unit early.
+        ''' </summary>
+        <Fact>
+        Public Sub AGhpCalculationTableFillsItsPagesDownToTheBottomOfThePrintArea()
+            Dim root As New JapaneseRoot()
+            Dim ts As TubingSystem = root.ActiveDocument.TubingSystems.ItemAt(0)
+            Dim ou As OutdoorUnit = ts.OutdoorUnits.ItemAt(0)
+            ou.Master.Division.Type = PpgGlobalModule.EnergyTypes.GHP
+            For k As Integer = 2 To 9
+                Dim tb As Tube = ts.Tubes.Add()
+                tb.Length = 5
+                ou.OutItems.Add(tb)
+                tb.InItems.Add(ou)
+                Dim iu As IndoorUnit = ts.IndoorUnits.Add()
+                iu.Master = ts.IndoorUnits.ItemAt(0).Master
+                iu.MasterDivision = iu.Master.Division
+                tb.OutItems.Add(iu)
+                iu.InItems.Add(tb)
+            Next
+            Dim document As New PrintCalculationTable(root)
+            Dim controller As New PreviewPrintController()
+            document.PrintDocument.PrintController = controller
+            document.OutputMode = PrintDocumentBase.OutputModes.Preview
+
+            document.Print()
+
+            Assert.Equal(2, controller.GetPreviewPageInfo().Length)
+        End Sub
+
     End Class
 
     Public Class TextExportTests
