@@ -184,6 +184,35 @@ Namespace DrawingJobsTests
             Assert.Equal({500.0, 700.0}, starts)
         End Sub
 
+        ''' <summary>
+        ''' Control wires meeting in a T 90 below an indoor unit, the upright leg ending on the unit, and
+        ''' a wire away from them drawn before that leg: the control-wire refresh moves the right leg's end
+        ''' 30 to the right and runs it from the unit, and joins the left leg and the upright one into one
+        ''' wire. (The wire away from the T, with no end there, was taken as its left leg: nothing joined.)
+        ''' </summary>
+        <Fact>
+        Public Sub AControlWireTBelowAUnitJoinsItsLeftAndUprightLegsWhenAnotherWireLiesAwayFromIt()
+            Dim wires As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(1)
+                                    Dim t As New SdoPoint(300, 390)
+                                    For Each points As SdoPoint() In {({t, New SdoPoint(500, 390)}), ({New SdoPoint(100, 390), t}), ({New SdoPoint(1000, 900), New SdoPoint(1100, 900)}), ({t, IndoorAt(0)})}
+                                        Dim wire As SdoPolylineShape = s.Page.Shapes.AddRightAnglePolylineShape(PpgGlobalModule.ReservedLayerKeys.ControlWiring)
+                                        For Each point As SdoPoint In points
+                                            wire.Vertexes.Add(point)
+                                        Next
+                                        wire.Refresh()
+                                        s.Wrapper.AddControlWireByShape(wire)
+                                    Next
+                                    s.System.Drawing.RefreshControlWire()
+                                    For Each wire As ControlWire In s.System.ControlWires
+                                        wires.Add(String.Join(";", Enumerable.Range(0, wire.Shape.Vertexes.Count).Select(Function(k) wire.Shape.Vertexes.Item(k).X & "," & wire.Shape.Vertexes.Item(k).Y)))
+                                    Next
+                                End Sub)
+
+            Assert.Equal({"300,300;330,390;500,390", "100,390;300,390;300,300", "1000,900;1100,900"}, wires.ToArray())
+        End Sub
+
     End Class
 
     ''' <summary>

@@ -938,7 +938,8 @@ Namespace DocumentObjects
 										chkPt(0) = s.Vertexes.Item(s.Vertexes.Count - 1)
 										chkPt(1) = s.Vertexes.Item(s.Vertexes.Count - 2)
 									End If
-									If (v_count >= 2) Then
+									' Only a wire with an end at v_point sets chkPt. For any other both stay (0,0) and set no leg.
+									If (v_point.Identical(chkPt(0))) Then
 										If chkPt(0).Y = chkPt(1).Y Then
 											If (chkPt(1).X > v_point.X) Then
 												e8_shp = s
