@@ -3296,10 +3296,10 @@ FirstFg:
 											' アイシング対応　分岐菅
 											If _tubingSystem.IceThermalStorageUnits.Count > 0 Then
 												' Runs after the branch logic above and can replace
-												' its table. The upstream object is read as a
-												' Branch, and both of its inputs must be tubes.
-												Dim brFirst As Branch = CType(frontRelatedTube.InItems(0), Branch)
-												If brFirst.InItems.Count = 2 AndAlso TypeOf brFirst.InItems(0) Is Tube AndAlso TypeOf brFirst.InItems(1) Is Tube Then
+												' its table. The upstream object must be a Branch,
+												' and both of its inputs must be tubes.
+												Dim brFirst As Branch = TryCast(frontRelatedTube.InItems(0), Branch)
+												If brFirst IsNot Nothing AndAlso brFirst.InItems.Count = 2 AndAlso TypeOf brFirst.InItems(0) Is Tube AndAlso TypeOf brFirst.InItems(1) Is Tube Then
 													Dim btb1 As Tube = CType(brFirst.InItems(0), Tube)
 													Dim btb2 As Tube = CType(brFirst.InItems(1), Tube)
 													' Two inputs fed by ice storage units, or either
