@@ -169,12 +169,7 @@ Namespace DrawingJobsTests
                                     ' The Normal mode ends the line input, as picking a tool does; then the first tube is pressed, moved
                                     ' 200 to the right with the button held, and let go.
                                     s.Wrapper.SdoWrapperActionMode = PPGDSSdoWrapper.SdoWrapperActionModeKeys.Normal
-                                    Dim down As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(New SdoPoint(300, 350))
-                                    Dim up As Drawing.Point = s.Page.ScreenDevice.GetDevicePoint(New SdoPoint(500, 350))
-                                    s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.None, 0, down.X, down.Y, 0))
-                                    s.Page._windowPictureBox_MouseDown(Nothing, New MouseEventArgs(MouseButtons.Left, 1, down.X, down.Y, 0))
-                                    s.Page._windowPictureBox_MouseMove(Nothing, New MouseEventArgs(MouseButtons.Left, 0, up.X, up.Y, 0))
-                                    s.Page._windowPictureBox_MouseUp(Nothing, New MouseEventArgs(MouseButtons.Left, 1, up.X, up.Y, 0))
+                                    ViewJobsTests.WindowViewTests.Drag(s.Page, New SdoPoint(300, 350), New SdoPoint(500, 350))
                                     For Each tb As Tube In s.System.Tubes
                                         starts.Add(tb.Shape.Vertexes.Item(0).X)
                                     Next
