@@ -189,11 +189,14 @@ Namespace OutputTests
 
         ''' <summary>
         ''' A system diagram of three systems, the first two UX 1600 units of two columns each, takes two
-        ''' blocks in its pipe size table: the height measured before the table is drawn, as the page
-        ''' measures it, is the height drawn.
+        ''' blocks in each of its tables: the height measured before a table is drawn, as the page
+        ''' measures it, is the height drawn. The third system's extra outdoor units have their row in the
+        ''' second block only.
         ''' </summary>
-        <Fact>
-        Public Sub APipeSizeTableOfUx1600SystemsIsMeasuredAsHighAsItIsDrawn()
+        <Theory>
+        <InlineData("SetTubingSize")>
+        <InlineData("SetJointType")>
+        Public Sub ATableOfUx1600SystemsIsMeasuredAsHighAsItIsDrawn(table As String)
             Dim root As New JapaneseRoot()
             Dim systems As TubingSystems = root.ActiveDocument.TubingSystems
             Dim third As TubingSystem = systems.Add("A-3", DrawingModeKeys.系統図)
@@ -201,13 +204,16 @@ Namespace OutputTests
             third.OutdoorUnits.ItemAt(0).MasterDivision = third.OutdoorUnits.ItemAt(0).Master.Division
             third.IndoorUnits.Add().Master = systems.ItemAt(0).IndoorUnits.ItemAt(0).Master
             third.IndoorUnits.ItemAt(0).MasterDivision = third.IndoorUnits.ItemAt(0).Master.Division
+            For k As Integer = 1 To 2
+                third.OutdoorUnits.Add().Master = third.OutdoorUnits.ItemAt(0).Master
+            Next
             Dim division As FixedOutdoorUnitDivision = third.OutdoorUnitDivision
             Dim groupKey As OutdoorUnitGroupKeys = division.GroupKey
             division.GroupKey = OutdoorUnitGroupKeys.PAC_UX4_設備用
             Try
                 ' Each half of the two UX 1600 systems has one tube of a master; the third system has none.
                 For Each ts As TubingSystem In {systems.ItemAt(0), systems.ItemAt(1)}
-                    ts.SetOutdoorUnit = New FixedOutdoorUnit(Nothing, 1) With {.UnitSize = 1600}
+                    ts.SetOutdoorUnit = New FixedOutdoorUnit(Nothing, 1) With {.UnitSize = 1600, .Division = division}
                     For Each half As Tubes In {ts.Eq1600Tubes1, ts.Eq1600Tubes2}
                         half.Add(1)
                         half(1).BaseMaster = FixedDatas.Tubes.Cast(Of FixedTube)().First()
@@ -230,9 +236,11 @@ Namespace OutputTests
                     Dim bounds As New Rectangle(0, 0, 820, 1200)
                     Dim e As New PrintPageEventArgs(g, bounds, bounds, New PageSettings())
 
-                    Dim measured As Single = document.SetTubingSize(e, True)
+                    Dim method As Reflection.MethodInfo = GetType(PrintSystemDiagram).GetMethod(table, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
 
-                    Assert.Equal(measured, document.SetTubingSize(e, False))
+                    Dim measured As Single = CSng(method.Invoke(document, {e, True}))
+
+                    Assert.Equal(measured, CSng(method.Invoke(document, {e, False})))
                 End Using
             Finally
                 division.GroupKey = groupKey
