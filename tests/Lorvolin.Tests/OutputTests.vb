@@ -190,11 +190,12 @@ Namespace OutputTests
         ''' <summary>
         ''' A system diagram of three systems, the first two UX 1600 units of two columns each, takes two
         ''' blocks in each of its tables: the height measured before a table is drawn, as the page
-        ''' measures it, is the height drawn. The third system's extra outdoor units have their row in the
-        ''' second block only.
+        ''' measures it, is the height drawn. The third system's rows (a third outdoor unit, a length
+        ''' check) stand only in the second block.
         ''' </summary>
         <Theory>
         <InlineData("SetTubingSize")>
+        <InlineData("SetRefrigerantTubingLength")>
         <InlineData("SetJointType")>
         Public Sub ATableOfUx1600SystemsIsMeasuredAsHighAsItIsDrawn(table As String)
             Dim root As New JapaneseRoot()
@@ -207,6 +208,7 @@ Namespace OutputTests
             For k As Integer = 1 To 2
                 third.OutdoorUnits.Add().Master = third.OutdoorUnits.ItemAt(0).Master
             Next
+            third.LengthCheckItems.Add(TubingLengthCheckItemKeys.総和長, New PpgGlobalModule.TubingLengthCheckItem(TubingLengthCheckItemKeys.総和長))
             Dim division As FixedOutdoorUnitDivision = third.OutdoorUnitDivision
             Dim groupKey As OutdoorUnitGroupKeys = division.GroupKey
             division.GroupKey = OutdoorUnitGroupKeys.PAC_UX4_設備用
