@@ -190,13 +190,14 @@ Namespace OutputTests
         ''' <summary>
         ''' A system diagram of three systems, the first two UX 1600 units of two columns each, takes two
         ''' blocks in each of its tables: the height measured before a table is drawn, as the page
-        ''' measures it, is the height drawn. The third system's rows (a third outdoor unit, a length
-        ''' check) stand only in the second block.
+        ''' measures it, is the height drawn. The third system's rows (a third outdoor unit, a second
+        ''' indoor model, a length check) stand only in the second block.
         ''' </summary>
         <Theory>
         <InlineData("SetTubingSize")>
         <InlineData("SetRefrigerantTubingLength")>
         <InlineData("SetJointType")>
+        <InlineData("SetUnitList")>
         Public Sub ATableOfUx1600SystemsIsMeasuredAsHighAsItIsDrawn(table As String)
             Dim root As New JapaneseRoot()
             Dim systems As TubingSystems = root.ActiveDocument.TubingSystems
@@ -208,6 +209,9 @@ Namespace OutputTests
             For k As Integer = 1 To 2
                 third.OutdoorUnits.Add().Master = third.OutdoorUnits.ItemAt(0).Master
             Next
+            third.IndoorUnits.Add().Master = FixedDatas.IndoorUnits.Cast(Of FixedIndoorUnit)().First(
+                Function(u) u IsNot third.IndoorUnits.ItemAt(0).Master AndAlso u.Division.OutdoorUnitDivisions.ContainsKey(third.OutdoorUnits.ItemAt(0).Master.DivisionKey))
+            third.IndoorUnits.ItemAt(1).MasterDivision = third.IndoorUnits.ItemAt(1).Master.Division
             third.LengthCheckItems.Add(TubingLengthCheckItemKeys.総和長, New PpgGlobalModule.TubingLengthCheckItem(TubingLengthCheckItemKeys.総和長))
             Dim division As FixedOutdoorUnitDivision = third.OutdoorUnitDivision
             Dim groupKey As OutdoorUnitGroupKeys = division.GroupKey
