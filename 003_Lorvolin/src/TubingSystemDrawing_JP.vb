@@ -119,7 +119,7 @@ Partial Public Class TubingSystemDrawing_JP
         Next
 
         'for multi_V_IV
-        If _tubingSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.MultiVIV_Series Then
+        If _tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso _tubingSystem.OutdoorUnitDivision.GroupKey = PpgGlobalModule.OutdoorUnitGroupKeys.MultiVIV_Series Then
             ' This only applies when the system has exactly four indoor units.
             If _tubingSystem.IndoorUnits.Count = 4 Then
                 '氷蓄熱システムの1室内機分岐チューブを見つる
@@ -200,7 +200,7 @@ Partial Public Class TubingSystemDrawing_JP
         For Each tripleBranch As DocumentObjects.TripleBranch In _tubingSystem.TripleBranches
             If triple Is Nothing Then
                 For Each fixedBranch In FixedDataObjects.FixedDatas.Branches
-                    If fixedBranch.GroupKey = _tubingSystem.OutdoorUnitDivision.BranchGroupKey AndAlso fixedBranch.IsTriple Then
+                    If _tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso fixedBranch.GroupKey = _tubingSystem.OutdoorUnitDivision.BranchGroupKey AndAlso fixedBranch.IsTriple Then
                         triple = fixedBranch
                         Exit For
                     End If
