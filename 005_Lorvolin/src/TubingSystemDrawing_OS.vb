@@ -134,7 +134,7 @@ Public Class TubingSystemDrawing_OS
                 End If
             Next
             'VRF20の一部システムについては片方室内機だけからしか選択してこないため逆方向にも流す
-            If _tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.VRF20_Sys_P22_28_Cassette3way Then
+            If _tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso _tubingSystem.OutdoorUnitDivision.GroupKey = OutdoorUnitGroupKeys.VRF20_Sys_P22_28_Cassette3way Then
                 If _tubingSystem.IndoorUnits.Count = 4 Then
                     Dim iceTankIndoorUnit As FixedDataObjects.FixedTube = Nothing
                     For Each unit As DocumentObjects.IceThermalStorageUnit In _tubingSystem.IceThermalStorageUnits
@@ -209,7 +209,7 @@ Public Class TubingSystemDrawing_OS
             For Each tr As TripleBranch In _tubingSystem.TripleBranches
                 If trmaster Is Nothing Then
                     For Each trm As FixedBranch In FixedDatas.Branches
-                        If trm.GroupKey = _tubingSystem.OutdoorUnitDivision.BranchGroupKey AndAlso trm.IsTriple Then
+                        If _tubingSystem.OutdoorUnitDivision IsNot Nothing AndAlso trm.GroupKey = _tubingSystem.OutdoorUnitDivision.BranchGroupKey AndAlso trm.IsTriple Then
                             trmaster = trm
                             Exit For
                         End If
