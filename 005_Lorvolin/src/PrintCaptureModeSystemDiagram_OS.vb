@@ -152,7 +152,9 @@ Public Class PrintCaptureModeSystemDiagram_OS : Inherits PrintObjects.PrintCaptu
                         End If
                     End If
                 End If
+                row += 1
             Next
+            row = tA
 
             ' This collects every distinct tube size used by the block's non-RBC systems, from
             ' both HR box between-tubes and plain tubes. SortedList orders the rows by
