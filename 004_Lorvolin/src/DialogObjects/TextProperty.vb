@@ -444,7 +444,7 @@ Partial Friend Class TextProperty
 
                     'テキスト色
                     If Me._colorVarious = False Then
-                        textShape.TextColor = colorSamplePictureBox.BackColor
+                        textShape.TextColor = If(colorSamplePictureBox.BackColor.Name = "White", Color.FromArgb(255, 254, 255, 255), colorSamplePictureBox.BackColor) ' the same substitute for white as above
                     End If
 
                     'コメント種別
@@ -483,7 +483,7 @@ Partial Friend Class TextProperty
 
                     'テキスト色
                     If Me._colorVarious = False Then
-                        textShape.TextColor = colorSamplePictureBox.BackColor
+                        textShape.TextColor = If(colorSamplePictureBox.BackColor.Name = "White", Color.FromArgb(255, 254, 255, 255), colorSamplePictureBox.BackColor) ' the same substitute for white as above
                     End If
 
                     'コメント種別
