@@ -51,7 +51,7 @@ Namespace DocumentObjects
                 ' nth configured unit is compared with the nth unit from the left. The first Key
                 ' mismatch stops with a warning.
                 For i As Integer = 1 To If(blsOuIndexError, 0, _ts.SetOutdoorUnit.SetOutdoorUnits.Count)
-                    If CType(_ts.SetOutdoorUnit.SetOutdoorUnits(i), Lorvolin.FixedDataObjects.FixedOutdoorUnit).Key _
+                    If index >= OUSortedList.Count OrElse CType(_ts.SetOutdoorUnit.SetOutdoorUnits(i), Lorvolin.FixedDataObjects.FixedOutdoorUnit).Key _
                         <> OUSortedList.Values(index).Key Then
                         blsOuIndexError = True
                         Exit For
