@@ -281,6 +281,24 @@ Namespace PlanModeTests
             Assert.Equal(before, after)
         End Sub
 
+        <Fact>
+        Public Sub TheFloorManagersOkRebuildsASolenoidValveOnItsFloorPageOnce()
+            Dim valveShapes As Integer
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   s.Menu("toolAutoTubingMenuItem")
+                                   ' A valve as the toolbox adds it on the active floor.
+                                   Dim valve As SolenoidValve = s.System.SolenoidValves.Add()
+                                   valve.Floor = s.System.ActiveFloor
+                                   valve.Shape = s.Wrapper.SpgAddSdoImageShape(s.System.ActiveFloor.Page.Shapes, New SdoPoint(5000, 7000), "solenoid_valve", ObjectTypeKeys.電磁弁, ReservedLayerKeys.Accessories)
+                                   valve.Shape.Tag = valve
+                                   s.Menu("editFloorManagerMenuItem")
+                                   valveShapes = s.System.ActiveFloor.Page.Shapes.Cast(Of SdoShape)().Count(Function(shape) shape.Tag Is valve)
+                               End Sub)
+
+            Assert.Equal(1, valveShapes)
+        End Sub
+
         ''' <summary>Each shape the active floor page draws over a unit or on the branch information layer: its type, layer and bounds.</summary>
         Private Shared Function OverUnits(ByVal s As JapaneseSession) As List(Of String)
             Dim units As List(Of SdoRectRegion) = s.System.OutdoorUnits.Cast(Of OutdoorUnit)().Select(Function(u) u.Shape.RectRegion).Concat(

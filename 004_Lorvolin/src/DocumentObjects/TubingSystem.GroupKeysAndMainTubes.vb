@@ -386,6 +386,8 @@ Namespace DocumentObjects
                             Dim oldShape As SdoShape = SV.Shape
                             SV.Shape = newTubeFlr.Page.Shapes.AddImage(oldShape.Pin, oldShape.RectRegion.ToSize, DirectCast(oldShape, SdoImageShape).Image, oldShape.LayerKey)
                             SV.Shape.Import(oldShape)
+                            ' oldShape is the image the loop above made on this page; only its copy stays.
+                            newTubeFlr.Page.Shapes.Remove(oldShape, False)
                         End If
                     Next
 
