@@ -1500,12 +1500,13 @@ Namespace DocumentObjects
                                                 Dim tempSolenoidValve As CompoundSolenoidValve = CType(tempSolenoidValveShapeSdo.Tag, CompoundSolenoidValve)
 
                                                 t.InItems.Add(tempSolenoidValve)
-                                                ' Port 0 and port 1 both continue from port 0. A
-                                                ' match on any other port leaves p3 where it was.
+                                                ' Port 0 and port 1 each continue from the other
+                                                ' 3-way port. A match on any other port leaves p3
+                                                ' where it was.
                                                 If tempSolenoidValveShapeFunctionPointNo = 1 Then
                                                     p3 = tempSolenoidValveShapeSdo.FunctionPoints(0).Location
                                                 ElseIf tempSolenoidValveShapeFunctionPointNo = 0 Then
-                                                    p3 = tempSolenoidValveShapeSdo.FunctionPoints(0).Location
+                                                    p3 = tempSolenoidValveShapeSdo.FunctionPoints(1).Location
                                                 End If
 
                                                 Dim tempSolenoidValveLineSdo As SdoShape = psw.SearchSdoPolylineShapeByVertex(_tubingSystem.SdoPage, p3, PpgGlobalModule.ReservedLayerKeys.RefrigerantTubing, Nothing, Nothing)
@@ -1799,7 +1800,7 @@ Namespace DocumentObjects
                                                         If csvFunctionPointNo = 1 Then
                                                             newPoint = csvShape.FunctionPoints(0).Location
                                                         ElseIf csvFunctionPointNo = 0 Then
-                                                            newPoint = csvShape.FunctionPoints(0).Location
+                                                            newPoint = csvShape.FunctionPoints(1).Location
                                                         ElseIf csvFunctionPointNo >= 2 And csvFunctionPointNo <= 4 Then
                                                             restartSearch = True
                                                             Exit For
