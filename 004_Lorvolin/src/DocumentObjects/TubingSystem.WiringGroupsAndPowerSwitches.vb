@@ -549,12 +549,13 @@ Namespace DocumentObjects
 
             Dim z3 As Integer = 0
             ' Leak current comes from the first row whose Capacity is strictly above the chosen
-            ' ELB capacity, and is appended as "/<n>mA", e.g. "3P30A/30mA".
+            ' ELB capacity, else the last row, and is appended as "/<n>mA", e.g. "3P30A/30mA".
             For z3 = 1 To Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyELBLeakCurrent.Count()
                 If Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyELBLeakCurrent(z3).Capacity > Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyELBCapacity(z1).ELBCapa(z2 - 1) Then
                     Exit For
                 End If
             Next
+            If z3 > Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyELBLeakCurrent.Count() Then z3 = Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyELBLeakCurrent.Count()
             ps.ELBText &= "/" & Lorvolin.FixedDataObjects.FixedDatas.PowerSupplyELBLeakCurrent(z3).LeakElectricCurrent.ToString() & "mA"
 
         End Sub
