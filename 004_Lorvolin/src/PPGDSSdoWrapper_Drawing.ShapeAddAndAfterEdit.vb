@@ -38,7 +38,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ' object of the same kind as that mode.
                 polyNew = SpgAddSdoPolylineShape(shapes)
 
-                ' The add of the new shape and the delete of the original are recorded before the
+                ' The add of the new shape and the edit of the original are recorded before the
                 ' original's vertices are rewritten. Both are skipped when undoCancel is True.
                 If undoCancel = False Then
                     undo.AddShape(SdoUndoActionTypes.Add, polyNew.Key, False, False)
@@ -59,7 +59,7 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 polyNew.Refresh()
 
                 If undoCancel = False Then
-                    undo.AddShape(SdoUndoActionTypes.Delete, polyline.Key, False, False)
+                    undo.AddShape(SdoUndoActionTypes.Edit, polyline.Key, False, False)
                 End If
 
                 'Vertexの配置を元に戻す

@@ -121,6 +121,39 @@ Namespace PlanModeTests
             Assert.Same(tube, indoor.InItems(0))
         End Sub
 
+        ''' <summary>
+        ''' A tube drawn by hand from the second indoor unit to the middle of the first unit's tube splits
+        ''' that tube there; undone, the page holds the first tube whole again. (The split recorded the
+        ''' tube it shortened as deleted, so the undo added it a second time under its key and threw.)
+        ''' </summary>
+        <Fact>
+        Public Sub ABranchDrawnToTheMiddleOfAPlanTubeIsUndoneToTheWholeTube()
+            Dim tubes As New List(Of String)
+            PlanSession.Run(2, Sub(s)
+                                   PlanSession.PlaceUnits(s, 2)
+                                   Dim ou As OutdoorUnit = s.System.OutdoorUnits.ItemAt(0), iu0 As IndoorUnit = s.System.IndoorUnits.ItemAt(0), iu1 As IndoorUnit = s.System.IndoorUnits.ItemAt(1)
+                                   Dim shown As Func(Of String) = Function() String.Join(" ", s.System.Tubes.Cast(Of Tube)().Select(Function(t) String.Join(";", Enumerable.Range(0, t.Shape.Vertexes.Count).Select(Function(k) CInt(t.Shape.Vertexes.Item(k).X) & "," & CInt(t.Shape.Vertexes.Item(k).Y)))))
+                                   For Each line As Integer In {0, 1}
+                                       Dim v As SdoPointCollection = If(line = 0, Nothing, s.System.Tubes.ItemAt(0).Shape.Vertexes)
+                                       ' The second line ends on the first tube's upright run, 30 % of the way down.
+                                       Dim points As SdoPoint() = If(line = 0, {ou.Shape.Pin, New SdoPoint(ou.Shape.Pin.X, iu0.Shape.Pin.Y), iu0.Shape.Pin},
+                                                                     {iu1.Shape.Pin, New SdoPoint(iu1.Shape.Pin.X, v.Item(0).Y * 0.3 + v.Item(1).Y * 0.7), New SdoPoint(v.Item(0).X, v.Item(0).Y * 0.3 + v.Item(1).Y * 0.7)})
+                                       s.Menu("editInputFreeAngleLineMenuItem")
+                                       For Each at As SdoPoint In points
+                                           s.Click(at)
+                                       Next
+                                       s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
+                                       tubes.Add(shown())
+                                   Next
+                                   ' The page's own undo, as Edit > Undo runs it.
+                                   s.Page.Undo()
+                                   tubes.Add(shown())
+                               End Sub)
+
+            Assert.Equal(3, tubes(1).Split(" "c).Length)
+            Assert.Equal(tubes(0), tubes(2))
+        End Sub
+
         <Fact>
         Public Sub AutomaticTubingJoinsUnitsOnTwoFloorsThroughAPairOfRisers()
             Dim risers As New List(Of String), fed As New List(Of Boolean), linked As New List(Of Boolean)
