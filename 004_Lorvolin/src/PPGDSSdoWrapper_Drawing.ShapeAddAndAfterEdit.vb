@@ -38,12 +38,6 @@ Partial Public Class PPGDSSdoWrapper_Drawing
                 ' object of the same kind as that mode.
                 polyNew = SpgAddSdoPolylineShape(shapes)
 
-                ' The add of the new shape and the edit of the original are recorded before the
-                ' original's vertices are rewritten. Both are skipped when undoCancel is True.
-                If undoCancel = False Then
-                    undo.AddShape(SdoUndoActionTypes.Add, polyNew.Key, False, False)
-                End If
-
                 ' On a vertex, that vertex is shared as the end of the first piece and the start
                 ' of the second; otherwise splitPt itself is added to both pieces.
                 If onVertex = True Then
@@ -58,7 +52,11 @@ Partial Public Class PPGDSSdoWrapper_Drawing
 
                 polyNew.Refresh()
 
+                ' The add of the new shape, once it holds its vertices (a redo puts it back as
+                ' recorded), and the edit of the original are recorded before the original's
+                ' vertices are rewritten. Both are skipped when undoCancel is True.
                 If undoCancel = False Then
+                    undo.AddShape(SdoUndoActionTypes.Add, polyNew.Key, False, False)
                     undo.AddShape(SdoUndoActionTypes.Edit, polyline.Key, False, False)
                 End If
 

@@ -125,14 +125,16 @@ Namespace PlanModeTests
         ''' A tube drawn by hand from the second indoor unit to the middle of the first unit's tube splits
         ''' that tube there; undone, the page holds the first tube whole again. (The split recorded the
         ''' tube it shortened as deleted, so the undo added it a second time under its key and threw.)
+        ''' Redone, both pieces are back as split. (The piece split off was recorded before it had its
+        ''' vertices, and came back empty.)
         ''' </summary>
         <Fact>
-        Public Sub ABranchDrawnToTheMiddleOfAPlanTubeIsUndoneToTheWholeTube()
+        Public Sub ABranchDrawnToTheMiddleOfAPlanTubeIsUndoneToTheWholeTubeAndRedoneToItsPieces()
             Dim tubes As New List(Of String)
             PlanSession.Run(2, Sub(s)
                                    PlanSession.PlaceUnits(s, 2)
                                    Dim ou As OutdoorUnit = s.System.OutdoorUnits.ItemAt(0), iu0 As IndoorUnit = s.System.IndoorUnits.ItemAt(0), iu1 As IndoorUnit = s.System.IndoorUnits.ItemAt(1)
-                                   Dim shown As Func(Of String) = Function() String.Join(" ", s.System.Tubes.Cast(Of Tube)().Select(Function(t) String.Join(";", Enumerable.Range(0, t.Shape.Vertexes.Count).Select(Function(k) CInt(t.Shape.Vertexes.Item(k).X) & "," & CInt(t.Shape.Vertexes.Item(k).Y)))))
+                                   Dim shown As Func(Of String) = Function() String.Join(" ", s.System.Tubes.Cast(Of Tube)().OrderBy(Function(t) t.Shape.Key).Select(Function(t) String.Join(";", Enumerable.Range(0, t.Shape.Vertexes.Count).Select(Function(k) CInt(t.Shape.Vertexes.Item(k).X) & "," & CInt(t.Shape.Vertexes.Item(k).Y)))))
                                    For Each line As Integer In {0, 1}
                                        Dim v As SdoPointCollection = If(line = 0, Nothing, s.System.Tubes.ItemAt(0).Shape.Vertexes)
                                        ' The second line ends on the first tube's upright run, 30 % of the way down.
@@ -145,13 +147,16 @@ Namespace PlanModeTests
                                        s.Page._windowPictureBox_PreviewKeyDown(Nothing, New PreviewKeyDownEventArgs(Keys.Enter))
                                        tubes.Add(shown())
                                    Next
-                                   ' The page's own undo, as Edit > Undo runs it.
+                                   ' The page's own undo and redo, as Edit > Undo and Redo run them.
                                    s.Page.Undo()
+                                   tubes.Add(shown())
+                                   s.Page.Redo()
                                    tubes.Add(shown())
                                End Sub)
 
             Assert.Equal(3, tubes(1).Split(" "c).Length)
             Assert.Equal(tubes(0), tubes(2))
+            Assert.Equal(tubes(1), tubes(3))
         End Sub
 
         <Fact>
