@@ -508,9 +508,6 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
                 '配管の分岐
                 Dim polyline2 As SdoPolylineShape = SpgAddSdoPolylineShape(shapes, ppg.InputModeTypes.None, 0)
 
-
-                If Not undoCancel Then undo.AddShape(SdoUndoActionTypes.Add, polyline2.Key)
-
                 ' On a vertex that vertex is shared by both pieces; otherwise splitPt is added to
                 ' both. A-B-C-D split at P on B-C gives A-B-P and P-C-D; split at C gives A-B-C
                 ' and C-D.
@@ -525,6 +522,8 @@ Partial Public Class PPGDSSdoWrapper : Inherits SdoWrapperBase
                 Next
                 polyline2.Refresh()
 
+                ' The new piece is recorded once it holds its vertices, as a redo puts it back as recorded.
+                If Not undoCancel Then undo.AddShape(SdoUndoActionTypes.Add, polyline2.Key)
                 If Not undoCancel Then undo.AddShape(SdoUndoActionTypes.Edit, polyline.Key)
 
                 polyline.Vertexes.Clear()

@@ -56,6 +56,31 @@ Namespace DrawingJobsTests
             Next
         End Sub
 
+        ''' <summary>
+        ''' A tube drawn from the second indoor unit to the middle of the first unit's tube splits that tube
+        ''' there; undone and redone, both pieces are back as split. (The piece split off was recorded
+        ''' before it had its vertices, and came back empty.)
+        ''' </summary>
+        <Fact>
+        Public Sub ABranchDrawnToTheMiddleOfATubeIsRedoneToItsPieces()
+            Dim tubes As New List(Of String)
+            JapaneseSession.Run(Sub(s)
+                                    s.PlaceSystem(2)
+                                    s.DrawLine(OutdoorAt, IndoorAt(0))
+                                    ' Zoomed in, the line's last click lands on the tube.
+                                    s.Page.ZoomArea(New SdoRectRegion(200, 300, 800, 700))
+                                    s.DrawLine(IndoorAt(1), New SdoPoint(700, 500), New SdoPoint(300, 500))
+                                    ' The page's own undo and redo, as Edit > Undo and Redo run them.
+                                    For Each [step] As Action In {Sub() Return, AddressOf s.Page.Undo, AddressOf s.Page.Redo}
+                                        [step]()
+                                        tubes.Add(String.Join(" ", s.System.Tubes.Cast(Of Tube)().OrderBy(Function(t) t.Shape.Key).Select(Function(t) String.Join(";", Enumerable.Range(0, t.Shape.Vertexes.Count).Select(Function(k) t.Shape.Vertexes.Item(k).X & "," & t.Shape.Vertexes.Item(k).Y)))))
+                                    Next
+                                End Sub)
+
+            Assert.Equal(3, tubes(0).Split(" "c).Length)
+            Assert.Equal(tubes(0), tubes(2))
+        End Sub
+
         <Fact>
         Public Sub AnOverLongTubeRaisesItsErrorInTheListAndShorteningItClearsIt()
             Dim listed As New List(Of Integer)
