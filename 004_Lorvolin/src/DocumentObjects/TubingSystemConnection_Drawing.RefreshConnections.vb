@@ -1940,7 +1940,7 @@ Namespace DocumentObjects
                                                         End If
                                                     Else
                                                         If _tubingSystem.InMainTube.OutItems.Count > 0 AndAlso TypeOf _tubingSystem.InMainTube.OutItems.Item(0) Is Riser Then
-                                                            pointS = If(DirectCast(_tubingSystem.OutMainTube.InItems.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), Riser).Shape.Pin.Identical(_tubingSystem.OutMainTube.Shape.Vertexes.Item(0)), _tubingSystem.OutMainTube.Shape.Vertexes.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), _tubingSystem.OutMainTube.Shape.Vertexes.Item(0))
+                                                            pointS = If(DirectCast(_tubingSystem.OutMainTube.InItems.Item(0), Riser).Shape.Pin.Identical(_tubingSystem.OutMainTube.Shape.Vertexes.Item(0)), _tubingSystem.OutMainTube.Shape.Vertexes.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1), _tubingSystem.OutMainTube.Shape.Vertexes.Item(0))
                                                         Else
                                                             pointS = _tubingSystem.InMainTube.Shape.Vertexes.Item(0)
                                                         End If
@@ -2200,7 +2200,7 @@ Namespace DocumentObjects
                                                                 End If
                                                                 f = True
                                                             ElseIf _tubingSystem.InMainTube.Shape.Vertexes.Item(_tubingSystem.InMainTube.Shape.Vertexes.Count - 1).Equals(DirectCast(_tubingSystem.InMainTube.InItems.Item(0), OutdoorUnit).Shape.Pin) Then
-                                                                If TypeOf _tubingSystem.InMainTube.OutItems.Item(_tubingSystem.InMainTube.Shape.Vertexes.Count - 1) Is Riser Then
+                                                                If TypeOf _tubingSystem.InMainTube.OutItems.Item(0) Is Riser Then
                                                                     If _tubingSystem.OutMainTube.Shape.Vertexes.Item(0).Equals(DirectCast(_tubingSystem.OutMainTube.InItems.Item(0), OutdoorUnit).Shape.Pin) Then
                                                                         p = _tubingSystem.OutMainTube.Shape.Vertexes.Item(_tubingSystem.OutMainTube.Shape.Vertexes.Count - 1)
                                                                     Else
